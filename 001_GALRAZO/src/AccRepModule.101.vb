@@ -9,8 +9,8 @@ Partial Public Class AccRepModule
         ' rebuilding it. ReportReload stays True here, so later calls keep stopping until the box
         ' is cleared.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
 
             Application.DoEvents()
@@ -32,7 +32,7 @@ Partial Public Class AccRepModule
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            Call ReportHelper.ReportFormatCreator(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            Call ReportFormatCreator(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             Dim RS1, RS2, RS3 As Recordset
             RS2 = New Recordset
@@ -44,32 +44,32 @@ Partial Public Class AccRepModule
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
-            Call ReportHelper.ApplyColumnWidths("monthlyAccCloseal", MastList)
+            Call ApplyColumnWidths("monthlyAccCloseal", MastList)
 
             Dim a(10) As String
-            Call ReportHelper.ReportFormatCreator(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            Call ReportFormatCreator(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             Dim d2 As Date
             Dim c As String = ""
-            d2 = ReportHelper.ReportState.Comp_BooksFrom_Roman
+            d2 = ReportState.Comp_BooksFrom_Roman
 
             For i1 As Integer = 0 To 11
-                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+                If ReportState.Comp_CompanyDateType = DateFormatTag Then
 
-                    If ReportFilters(1) = ReportHelper.Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
-                        If Database.ActiveModel = "Acc_Model" Then
+                    If ReportFilters(1) = Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
+                        If DatabaseHandles.ActiveModel = "Acc_Model" Then
                             ' Acc_Model takes # around date literals, and any other model takes
                             ' quotes.
-                            c = "dated < #" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MMM-yyyy") & "# "
+                            c = "dated < #" & Format(CDate(CheckDateFormate(ReportFilters(1))), "dd-MMM-yyyy") & "# "
                         Else
-                            c = "dated < '" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "' "
+                            c = "dated < '" & Format(CDate(CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "' "
                         End If
                         Exit For
                     End If
                 Else
 
                     If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, i1, d2)), False) Then
-                        If Database.ActiveModel = "Acc_Model" Then
+                        If DatabaseHandles.ActiveModel = "Acc_Model" Then
                             c = "dated < #" & Format(DateAdd(DateInterval.Month, i1, d2), "MM\/dd\/yyyy") & "# "
                         Else
                             c = "dated < '" & Format(DateAdd(DateInterval.Month, i1, d2), "yyyyMMdd") & "' "
@@ -86,19 +86,19 @@ Partial Public Class AccRepModule
 
             rat = "Select code,v12 from master1 where code in (select code from master1 where mastertype=2 and (name='" & AccName & "' or alias='" & AccName & "' ))"
 
-            RS2 = AppContext.QueryExecutor2.RunSqlQueryReturn(rat, 1)
+            RS2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(rat, 1)
             RS3 = New Recordset
 
             Dim sef As String
 
             sef = "Select mastercode1,sum(v3) as bal from tran2 where mastercode1 in (select code from master1 where mastertype=2 and (name='" & AccName & "' or alias='" & AccName & "' )) and " & c & " group by mastercode1"
-            RS3 = AppContext.QueryExecutor2.RunSqlQueryReturn(sef, 1)
+            RS3 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(sef, 1)
 
             ' When nothing was posted before the start month, or the sum is null, the opening
             ' amount is 0.
             If RS3.RecordCount > 0 Then
                 If Not IsDBNull(RS3.Fields("bal").Value) Then
-                    hold_opening = NumberFormatter.FormatAmount2(CDbl(RS3.Fields("bal").Value), AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                    hold_opening = NumberToWords.FormatAmount2(CDbl(RS3.Fields("bal").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                 Else
                     hold_opening = 0
                 End If
@@ -116,7 +116,7 @@ Partial Public Class AccRepModule
 
             ' The header opening balance is v12 plus the postings before the start month, the
             ' same value that seeds the running balance.
-            Lbl_Header5.Text = "Opening Bal : " & ReportHelper.ReportBalance(CDbl(holdVar2) + CDbl(hold_opening), Label11)
+            Lbl_Header5.Text = "Opening Bal : " & ReportBalance(CDbl(holdVar2) + CDbl(hold_opening), Label11)
 
             Dim d1 As String = ""
             Dim d4 As String = ""
@@ -126,20 +126,20 @@ Partial Public Class AccRepModule
             ' Only the twelve months from the books start date are searched, so d1 and d4 fall
             ' within one year. Grouping by month number alone then never merges two years.
             For i1 As Integer = 0 To 11
-                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+                If ReportState.Comp_CompanyDateType = DateFormatTag Then
 
-                    If ReportFilters(1) = ReportHelper.Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
-                        If Database.ActiveModel = "Acc_Model" Then
-                            d1 = "dated >= #" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MMM-yyyy") & "# "
+                    If ReportFilters(1) = Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
+                        If DatabaseHandles.ActiveModel = "Acc_Model" Then
+                            d1 = "dated >= #" & Format(CDate(CheckDateFormate(ReportFilters(1))), "dd-MMM-yyyy") & "# "
                         Else
-                            d1 = "dated >= '" & Format(CDate(ReportHelper.CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "' "
+                            d1 = "dated >= '" & Format(CDate(CheckDateFormate(ReportFilters(1))), "dd-MM-yyyy") & "' "
                         End If
                         Exit For
                     End If
                 Else
 
                     If ReportFilters(1) = MonthName(Month(DateAdd(DateInterval.Month, i1, d2)), False) Then
-                        If Database.ActiveModel = "Acc_Model" Then
+                        If DatabaseHandles.ActiveModel = "Acc_Model" Then
                             d1 = " dated >= #" & Format(DateAdd(DateInterval.Month, i1, d2), "MM\/dd\/yyyy") & "# "
                         Else
                             d1 = " dated >= '" & Format(DateAdd(DateInterval.Month, i1, d2), "yyyyMMdd") & "' "
@@ -154,20 +154,20 @@ Partial Public Class AccRepModule
             ' start month, so the range is half-open. Example: books from April, start June, end
             ' August gives i1 = 2 and 4, so dated >= 1 June and dated < 1 September.
             For i1 As Integer = 0 To 11
-                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+                If ReportState.Comp_CompanyDateType = DateFormatTag Then
 
-                    If ReportFilters(2) = ReportHelper.Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
-                        If Database.ActiveModel = "Acc_Model" Then
-                            d4 = "dated < #" & Format(CDate(ReportHelper.CheckEndDateFormate(ReportFilters(2))), "dd-MMM-yyyy") & "# "
+                    If ReportFilters(2) = Get_Month(Month(DateAdd(DateInterval.Month, i1, d2))) Then
+                        If DatabaseHandles.ActiveModel = "Acc_Model" Then
+                            d4 = "dated < #" & Format(CDate(CheckEndDateFormate(ReportFilters(2))), "dd-MMM-yyyy") & "# "
                         Else
-                            d4 = "dated < '" & Format(CDate(ReportHelper.CheckEndDateFormate(ReportFilters(2))), "dd-MM-yyyy") & "' "
+                            d4 = "dated < '" & Format(CDate(CheckEndDateFormate(ReportFilters(2))), "dd-MM-yyyy") & "' "
                         End If
                         Exit For
                     End If
                 Else
 
                     If ReportFilters(2) = MonthName(Month(DateAdd(DateInterval.Month, i1, d2)), False) Then
-                        If Database.ActiveModel = "Acc_Model" Then
+                        If DatabaseHandles.ActiveModel = "Acc_Model" Then
                             d4 = " dated < #" & Format(DateAdd(DateInterval.Month, i1 + 1, d2), "MM\/dd\/yyyy") & "# "
                         Else
                             d4 = " dated < '" & Format(DateAdd(DateInterval.Month, i1 + 1, d2), "yyyyMMdd") & "' "
@@ -192,22 +192,22 @@ Partial Public Class AccRepModule
 
             SQLQuery = SQLQuery & " GROUP BY month(dated), mastercode1, dated ) as v group by m,mastercode1"
 
-            RS1 = AppContext.QueryExecutor2.RunSqlQueryReturn(SQLQuery, 1)
+            RS1 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SQLQuery, 1)
 
             Dim LSec As Object
             itmcnt2 = 1
             TotalRate = 0
-            ReportHelper.ProgressCounter = 1
+            ProgressCounter = 1
 
             Do While Not RS1.EOF
 
                 ' Leaving here skips the cleanup below, so the progress bar and flags stay as they
                 ' are.
-                If ReportHelper.ReportState.reportAbort Then Exit Sub
+                If ReportState.reportAbort Then Exit Sub
 
                 ' The counter starts at 1, so with 4 rows the bar shows 25, 50, 75 and 100.
-                PrgressBar.Value = CInt(ReportHelper.ProgressCounter / RS1.RecordCount * 100)
-                ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                PrgressBar.Value = CInt(ProgressCounter / RS1.RecordCount * 100)
+                ProgressCounter = ProgressCounter + 1
 
                 ' The array a is reused for every row, so each shown slot is cleared first.
                 a(0) = ""   ''month
@@ -217,7 +217,7 @@ Partial Public Class AccRepModule
                 a(4) = ""   '' Blank.
 
                 If Not IsDBNull(RS1.Fields("balance").Value) Then
-                    LSec = NumberFormatter.FormatAmount2(CDbl(RS1.Fields("balance").Value), AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                    LSec = NumberToWords.FormatAmount2(CDbl(RS1.Fields("balance").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                 Else
                     LSec = 0
                 End If
@@ -237,64 +237,64 @@ Partial Public Class AccRepModule
                 End If
 
 
-                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                    a(0) = ReportHelper.Get_Month(CInt(RS1.Fields(0).Value))
+                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                    a(0) = Get_Month(CInt(RS1.Fields(0).Value))
                 Else
-                    a(0) = ReportHelper.GetMonthName(CInt(RS1.Fields(0).Value), False)
+                    a(0) = GetMonthName(CInt(RS1.Fields(0).Value), False)
                 End If
 
                 If Not IsDBNull(RS1.Fields("dr").Value) Then
                     ' Debits are stored as negative v3, so they are negated to show as positive
                     ' amounts.
-                    a(1) = NumberFormatter.FormatAmount2(RS1.Fields("dr").Value * -1, 2)
+                    a(1) = NumberToWords.FormatAmount2(RS1.Fields("dr").Value * -1, 2)
 
                     ' Throw_Total_Footer keeps each total as a formatted string across rows. A
                     ' blank slot is seeded with 0 before CDbl reads it, and the sum is reformatted
                     ' after every row.
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then _
                     Throw_Total_Footer(1) = 0
-                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2((CDbl(Throw_Total_Footer(1)) + CDbl(RS1.Fields("dr").Value * -1)), 2)
+                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2((CDbl(Throw_Total_Footer(1)) + CDbl(RS1.Fields("dr").Value * -1)), 2)
                 Else
-                    a(1) = NumberFormatter.FormatAmount2(0, 2)
+                    a(1) = NumberToWords.FormatAmount2(0, 2)
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then _
                      Throw_Total_Footer(1) = 0
                     ' Adding 0 still rewrites the slot, so it holds a two-decimal string even when
                     ' a month has no debits.
-                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2((CDbl(Throw_Total_Footer(1)) + 0), 2)
+                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2((CDbl(Throw_Total_Footer(1)) + 0), 2)
 
                 End If
 
                 If Not IsDBNull(RS1.Fields("cr").Value) Then
 
-                    a(2) = NumberFormatter.FormatAmount2(RS1.Fields("cr").Value, 2)
+                    a(2) = NumberToWords.FormatAmount2(RS1.Fields("cr").Value, 2)
 
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then _
                        Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2((CDbl(Throw_Total_Footer(2)) + CDbl(RS1.Fields("cr").Value)), 2)
+                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2((CDbl(Throw_Total_Footer(2)) + CDbl(RS1.Fields("cr").Value)), 2)
 
                 Else
-                    a(2) = NumberFormatter.FormatAmount2(0, 2)
+                    a(2) = NumberToWords.FormatAmount2(0, 2)
                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then _
                           Throw_Total_Footer(2) = 0
-                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2((CDbl(Throw_Total_Footer(2)) + 0), 2)
+                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2((CDbl(Throw_Total_Footer(2)) + 0), 2)
                 End If
 
-                a(3) = ReportHelper.ReportBalance(TotalRate, Label11)
+                a(3) = ReportBalance(TotalRate, Label11)
                 ' This is overwritten on every row, so after the loop it shows the last month's
                 ' running balance. When there are no rows, it is never set here.
-                Lbl_Footer4.Text = "Closing Bal : " & ReportHelper.ReportBalance(TotalRate, Label11)
+                Lbl_Footer4.Text = "Closing Bal : " & ReportBalance(TotalRate, Label11)
 
-                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                    fld_name = ReportHelper.Get_Month(CInt(RS1.Fields(0).Value))
+                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                    fld_name = Get_Month(CInt(RS1.Fields(0).Value))
                 Else
-                    fld_name = ReportHelper.GetMonthName(CInt(RS1.Fields(0).Value), False)
+                    fld_name = GetMonthName(CInt(RS1.Fields(0).Value), False)
                 End If
 
 
                 TotMast = New ListViewItem(a)
                 ' The Tag is one semicolon-separated string in which the month name fills two
                 ' consecutive fields.
-                TotMast.Tag = "Rep5026;" & AppContext.Masters.MasterCode2Name(CLng(RS1.Fields("mastercode1").Value)) & ";" & fld_name & ";" & fld_name & ";Name;Single Account (Auto);" & "N;N;N;N;N;N;" & "All Entries;N;N;N;N;N;"
+                TotMast.Tag = "Rep5026;" & AppGlobals.Masters.MasterCode2Name(CLng(RS1.Fields("mastercode1").Value)) & ";" & fld_name & ";" & fld_name & ";Name;Single Account (Auto);" & "N;N;N;N;N;N;" & "All Entries;N;N;N;N;N;"
 
                 MastList.Items.Add(TotMast)
 
@@ -305,8 +305,8 @@ Partial Public Class AccRepModule
             Loop
 
             ' The list is complete, and the same flags as the stop branch above are set.
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
 
             Application.DoEvents()

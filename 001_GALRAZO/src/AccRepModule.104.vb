@@ -16,8 +16,8 @@ Partial Public Class AccRepModule
         ' build anything. It only raises reportAbort, which the row loop below checks, and then
         ' hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -27,15 +27,15 @@ Partial Public Class AccRepModule
         MastList.Items.Clear()
         MastList.Columns.Clear()
         MastList.Refresh()
-        ReportHelper.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim stitch As String = ""
         ' A branch filter is added only when a single branch is chosen. Any ReportBranchGroup
         ' value other than "ONE" or "GROUP" adds no series filter at all.
-        If Not ReportHelper.ReportState.ReportBranchName = "ALL" Then
-            If ReportHelper.ReportState.ReportBranchGroup = "ONE" Then
-                stitch = stitch & " and  tt2.seriescode in (" & ReportHelper.GetSeriesCodeList(ReportHelper.ReportState.ReportBranchName, False) & " ) "
-            ElseIf ReportHelper.ReportState.ReportBranchGroup = "GROUP" Then
-                stitch = stitch & " and  tt2.seriescode in (" & ReportHelper.GetSeriesCodeList(ReportHelper.ReportState.ReportBranchName, True) & " ) "
+        If Not ReportState.ReportBranchName = "ALL" Then
+            If ReportState.ReportBranchGroup = "ONE" Then
+                stitch = stitch & " and  tt2.seriescode in (" & GetSeriesCodeList(ReportState.ReportBranchName, False) & " ) "
+            ElseIf ReportState.ReportBranchGroup = "GROUP" Then
+                stitch = stitch & " and  tt2.seriescode in (" & GetSeriesCodeList(ReportState.ReportBranchName, True) & " ) "
             End If
         End If
         Dim statement As String
@@ -49,7 +49,7 @@ Partial Public Class AccRepModule
         Dim GrpList As String = ""
         ' These exclusions apply only to the opening sum in the account query below, not to the
         ' voucher rows. Voucher type 39 is counted only when the job work transfer setting is on.
-        If AppContext.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If AppGlobals.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             amtflds = "and vchtype not in( 26,27,30,31,32,36)" 'JobWork_Out 
         Else
             amtflds = "and vchtype not in( 26,27,30,31,32,39,36)" 'JobWork_Out 
@@ -66,17 +66,17 @@ Partial Public Class AccRepModule
         ElseIf ReportFilters.Item(0) = "Cash-In-Hand" Then
             ' The group code list is joined straight onto " -1", so it must be empty or end with a
             ' separator. The trailing -1 keeps the IN list valid when it is empty.
-            GrpList = ReportHelper.GetGroupCodeList(111)
+            GrpList = GetGroupCodeList(111)
             statement = statement & "where parentgrp in (" & GrpList & " -1)   and mastertype = 2    order by name"
         ElseIf ReportFilters.Item(0) = "Bank Accounts" Then
-            GrpList = ReportHelper.GetGroupCodeList(112)
+            GrpList = GetGroupCodeList(112)
             statement = statement & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
         ElseIf ReportFilters.Item(0) = "Bank O/D Account" Then
-            GrpList = ReportHelper.GetGroupCodeList(128)
+            GrpList = GetGroupCodeList(128)
             statement = statement & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
         End If
 
-        rsMast = AppContext.QueryExecutor2.RunSqlQueryReturn(statement, 1)
+        rsMast = AppGlobals.QueryExecutor2.RunSqlQueryReturn(statement, 1)
 
         MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Type", 80, HorizontalAlignment.Center)
@@ -119,9 +119,9 @@ Partial Public Class AccRepModule
                 If otherCol <> 0 Then
                     ' The balance is taken up to the to-date and its sign is flipped, so a balance
                     ' of -1500 prints as 1500.
-                    Lbl_Footer1.Text = Lbl_Footer1.Text & " , " & rsMast.Fields("Name").Value & " : " & NumberFormatter.FormatAmount2(AppContext.Masters.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                    Lbl_Footer1.Text = Lbl_Footer1.Text & " , " & rsMast.Fields("Name").Value & " : " & NumberToWords.FormatAmount2(AppGlobals.Masters.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                 Else
-                    Lbl_Footer1.Text = rsMast.Fields("Name").Value & " : " & NumberFormatter.FormatAmount2(AppContext.Masters.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                    Lbl_Footer1.Text = rsMast.Fields("Name").Value & " : " & NumberToWords.FormatAmount2(AppGlobals.Masters.GetAccountBalance(rsMast.Fields("code").Value, ReportFilters.Item(2), 0, True, False) * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                 End If
 
                 otherCol = otherCol + 1
@@ -143,18 +143,18 @@ Partial Public Class AccRepModule
         ElseIf ReportFilters.Item(0) = "Bank O/D Account" Then
             Lbl_Header4.Text = "Account Group : " & ReportFilters.Item(0)
         End If
-        If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-            Lbl_Header5.Text = "From : " & ReportHelper.FormatReportDate(ReportFilters.Item(1)) & " To : " & ReportHelper.FormatReportDate(ReportFilters.Item(2))
+        If ReportState.Comp_CompanyDateType = DateFormatTag Then
+            Lbl_Header5.Text = "From : " & FormatReportDate(ReportFilters.Item(1)) & " To : " & FormatReportDate(ReportFilters.Item(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & _
                                " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
         End If
 
-        ReportHelper.List_DoFrmting(MastList)
+        List_DoFrmting(MastList)
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        ReportHelper.SetColumHeaderText("CashAndBankBook", MastList)
+        SetColumHeaderText("CashAndBankBook", MastList)
 
         Dim tmpinv() As String
         ' This starting value cannot match a real vchcode. The EntryCount check also keeps the
@@ -165,7 +165,7 @@ Partial Public Class AccRepModule
         tmpinv = New String(Math.Max(30, MastList.Columns.Count - 1)) {}
         Dim LedgerFldName As String
         LedgerFldName = ""
-        If Database.ActiveModel = "Acc_Model" Then
+        If DatabaseHandles.ActiveModel = "Acc_Model" Then
             LedgerFldName = " Top 999999999 "
         End If
 
@@ -189,20 +189,20 @@ Partial Public Class AccRepModule
         statement = statement & " where  tt2.trantype=0    " & stitch
 
         ' Both range ends come from the filters, and Between includes both dates.
-        statement = statement & " and  tt2.dated Between " & DateFormatter.FormatDate(CType(ReportFilters.Item(1), Date), 0, False) & " and " & DateFormatter.FormatDate(CType(ReportFilters.Item(2), Date), 0, False)
+        statement = statement & " and  tt2.dated Between " & SqlFormatter.FormatDate(CType(ReportFilters.Item(1), Date), 0, False) & " and " & SqlFormatter.FormatDate(CType(ReportFilters.Item(2), Date), 0, False)
 
         statement = statement & " and m1.mastertype = 2  "
 
         If ReportFilters.Item(0) = "ALL" Then
             ' The three lists are concatenated directly, so each must end with a separator before
             ' the closing -1.
-            statement = statement & " and m1.parentgrp in (" & ReportHelper.GetGroupCodeList(111) & ReportHelper.GetGroupCodeList(112) & ReportHelper.GetGroupCodeList(128) & "-1)"
+            statement = statement & " and m1.parentgrp in (" & GetGroupCodeList(111) & GetGroupCodeList(112) & GetGroupCodeList(128) & "-1)"
         ElseIf ReportFilters.Item(0) = "Cash-In-Hand" Then
-            statement = statement & " and m1.parentgrp in (" & ReportHelper.GetGroupCodeList(111) & "-1)  "
+            statement = statement & " and m1.parentgrp in (" & GetGroupCodeList(111) & "-1)  "
         ElseIf ReportFilters.Item(0) = "Bank Accounts" Then
-            statement = statement & " and m1.parentgrp in (" & ReportHelper.GetGroupCodeList(112) & "-1)"
+            statement = statement & " and m1.parentgrp in (" & GetGroupCodeList(112) & "-1)"
         ElseIf ReportFilters.Item(0) = "Bank O/D Account" Then
-            statement = statement & " and m1.parentgrp in (" & ReportHelper.GetGroupCodeList(128) & "-1)"
+            statement = statement & " and m1.parentgrp in (" & GetGroupCodeList(128) & "-1)"
         End If
         ' The "is null" test is needed because comparing a NULL t3 gives unknown, which would drop
         ' lines that have no t3.
@@ -213,14 +213,14 @@ Partial Public Class AccRepModule
         " left join master1 as m2 on m2.code =  v.dracr) left join master1 as m3 on m3.code =  v.cracr) order by  v.dated, v.vchcode, v.vchno, v.vchtype"
 
         rsMast.Close()
-        rsMast = AppContext.QueryExecutor2.RunSqlQueryReturn(statement, 1)
+        rsMast = AppGlobals.QueryExecutor2.RunSqlQueryReturn(statement, 1)
 
-        ReportHelper.ProgressCounter = 1
+        ProgressCounter = 1
         Dim EntryCount As Integer = 0
         Dim Throw_to_Footer As Double = 0.0#
         If Not rsMast.EOF Then
             Do While Not rsMast.EOF
-                If ReportHelper.ReportState.reportAbort = True Then
+                If ReportState.reportAbort = True Then
                     rsMast.Close()
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
@@ -229,8 +229,8 @@ Partial Public Class AccRepModule
 
                 ' ProgressCounter starts at 1, so the 1st of 200 rows gives 0.5, which rounds to
                 ' 0, and the 200th gives 100.
-                PrgressBar.Value = (ReportHelper.ProgressCounter / rsMast.RecordCount) * 100
-                ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                PrgressBar.Value = (ProgressCounter / rsMast.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
 
                 ' Under ALL only lines whose parentgrp is exactly 111, 112 or 128 fill the grid. A
                 ' single group takes the lines of its subgroups too, as its columns do.
@@ -239,7 +239,7 @@ Partial Public Class AccRepModule
                         ' A grid row is written only when vchcode changes. All cash and bank lines
                         ' of one voucher share one row, each filling its own account column.
                         If ItemColCnt <> rsMast.Fields("vchcode").Value Then
-                            ReportHelper.AddSubTotalRow(MastList, tmpinv, obDate, 1, 1, 1, 0)
+                            AddSubTotalRow(MastList, tmpinv, obDate, 1, 1, 1, 0)
                             Dim tmpSubItemforList As New ListViewItem(tmpinv)
                             ' The tag is "vchcode;vchtype;seriescode;", because the variables are
                             ' set from those fields further down.
@@ -256,13 +256,13 @@ Partial Public Class AccRepModule
 
                     If ReportFilters.Item(0) = "ALL" Then
                         If (rsMast.Fields("parentgrp").Value = 111) Or (rsMast.Fields("parentgrp").Value = 112) Or (rsMast.Fields("parentgrp").Value = 128) Then
-                            If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
+                            If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                tmpinv(0) = FormatReportDate(rsMast.Fields("dated").Value)
                             Else
                                 tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                             End If
 
-                            tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                            tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                             tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                             If IsDBNull(rsMast.Fields("pname").Value) = True Then
                                 ' Only the "ALL" branch replaces a null counter-party with "NA".
@@ -277,7 +277,7 @@ Partial Public Class AccRepModule
                                     ' column as a positive number, so -500 shows as 500. A zero
                                     ' amount fills neither column.
                                     If rsMast.Fields("VchAmt").Value < 0 Then
-                                        tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         ' An empty total slot is seeded with 0 first, because CDbl
                                         ' cannot convert an empty string.
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
@@ -286,18 +286,18 @@ Partial Public Class AccRepModule
                                         ' The running total is kept as formatted text and parsed
                                         ' again on each add, so it is rounded to
                                         ' CurrencyDecimalPlace at every step.
-                                        Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         Throw_to_Footer = cnt + 1
                                     End If
                                 ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                     ' A positive line amount goes to the account's payment column
                                     ' as it is.
                                     If rsMast.Fields("VchAmt").Value > 0 Then
-                                        tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                             Throw_Total_Footer(cnt) = 0
                                         End If
-                                        Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         Throw_to_Footer = cnt + 1
                                     End If
                                 ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -314,33 +314,33 @@ Partial Public Class AccRepModule
                         ' is that group's code or one of its subgroups.
                         If ReportFilters.Item(0) = "Cash-In-Hand" Then
                             If InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
-                                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
+                                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                    tmpinv(0) = FormatReportDate(rsMast.Fields("dated").Value)
                                 Else
                                     tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
 
-                                tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                                tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                                 tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
                                         If rsMast.Fields("VchAmt").Value < 0 Then
-                                            tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                         If rsMast.Fields("VchAmt").Value > 0 Then
-                                            tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -354,32 +354,32 @@ Partial Public Class AccRepModule
                             End If
                         ElseIf ReportFilters.Item(0) = "Bank Accounts" Then
                             If InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
-                                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
+                                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                    tmpinv(0) = FormatReportDate(rsMast.Fields("dated").Value)
                                 Else
                                     tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                                tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                                 tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
                                         If rsMast.Fields("VchAmt").Value < 0 Then
-                                            tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                         If rsMast.Fields("VchAmt").Value > 0 Then
-                                            tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -392,32 +392,32 @@ Partial Public Class AccRepModule
                             End If
                         ElseIf ReportFilters.Item(0) = "Bank O/D Account" Then
                             If InGroupList(GrpList, rsMast.Fields("parentgrp").Value) Then
-                                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    tmpinv(0) = ReportHelper.FormatReportDate(rsMast.Fields("dated").Value)
+                                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                    tmpinv(0) = FormatReportDate(rsMast.Fields("dated").Value)
                                 Else
                                     tmpinv(0) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                tmpinv(1) = AppContext.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
+                                tmpinv(1) = AppGlobals.Masters.Vchtype2ShortName(rsMast.Fields("vchtype").Value)
                                 tmpinv(2) = Trim(rsMast.Fields("vchno").Value)
                                 tmpinv(3) = Convert.ToString(rsMast.Fields("pname").Value)
                                 Throw_to_Footer = 4
                                 For cnt As Integer = 4 To MastList.Columns.Count - 1
                                     If MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Rcpt." Then
                                         If rsMast.Fields("VchAmt").Value < 0 Then
-                                            tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + (rsMast.Fields("VchAmt").Value * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = rsMast.Fields("accname").Value & " Pymt." Then
                                         If rsMast.Fields("VchAmt").Value > 0 Then
-                                            tmpinv(cnt) = NumberFormatter.FormatAmount2(rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            tmpinv(cnt) = NumberToWords.FormatAmount2(rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(cnt))) = 0 Then
                                                 Throw_Total_Footer(cnt) = 0
                                             End If
-                                            Throw_Total_Footer(cnt) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(cnt) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(cnt)) + rsMast.Fields("VchAmt").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             Throw_to_Footer = Throw_to_Footer + 1
                                         End If
                                     ElseIf MastList.Columns(cnt).Text = "Short Narration" Then
@@ -447,18 +447,18 @@ Partial Public Class AccRepModule
             MastList.EndUpdate()
             ' The last voucher is never followed by a vchcode change, so its row is written here.
             ' This happens only when at least one line was read.
-            ReportHelper.AddSubTotalRow(MastList, tmpinv, obDate, 1, 1, 1, 0)
+            AddSubTotalRow(MastList, tmpinv, obDate, 1, 1, 1, 0)
             Dim tmpItemforList As New ListViewItem(tmpinv)
             tmpItemforList.Tag = CStr(obDate) & ";" & partyCode & ";" & seriesCode & ";"
             MastList.Items.Add(tmpItemforList)
         End If
         rsMast.Close()
         ' setFooterValue returns a new footer array, which replaces the one the caller passed in.
-        Throw_Total_Footer = ReportHelper.setFooterValue(MastList, Throw_Total_Footer)
+        Throw_Total_Footer = setFooterValue(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
         ' Both flags are left True, the same state the re-entry guard at the top sets.
-        ReportHelper.ReportState.tmpentercnt = True
-        ReportHelper.ReportState.reportAbort = True
+        ReportState.tmpentercnt = True
+        ReportState.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

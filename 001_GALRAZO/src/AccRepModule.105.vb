@@ -20,8 +20,8 @@ Partial Public Class AccRepModule
         ' returns instead of loading. Otherwise ReportReload is set True, and this method never
         ' sets it back to False.
         If RefreshReport.Checked And ReportReload = True Then
-            ReportHelper.tp.tmpentercnt = True
-            ReportHelper.tp.reportAbort = True
+            tp.tmpentercnt = True
+            tp.reportAbort = True
 
             PrgressBar.Visible = False
             Application.DoEvents()
@@ -37,7 +37,7 @@ Partial Public Class AccRepModule
         MastList.Refresh()
 
 
-        ReportHelper.DisplayDateType(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        DisplayDateType(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         ShowAccountDetails = True
 
@@ -60,15 +60,15 @@ Partial Public Class AccRepModule
             " order by name"
         Else
             If ReportFilters.Item(0) = "Cash-In-Hand" Then
-                GrpList = ReportHelper.AG(111)
+                GrpList = AG(111)
                 SQL = SQL & "where parentgrp in (" & GrpList & " -1)   and mastertype = 2    order by name"
             Else
                 If ReportFilters.Item(0) = "Bank Accounts" Then
-                    GrpList = ReportHelper.AG(112)
+                    GrpList = AG(112)
                     SQL = SQL & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
                 Else
                     If ReportFilters.Item(0) = "Bank O/D Account" Then
-                        GrpList = ReportHelper.AG(128)
+                        GrpList = AG(128)
                         SQL = SQL & " where parentgrp in (" & GrpList & " -1)   and mastertype = 2   order by name"
                     End If
                 End If
@@ -147,9 +147,9 @@ Partial Public Class AccRepModule
 
         ' Header dates follow the company's date setting. Otherwise the filter strings go through
         ' CDate, which parses them with the current culture.
-        If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+        If tp.Comp_CompanyDateType = DateFormatTag Then
 
-            Lbl_Header5.Text = "From : " & ReportHelper.dspDate1(ReportFilters.Item(1)) & " To : " & ReportHelper.dspDate1(ReportFilters.Item(2))
+            Lbl_Header5.Text = "From : " & dspDate1(ReportFilters.Item(1)) & " To : " & dspDate1(ReportFilters.Item(2))
 
         Else
 
@@ -161,7 +161,7 @@ Partial Public Class AccRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        ReportHelper.FormatListView("CashAndBankBook", MastList)
+        FormatListView("CashAndBankBook", MastList)
 
 
         ' RepHdng holds at least 31 cells, indexes 0 to 30, and at least one cell per list column:
@@ -190,7 +190,7 @@ Partial Public Class AccRepModule
         mrs.Close()
         mrs = AppGlobals.QueryExecutor.RunSqlQueryReturn(SQL, 1)
 
-        ReportHelper.to1 = 1
+        to1 = 1
 
         Dim temp As Double
         temp = 0
@@ -200,7 +200,7 @@ Partial Public Class AccRepModule
             ' The abort flag is checked once per row. This method leaves reportAbort True on every
             ' exit and never clears it, so rows are listed only if it is reset to False before the
             ' call.
-            If ReportHelper.tp.reportAbort = True Then
+            If tp.reportAbort = True Then
                 ' This exit leaves the progress bar visible and tmpentercnt unchanged, unlike the
                 ' normal end of the loop.
                 mrs.Close()
@@ -209,8 +209,8 @@ Partial Public Class AccRepModule
 
             ' Progress uses the counter before it is incremented, and the counter starts at 1.
             ' With 50 rows, the 25th row shows 50 and the last row shows 100.
-            PrgressBar.Value = (ReportHelper.to1 / mrs.RecordCount) * 100
-            ReportHelper.to1 = ReportHelper.to1 + 1
+            PrgressBar.Value = (to1 / mrs.RecordCount) * 100
+            to1 = to1 + 1
 
             RepHdng(0) = ""
             RepHdng(1) = ""
@@ -229,8 +229,8 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(0) = "ALL" Then
                 If mrs.Fields("parentgrp").Value = 111 Or mrs.Fields("parentgrp").Value = 112 Or mrs.Fields("parentgrp").Value = 128 Then
 
-                    If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                        RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
+                    If tp.Comp_CompanyDateType = DateFormatTag Then
+                        RepHdng(0) = dspDate1(mrs.Fields("dated").Value)
                     Else
                         RepHdng(0) = Format(mrs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
@@ -304,8 +304,8 @@ Partial Public Class AccRepModule
                 If ReportFilters.Item(0) = "Cash-In-Hand" Then
                     If InGroupList(GrpList, mrs.Fields("parentgrp").Value) Then
 
-                        If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                            RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
+                        If tp.Comp_CompanyDateType = DateFormatTag Then
+                            RepHdng(0) = dspDate1(mrs.Fields("dated").Value)
                         Else
                             RepHdng(0) = Format(mrs.Fields("dated").Value, "dd-MM-yyyy")
                         End If
@@ -368,8 +368,8 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(0) = "Bank Accounts" Then
                         If InGroupList(GrpList, mrs.Fields("parentgrp").Value) Then
 
-                            If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
+                            If tp.Comp_CompanyDateType = DateFormatTag Then
+                                RepHdng(0) = dspDate1(mrs.Fields("dated").Value)
                             Else
                                 RepHdng(0) = Format(mrs.Fields("dated").Value, "dd-MM-yyyy")
                             End If
@@ -430,8 +430,8 @@ Partial Public Class AccRepModule
                         If ReportFilters.Item(0) = "Bank O/D Account" Then
                             If InGroupList(GrpList, mrs.Fields("parentgrp").Value) Then
 
-                                If ReportHelper.tp.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    RepHdng(0) = ReportHelper.dspDate1(mrs.Fields("dated").Value)
+                                If tp.Comp_CompanyDateType = DateFormatTag Then
+                                    RepHdng(0) = dspDate1(mrs.Fields("dated").Value)
                                 Else
                                     RepHdng(0) = Format(mrs.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
@@ -498,8 +498,8 @@ Partial Public Class AccRepModule
 
         mrs.Close()
 
-        ReportHelper.tp.tmpentercnt = True
-        ReportHelper.tp.reportAbort = True
+        tp.tmpentercnt = True
+        tp.reportAbort = True
 
         PrgressBar.Visible = False
         Application.DoEvents()

@@ -5,7 +5,7 @@ Partial Public Class AccRepModule
         ' When RefreshReport is checked and ReportReload is already True, the list is not rebuilt.
         ' Only the state flags are reset and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True : ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True : ReportState.reportAbort = True
             PrgressBar.Visible = False : Application.DoEvents()
             Exit Sub
         End If
@@ -16,7 +16,7 @@ Partial Public Class AccRepModule
         LableHading.Text = "Day Book"
         MastList.Items.Clear() : MastList.Columns.Clear() : MastList.Refresh()
 
-        Call ReportHelper.fill_header_footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        Call fill_header_footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         ' This optional 15-pixel first column shifts every later column index by one.
         If ReportFilters(8) = "Y" Then MastList.Columns.Add("", 15, HorizontalAlignment.Center)
@@ -24,13 +24,13 @@ Partial Public Class AccRepModule
         MastList.Columns.Add("Type", 70, HorizontalAlignment.Center)
         MastList.Columns.Add("Vch No", 100, HorizontalAlignment.Center)
         MastList.Columns.Add("Account", 400, HorizontalAlignment.Left)
-        MastList.Columns.Add("Debit(" & AppContext.CompanyInfo2.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
-        MastList.Columns.Add("Credit(" & AppContext.CompanyInfo2.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
+        MastList.Columns.Add("Debit(" & AppGlobals.CompanyInfo2.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
+        MastList.Columns.Add("Credit(" & AppGlobals.CompanyInfo2.CurrencySymbol & ")", 100, HorizontalAlignment.Right)
         MastList.Columns.Add("Short Narration", 260, HorizontalAlignment.Left)
 
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
 
-        Call ReportHelper.FilterCrt_fill("DayBook", MastList)
+        Call FilterCrt_fill("DayBook", MastList)
 
         ' Any other filter value leaves the columns with no rows, but footer totals still run.
         If ReportFilters(7) = "Full Voucher Details" Then
@@ -38,10 +38,10 @@ Partial Public Class AccRepModule
         ElseIf ReportFilters(7) = "Single Account (Auto)" Then
             Load_Day_Book_SingleAccount(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
         End If
-        Throw_Total_Footer = ReportHelper.footer_total(MastList, Throw_Total_Footer)
+        Throw_Total_Footer = footer_total(MastList, Throw_Total_Footer)
 
         ' These are the same resets as the early exit, so both paths leave the state alike.
-        ReportHelper.ReportState.tmpentercnt = True : ReportHelper.ReportState.reportAbort = True
+        ReportState.tmpentercnt = True : ReportState.reportAbort = True
         PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 

@@ -13,8 +13,8 @@ Partial Public Class AccRepModule
         ' It sets reportAbort, which the day loop checks at the start of each day, and it hides
         ' the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 
@@ -44,14 +44,14 @@ Partial Public Class AccRepModule
             ' The group list is spliced directly before "-1" inside every IN list. It must
             ' therefore be empty or a comma-terminated list of codes, and the -1 keeps the list
             ' valid when it is empty.
-            tmpgrpcode = ReportHelper.GetSubGroupCodes(111)
+            tmpgrpcode = GetSubGroupCodes(111)
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            ReportHelper.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' The date display follows the company date setting, otherwise dd-MM-yyyy.
-            If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                Lbl_Header4.Text = "From : " & ReportHelper.Format_Date(CDate(ReportFilters(0))) & " To : " & ReportHelper.Format_Date(CDate(ReportFilters(1)))
+            If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                Lbl_Header4.Text = "From : " & Format_Date(CDate(ReportFilters(0))) & " To : " & Format_Date(CDate(ReportFilters(1)))
             Else
                 Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
             End If
@@ -73,7 +73,7 @@ Partial Public Class AccRepModule
             ' The array has sixteen slots. The widest row uses indices 0 to 8, so the resets of 0
             ' to 14 clear every used cell.
             Dim ArrColHead(15) As String
-            Call ReportHelper.GridHeaderInitialise("DayBookprofeshional", MastList)
+            Call GridHeaderInitialise("DayBookprofeshional", MastList)
             rs = New ADODB.Recordset
             Dim rsTemp As Recordset
             Dim SqlTemp As String
@@ -82,25 +82,25 @@ Partial Public Class AccRepModule
             ' per-side filters. Such a day still gets opening, total, closing and grand total
             ' rows.
             cursql = "select distinct dated from tran2 where "
-            cursql = cursql & " dated >= " & DateFormatter.FormatDate(CDate(ReportFilters(0)), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(1)), 0, False) & ""
+            cursql = cursql & " dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(0)), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(1)), 0, False) & ""
 
-            rs = AppContext.QueryExecutor2.RunSqlQueryReturn(cursql, 1)
+            rs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(cursql, 1)
 
-            ReportHelper.ProgressCounter = 1
+            ProgressCounter = 1
             Dim TotColl1 As Double = 0
             Dim TotColl2 As Double = 0
             Dim openingamt As Double = 0
 
             While rs.EOF = False
                 ' Leaving here keeps the rows of the days already processed in the list.
-                If ReportHelper.ReportState.reportAbort = True Then
+                If ReportState.reportAbort = True Then
                     Exit Sub
                 End If
                 ' Progress is the share of days started. ProgressCounter starts at 1, so with 4
                 ' days the bar reads 25, 50, 75, 100. This relies on RecordCount giving the real
                 ' number of days.
-                PrgressBar.Value = ((ReportHelper.ProgressCounter / rs.RecordCount) * 100)
-                ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                PrgressBar.Value = ((ProgressCounter / rs.RecordCount) * 100)
+                ProgressCounter = ProgressCounter + 1
                 ArrColHead(0) = ""
                 ArrColHead(1) = ""
                 ArrColHead(2) = ""
@@ -125,14 +125,14 @@ Partial Public Class AccRepModule
                     " and v2>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                    " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 SqlTemp = SqlTemp & " union all"
                 SqlTemp = SqlTemp & " select dated,vchcode "
                 SqlTemp = SqlTemp & " from tran2 where trantype=0 " & _
                      " and v2>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                SqlTemp = SqlTemp & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                SqlTemp = SqlTemp & " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 SqlTemp = SqlTemp & " ) as mm ) as v group by dated order by dated"
 
                 Sql = "select dated from(select * from (select dated,vchcode "
@@ -140,20 +140,20 @@ Partial Public Class AccRepModule
                     " and v1>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                    " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 Sql = Sql & " union all"
                 Sql = Sql & " select dated,vchcode "
                 Sql = Sql & " from tran2 where trantype=0 " & _
                      " and v1>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                Sql = Sql & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                Sql = Sql & " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 Sql = Sql & " ) as mm  ) as v group by dated order by dated"
 
                 rsTemp = New Recordset()
-                rsTemp = AppContext.QueryExecutor2.RunSqlQueryReturn(SqlTemp, 1)
+                rsTemp = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SqlTemp, 1)
                 Dim rs4 As New Recordset()
-                rs4 = AppContext.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
+                rs4 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
 
                 Dim i1 As Integer = 0
                 Dim TotRecoResultLen As Long = 0
@@ -192,8 +192,8 @@ Partial Public Class AccRepModule
                             ' PrevDate and PrevDate1 persist across days, so a banner is written
                             ' only when the side's date differs from the last one written.
                             If PrevDate <> rsTemp.Fields("dated").Value Then
-                                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    tmpdate = "*****<  " & ReportHelper.Format_Date(CDate(rsTemp.Fields("dated").Value)) & "  >*****"
+                                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                    tmpdate = "*****<  " & Format_Date(CDate(rsTemp.Fields("dated").Value)) & "  >*****"
                                 Else
                                     tmpdate = "*****<  " & Format(rsTemp.Fields("dated").Value, "dd-MM-yyyy") & "  >*****"
                                 End If
@@ -205,8 +205,8 @@ Partial Public Class AccRepModule
                         End If
                         If ((rs4.RecordCount <= TotRecoResultLen) And (i1 <= TotRecoResultLen3)) Then
                             If PrevDate1 <> rs4.Fields("dated").Value Then
-                                If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    tmpdate1 = "*****<  " & ReportHelper.Format_Date(CDate(rs4.Fields("dated").Value)) & "  >*****"
+                                If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                    tmpdate1 = "*****<  " & Format_Date(CDate(rs4.Fields("dated").Value)) & "  >*****"
                                 Else
                                     tmpdate1 = "*****<  " & Format(rs4.Fields("dated").Value, "dd-MM-yyyy") & "  >*****"
                                 End If
@@ -229,8 +229,8 @@ Partial Public Class AccRepModule
                         If rsTemp.RecordCount > 0 And rs4.RecordCount = 0 Then
                             If ((rsTemp.RecordCount <= TotRecoResultLen) And (i1 <= TotRecoResultLen2)) Then
                                 If PrevDate <> rsTemp.Fields("dated").Value Then
-                                    If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                        ArrColHead(ArrVchtypeCredit) = "*****<  " & ReportHelper.Format_Date(CDate(rsTemp.Fields("dated").Value)) & "  >*****"
+                                    If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                        ArrColHead(ArrVchtypeCredit) = "*****<  " & Format_Date(CDate(rsTemp.Fields("dated").Value)) & "  >*****"
                                     Else
                                         ArrColHead(ArrVchtypeCredit) = "*****<  " & Format(rsTemp.Fields("dated").Value, "dd-MM-yyyy") & "  >*****"
                                     End If
@@ -252,8 +252,8 @@ Partial Public Class AccRepModule
                                         ArrVchtypeCredit = 4
                                     End If
                                     If PrevDate1 <> rs4.Fields("dated").Value Then
-                                        If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                            ArrColHead(ArrVchtypeCredit) = "*****<  " & ReportHelper.Format_Date(CDate(rs4.Fields("dated").Value)) & "  >*****"
+                                        If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                                            ArrColHead(ArrVchtypeCredit) = "*****<  " & Format_Date(CDate(rs4.Fields("dated").Value)) & "  >*****"
                                         Else
                                             ArrColHead(ArrVchtypeCredit) = "*****<  " & Format(rs4.Fields("dated").Value, "dd-MM-yyyy") & "  >*****"
                                         End If
@@ -283,9 +283,9 @@ Partial Public Class AccRepModule
                 ' type-2 masters. The outer select sums both union branches into one value, which
                 ' is negated below so that a positive opening lands on the left.
                 Sql = "select sum(opn) as opnamt from (select sum(v3) as opn  from tran2 where trantype=0 and vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1)) "
-                Sql = Sql & " and dated < " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & " "
+                Sql = Sql & " and dated < " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & " "
                 Sql = Sql & " union all select sum(v12) from master1 where code in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))) as v "
-                rs6 = AppContext.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
+                rs6 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Sql, 1)
                 If rs6.RecordCount > 0 Then
                     TotOpnBal = rs6.Fields("opnamt").Value * -1
                 End If
@@ -307,7 +307,7 @@ Partial Public Class AccRepModule
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
-                    ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(TotOpnBal, 2)
+                    ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(TotOpnBal, 2)
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
@@ -347,7 +347,7 @@ Partial Public Class AccRepModule
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
-                    ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(TotOpnBal * -1, 2)
+                    ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(TotOpnBal * -1, 2)
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
@@ -377,14 +377,14 @@ Partial Public Class AccRepModule
                     " and v2>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                    " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 vchfield_cr = vchfield_cr & " union all"
                 vchfield_cr = vchfield_cr & " select dated,vchcode,vchtype,seriescode,srno,vchno,t1,(select " & ReportFilters(2) & " from master1 where code = tran2.mastercode1) as nme,0 as cash,v2 as gen "
                 vchfield_cr = vchfield_cr & " from tran2 where trantype=0 " & _
                      " and v2>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                vchfield_cr = vchfield_cr & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                vchfield_cr = vchfield_cr & " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 ' Ordering by vchtype, vchcode and srno keeps each voucher's lines together in
                 ' line order. It also fixes which line counts as last for the footer.
                 vchfield_cr = vchfield_cr & " ) as mm order by dated,vchtype,vchcode,srno"
@@ -394,20 +394,20 @@ Partial Public Class AccRepModule
                     " and v1>0" & _
                     " and  vchcode in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1)))" & _
                     " and mastercode1 not in (select distinct code from master1 where mastertype=2 and parentgrp in (" & tmpgrpcode & "-1))" & _
-                    " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                    " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
 
                 vchfield_dr = vchfield_dr & " union all"
                 vchfield_dr = vchfield_dr & " select dated,vchcode,vchtype,seriescode,srno,vchno,t1,(select " & ReportFilters(2) & " from master1 where code = tran2.mastercode1) as nme,0 as cash,v1 as gen "
                 vchfield_dr = vchfield_dr & " from tran2 where trantype=0 " & _
                      " and v1>0" & _
                      " and  vchcode not in (select distinct vchcode from tran2 where mastercode1 in (select code from master1 where parentgrp in (" & tmpgrpcode & "-1))) "
-                vchfield_dr = vchfield_dr & " and dated = " & DateFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
+                vchfield_dr = vchfield_dr & " and dated = " & SqlFormatter.FormatDate(CDate(rs.Fields("dated").Value), 0, False) & ""
                 vchfield_dr = vchfield_dr & " ) as mm order by dated,vchtype,vchcode,srno"
 
                 rsTemp = New Recordset()
-                rsTemp = AppContext.QueryExecutor2.RunSqlQueryReturn(vchfield_cr, 1)
+                rsTemp = AppGlobals.QueryExecutor2.RunSqlQueryReturn(vchfield_cr, 1)
                 resultgen = New Recordset()
-                resultgen = AppContext.QueryExecutor2.RunSqlQueryReturn(vchfield_dr, 1)
+                resultgen = AppGlobals.QueryExecutor2.RunSqlQueryReturn(vchfield_dr, 1)
 
 
                 Dim i2 As Integer = 0
@@ -466,7 +466,7 @@ Partial Public Class AccRepModule
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
 
                         If Not IsDBNull(rsTemp.Fields("vchtype").Value) Then
-                            ArrColHead(ArrVchtypeCredit) = AppContext.Masters.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
+                            ArrColHead(ArrVchtypeCredit) = AppGlobals.Masters.Vchtype2ShortName(rsTemp.Fields("vchtype").Value)
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
                         End If
@@ -475,7 +475,7 @@ Partial Public Class AccRepModule
                             ' Amounts of zero or less leave the cell blank and add nothing to the
                             ' totals.
                             If rsTemp.Fields("cash").Value > 0 Then
-                                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(rsTemp.Fields("cash").Value, 2)
+                                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(rsTemp.Fields("cash").Value, 2)
                                 tmpCredit = tmpCredit + CDbl(rsTemp.Fields("cash").Value)
                             End If
                         Else
@@ -484,8 +484,8 @@ Partial Public Class AccRepModule
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
                         If Not IsDBNull(rsTemp.Fields("gen").Value) Then
                             If rsTemp.Fields("gen").Value > 0 Then
-                                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(rsTemp.Fields("gen").Value, 2)
-                                tmpDebit = tmpDebit + NumberFormatter.FormatAmount2(rsTemp.Fields("gen").Value, 2)
+                                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(rsTemp.Fields("gen").Value, 2)
+                                tmpDebit = tmpDebit + NumberToWords.FormatAmount2(rsTemp.Fields("gen").Value, 2)
                             End If
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
@@ -537,15 +537,15 @@ Partial Public Class AccRepModule
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
 
                         If Not IsDBNull(resultgen.Fields("vchtype").Value) Then
-                            ArrColHead(ArrVchtypeCredit) = AppContext.Masters.Vchtype2ShortName(resultgen.Fields("vchtype").Value)
+                            ArrColHead(ArrVchtypeCredit) = AppGlobals.Masters.Vchtype2ShortName(resultgen.Fields("vchtype").Value)
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
                         End If
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
                         If Not IsDBNull(resultgen.Fields("cash").Value) Then
                             If resultgen.Fields("cash").Value > 0 Then
-                                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(resultgen.Fields("cash").Value, 2)
-                                tmpAmt = tmpAmt + NumberFormatter.FormatAmount2(resultgen.Fields("cash").Value, 2)
+                                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(resultgen.Fields("cash").Value, 2)
+                                tmpAmt = tmpAmt + NumberToWords.FormatAmount2(resultgen.Fields("cash").Value, 2)
                             End If
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
@@ -553,8 +553,8 @@ Partial Public Class AccRepModule
                         ArrVchtypeCredit = ArrVchtypeCredit + 1
                         If Not IsDBNull(resultgen.Fields("gen").Value) Then
                             If resultgen.Fields("gen").Value > 0 Then
-                                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(resultgen.Fields("gen").Value, 2)
-                                tmpAmt2 = tmpAmt2 + NumberFormatter.FormatAmount2(resultgen.Fields("gen").Value, 2)
+                                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(resultgen.Fields("gen").Value, 2)
+                                tmpAmt2 = tmpAmt2 + NumberToWords.FormatAmount2(resultgen.Fields("gen").Value, 2)
                             End If
                         Else
                             ArrColHead(ArrVchtypeCredit) = ""
@@ -718,9 +718,9 @@ Partial Public Class AccRepModule
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
                 ArrColHead(ArrVchtypeCredit) = ""
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpCredit, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpCredit, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpDebit, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpDebit, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
                 If ReportFilters(3) = "Y" Then
                     ArrColHead(ArrVchtypeCredit) = ""
@@ -730,9 +730,9 @@ Partial Public Class AccRepModule
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
                 ArrColHead(ArrVchtypeCredit) = ""
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpAmt, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpAmt, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpAmt2, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpAmt2, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
 
                 lvi = New ListViewItem(ArrColHead)
@@ -766,7 +766,7 @@ Partial Public Class AccRepModule
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
-                    ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(openingamt * -1, 2)
+                    ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(openingamt * -1, 2)
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
@@ -781,7 +781,7 @@ Partial Public Class AccRepModule
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
-                    ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(openingamt, 2)
+                    ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(openingamt, 2)
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
                     ArrColHead(ArrVchtypeCredit) = ""
                     ArrVchtypeCredit = ArrVchtypeCredit + 1
@@ -835,9 +835,9 @@ Partial Public Class AccRepModule
                 ' added to the smaller side. For example, left cash of 500 and right cash of 800
                 ' give a closing of 300 on the left. The left then shows 300 + 500 = 800 and the
                 ' right shows 800 + 0 = 800.
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(TotOpnBal + tmpCredit, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(TotOpnBal + tmpCredit, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpDebit, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpDebit, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
                 If ReportFilters(3) = "Y" Then
                     ArrColHead(ArrVchtypeCredit) = ""
@@ -847,9 +847,9 @@ Partial Public Class AccRepModule
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
                 ArrColHead(ArrVchtypeCredit) = ""
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpAmt + tmpRunBal, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpAmt + tmpRunBal, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
-                ArrColHead(ArrVchtypeCredit) = NumberFormatter.FormatAmount2(tmpAmt2, 2)
+                ArrColHead(ArrVchtypeCredit) = NumberToWords.FormatAmount2(tmpAmt2, 2)
                 ArrVchtypeCredit = ArrVchtypeCredit + 1
                 lvi = New ListViewItem(ArrColHead)
                 MastList.Items.Add(lvi)
@@ -902,8 +902,8 @@ Partial Public Class AccRepModule
                 rs.MoveNext()
             End While
             ' A finished run sets the same flags as the stop branch.
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

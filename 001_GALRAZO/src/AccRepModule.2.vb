@@ -148,7 +148,7 @@ Partial Public Class AccRepModule
             DateFilter = ""
             If ReportState.Comp_CompanyDateType = DateFormatTag Then
                 ' Acc_Model takes #...# date literals, while the other backend takes quoted text.
-                If Database.ActiveModel = "Acc_Model" Then
+                If DatabaseHandles.ActiveModel = "Acc_Model" Then
                     DateFromFilter = "dated >= #" & Begining_Date(ReportFilters(3)) & "# "
                     ' The upper bound is exclusive. The drill-down tag below subtracts one day
                     ' from the same kind of Ending_Date value.
@@ -188,7 +188,7 @@ Partial Public Class AccRepModule
 
             ' With the job-work transfer setting on, voucher type 39 stays in the month figures.
             ' The other listed types are always left out.
-            If AppContext.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 ExclVchType = "vchtype not in(26,27,30,31,32,36)"
             Else
                 ExclVchType = "vchtype not in(26,27,30,31,32,39,36)"
@@ -305,7 +305,7 @@ Partial Public Class AccRepModule
             ' The balance queries also leave out types 12 and 13, which the month figures keep.
             ' This clause carries its own leading "and" and the t1 alias.
             ExclVchType_SuppressVchType = ""
-            If AppContext.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.AppSettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 ExclVchType_SuppressVchType = "and t1.vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 ExclVchType_SuppressVchType = "and t1.vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -345,23 +345,23 @@ Partial Public Class AccRepModule
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code  "
             ' This is strictly before fromdate, so movements on the first day of the period belong
             ' to the month rows, not the opening.
-            str = str & " and t1.dated < " & DateFormatter.FormatDate(fromdate, 0, False) & " "
+            str = str & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
             str = str & " and parentgrp not in (" & AllGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
             ' "Later than the day before books start" is the same as "on or after books start" for
             ' dates with no time part.
-            str = str & "and t1.dated > " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & DateFormatter.FormatDate(fromdate, 0, False) & " "
+            str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & BalanceGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
-            str = str & "and t1.dated > " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & DateFormatter.FormatDate(fromdate, 0, False) & " "
+            str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group8 & "-1) "
             str = str & " union all select  "
             ' v12 counts here only when Books_From_Date() returns the same dd-MM-yyyy text as
@@ -375,13 +375,13 @@ Partial Public Class AccRepModule
             ' This takes the latest stored value strictly before books start. It is NULL when
             ' there is none, and the reader below skips NULLs.
             str = str & " ,(select top 1 amount from ClosingStockValuenew  where "
-            str = str & "  dated < " & DateFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+            str = str & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
             str = str & " and mastercode=master1.code  order by dated desc) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group7 & "-1) "
             str = str & " ) as v  "
 
-            clsRs_masteramount = AppContext.QueryExecutor2.RunSqlQueryReturn(str, 1)
+            clsRs_masteramount = AppGlobals.QueryExecutor2.RunSqlQueryReturn(str, 1)
 
             MonthClosingValue = 0
 
@@ -402,21 +402,21 @@ Partial Public Class AccRepModule
             ' closing amount.
             str = " select * from (select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code  "
-            str = str & " and t1.dated < " & DateFormatter.FormatDate(todate, 0, False) & " "
+            str = str & " and t1.dated < " & SqlFormatter.FormatDate(todate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & ""
             str = str & " and parentgrp not in (" & AllGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
-            str = str & "and t1.dated > " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & DateFormatter.FormatDate(todate, 0, False) & " "
+            str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(todate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & BalanceGroups & ") "
             str = str & " union all select v12 as opening "
             str = str & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
-            str = str & "and t1.dated > " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & DateFormatter.FormatDate(todate, 0, False) & " "
+            str = str & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(todate, 0, False) & " "
             str = str & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group8 & "-1) "
             str = str & " union all select  "
             If Books_From_Date() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
@@ -425,14 +425,14 @@ Partial Public Class AccRepModule
                 str = str & " 0 as opening "
             End If
             str = str & " ,(select top 1 amount from ClosingStockValuenew  where "
-            str = str & "  dated < " & DateFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+            str = str & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
             str = str & " and mastercode=master1.code  order by dated desc) as bal "
-            str = str & " ,code from master1  where mastertype=2  and code=" & AppContext.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
+            str = str & " ,code from master1  where mastertype=2  and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 2, 0) & " "
             str = str & " and parentgrp  in (" & Group7 & "-1) "
             str = str & " ) as v  "
 
             clsRs_closingbal = New Recordset
-            clsRs_closingbal = AppContext.QueryExecutor2.RunSqlQueryReturn(str, 1)
+            clsRs_closingbal = AppGlobals.QueryExecutor2.RunSqlQueryReturn(str, 1)
             If clsRs_closingbal.RecordCount > 0 Then
                 While Not clsRs_closingbal.EOF
                     If Not IsDBNull(clsRs_closingbal.Fields("opening").Value) Then TotalOpDr = TotalOpDr + clsRs_closingbal.Fields("opening").Value
@@ -507,12 +507,12 @@ Partial Public Class AccRepModule
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     ' This resolves the category name in ReportFilters(2) and takes every account
                     ' linked to it in mastercategory.
-                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppContext.Masters.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
 
                 End If
 
                 Selectcmd = Selectcmd & " group by mastercode1 ) as v1 order by pname  "
-                clsRs = AppContext.QueryExecutor2.RunSqlQueryReturn(Selectcmd, 1)
+                clsRs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Selectcmd, 1)
 
                 ProgressCounter = 1
 
@@ -597,7 +597,7 @@ Partial Public Class AccRepModule
                     BroughtForward = BroughtForward & ",day(dated)"
                     BroughtForward = BroughtForward & " order by month(dated) "
 
-                    clsRs2 = AppContext.QueryExecutor2.RunSqlQueryReturn(BroughtForward, 1)
+                    clsRs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BroughtForward, 1)
 
                     If clsRs2.RecordCount > 0 Then
 
@@ -759,127 +759,127 @@ Partial Public Class AccRepModule
                                 If DurationArray(MonthIndex) = "Shrawan" Then
                                     ' Debits are negative in v8, so they are negated to show as
                                     ' positive amounts.
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrAprAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrAprAmt * -1, 2)
                                     ' The footer totals are kept as formatted strings and parsed
                                     ' back with CDbl every month. A blank entry is first set to 0,
                                     ' and FormatAmount2's output must parse back through CDbl.
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAprAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrAprAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAprAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrAprAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAprAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAprAmt, 2)
                                     ' Balance adds the signed amounts. For example, an opening of
                                     ' -500 with Dr -200 and Cr 300 gives -400, a net debit.
                                     GrandTotal = GrandTotal + DrAprAmt + CrAprAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Bhadra" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrMayAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrMayAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMayAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrMayAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMayAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrMayAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMayAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMayAmt, 2)
                                     GrandTotal = GrandTotal + DrMayAmt + CrMayAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Aswin" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrJunAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrJunAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJunAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrJunAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJunAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrJunAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJunAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJunAmt, 2)
                                     GrandTotal = GrandTotal + DrJunAmt + CrJunAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Kartik" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrJulAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrJulAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJulAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrJulAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJulAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrJulAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJulAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJulAmt, 2)
                                     GrandTotal = GrandTotal + DrJulAmt + CrJulAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Mansir" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrAugAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrAugAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAugAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrAugAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAugAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrAugAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAugAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAugAmt, 2)
                                     GrandTotal = GrandTotal + DrAugAmt + CrAugAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Paush" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrSepAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrSepAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrSepAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrSepAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrSepAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrSepAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrSepAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrSepAmt, 2)
                                     GrandTotal = GrandTotal + DrSepAmt + CrSepAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Magh" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrOctAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrOctAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrOctAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrOctAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrOctAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrOctAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrOctAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrOctAmt, 2)
                                     GrandTotal = GrandTotal + DrOctAmt + CrOctAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Falgun" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrNovAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrNovAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrNovAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrNovAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrNovAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrNovAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrNovAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrNovAmt, 2)
                                     GrandTotal = GrandTotal + DrNovAmt + CrNovAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Chaitra" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrDecAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrDecAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrDecAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrDecAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrDecAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrDecAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrDecAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrDecAmt, 2)
                                     GrandTotal = GrandTotal + DrDecAmt + CrDecAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Baishakh" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrJanAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrJanAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJanAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrJanAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJanAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrJanAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJanAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJanAmt, 2)
                                     GrandTotal = GrandTotal + DrJanAmt + CrJanAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Jestha" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrFebAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrFebAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrFebAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrFebAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrFebAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrFebAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrFebAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrFebAmt, 2)
                                     GrandTotal = GrandTotal + DrFebAmt + CrFebAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "Asar" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrMarAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrMarAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMarAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrMarAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMarAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrMarAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMarAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMarAmt, 2)
                                     GrandTotal = GrandTotal + DrMarAmt + CrMarAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
@@ -893,122 +893,122 @@ Partial Public Class AccRepModule
                                 SubItem_Array(0) = DurationArray(MonthIndex)
 
                                 If DurationArray(MonthIndex) = "April" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrAprAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrAprAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAprAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrAprAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAprAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrAprAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAprAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAprAmt, 2)
                                     GrandTotal = GrandTotal + DrAprAmt + CrAprAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "May" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrMayAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrMayAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMayAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrMayAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMayAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrMayAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMayAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMayAmt, 2)
                                     GrandTotal = GrandTotal + DrMayAmt + CrMayAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "June" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrJunAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrJunAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJunAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrJunAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJunAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrJunAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJunAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJunAmt, 2)
                                     GrandTotal = GrandTotal + DrJunAmt + CrJunAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "July" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrJulAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrJulAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJulAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrJulAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJulAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrJulAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJulAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJulAmt, 2)
                                     GrandTotal = GrandTotal + DrJulAmt + CrJulAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "August" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrAugAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrAugAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAugAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrAugAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrAugAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrAugAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAugAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrAugAmt, 2)
                                     GrandTotal = GrandTotal + DrAugAmt + CrAugAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "September" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrSepAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrSepAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrSepAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrSepAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrSepAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrSepAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrSepAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrSepAmt, 2)
                                     GrandTotal = GrandTotal + DrSepAmt + CrSepAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "October" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrOctAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrOctAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrOctAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrOctAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrOctAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrOctAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrOctAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrOctAmt, 2)
                                     GrandTotal = GrandTotal + DrOctAmt + CrOctAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "November" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrNovAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrNovAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrNovAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrNovAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrNovAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrNovAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrNovAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrNovAmt, 2)
                                     GrandTotal = GrandTotal + DrNovAmt + CrNovAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "December" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrDecAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrDecAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrDecAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrDecAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrDecAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrDecAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrDecAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrDecAmt, 2)
                                     GrandTotal = GrandTotal + DrDecAmt + CrDecAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "January" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrJanAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrJanAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJanAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrJanAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrJanAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrJanAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJanAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrJanAmt, 2)
                                     GrandTotal = GrandTotal + DrJanAmt + CrJanAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "February" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrFebAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrFebAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrFebAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrFebAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrFebAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrFebAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrFebAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrFebAmt, 2)
                                     GrandTotal = GrandTotal + DrFebAmt + CrFebAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
                                 ElseIf DurationArray(MonthIndex) = "March" Then
-                                    SubItem_Array(1) = NumberFormatter.FormatAmount2(DrMarAmt * -1, 2)
+                                    SubItem_Array(1) = NumberToWords.FormatAmount2(DrMarAmt * -1, 2)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMarAmt * -1), 2)
-                                    SubItem_Array(2) = NumberFormatter.FormatAmount2(CrMarAmt, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(1)) + (DrMarAmt * -1), 2)
+                                    SubItem_Array(2) = NumberToWords.FormatAmount2(CrMarAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMarAmt, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(CDbl(Throw_Total_Footer(2)) + CrMarAmt, 2)
                                     GrandTotal = GrandTotal + DrMarAmt + CrMarAmt
                                     SubItem_Array(3) = ToCurrentFormat2(GrandTotal, Label11)
 
@@ -1059,13 +1059,13 @@ Partial Public Class AccRepModule
                     ' comma-separated list of account codes.
                     Selectcmd = Selectcmd & " and mastercode1 in (" & ReportState.TempSelectedAccount & ")   "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
-                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppContext.Masters.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
+                    Selectcmd = Selectcmd & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
 
                 End If
 
                 Selectcmd = Selectcmd & " group by mastercode1 ) as v1 order by pname  "
 
-                clsRs = AppContext.QueryExecutor2.RunSqlQueryReturn(Selectcmd, 1)
+                clsRs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Selectcmd, 1)
 
 
                 ProgressCounter = 1
@@ -1096,19 +1096,19 @@ Partial Public Class AccRepModule
                     ' code instead of the name in ReportFilters(2).
                     Cmd = " select * from (select v12 as opening "
                     Cmd = Cmd & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code  "
-                    Cmd = Cmd & " and t1.dated < " & DateFormatter.FormatDate(fromdate, 0, False) & " "
+                    Cmd = Cmd & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
                     Cmd = Cmd & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
                     Cmd = Cmd & " ,code from master1  where mastertype=2  and code=" & clsRs.Fields("mastercode1").Value & ""
                     Cmd = Cmd & " and parentgrp not in (" & AllGroups & ") "
                     Cmd = Cmd & " union all select v12 as opening "
                     Cmd = Cmd & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
-                    Cmd = Cmd & "and t1.dated > " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & DateFormatter.FormatDate(fromdate, 0, False) & " "
+                    Cmd = Cmd & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
                     Cmd = Cmd & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
                     Cmd = Cmd & " ,code from master1  where mastertype=2  and code=" & clsRs.Fields("mastercode1").Value & " "
                     Cmd = Cmd & " and parentgrp  in (" & BalanceGroups & ") "
                     Cmd = Cmd & " union all select v12 as opening "
                     Cmd = Cmd & ", (select sum(v8) from tran2 as t1  where t1.mastercode1=master1.code "
-                    Cmd = Cmd & "and t1.dated > " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & DateFormatter.FormatDate(fromdate, 0, False) & " "
+                    Cmd = Cmd & "and t1.dated > " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and t1.dated < " & SqlFormatter.FormatDate(fromdate, 0, False) & " "
                     Cmd = Cmd & " " & ExclVchType_SuppressVchType & "  group by  t1.mastercode1) as bal "
                     Cmd = Cmd & " ,code from master1  where mastertype=2  and code=" & clsRs.Fields("mastercode1").Value & " "
                     Cmd = Cmd & " and parentgrp  in (" & Group8 & "-1) "
@@ -1119,13 +1119,13 @@ Partial Public Class AccRepModule
                         Cmd = Cmd & " 0 as opening "
                     End If
                     Cmd = Cmd & " ,(select top 1 amount from ClosingStockValuenew  where "
-                    Cmd = Cmd & "  dated < " & DateFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                    Cmd = Cmd & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                     Cmd = Cmd & " and mastercode=master1.code  order by dated desc) as bal "
                     Cmd = Cmd & " ,code from master1  where mastertype=2  and code=" & clsRs.Fields("mastercode1").Value & " "
                     Cmd = Cmd & " and parentgrp  in (" & Group7 & "-1) "
                     Cmd = Cmd & " ) as v  "
 
-                    clsRs_masteramount2 = AppContext.QueryExecutor2.RunSqlQueryReturn(Cmd, 1)
+                    clsRs_masteramount2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(Cmd, 1)
 
                     While Not clsRs_masteramount2.EOF
                         If Not IsDBNull(clsRs_masteramount2.Fields("opening").Value) Then MonthClosingValue = MonthClosingValue + clsRs_masteramount2.Fields("opening").Value
@@ -1173,7 +1173,7 @@ Partial Public Class AccRepModule
 
                     BroughtForward = BroughtForward & " group by month(dated) order by month(dated) "
 
-                    clsRs2 = AppContext.QueryExecutor2.RunSqlQueryReturn(BroughtForward, 1)
+                    clsRs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BroughtForward, 1)
 
                     If clsRs2.RecordCount > 0 Then
                         While Not clsRs2.EOF
@@ -1359,8 +1359,8 @@ Partial Public Class AccRepModule
                                     ' Debit and Credit here use the quantity decimal setting
                                     ' through toamount. The ONE branch uses FormatAmount2 with 2
                                     ' places instead.
-                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAprAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAprAmt, AppGlobals.AppSettings.QtyDecimal)
                                     ' This is the running balance: the previous Balance
                                     ' (TmpClosingDr), plus this month's signed debit and credit,
                                     ' plus MonthClosingValue, which holds the opening only until
@@ -1378,88 +1378,88 @@ Partial Public Class AccRepModule
                                 ElseIf DurationArray(MonthIndex) = "Bhadra" Then
 
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMayAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMayAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMayAmt + CrMayAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Aswin" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJunAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJunAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJunAmt + CrJunAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Kartik" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJulAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJulAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJulAmt + CrJulAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Mansir" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAugAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAugAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrAugAmt + CrAugAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Paush" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrSepAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrSepAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrSepAmt + CrSepAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Magh" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrOctAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrOctAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrOctAmt + CrOctAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Falgun" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrNovAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrNovAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrNovAmt + CrNovAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Chaitra" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrDecAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrDecAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrDecAmt + CrDecAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Baishakh" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJanAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJanAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJanAmt + CrJanAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Jestha" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrFebAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrFebAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrFebAmt + CrFebAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "Asar" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMarAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMarAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMarAmt + CrMarAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
@@ -1488,89 +1488,89 @@ Partial Public Class AccRepModule
                                 ' Nepali block above.
                                 If DurationArray(MonthIndex) = "April" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAprAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAprAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAprAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrAprAmt + CrAprAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "May" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMayAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMayAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMayAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMayAmt + CrMayAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "June" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJunAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJunAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJunAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJunAmt + CrJunAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "July" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJulAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJulAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJulAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJulAmt + CrJulAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "August" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrAugAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrAugAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrAugAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrAugAmt + CrAugAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "September" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrSepAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrSepAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrSepAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrSepAmt + CrSepAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "October" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrOctAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrOctAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrOctAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrOctAmt + CrOctAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "November" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrNovAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrNovAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrNovAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrNovAmt + CrNovAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "December" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrDecAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrDecAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrDecAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrDecAmt + CrDecAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
 
                                 ElseIf DurationArray(MonthIndex) = "January" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrJanAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrJanAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrJanAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrJanAmt + CrJanAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "February" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrFebAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrFebAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrFebAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrFebAmt + CrFebAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
                                 ElseIf DurationArray(MonthIndex) = "March" Then
                                     SubItem_Array(2) = ToCurrentFormat2(MonthClosingValue + GrandTotal, Label11)
-                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppContext.AppSettings.QtyDecimal)
-                                    SubItem_Array(4) = toamount(CrMarAmt, AppContext.AppSettings.QtyDecimal)
+                                    SubItem_Array(3) = toamount(DrMarAmt * -1, AppGlobals.AppSettings.QtyDecimal)
+                                    SubItem_Array(4) = toamount(CrMarAmt, AppGlobals.AppSettings.QtyDecimal)
                                     GrandTotal = MonthClosingValue + DrMarAmt + CrMarAmt + TmpClosingDr
                                     SubItem_Array(5) = ToCurrentFormat2(GrandTotal, Label11)
                                     MonthClosingValue = 0
@@ -1610,8 +1610,8 @@ Partial Public Class AccRepModule
                     SubItem_Array(1) = "Total"
                     SubItem_Array(2) = ""
                     ' The debit total is negated for display, as in the month rows.
-                    SubItem_Array(3) = NumberFormatter.FormatAmount2(TotalClosingDr * -1, 2)
-                    SubItem_Array(4) = NumberFormatter.FormatAmount2(TotalClosingCr, 2)
+                    SubItem_Array(3) = NumberToWords.FormatAmount2(TotalClosingDr * -1, 2)
+                    SubItem_Array(4) = NumberToWords.FormatAmount2(TotalClosingCr, 2)
                     SubItem_Array(5) = ""
                     mainitem = New ListViewItem(SubItem_Array)
                     MastList.Items.Add(mainitem)

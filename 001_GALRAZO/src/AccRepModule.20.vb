@@ -20,8 +20,8 @@ Partial Public Class AccRepModule
         ' re-querying. It sets the same end-of-load flags as a finished run and leaves the list as
         ' it was.
         If RefreshReport.Checked And ReportReload Then
-            ReportHelper.ReportOptions.tmpentercnt = True
-            ReportHelper.ReportOptions.reportAbort = True
+            ReportOptions.tmpentercnt = True
+            ReportOptions.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -36,11 +36,11 @@ Partial Public Class AccRepModule
         MastList.Columns.Clear()
         MastList.Refresh()
 
-        ReportHelper.Clear_Header_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        Clear_Header_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Dim sTypeWhere As String = ""
         '####### Final extract for and linked based on the arraylist
-        sTypeWhere = " and  s.vchtype = " & ReportHelper.GetVoucherTypeCode(ReportFilters(0)) & " "
+        sTypeWhere = " and  s.vchtype = " & GetVoucherTypeCode(ReportFilters(0)) & " "
         ' For Sales or Purchase with filter 8 set, this replaces the single-type condition with a
         ' two-code list. Any other voucher type keeps the single code.
         If ReportFilters(8) = "Y" And ReportFilters(0) = "Sales" Then
@@ -94,11 +94,11 @@ Partial Public Class AccRepModule
             MastList.Columns.Add("Cheque Amt", 138, HorizontalAlignment.Right)
             arEab(11) = True
         Else
-            _voucherSeriesConfig = AppContext.Configuration.LoadVoucherSeriesConfig(AppContext.MasterData.MasterSeriesName2Code(ReportFilters(1), CInt(ReportHelper.GetVoucherTypeCode(ReportFilters(0)))), "", 0)
+            _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(1), CInt(GetVoucherTypeCode(ReportFilters(0)))), "", 0)
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCash = True Then
                 ' An empty caption falls back to the name of the account linked to that method.
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCash = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCash) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCash) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCash & "", 138, HorizontalAlignment.Right)
                 End If
@@ -109,7 +109,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard1 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard1 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard1) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard1) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard1 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -118,7 +118,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard2 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard2 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard2) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard2) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard2 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -127,7 +127,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard3 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard3 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard3) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard3) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard3 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -136,7 +136,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard4 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard4 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard4) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard4) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard4 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -145,7 +145,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard5 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard5 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard5) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard5) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard5 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -154,7 +154,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard6 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard6 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard6) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard6) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard6 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -163,7 +163,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard7 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard7 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard7) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard7) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard7 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -172,7 +172,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard8 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard8 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard8) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard8) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard8 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -181,7 +181,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard9 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard9 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard9) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard9) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard9 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -190,7 +190,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCard10 = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard10 = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard10) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCard10) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCard10 & "", 138, HorizontalAlignment.Right)
                 End If
@@ -199,7 +199,7 @@ Partial Public Class AccRepModule
             End If
             If _voucherSeriesConfig.udtConfigEnaSettle.EnableCheque = True Then
                 If _voucherSeriesConfig.udtConfigEnaSettle.CaptionCheque = "" Then
-                    MastList.Columns.Add("" & AppContext.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCheque) & "", 138, HorizontalAlignment.Right)
+                    MastList.Columns.Add("" & AppGlobals.MasterData.MasterCode2Name(_voucherSeriesConfig.udtConfigEnaSettle.AccountCheque) & "", 138, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("" & _voucherSeriesConfig.udtConfigEnaSettle.CaptionCheque & "", 138, HorizontalAlignment.Right)
                 End If
@@ -215,8 +215,8 @@ Partial Public Class AccRepModule
         Lbl_Header2.Text = "Series Name : " & ReportFilters(1)
         ' The report header shows the dates in the company format when that option is set.
         ' Otherwise it uses a fixed day-month-year pattern.
-        If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-            Lbl_Header3.Text = "From : " & ReportHelper.FormatDisplayDate(CDate(ReportFilters(2))) & " To : " & ReportHelper.FormatDisplayDate(CDate(ReportFilters(3)))
+        If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+            Lbl_Header3.Text = "From : " & FormatDisplayDate(CDate(ReportFilters(2))) & " To : " & FormatDisplayDate(CDate(ReportFilters(3)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
         End If
@@ -225,7 +225,7 @@ Partial Public Class AccRepModule
         ReDim arrval(20)
 
         '###### Filling the Layouts
-        ReportHelper.fillRepLayout("SattelmentSummary", MastList)
+        fillRepLayout("SattelmentSummary", MastList)
 
         Dim qur As String
         ' Each result row is one series and user pair. Its count and sums cover every settlement
@@ -239,7 +239,7 @@ Partial Public Class AccRepModule
         qur = qur & " from settlement as s  "
         qur = qur & " left join tran1 on tran1.vchcode = s.vchcode"
         qur = qur & " where  "
-        qur = qur & " s.dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " and s.dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & sTypeWhere
+        qur = qur & " s.dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " and s.dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & sTypeWhere
         ' When this condition is added, a settlement with no matching tran1 row has a NULL v40 and
         ' fails the test. The left join then excludes it just as an inner join would.
         If ReportFilters(5) <> "Y" Then
@@ -253,7 +253,7 @@ Partial Public Class AccRepModule
             ' With all series selected, no series condition is added.
             qur = qur & "  "
         Else
-            qur = qur & " and s.seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(1), CInt(ReportHelper.GetVoucherTypeCode(ReportFilters(0)))) & " "
+            qur = qur & " and s.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(1), CInt(GetVoucherTypeCode(ReportFilters(0)))) & " "
         End If
         ' Ordering by user name keeps each user's series rows next to each other in the list.
         qur = qur & " group by s.seriescode,tran1.username order by tran1.username"
@@ -261,17 +261,17 @@ Partial Public Class AccRepModule
 
         Dim RecLayout As ADODB.Recordset = New ADODB.Recordset
 
-        RecDetails = AppContext.QueryExecutor.RunSqlQueryReturn(qur, 1)
+        RecDetails = AppGlobals.QueryExecutor.RunSqlQueryReturn(qur, 1)
 
         ' The counter starts at 1, so the last row sets the bar to 100. For example, the 3rd of 12
         ' rows gives 3 / 12 * 100 = 25.
-        ReportHelper.ProgressCounter = 1
+        ProgressCounter = 1
         Do While Not RecDetails.EOF
             ' On abort, the rows added so far stay in the list, and the footer totals and
             ' end-of-load flags below are skipped.
-            If ReportHelper.ReportOptions.reportAbort Then Exit Sub
-            PrgressBar.Value = (ReportHelper.ProgressCounter / RecDetails.RecordCount) * 100
-            ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+            If ReportOptions.reportAbort Then Exit Sub
+            PrgressBar.Value = (ProgressCounter / RecDetails.RecordCount) * 100
+            ProgressCounter = ProgressCounter + 1
 
             ' Cells for zero or null amounts are skipped rather than written. Clearing all 21
             ' slots first keeps an earlier row's value from showing in them.
@@ -311,18 +311,18 @@ Partial Public Class AccRepModule
                 ' A blank footer slot is treated as a total of 0. The bill count is always added
                 ' up with 2 decimals, whatever the currency setting.
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("totalbil").Value), 2)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("totalbil").Value), 2)
                 RowNo = RowNo + 1
             End If
 
             ' The zero test is done on the rounded amount. At 2 decimals, 0.004 counts as zero, so
             ' the cell stays blank and the footer is not changed.
-            If IsDBNull(RecDetails.Fields("party").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("party").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go1
-            arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("party").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+            If IsDBNull(RecDetails.Fields("party").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("party").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go1
+            arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("party").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
             ' The running total is stored as formatted text and read back with CDbl on the next
             ' row. The formatted result must therefore stay parseable by CDbl.
-            Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("party").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+            Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("party").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 ' The jump lands before the increment so that a skipped amount still uses up its column. Without
 ' this, every later value would shift one column to the left.
 go1:
@@ -331,99 +331,99 @@ go1:
             ' header. That keeps each position matched to its column when a series disables some
             ' methods.
             If arEab(0) = True Then
-                If IsDBNull(RecDetails.Fields("cash").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("cash").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go2
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("cash").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("cash").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("cash").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go2
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("cash").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("cash").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("cash").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go2:
                 RowNo = RowNo + 1
             End If
             If arEab(1) = True Then
-                If IsDBNull(RecDetails.Fields("card1").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card1").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go3
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card1").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card1").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go3
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card1").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card1").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go3:
                 RowNo = RowNo + 1
             End If
             If arEab(2) = True Then
-                If IsDBNull(RecDetails.Fields("card2").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card2").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go4
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card2").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card2").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card2").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go4
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card2").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card2").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card2").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go4:
                 RowNo = RowNo + 1
             End If
             If arEab(3) = True Then
-                If IsDBNull(RecDetails.Fields("card3").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card3").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go5
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card3").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card3").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card3").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go5
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card3").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card3").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card3").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go5:
                 RowNo = RowNo + 1
             End If
             If arEab(4) = True Then
-                If IsDBNull(RecDetails.Fields("card4").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card4").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go6
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card4").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card4").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card4").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go6
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card4").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card4").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card4").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go6:
                 RowNo = RowNo + 1
             End If
             If arEab(5) = True Then
-                If IsDBNull(RecDetails.Fields("card5").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card5").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go7
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card5").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card5").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card5").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go7
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card5").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card5").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card5").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go7:
                 RowNo = RowNo + 1
             End If
             If arEab(6) = True Then
-                If IsDBNull(RecDetails.Fields("card6").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card6").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go8
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card6").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card6").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card6").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go8
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card6").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card6").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card6").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go8:
                 RowNo = RowNo + 1
             End If
             If arEab(7) = True Then
-                If IsDBNull(RecDetails.Fields("card7").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card7").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go22
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card7").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card7").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card7").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go22
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card7").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card7").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card7").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go22:
                 RowNo = RowNo + 1
             End If
             If arEab(8) = True Then
-                If IsDBNull(RecDetails.Fields("card8").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card8").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go9
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card8").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card8").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card8").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go9
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card8").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card8").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card8").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go9:
                 RowNo = RowNo + 1
             End If
             If arEab(9) = True Then
-                If IsDBNull(RecDetails.Fields("card9").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card9").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go10
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card9").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card9").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card9").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go10
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card9").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card9").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card9").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 go10:
                 RowNo = RowNo + 1
             End If
             If arEab(10) = True Then
-                If IsDBNull(RecDetails.Fields("card10").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("card10").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go11
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("card10").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("card10").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("card10").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go11
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("card10").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card10").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("card10").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 go11:
                 RowNo = RowNo + 1
             End If
             If arEab(11) = True Then
-                If IsDBNull(RecDetails.Fields("cheque").Value) OrElse NumberFormatter.FormatAmount(RecDetails.Fields("cheque").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go12
-                arrval(RowNo) = NumberFormatter.FormatAmount(RecDetails.Fields("cheque").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                If IsDBNull(RecDetails.Fields("cheque").Value) OrElse NumberToWords.FormatAmount(RecDetails.Fields("cheque").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) = 0 Then GoTo go12
+                arrval(RowNo) = NumberToWords.FormatAmount(RecDetails.Fields("cheque").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(RowNo))) = 0 Then Throw_Total_Footer(RowNo) = 0
-                Throw_Total_Footer(RowNo) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("cheque").Value), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(RowNo) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(RowNo)) + CDbl(RecDetails.Fields("cheque").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 go12:
                 RowNo = RowNo + 1
@@ -444,12 +444,12 @@ go12:
         Loop
 
         '###### To Show the Footer Values
-        Throw_Total_Footer = ReportHelper.set_Footer_Total_List(MastList, Throw_Total_Footer)
+        Throw_Total_Footer = set_Footer_Total_List(MastList, Throw_Total_Footer)
 
         ' These are the same flags the early return sets. A finished load and a skipped reload
         ' leave the options in the same state.
-        ReportHelper.ReportOptions.tmpentercnt = True
-        ReportHelper.ReportOptions.reportAbort = True
+        ReportOptions.tmpentercnt = True
+        ReportOptions.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -5,8 +5,8 @@ Partial Public Class AccRepModule
 
     Public Sub loadAccountRegister_Old(ByRef LableHading As Windows.Forms.Label, ByVal PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean, ByRef NewMasterType As String)
         If RefreshReport.Checked And ReportReload = True Then
-            ReportHelper.ReportOptions.tmpentercnt = True
-            ReportHelper.ReportOptions.reportAbort = True
+            ReportOptions.tmpentercnt = True
+            ReportOptions.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -26,10 +26,10 @@ Partial Public Class AccRepModule
         Dim ChkVType As Integer = 0
         If NewMasterType = "PurchaseReturnRegister" Then
             If ReportFilters(5) <> "--All Series--" Then
-                AbsolutePur = " and t2.seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                AbsolutePur = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                AbsoluteSales = " and seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                AbsoluteSales = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             VchCodeS = " = 10 "
             vchtype = " Purchase Return "
@@ -38,10 +38,10 @@ Partial Public Class AccRepModule
             ChkVType = 14
         ElseIf NewMasterType = "SaleRegister" Then
             If ReportFilters(5) <> "--All Series--" Then
-                AbsolutePur = " and t2.seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                AbsolutePur = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                AbsoluteSales = " and seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
+                AbsoluteSales = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  "
             End If
             VchCodeS = " = 10 "
             vchtype = " Purchase Return "
@@ -50,10 +50,10 @@ Partial Public Class AccRepModule
             ChkVType = 13
         ElseIf NewMasterType = "SalesReturnRegister" Then
             If ReportFilters(5) <> "--All Series--" Then
-                AbsolutePur = " and t2.seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
+                AbsolutePur = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
             End If
             If ReportFilters(5) <> "--All Series--" Then
-                AbsoluteSales = " and seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
+                AbsoluteSales = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
             End If
             VchCodeS = " = 3 "
             vchtype = " Sales Return "
@@ -61,19 +61,19 @@ Partial Public Class AccRepModule
         ElseIf NewMasterType = "PurchaseRegister" Then
             If ReportFilters(23) = "N" Then
                 If ReportFilters(5) <> "--All Series--" Then
-                    AbsolutePur = " and t2.seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
+                    AbsolutePur = " and t2.seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
                 End If
                 If ReportFilters(5) <> "--All Series--" Then
-                    AbsoluteSales = " and seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
+                    AbsoluteSales = " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "  "
                 End If
                 VchCodeS = " = 2 "
 
             Else
                 If ReportFilters(5) <> "--All Series--" Then
-                    AbsolutePur = " and t2.seriescode  in ( " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "," & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  )  "
+                    AbsolutePur = " and t2.seriescode  in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  )  "
                 End If
                 If ReportFilters(5) <> "--All Series--" Then
-                    AbsoluteSales = " and seriescode  in ( " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "," & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  )  "
+                    AbsoluteSales = " and seriescode  in ( " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 2) & "," & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 10) & "  )  "
                 End If
                 VchCodeS = " in ( 2,10 )"
             End If
@@ -85,7 +85,7 @@ Partial Public Class AccRepModule
         MastList.Columns.Clear()
         MastList.Refresh()
 
-        ReportHelper.loadHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        loadHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         CACT = CDbl("99999999999.99")
         Dim rowcnt As Integer = 0
 
@@ -102,7 +102,7 @@ Partial Public Class AccRepModule
         If ReportFilters(20) = "Y" Then
             MastList.Columns.Add("State", 100, HorizontalAlignment.Left)
         End If
-        If ReportHelper.ReportOptions.Comp_GSTType <> "VAT" Then
+        If ReportOptions.Comp_GSTType <> "VAT" Then
             If ReportFilters(9) = "Y" Then
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
             End If
@@ -119,7 +119,7 @@ Partial Public Class AccRepModule
         If ReportFilters(21) = "Y" Then
             MastList.Columns.Add(vchtype & "  Type", 150, HorizontalAlignment.Left)
         End If
-        If ReportHelper.ReportOptions.Comp_Country = "Pakistan" Then
+        If ReportOptions.Comp_Country = "Pakistan" Then
             If ReportFilters(11) = "N" Then
                 MastList.Columns.Add("Bill Amount", 150, HorizontalAlignment.Right)
             End If
@@ -136,10 +136,10 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("List Price", 100, HorizontalAlignment.Right)
             End If
             If ReportFilters(19) = "Y" Then
-                If AppContext.InventorySettings.EnableItemWiseDiscount = True Then
+                If AppGlobals.InventorySettings.EnableItemWiseDiscount = True Then
                     MastList.Columns.Add("Comp. Discount", 100, HorizontalAlignment.Right)
                 End If
-                If AppContext.InventorySettings.EnableItemWiseMarkup = True Then
+                If AppGlobals.InventorySettings.EnableItemWiseMarkup = True Then
                     MastList.Columns.Add("Comp. Markup", 100, HorizontalAlignment.Right)
                 End If
             End If
@@ -149,7 +149,7 @@ Partial Public Class AccRepModule
         If ReportFilters(11) = "Y" Then
 
 
-            If ReportHelper.ReportOptions.Comp_Country = "Pakistan" Then
+            If ReportOptions.Comp_Country = "Pakistan" Then
 
                 MastList.Columns.Add("Taxable Amt", 140, HorizontalAlignment.Right)
 
@@ -157,15 +157,15 @@ Partial Public Class AccRepModule
 
                 MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("Bill Amount", 150, HorizontalAlignment.Right)
-            ElseIf Not ReportHelper.ReportOptions.Comp_Country = "India" Then
+            ElseIf Not ReportOptions.Comp_Country = "India" Then
 
                 MastList.Columns.Add("Taxable Amt", 140, HorizontalAlignment.Right)
                 MastList.Columns.Add("VAT Amt", 120, HorizontalAlignment.Right)
                 MastList.Columns.Add("Import Tax", 120, HorizontalAlignment.Right)
-                If ReportHelper.ReportOptions.Comp_EnableCess = True Or AppContext.GstInfoSettings.EnableCess = True Then
+                If ReportOptions.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                     MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
                 End If
-                If ReportHelper.ReportOptions.Comp_EnableACess = True Or AppContext.GstInfoSettings.EnableAddCess = True Then
+                If ReportOptions.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                     MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
                 End If
                 MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
@@ -174,7 +174,7 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("IGST Amt", 100, HorizontalAlignment.Right)
                 MastList.Columns.Add("CGST Amt", 100, HorizontalAlignment.Right)
 
-                If ReportHelper.ReportOptions.Comp_UTState = True Then
+                If ReportOptions.Comp_UTState = True Then
                     MastList.Columns.Add("UTGST Amt", 100, HorizontalAlignment.Right)
 
                 Else
@@ -182,10 +182,10 @@ Partial Public Class AccRepModule
 
                 End If
 
-                If ReportHelper.ReportOptions.Comp_EnableCess = True Or AppContext.GstInfoSettings.EnableCess = True Then
+                If ReportOptions.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                     MastList.Columns.Add("Cess Amt", 100, HorizontalAlignment.Right)
                 End If
-                If ReportHelper.ReportOptions.Comp_EnableACess = True Or AppContext.GstInfoSettings.EnableAddCess = True Then
+                If ReportOptions.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                     MastList.Columns.Add("Acess Amt", 100, HorizontalAlignment.Right)
                 End If
                 MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
@@ -214,7 +214,7 @@ Partial Public Class AccRepModule
 
             Else
 
-                _voucherSeriesConfig = AppContext.Configuration.LoadVoucherSeriesConfig(AppContext.MasterData.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
+                _voucherSeriesConfig = AppGlobals.Configuration.LoadVoucherSeriesConfig(AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(5), 9), "OptionalWindow", 0)
                 If _voucherSeriesConfig.OptFld = 1 Then OP1 = True
                 If _voucherSeriesConfig.OptFld = 2 Then OP1 = True : VP1 = True
                 If _voucherSeriesConfig.OptFld = 3 Then OP1 = True : VP1 = True : VP3 = True
@@ -341,11 +341,11 @@ Partial Public Class AccRepModule
             End If
         End If
 
-        ReportHelper.grd(MastList)
+        grd(MastList)
         MastList.View = System.Windows.Forms.View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        ReportHelper.ShowMastColoums(NewMasterType, MastList)
+        ShowMastColoums(NewMasterType, MastList)
 
         Dim AcctQry As String
         Dim Rst1, Rst2 As ADODB.Recordset
@@ -359,7 +359,7 @@ Partial Public Class AccRepModule
             ReportVchType = "1,1001"
         End If
 
-        ReportHelper.loadHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        loadHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         If ReportFilters(0) = "ONE" Then
             Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
@@ -382,8 +382,8 @@ Partial Public Class AccRepModule
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(5)
 
-        If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-            Lbl_Header5.Text = "From : " & ReportHelper.Date1ToString(CDate(ReportFilters(6))) & " To : " & ReportHelper.Date1ToString(CDate(ReportFilters(7)))
+        If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+            Lbl_Header5.Text = "From : " & Date1ToString(CDate(ReportFilters(6))) & " To : " & Date1ToString(CDate(ReportFilters(7)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
         End If
@@ -415,7 +415,7 @@ Partial Public Class AccRepModule
             AddVch = AddVch & ",t2.V81"
         End If
 
-        If ReportHelper.ReportOptions.Comp_GSTType <> "VAT" Then
+        If ReportOptions.Comp_GSTType <> "VAT" Then
             If ReportFilters(9) = "Y" Then
                 AcctQry = AcctQry & ",mm1.t10   as GstNo"
             End If
@@ -541,23 +541,23 @@ Partial Public Class AccRepModule
         AcctQry = AcctQry & "   left join gstsummary as gst1 on gst1.vchcode = t2.vchcode) "
         AcctQry = AcctQry & "   left join master1 as mm1 on mm1.code = t2.v80) "
         AcctQry = AcctQry & " where t2.trantype in (" & ReportVchType & ") "
-        AcctQry = AcctQry & " and t2.dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & "  and t2.dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(7)), 0, False) & "  "
+        AcctQry = AcctQry & " and t2.dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & "  and t2.dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(7)), 0, False) & "  "
         If ReportFilters(25) = "N" Then
             AcctQry = AcctQry & "  and ((t1.ApprovalStatus = 0) OR (t1.V40 <> 0)) "
         End If
         AcctQry = AcctQry & "  and t2.vchtype" & VchCodeS & AbsolutePur & "  "
         If ReportFilters(0) = "ONE" Then
-            AcctQry = AcctQry & " and t2.V80 in (" & AppContext.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+            AcctQry = AcctQry & " and t2.V80 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
         ElseIf ReportFilters(0) = "ALL" Then
         ElseIf ReportFilters(0) = "GROUP" Then
-            AcctQry = AcctQry & " and t2.V80 in ( select code from master1 where parentgrp in (" & ReportHelper.ConvStr2List(ReportFilters(1), False) & "-1))"
+            AcctQry = AcctQry & " and t2.V80 in ( select code from master1 where parentgrp in (" & ConvStr2List(ReportFilters(1), False) & "-1))"
         ElseIf ReportFilters(0) = "SELECTED" Then
-            AcctQry = AcctQry & " and t2.V80 in (" & ReportHelper.ReportOptions.TempSelectedAccount & ")"
+            AcctQry = AcctQry & " and t2.V80 in (" & ReportOptions.TempSelectedAccount & ")"
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            AcctQry = AcctQry & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppContext.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+            AcctQry = AcctQry & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         End If
         If ReportFilters(3) = "ONE" Then
-            AcctQry = AcctQry & " and t1.v3 in (" & AppContext.MasterData.MasterName2Code(ReportFilters(4), ChkVType, 0) & ") "
+            AcctQry = AcctQry & " and t1.v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), ChkVType, 0) & ") "
         End If
 
         If ReportFilters(12) = "N" Then
@@ -597,7 +597,7 @@ Partial Public Class AccRepModule
                 AcctQry = AcctQry & ",V3,(select top 1 m1.name from master1 as m1 where m1.code = tran1.V3) as SalePurType "
             End If
 
-            If ReportHelper.ReportOptions.Comp_GSTType <> "VAT" Then
+            If ReportOptions.Comp_GSTType <> "VAT" Then
                 If ReportFilters(9) = "Y" Then
                     AcctQry = AcctQry & ",(select top 1 m1.t10  from master1 as m1 where m1.code = tran1.V1) as GstNo"
                 End If
@@ -704,20 +704,20 @@ Partial Public Class AccRepModule
             If ReportFilters(25) = "N" Then
                 AcctQry = AcctQry & "  and (ApprovalStatus = 0 or v40 <> 0) "
             End If
-            AcctQry = AcctQry & " and dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(7)), 0, False) & AbsoluteSales & "  "
+            AcctQry = AcctQry & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(7)), 0, False) & AbsoluteSales & "  "
             If ReportFilters(0) = "ONE" Then
-                AcctQry = AcctQry & " and V1 in (" & AppContext.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
+                AcctQry = AcctQry & " and V1 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 2, 0) & ")"
             ElseIf ReportFilters(0) = "ALL" Then
             ElseIf ReportFilters(0) = "GROUP" Then
-                AcctQry = AcctQry & " and V1 in ( select code from master1 where parentgrp in (" & ReportHelper.ConvStr2List(ReportFilters(1), False) & "-1))"
+                AcctQry = AcctQry & " and V1 in ( select code from master1 where parentgrp in (" & ConvStr2List(ReportFilters(1), False) & "-1))"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                AcctQry = AcctQry & " and V1 in (" & ReportHelper.ReportOptions.TempSelectedAccount & ")"
+                AcctQry = AcctQry & " and V1 in (" & ReportOptions.TempSelectedAccount & ")"
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                AcctQry = AcctQry & " and V1 in (select mastercode from mastercategory where catecode=" & AppContext.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
+                AcctQry = AcctQry & " and V1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(2), 101, 0) & ")"
             End If
 
             If ReportFilters(3) = "ONE" Then
-                AcctQry = AcctQry & " and v3 in (" & AppContext.MasterData.MasterName2Code(ReportFilters(4), ChkVType, 0) & ") "
+                AcctQry = AcctQry & " and v3 in (" & AppGlobals.MasterData.MasterName2Code(ReportFilters(4), ChkVType, 0) & ") "
             End If
         End If
 
@@ -725,10 +725,10 @@ Partial Public Class AccRepModule
         AcctQry = AcctQry & " ) as v order by dated,vchno,vchcode,vchtype,srno "
 
         Rst2 = New ADODB.Recordset
-        Rst2 = AppContext.QueryExecutor.RunSqlQueryReturn(AcctQry, 1)
+        Rst2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(AcctQry, 1)
 
 
-        ReportHelper.ProgressCounter = 1
+        ProgressCounter = 1
         Rst1 = New ADODB.Recordset
 
         salesaccounts = "" : SalAmt = 0 : TaxAc = "" : TaxAmt = 0 : OtherAmt5 = 0 : ItemTax = 0
@@ -738,9 +738,9 @@ Partial Public Class AccRepModule
         MastList.BeginUpdate()
         If Rst2.RecordCount > 0 Then
             Do While Rst2.EOF = False
-                If ReportHelper.ReportOptions.reportAbort = True Then Exit Do
-                PrgressBar.Value = CInt(ReportHelper.ProgressCounter / Rst2.RecordCount * 100)
-                ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                If ReportOptions.reportAbort = True Then Exit Do
+                PrgressBar.Value = CInt(ProgressCounter / Rst2.RecordCount * 100)
+                ProgressCounter = ProgressCounter + 1
 
                 AMTARR(0) = ""
                 AMTARR(1) = ""
@@ -838,10 +838,10 @@ Partial Public Class AccRepModule
                     End If
                     If ReportFilters(13) = "Y" And Rst2.Fields("Srno").Value = 1 Then
                         If Not IsDBNull(Rst2.Fields("OtherAmt5").Value) Then
-                            OtherAmt5 = NumberFormatter.FormatAmount(Rst2.Fields("OtherAmt5").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                            OtherAmt5 = NumberToWords.FormatAmount(Rst2.Fields("OtherAmt5").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                         End If
                         SimpleQryStr = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & Rst2.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =123)  group by mastercode1"
-                        Rst1 = AppContext.QueryExecutor.RunSqlQueryReturn(SimpleQryStr, 1)
+                        Rst1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SimpleQryStr, 1)
                         If (Rst1.RecordCount > 0) Then
                             Do While Rst1.EOF = False
                                 If Not IsDBNull(Rst1.Fields("salesaccount").Value) Then
@@ -854,7 +854,7 @@ Partial Public Class AccRepModule
                             Loop
                         End If
                         SimpleQryStr = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & Rst2.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                        Rst1 = AppContext.QueryExecutor.RunSqlQueryReturn(SimpleQryStr, 1)
+                        Rst1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SimpleQryStr, 1)
                         If (Rst1.RecordCount > 0) Then
                             Do While Rst1.EOF = False
                                 If Not IsDBNull(Rst1.Fields("taxaccount").Value) Then
@@ -872,8 +872,8 @@ Partial Public Class AccRepModule
 
                 rowcnt = 0
                 If vchchange = True Then
-                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                        AMTARR(rowcnt) = ReportHelper.Date1ToString(Rst2.Fields("dated").Value)
+                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                        AMTARR(rowcnt) = Date1ToString(Rst2.Fields("dated").Value)
                     Else
                         AMTARR(rowcnt) = (Format(Rst2.Fields("dated").Value, "dd-MM-yyyy"))
                     End If
@@ -881,7 +881,7 @@ Partial Public Class AccRepModule
                     AMTARR(rowcnt) = Trim(Rst2.Fields("vchno").Value)
                     rowcnt = rowcnt + 1
                     If ReportFilters(23) = "Y" Then
-                        AMTARR(rowcnt) = AppContext.MasterData.Vchtype2ShortName(Rst2.Fields("vchtype").Value)
+                        AMTARR(rowcnt) = AppGlobals.MasterData.Vchtype2ShortName(Rst2.Fields("vchtype").Value)
                         rowcnt = rowcnt + 1
                     End If
                     If ReportFilters(15) = "Y" Then
@@ -952,43 +952,43 @@ Partial Public Class AccRepModule
                         End If
                         rowcnt = rowcnt + 1
                     End If
-                    If ReportHelper.ReportOptions.Comp_Country = "Pakistan" Then
+                    If ReportOptions.Comp_Country = "Pakistan" Then
                         If ReportFilters(11) = "N" Then
                             If Rst2.Fields("vchtype").Value = 3 Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("GrandTotal").Value * RetInd, 2)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("GrandTotal").Value * RetInd, 2)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value * RetInd), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value * RetInd), 2)
                                 End If
                             Else
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("GrandTotal").Value, 2)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("GrandTotal").Value, 2)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
                         End If
                     Else
                         If Rst2.Fields("vchtype").Value = 3 Then
-                            AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("GrandTotal").Value * RetInd, 2)
+                            AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("GrandTotal").Value * RetInd, 2)
                             If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value * RetInd), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value * RetInd), 2)
                             End If
                         Else
-                            AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("GrandTotal").Value, 2)
+                            AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("GrandTotal").Value, 2)
                             If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value), 2)
                             End If
                         End If
                         rowcnt = rowcnt + 1
@@ -1022,7 +1022,7 @@ Partial Public Class AccRepModule
                         AMTARR(rowcnt) = ""
                         rowcnt = rowcnt + 1
                     End If
-                    If ReportHelper.ReportOptions.Comp_Country = "Pakistan" Then
+                    If ReportOptions.Comp_Country = "Pakistan" Then
                         If ReportFilters(11) = "N" Then
                             AMTARR(rowcnt) = ""
                             rowcnt = rowcnt + 1
@@ -1041,18 +1041,18 @@ Partial Public Class AccRepModule
                 If ReportFilters(12) = "Y" Then
                     AMTARR(rowcnt) = Rst2.Fields("ItemName").Value
                     rowcnt = rowcnt + 1
-                    AMTARR(rowcnt) = ReportHelper.changeNumericFormat(Rst2.Fields("qty").Value, AppContext.InventorySettings.QtyDecimal)
+                    AMTARR(rowcnt) = changeNumericFormat(Rst2.Fields("qty").Value, AppGlobals.InventorySettings.QtyDecimal)
                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                         Throw_Total_Footer(rowcnt) = 0
                     End If
-                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("qty").Value), 2)
+                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("qty").Value), 2)
                     rowcnt = rowcnt + 1
                     If ReportFilters(18) = "Y" Then
-                        AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("price").Value, 2)
+                        AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("price").Value, 2)
                         rowcnt = rowcnt + 1
                     End If
                     If ReportFilters(19) = "Y" Then
-                        If AppContext.InventorySettings.EnableItemWiseDiscount = True Then
+                        If AppGlobals.InventorySettings.EnableItemWiseDiscount = True Then
                             If Not IsDBNull(Rst2.Fields("disfields").Value) Then
                                 AMTARR(rowcnt) = ""
                                 If Len(Trim(Rst2.Fields("disfields").Value)) > 0 Then
@@ -1078,7 +1078,7 @@ Partial Public Class AccRepModule
                                 rowcnt = rowcnt + 1
                             End If
                         End If
-                        If AppContext.InventorySettings.EnableItemWiseMarkup = True Then
+                        If AppGlobals.InventorySettings.EnableItemWiseMarkup = True Then
                             If Not IsDBNull(Rst2.Fields("markfields").Value) Then
                                 AMTARR(rowcnt) = ""
                                 If Len(Trim(Rst2.Fields("markfields").Value)) > 0 Then
@@ -1104,7 +1104,7 @@ Partial Public Class AccRepModule
                             End If
                         End If
                     End If
-                    AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("netamount").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                    AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("netamount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                     rowcnt = rowcnt + 1
                 End If
                 If vchchange = True Then
@@ -1112,16 +1112,16 @@ Partial Public Class AccRepModule
 
                     If ReportFilters(11) = "Y" Then
 
-                        If ReportHelper.ReportOptions.Comp_Country = "Pakistan" Then
+                        If ReportOptions.Comp_Country = "Pakistan" Then
 
                             If Not IsDBNull(Rst2.Fields("TotalTaxableAmt").Value) Then
 
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalTaxableAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalTaxableAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalTaxableAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalTaxableAmt").Value), 2)
                                 End If
                             End If
 
@@ -1129,12 +1129,12 @@ Partial Public Class AccRepModule
 
                             If Not IsDBNull(Rst2.Fields("TotalSgstAmt").Value) Then
 
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalSgstAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalSgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalSgstAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalSgstAmt").Value), 2)
                                 End If
                             End If
 
@@ -1156,35 +1156,35 @@ Partial Public Class AccRepModule
                             If BillAmount < 0 Then
                                 BillAmount = BillAmount
                             End If
-                            AMTARR(rowcnt) = NumberFormatter.FormatAmount(BillAmount, 2)
+                            AMTARR(rowcnt) = NumberToWords.FormatAmount(BillAmount, 2)
 
                             If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + (BillAmount), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + (BillAmount), 2)
                             End If
 
                             rowcnt = rowcnt + 1
 
                             If Rst2.Fields("vchtype").Value = 3 Then
 
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("GrandTotal").Value * RetInd, 2)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("GrandTotal").Value * RetInd, 2)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value * RetInd), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value * RetInd), 2)
                                 End If
 
                             Else
 
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("GrandTotal").Value, 2)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("GrandTotal").Value, 2)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("GrandTotal").Value), 2)
                                 End If
 
                             End If
@@ -1192,59 +1192,59 @@ Partial Public Class AccRepModule
                             rowcnt = rowcnt + 1
 
 
-                        ElseIf Not ReportHelper.ReportOptions.Comp_Country = "India" Then
+                        ElseIf Not ReportOptions.Comp_Country = "India" Then
                             If Not IsDBNull(Rst2.Fields("TotalTaxableAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalTaxableAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalTaxableAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalTaxableAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalTaxableAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
                             If Not IsDBNull(Rst2.Fields("TotalSgstAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalSgstAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalSgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalSgstAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalSgstAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
                             If Not IsDBNull(Rst2.Fields("TotalIgstAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalIgstAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalIgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalIgstAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalIgstAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
 
 
-                            If ReportHelper.ReportOptions.Comp_EnableCess = True Or AppContext.GstInfoSettings.EnableCess = True Then
+                            If ReportOptions.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                 If Not IsDBNull(Rst2.Fields("TotalCessAmt").Value) Then
-                                    AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalCessAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalCessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                             Throw_Total_Footer(rowcnt) = 0
                                         End If
-                                        Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalCessAmt").Value), 2)
+                                        Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalCessAmt").Value), 2)
                                     End If
                                 End If
                                 rowcnt = rowcnt + 1
                             End If
-                            If ReportHelper.ReportOptions.Comp_EnableACess = True Or AppContext.GstInfoSettings.EnableAddCess = True Then
+                            If ReportOptions.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                 If Not IsDBNull(Rst2.Fields("TotalAcessAmt").Value) Then
-                                    AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalAcessAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalAcessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                             Throw_Total_Footer(rowcnt) = 0
                                         End If
-                                        Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalAcessAmt").Value), 2)
+                                        Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalAcessAmt").Value), 2)
                                     End If
                                 End If
                                 rowcnt = rowcnt + 1
@@ -1265,78 +1265,78 @@ Partial Public Class AccRepModule
                             If BillAmount < 0 Then
                                 BillAmount = BillAmount * -1
                             End If
-                            AMTARR(rowcnt) = NumberFormatter.FormatAmount(BillAmount, 2)
+                            AMTARR(rowcnt) = NumberToWords.FormatAmount(BillAmount, 2)
 
                             If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + (BillAmount), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + (BillAmount), 2)
                             End If
 
                             rowcnt = rowcnt + 1
 
                         Else
                             If Not IsDBNull(Rst2.Fields("TotalTaxableAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalTaxableAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalTaxableAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalTaxableAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalTaxableAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
                             If Not IsDBNull(Rst2.Fields("TotalIgstAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalIgstAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalIgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalIgstAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalIgstAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
                             If Not IsDBNull(Rst2.Fields("TotalCgstAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalCgstAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalCgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalCgstAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalCgstAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
                             If Not IsDBNull(Rst2.Fields("TotalSgstAmt").Value) Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalSgstAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalSgstAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                         Throw_Total_Footer(rowcnt) = 0
                                     End If
-                                    Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalSgstAmt").Value), 2)
+                                    Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalSgstAmt").Value), 2)
                                 End If
                             End If
                             rowcnt = rowcnt + 1
-                            If ReportHelper.ReportOptions.Comp_EnableCess = True Or AppContext.GstInfoSettings.EnableCess = True Then
+                            If ReportOptions.Comp_EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                                 If Not IsDBNull(Rst2.Fields("TotalCessAmt").Value) Then
-                                    AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalCessAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalCessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                             Throw_Total_Footer(rowcnt) = 0
                                         End If
-                                        Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalCessAmt").Value), 2)
+                                        Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalCessAmt").Value), 2)
                                     End If
                                 End If
                                 rowcnt = rowcnt + 1
                             End If
-                            If ReportHelper.ReportOptions.Comp_EnableACess = True Or AppContext.GstInfoSettings.EnableAddCess = True Then
+                            If ReportOptions.Comp_EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                                 If Not IsDBNull(Rst2.Fields("TotalAcessAmt").Value) Then
-                                    AMTARR(rowcnt) = NumberFormatter.FormatAmount(Rst2.Fields("TotalAcessAmt").Value, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    AMTARR(rowcnt) = NumberToWords.FormatAmount(Rst2.Fields("TotalAcessAmt").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                             Throw_Total_Footer(rowcnt) = 0
                                         End If
-                                        Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalAcessAmt").Value), 2)
+                                        Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + CDbl(Rst2.Fields("TotalAcessAmt").Value), 2)
                                     End If
                                 End If
                                 rowcnt = rowcnt + 1
@@ -1355,13 +1355,13 @@ Partial Public Class AccRepModule
                                 BillAmount = BillAmount * -1
                             End If
 
-                            AMTARR(rowcnt) = NumberFormatter.FormatAmount(BillAmount, 2)
+                            AMTARR(rowcnt) = NumberToWords.FormatAmount(BillAmount, 2)
 
                             If prevvchcode <> Rst2.Fields("Vchcode").Value Then
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + (BillAmount), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + (BillAmount), 2)
                             End If
 
                             rowcnt = rowcnt + 1
@@ -1379,11 +1379,11 @@ Partial Public Class AccRepModule
                             rowcnt = rowcnt + 1
                         End If
                         If Not IsDBNull(SalAmt) Then
-                            AMTARR(rowcnt) = NumberFormatter.FormatAmount(SalAmt, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                            AMTARR(rowcnt) = NumberToWords.FormatAmount(SalAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                 Throw_Total_Footer(rowcnt) = 0
                             End If
-                            Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + (SalAmt), 2)
+                            Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + (SalAmt), 2)
                             rowcnt = rowcnt + 1
                         Else
                             AMTARR(rowcnt) = ""
@@ -1398,17 +1398,17 @@ Partial Public Class AccRepModule
                         End If
                         If Not IsDBNull(TaxAmt) Then
                             If NewMasterType = "PurchaseRegister" Then
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(TaxAmt * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(TaxAmt * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + (TaxAmt * -1), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + (TaxAmt * -1), 2)
                             Else
-                                AMTARR(rowcnt) = NumberFormatter.FormatAmount(TaxAmt, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                AMTARR(rowcnt) = NumberToWords.FormatAmount(TaxAmt, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(rowcnt))) = 0 Then
                                     Throw_Total_Footer(rowcnt) = 0
                                 End If
-                                Throw_Total_Footer(rowcnt) = NumberFormatter.FormatAmount(Throw_Total_Footer(rowcnt) + (TaxAmt), 2)
+                                Throw_Total_Footer(rowcnt) = NumberToWords.FormatAmount(Throw_Total_Footer(rowcnt) + (TaxAmt), 2)
                             End If
                             rowcnt = rowcnt + 1
                         Else
@@ -1436,121 +1436,121 @@ Partial Public Class AccRepModule
                 If ReportFilters(14) = "Y" Then
                     If OP1 = True Then
                         If Not IsDBNull(Rst2.Fields("opf1").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf1").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf1").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP1 = True Then
                         If Not IsDBNull(Rst2.Fields("opf2").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf2").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf2").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP3 = True Then
                         If Not IsDBNull(Rst2.Fields("opf3").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf3").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf3").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP4 = True Then
                         If Not IsDBNull(Rst2.Fields("opf4").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf4").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf4").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP5 = True Then
                         If Not IsDBNull(Rst2.Fields("opf5").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf5").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf5").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP6 = True Then
                         If Not IsDBNull(Rst2.Fields("opf6").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf6").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf6").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP7 = True Then
                         If Not IsDBNull(Rst2.Fields("opf7").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf7").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf7").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP8 = True Then
                         If Not IsDBNull(Rst2.Fields("opf8").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf8").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf8").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP9 = True Then
                         If Not IsDBNull(Rst2.Fields("opf9").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf9").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf9").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If OP2 = True Then
                         If Not IsDBNull(Rst2.Fields("opf10").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf10").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf10").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP2 = True Then
                         If Not IsDBNull(Rst2.Fields("opf11").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf11").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf11").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP10 = True Then
                         If Not IsDBNull(Rst2.Fields("opf12").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf12").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf12").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP11 = True Then
                         If Not IsDBNull(Rst2.Fields("opf13").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf13").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf13").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP12 = True Then
                         If Not IsDBNull(Rst2.Fields("opf14").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf14").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf14").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP13 = True Then
                         If Not IsDBNull(Rst2.Fields("opf15").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf15").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf15").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP14 = True Then
                         If Not IsDBNull(Rst2.Fields("opf16").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf16").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf16").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP15 = True Then
                         If Not IsDBNull(Rst2.Fields("opf17").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf17").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf17").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP16 = True Then
                         If Not IsDBNull(Rst2.Fields("opf18").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf18").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf18").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP17 = True Then
                         If Not IsDBNull(Rst2.Fields("opf19").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf19").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf19").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
                     If VP18 = True Then
                         If Not IsDBNull(Rst2.Fields("opf20").Value) Then
-                            AMTARR(rowcnt) = AppContext.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf20").Value)
+                            AMTARR(rowcnt) = AppGlobals.MasterData.MasterOptFldCode2Name(Rst2.Fields("opf20").Value)
                         End If
                         rowcnt = rowcnt + 1
                     End If
@@ -1558,7 +1558,7 @@ Partial Public Class AccRepModule
 
                 prevvchcode = Rst2.Fields("Vchcode").Value
                 PrevSeriesCode = Rst2.Fields("seriescode").Value
-                ReportHelper.FillListValues(MastList, AMTARR, Rst2.Fields("Vchcode").Value, 1, 1, 1, 0)
+                FillListValues(MastList, AMTARR, Rst2.Fields("Vchcode").Value, 1, 1, 1, 0)
 
                 Dim lvi As New ListViewItem(AMTARR)
                 If Rst2.Fields("CCVch").Value = 1 Then lvi.ForeColor = Color.Chocolate
@@ -1574,8 +1574,8 @@ Partial Public Class AccRepModule
             Loop
         End If
         MastList.EndUpdate()
-        ReportHelper.ReportOptions.tmpentercnt = True
-        ReportHelper.ReportOptions.reportAbort = True
+        ReportOptions.tmpentercnt = True
+        ReportOptions.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -10,8 +10,8 @@ Partial Public Class AccRepModule
         ' the build instead of starting another. It raises reportAbort, which the row loop checks,
         ' and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint and pending UI messages run before returning.
             Application.DoEvents()
@@ -28,7 +28,7 @@ Partial Public Class AccRepModule
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            ReportHelper.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim TmpTotalFoot As Double = "99999999999.99"
             Dim ColumnIndex As Integer = 0
             ' Column order here is a contract with the row loop. ItemArray is filled left to right
@@ -40,7 +40,7 @@ Partial Public Class AccRepModule
 
             ' The tax-ID caption depends on Comp_GSTType. The SELECT reads mm1.t10 for non-VAT
             ' companies and mm1.t7 for VAT ones, both under the alias GstNo.
-            If ReportHelper.ReportState.Comp_GSTType <> "VAT" Then
+            If ReportState.Comp_GSTType <> "VAT" Then
                 If ReportFilters.Item(9) = "Y" Then
                     MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
                 End If
@@ -57,7 +57,7 @@ Partial Public Class AccRepModule
             MastList.Columns.Add("Purchase Type", 150, HorizontalAlignment.Left)
             ' For Pakistan with item 11 Y, Bill Amount moves after the tax columns instead of
             ' sitting here.
-            If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+            If ReportState.Comp_Country = "Pakistan" Then
                 If ReportFilters.Item(11) = "N" Then
                     MastList.Columns.Add("Bill Amount", 150, HorizontalAlignment.Right)
                 End If
@@ -73,13 +73,13 @@ Partial Public Class AccRepModule
             End If
 
             If ReportFilters.Item(11) = "Y" Then
-                If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+                If ReportState.Comp_Country = "Pakistan" Then
                     MastList.Columns.Add("Taxable Amt", 140, HorizontalAlignment.Right)
                     MastList.Columns.Add("Tax Amt", 120, HorizontalAlignment.Right)
                     MastList.Columns.Add("Other Amt", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Bill Amount", 150, HorizontalAlignment.Right)
                 Else
-                    If ReportHelper.ReportState.Comp_Country <> "India" Then
+                    If ReportState.Comp_Country <> "India" Then
                         MastList.Columns.Add("Taxable Amount", 140, HorizontalAlignment.Right)
                         MastList.Columns.Add("VAT Amt", 120, HorizontalAlignment.Right)
                         MastList.Columns.Add("Import Tax", 120, HorizontalAlignment.Right)
@@ -89,15 +89,15 @@ Partial Public Class AccRepModule
                         MastList.Columns.Add("CGST Amt", 120, HorizontalAlignment.Right)
                         ' Comp_UTState changes only this caption; the cell is filled from the
                         ' sgstamt sum either way.
-                        If ReportHelper.ReportState.Comp_UTState = True Then
+                        If ReportState.Comp_UTState = True Then
                             MastList.Columns.Add("UTGST Amt", 120, HorizontalAlignment.Right)
                         Else
                             MastList.Columns.Add("SGST Amt", 120, HorizontalAlignment.Right)
                         End If
-                        If ReportHelper.ReportState.Comp_EnableCess Or AppContext.CompanyOptions.EnableCess = True Then
+                        If ReportState.Comp_EnableCess Or AppGlobals.CompanyOptions.EnableCess = True Then
                             MastList.Columns.Add("Cess Amt", 120, HorizontalAlignment.Right)
                         End If
-                        If ReportHelper.ReportState.Comp_EnableACess Or AppContext.CompanyOptions.EnableAddCess = True Then
+                        If ReportState.Comp_EnableACess Or AppGlobals.CompanyOptions.EnableAddCess = True Then
                             MastList.Columns.Add("Acess Amt", 120, HorizontalAlignment.Right)
                         End If
                         MastList.Columns.Add("Other Amt", 120, HorizontalAlignment.Right)
@@ -210,7 +210,7 @@ Partial Public Class AccRepModule
                     ' on the first N fields: OptFld 3 sets CheckCol5 to CheckCol7, i.e. Op1 to
                     ' Op3. A value outside 1 to 20 turns none on, and no optional columns are
                     ' added.
-                    _voucherSeriesConfig = AppContext.ConfigRepository.LoadVoucherSeriesConfig(AppContext.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2), "OptionalWindow", 0)
+                    _voucherSeriesConfig = AppGlobals.ConfigRepository.LoadVoucherSeriesConfig(AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2), "OptionalWindow", 0)
                     If _voucherSeriesConfig.OptFld = 1 Then
                         CheckCol5 = True
                     ElseIf _voucherSeriesConfig.OptFld = 2 Then
@@ -637,11 +637,11 @@ Partial Public Class AccRepModule
 
             End If
 
-            ReportHelper.ApplyListViewStyle(MastList)
+            ApplyListViewStyle(MastList)
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
-            ReportHelper.LoadColumnWidths("PurchaseRegister", MastList)
+            LoadColumnWidths("PurchaseRegister", MastList)
             ' 42 cells, indices 0 to 41, one per column in the order the headers were added. A row
             ' that needs more than 42 cells raises IndexOutOfRangeException.
             Dim ItemArray(41) As String
@@ -649,7 +649,7 @@ Partial Public Class AccRepModule
             If ReportFilters.Item(19) = "Y" Then
                 PurchaseType = "1,1001"
             End If
-            ReportHelper.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             If ReportFilters.Item(0) = "ONE" Then
                 Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(2)
             ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -672,8 +672,8 @@ Partial Public Class AccRepModule
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(5)
             ' When the company date type matches DateFormatTag, dates go through ConvForeignDate;
             ' otherwise they use dd-MM-yyyy. Row dates follow the same rule.
-            If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                Lbl_Header5.Text = "From : " & ReportHelper.ConvForeignDate(CDate(ReportFilters.Item(6))) & " To : " & ReportHelper.ConvForeignDate(CDate(ReportFilters.Item(7)))
+            If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                Lbl_Header5.Text = "From : " & ConvForeignDate(CDate(ReportFilters.Item(6))) & " To : " & ConvForeignDate(CDate(ReportFilters.Item(7)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CType(ReportFilters.Item(6), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters.Item(7), Date), "dd-MM-yyyy")
             End If
@@ -699,7 +699,7 @@ Partial Public Class AccRepModule
             strFieldswithComma = strFieldswithComma & ",t2.mastercode2"
             qrystr = qrystr & ",t2.V81,(select name from master1   where  code = t2.V81) as SalePurType "
             strFieldswithComma = strFieldswithComma & ",t2.V81"
-            If ReportHelper.ReportState.Comp_GSTType <> "VAT" Then
+            If ReportState.Comp_GSTType <> "VAT" Then
                 If ReportFilters.Item(9) = "Y" Then
                     qrystr = qrystr & ",mm1.t10   as GstNo"
                 End If
@@ -822,7 +822,7 @@ Partial Public Class AccRepModule
             ' in trantype 1001 rows.
             qrystr = qrystr & " where t2.trantype in (" & PurchaseType & ") "
             ' Both date bounds are inclusive, and the cancelled branch applies the same bounds.
-            qrystr = qrystr & " and t2.dated >= " & DateFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and t2.dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+            qrystr = qrystr & " and t2.dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and t2.dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
             If ReportFilters.Item(19) = "N" Then
                 ' Keeps a voucher when ApprovalStatus is 0 or V40 is non-zero. The other rows
                 ' appear only when item 19 is Y, and then they are painted maroon. The cancelled
@@ -838,7 +838,7 @@ Partial Public Class AccRepModule
                 If ReportFilters.Item(5) = "--All Series--" Then
                     qrystr = qrystr & ""
                 Else
-                    qrystr = qrystr & " and t2.seriescode = " & AppContext.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
+                    qrystr = qrystr & " and t2.seriescode = " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "  "
                 End If
             Else
                 qrystr = qrystr & "  and t2.vchtype in (10,2)  "
@@ -849,32 +849,32 @@ Partial Public Class AccRepModule
                     ' With item 18 Y the series name is looked up once per voucher type. The
                     ' lookup takes the type, so type 2 and type 10 vouchers of the same series can
                     ' yield different codes.
-                    qrystr = qrystr & " and t2.seriescode in ( " & AppContext.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppContext.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
+                    qrystr = qrystr & " and t2.seriescode in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
                 End If
             End If
 
             If ReportFilters.Item(0) = "ONE" Then
-                qrystr = qrystr & " and t2.V80 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                qrystr = qrystr & " and t2.V80 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
             ElseIf ReportFilters.Item(0) = "ALL" Then
 
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 ' Appending -1 requires Cate2Codes to return either an empty string or a
                 ' comma-terminated list. Then "" gives "in (-1)" and "12,15," gives "in
                 ' (12,15,-1)".
-                qrystr = qrystr & " and t2.V80 in ( select code from master1 where parentgrp in (" & ReportHelper.Cate2Codes(ReportFilters.Item(1), False) & "-1))"
+                qrystr = qrystr & " and t2.V80 in ( select code from master1 where parentgrp in (" & Cate2Codes(ReportFilters.Item(1), False) & "-1))"
 
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount is inserted as it stands. It must be a non-empty,
                 ' comma-separated list of codes, or "in ()" is invalid SQL.
-                qrystr = qrystr & " and t2.V80 in (" & ReportHelper.ReportState.TempSelectedAccount & ")"
+                qrystr = qrystr & " and t2.V80 in (" & ReportState.TempSelectedAccount & ")"
 
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                qrystr = qrystr & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppContext.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                qrystr = qrystr & " and t2.V80 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
 
             End If
 
             If ReportFilters.Item(3) = "ONE" Then
-                qrystr = qrystr & " and t1.v3 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
+                qrystr = qrystr & " and t1.v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
             End If
 
             ' Without item lines, only srno 1 is kept, giving one row per voucher. With item lines
@@ -917,7 +917,7 @@ Partial Public Class AccRepModule
 
                 qrystr = qrystr & ",V3,(select top 1 m1.name from master1 as m1 where m1.code = tran1.V3) as SalePurType "
 
-                If ReportHelper.ReportState.Comp_GSTType <> "VAT" Then
+                If ReportState.Comp_GSTType <> "VAT" Then
                     If ReportFilters.Item(9) = "Y" Then
                         qrystr = qrystr & ",(select top 1 m1.t10  from master1 as m1 where m1.code = tran1.V1) as GstNo"
                     End If
@@ -1041,7 +1041,7 @@ Partial Public Class AccRepModule
                     qrystr = qrystr & "  and (ApprovalStatus = 0 or v40 <> 0) "
                 End If
 
-                qrystr = qrystr & " and dated >= " & DateFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+                qrystr = qrystr & " and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
 
                 If ReportFilters.Item(5) = "--All Series--" Then
                     qrystr = qrystr & ""
@@ -1052,28 +1052,28 @@ Partial Public Class AccRepModule
                         ' Here the series filter always takes both the type 2 and type 10 codes,
                         ' even when item 18 is N. In that case the vchtype test above has already
                         ' limited the rows to type 2.
-                        qrystr = qrystr & " and seriescode in ( " & AppContext.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppContext.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
+                        qrystr = qrystr & " and seriescode in ( " & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 2) & "," & AppGlobals.Masters.MasterSeriesName2Code(ReportFilters.Item(5), 10) & "  )  "
                     End If
 
                 End If
 
                 If ReportFilters.Item(0) = "ONE" Then
-                    qrystr = qrystr & " and V1 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
+                    qrystr = qrystr & " and V1 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 2, 0) & ")"
                 ElseIf ReportFilters.Item(0) = "ALL" Then
 
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    qrystr = qrystr & " and V1 in ( select code from master1 where parentgrp in (" & ReportHelper.Cate2Codes(ReportFilters.Item(1), False) & "-1))"
+                    qrystr = qrystr & " and V1 in ( select code from master1 where parentgrp in (" & Cate2Codes(ReportFilters.Item(1), False) & "-1))"
 
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    qrystr = qrystr & " and V1 in (" & ReportHelper.ReportState.TempSelectedAccount & ")"
+                    qrystr = qrystr & " and V1 in (" & ReportState.TempSelectedAccount & ")"
 
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-                    qrystr = qrystr & " and V1 in (select mastercode from mastercategory where catecode=" & AppContext.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
+                    qrystr = qrystr & " and V1 in (select mastercode from mastercategory where catecode=" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(2), 101, 0) & ")"
 
                 End If
 
                 If ReportFilters.Item(3) = "ONE" Then
-                    qrystr = qrystr & " and v3 in (" & AppContext.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
+                    qrystr = qrystr & " and v3 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(4), 14, 0) & ") "
                 End If
 
             End If
@@ -1091,9 +1091,9 @@ Partial Public Class AccRepModule
             ' The loop relies on RecordCount being a real count. ADO reports -1 when the cursor
             ' cannot give one; then no rows are read and the list stays empty. The count also
             ' drives the progress bar.
-            rs = AppContext.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+            rs = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
 
-            ReportHelper.ProgressCounter = 1
+            ProgressCounter = 1
 
             Dim taxaccount As String = ""
             Dim taxAmount As Double = 0
@@ -1118,13 +1118,13 @@ Partial Public Class AccRepModule
                     ' stay in the list, and the closing state at the end is skipped. This method
                     ' never sets reportAbort back to False, so it must be False on entry for any
                     ' row to be read.
-                    If ReportHelper.ReportState.reportAbort = True Then
+                    If ReportState.reportAbort = True Then
                         Exit Sub
                     End If
                     ' Share of rows done, counting from 1. With 3 rows the bar shows 33, 67 and
                     ' 100.
-                    PrgressBar.Value = (ReportHelper.ProgressCounter / rs.RecordCount) * 100
-                    ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                    PrgressBar.Value = (ProgressCounter / rs.RecordCount) * 100
+                    ProgressCounter = ProgressCounter + 1
 
 
                     ' Cells are cleared on every row because many writes below are skipped on
@@ -1205,7 +1205,7 @@ Partial Public Class AccRepModule
                         If ReportFilters.Item(13) = "Y" And rs.Fields("Srno").Value = 1 Then
 
                             If Not IsDBNull(rs.Fields("OtherAmt5").Value) Then
-                                otheramt = NumberFormatter.FormatAmount2(rs.Fields("OtherAmt5").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                otheramt = NumberToWords.FormatAmount2(rs.Fields("OtherAmt5").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                             End If
 
                             ' Sums every trantype 0 line of this voucher whose account has
@@ -1215,7 +1215,7 @@ Partial Public Class AccRepModule
                             ' two accounts give othamount -1000 under a single account name.
                             BillSetlment = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as salesaccount,sum(v3)  as salesamt from tran2 where vchcode=" & rs.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =122)  group by mastercode1"
                             ' When item 13 is Y, two extra queries run for each voucher.
-                            rs2 = AppContext.QueryExecutor2.RunSqlQueryReturn(BillSetlment, 1)
+                            rs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BillSetlment, 1)
                             If rs2.RecordCount > 0 Then
                                 While rs2.EOF = False
                                     If Not IsDBNull(rs2.Fields("salesaccount").Value) Then
@@ -1231,7 +1231,7 @@ Partial Public Class AccRepModule
                             ' Same pattern for accounts with parentgrp 118: taxaccount keeps the
                             ' last name returned and taxAmount the sum over all of them.
                             BillSetlment = "select mastercode1,(select name from master1 where code=tran2.mastercode1) as taxaccount,sum(v3) as taxamount from tran2 where vchcode=" & rs.Fields("vchcode").Value & "  and trantype=0 and mastercode1 in (select code from master1 where parentgrp =118) group by mastercode1"
-                            rs2 = AppContext.QueryExecutor2.RunSqlQueryReturn(BillSetlment, 1)
+                            rs2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(BillSetlment, 1)
                             If rs2.RecordCount > 0 Then
                                 While rs2.EOF = False
                                     If Not IsDBNull(rs2.Fields("taxaccount").Value) Then
@@ -1251,8 +1251,8 @@ Partial Public Class AccRepModule
                     Dim Colindex As Double = 0
 
                     If ShipAcFlag = True Then
-                        If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                            ItemArray(Colindex) = ReportHelper.ConvForeignDate(CDate(rs.Fields("dated").Value))
+                        If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                            ItemArray(Colindex) = ConvForeignDate(CDate(rs.Fields("dated").Value))
                         Else
                             ItemArray(Colindex) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                         End If
@@ -1313,10 +1313,10 @@ Partial Public Class AccRepModule
 
                         ' For Pakistan with item 11 Y, Bill Amount is not written here. It follows
                         ' the tax columns, matching the header order.
-                        If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+                        If ReportState.Comp_Country = "Pakistan" Then
                             If ReportFilters.Item(11) = "N" Then
                                 If rs.Fields("vchtype").Value = 10 Then
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("GrandTotal").Value * -1, 2)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("GrandTotal").Value * -1, 2)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         ' Throw_Total_Footer holds one running total per column,
@@ -1326,15 +1326,15 @@ Partial Public Class AccRepModule
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
                                         End If
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value * -1, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value * -1, 2)
                                     End If
                                 Else
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("GrandTotal").Value, 2)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("GrandTotal").Value, 2)
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
                                         End If
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value, 2)
                                     End If
                                 End If
                                 Colindex = Colindex + 1
@@ -1344,7 +1344,7 @@ Partial Public Class AccRepModule
                             ' type 2 rows use it as stored. Example: a type 10 voucher with
                             ' GrandTotal 250 shows -250 and lowers the footer by 250.
                             If rs.Fields("vchtype").Value = 10 Then
-                                ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("GrandTotal").Value * -1, 2)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("GrandTotal").Value * -1, 2)
 
                                 ' Bill totals are added to the footer only on a voucher's first
                                 ' row. A voucher spread over three item lines, or repeated on
@@ -1353,15 +1353,15 @@ Partial Public Class AccRepModule
                                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                         Throw_Total_Footer(Colindex) = 0
                                     End If
-                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value * -1, 2)
+                                    Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value * -1, 2)
                                 End If
                             Else
-                                ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("GrandTotal").Value, 2)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("GrandTotal").Value, 2)
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                         Throw_Total_Footer(Colindex) = 0
                                     End If
-                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value, 2)
+                                    Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value, 2)
                                 End If
                             End If
                             Colindex = Colindex + 1
@@ -1392,7 +1392,7 @@ Partial Public Class AccRepModule
                         ItemArray(Colindex) = ""
                         Colindex = Colindex + 1
 
-                        If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+                        If ReportState.Comp_Country = "Pakistan" Then
                             If ReportFilters.Item(11) = "N" Then
                                 ItemArray(Colindex) = ""
                                 Colindex = Colindex + 1
@@ -1417,24 +1417,24 @@ Partial Public Class AccRepModule
                         ' The SQL already returns qty as t2.v145 * -1. Negating it again here
                         ' shows and totals the value with v145's own sign: v145 = -5 gives qty 5
                         ' and displays -5.
-                        ItemArray(Colindex) = ReportHelper.LRset(CStr(rs.Fields("qty").Value * -1), AppContext.AppSettings.QtyDecimal)
+                        ItemArray(Colindex) = LRset(CStr(rs.Fields("qty").Value * -1), AppGlobals.AppSettings.QtyDecimal)
                         ' Quantity and amount totals are added on every row, not once per voucher,
                         ' because each row here is a separate item line.
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                             Throw_Total_Footer(Colindex) = 0
                         End If
 
-                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("qty").Value * -1, 2)
+                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("qty").Value * -1, 2)
                         Colindex = Colindex + 1
 
                         ' The Rate column is filled from netamount (t2.v43), formatted to
                         ' ItemPriceDecimal.
-                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("netamount").Value, AppContext.AppSettings.ItemPriceDecimal)
+                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("netamount").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                             Throw_Total_Footer(Colindex) = 0
                         End If
 
-                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("netamount").Value, 2)
+                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("netamount").Value, 2)
 
 
                         Colindex = Colindex + 1
@@ -1446,16 +1446,16 @@ Partial Public Class AccRepModule
                         If ReportFilters.Item(11) = "Y" Then
 
 
-                            If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+                            If ReportState.Comp_Country = "Pakistan" Then
                                 If Not IsDBNull(rs.Fields("TotalTaxableAmt").Value) Then
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
                                         End If
 
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalTaxableAmt").Value, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalTaxableAmt").Value, 2)
                                     End If
                                 End If
                                 Colindex = Colindex + 1
@@ -1463,13 +1463,13 @@ Partial Public Class AccRepModule
                                 ' The Pakistan "Tax Amt" column shows the sgstamt sum; no other
                                 ' tax sum is shown for Pakistan.
                                 If Not IsDBNull(rs.Fields("TotalSgstAmt").Value) Then
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
 
                                         End If
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalSgstAmt").Value, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalSgstAmt").Value, 2)
                                     End If
                                 End If
                                 Colindex = Colindex + 1
@@ -1480,7 +1480,7 @@ Partial Public Class AccRepModule
                                     OtherAmtFromArr = rs.Fields("otheramt5").Value
                                 End If
 
-                                ItemArray(Colindex) = NumberFormatter.FormatAmount2(OtherAmtFromArr, AppContext.AppSettings.ItemPriceDecimal)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(OtherAmtFromArr, AppGlobals.AppSettings.ItemPriceDecimal)
 
 
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
@@ -1488,44 +1488,44 @@ Partial Public Class AccRepModule
                                         Throw_Total_Footer(Colindex) = 0
 
                                     End If
-                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + OtherAmtFromArr, 2)
+                                    Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + OtherAmtFromArr, 2)
                                 End If
                                 Colindex = Colindex + 1
 
 
                                 If rs.Fields("vchtype").Value = 10 Then
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("GrandTotal").Value * -1, 2)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("GrandTotal").Value * -1, 2)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
 
                                         End If
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value * -1, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value * -1, 2)
                                     End If
                                 Else
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("GrandTotal").Value, 2)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("GrandTotal").Value, 2)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
 
                                         End If
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("GrandTotal").Value, 2)
                                     End If
                                 End If
                                 Colindex = Colindex + 1
 
                             Else
-                                If ReportHelper.ReportState.Comp_Country <> "India" Then
+                                If ReportState.Comp_Country <> "India" Then
                                     If Not IsDBNull(rs.Fields("TotalTaxableAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
 
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalTaxableAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalTaxableAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
@@ -1534,70 +1534,70 @@ Partial Public Class AccRepModule
                                     ' VAT Amt and Import Tax. VAT Amt takes the sgstamt sum and
                                     ' Import Tax the igstamt sum.
                                     If Not IsDBNull(rs.Fields("TotalSgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
 
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalSgstAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalSgstAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
 
                                     If Not IsDBNull(rs.Fields("TotalIgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalIgstAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalIgstAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
 
                                 Else
                                     If Not IsDBNull(rs.Fields("TotalTaxableAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalTaxableAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
 
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalTaxableAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalTaxableAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
 
                                     If Not IsDBNull(rs.Fields("TotalIgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalIgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalIgstAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalIgstAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
                                     If Not IsDBNull(rs.Fields("TotalCgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalCgstAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalCgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
 
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalCgstAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalCgstAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
 
                                     If Not IsDBNull(rs.Fields("TotalSgstAmt").Value) Then
-                                        ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                        ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalSgstAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                         If LastVoucher <> rs.Fields("Vchcode").Value Then
                                             If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                 Throw_Total_Footer(Colindex) = 0
                                             End If
-                                            Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalSgstAmt").Value, 2)
+                                            Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalSgstAmt").Value, 2)
                                         End If
                                     End If
                                     Colindex = Colindex + 1
@@ -1605,26 +1605,26 @@ Partial Public Class AccRepModule
                                     ' Cess and additional cess are written only when enabled, and
                                     ' either the ReportState flag or the CompanyOptions flag is
                                     ' enough.
-                                    If ReportHelper.ReportState.Comp_EnableCess Or AppContext.CompanyOptions.EnableCess = True Then
+                                    If ReportState.Comp_EnableCess Or AppGlobals.CompanyOptions.EnableCess = True Then
                                         If Not IsDBNull(rs.Fields("TotalCessAmt").Value) Then
-                                            ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalCessAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                            ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalCessAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                             If LastVoucher <> rs.Fields("Vchcode").Value Then
                                                 If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                     Throw_Total_Footer(Colindex) = 0
                                                 End If
-                                                Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalCessAmt").Value, 2)
+                                                Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalCessAmt").Value, 2)
                                             End If
                                         End If
                                         Colindex = Colindex + 1
                                     End If
-                                    If ReportHelper.ReportState.Comp_EnableACess Or AppContext.CompanyOptions.EnableAddCess = True Then
+                                    If ReportState.Comp_EnableACess Or AppGlobals.CompanyOptions.EnableAddCess = True Then
                                         If Not IsDBNull(rs.Fields("TotalAcessAmt").Value) Then
-                                            ItemArray(Colindex) = NumberFormatter.FormatAmount2(rs.Fields("TotalAcessAmt").Value, AppContext.AppSettings.ItemPriceDecimal)
+                                            ItemArray(Colindex) = NumberToWords.FormatAmount2(rs.Fields("TotalAcessAmt").Value, AppGlobals.AppSettings.ItemPriceDecimal)
                                             If LastVoucher <> rs.Fields("Vchcode").Value Then
                                                 If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                                     Throw_Total_Footer(Colindex) = 0
                                                 End If
-                                                Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalAcessAmt").Value, 2)
+                                                Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + rs.Fields("TotalAcessAmt").Value, 2)
                                             End If
                                         End If
                                         Colindex = Colindex + 1
@@ -1634,14 +1634,14 @@ Partial Public Class AccRepModule
                                         OtherAmtFromArr = rs.Fields("otheramt5").Value
                                     End If
 
-                                    ItemArray(Colindex) = NumberFormatter.FormatAmount2(OtherAmtFromArr, AppContext.AppSettings.ItemPriceDecimal)
+                                    ItemArray(Colindex) = NumberToWords.FormatAmount2(OtherAmtFromArr, AppGlobals.AppSettings.ItemPriceDecimal)
 
                                     If LastVoucher <> rs.Fields("Vchcode").Value Then
                                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                             Throw_Total_Footer(Colindex) = 0
 
                                         End If
-                                        Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + OtherAmtFromArr, 2)
+                                        Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + OtherAmtFromArr, 2)
                                     End If
                                     Colindex = Colindex + 1
                                 End If
@@ -1663,13 +1663,13 @@ Partial Public Class AccRepModule
                                 ' The sum is shown and totalled with its sign flipped, so an
                                 ' othamount of -1000 shows as 1000. The tax account amount below
                                 ' follows the same rule.
-                                ItemArray(Colindex) = NumberFormatter.FormatAmount2(othamount * (-1), AppContext.AppSettings.ItemPriceDecimal)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(othamount * (-1), AppGlobals.AppSettings.ItemPriceDecimal)
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                         Throw_Total_Footer(Colindex) = 0
                                     End If
 
-                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + othamount * (-1), 2)
+                                    Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + othamount * (-1), 2)
                                 End If
                                 Colindex = Colindex + 1
                             Else
@@ -1686,13 +1686,13 @@ Partial Public Class AccRepModule
                             End If
 
                             If Not IsDBNull(taxAmount) Then
-                                ItemArray(Colindex) = NumberFormatter.FormatAmount2(taxAmount * (-1), AppContext.AppSettings.ItemPriceDecimal)
+                                ItemArray(Colindex) = NumberToWords.FormatAmount2(taxAmount * (-1), AppGlobals.AppSettings.ItemPriceDecimal)
                                 If LastVoucher <> rs.Fields("Vchcode").Value Then
                                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then
                                         Throw_Total_Footer(Colindex) = 0
                                     End If
 
-                                    Throw_Total_Footer(Colindex) = NumberFormatter.FormatAmount2(Throw_Total_Footer(Colindex) + taxAmount * (-1), 2)
+                                    Throw_Total_Footer(Colindex) = NumberToWords.FormatAmount2(Throw_Total_Footer(Colindex) + taxAmount * (-1), 2)
                                 End If
                                 Colindex = Colindex + 1
                             Else
@@ -1703,16 +1703,16 @@ Partial Public Class AccRepModule
                         End If
                     Else
                         If ReportFilters.Item(11) = "Y" Then
-                            If ReportHelper.ReportState.Comp_Country = "Pakistan" Then
+                            If ReportState.Comp_Country = "Pakistan" Then
                                 Colindex = Colindex + 4
-                            ElseIf ReportHelper.ReportState.Comp_Country <> "India" Then
+                            ElseIf ReportState.Comp_Country <> "India" Then
                                 Colindex = Colindex + 3
                             Else
                                 Colindex = Colindex + 5
-                                If ReportHelper.ReportState.Comp_EnableCess Or AppContext.CompanyOptions.EnableCess = True Then
+                                If ReportState.Comp_EnableCess Or AppGlobals.CompanyOptions.EnableCess = True Then
                                     Colindex = Colindex + 1
                                 End If
-                                If ReportHelper.ReportState.Comp_EnableACess Or AppContext.CompanyOptions.EnableAddCess = True Then
+                                If ReportState.Comp_EnableACess Or AppGlobals.CompanyOptions.EnableAddCess = True Then
                                     Colindex = Colindex + 1
                                 End If
                             End If
@@ -1727,140 +1727,140 @@ Partial Public Class AccRepModule
                     If ReportFilters.Item(14) = "Y" Then
                         If CheckCol5 = True Then
                             If Not IsDBNull(rs.Fields("opf1").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf1").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf1").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol6 = True Then
                             If Not IsDBNull(rs.Fields("opf2").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf2").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf2").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol7 = True Then
                             If Not IsDBNull(rs.Fields("opf3").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf3").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf3").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol8 = True Then
                             If Not IsDBNull(rs.Fields("opf4").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf4").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf4").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol9 = True Then
                             If Not IsDBNull(rs.Fields("opf5").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf5").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf5").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol10 = True Then
                             If Not IsDBNull(rs.Fields("opf6").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf6").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf6").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol11 = True Then
                             If Not IsDBNull(rs.Fields("opf7").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf7").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf7").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol12 = True Then
                             If Not IsDBNull(rs.Fields("opf8").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf8").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf8").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol13 = True Then
                             If Not IsDBNull(rs.Fields("opf9").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf9").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf9").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol14 = True Then
                             If Not IsDBNull(rs.Fields("opf10").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf10").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf10").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol15 = True Then
                             If Not IsDBNull(rs.Fields("opf11").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf11").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf11").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol16 = True Then
                             If Not IsDBNull(rs.Fields("opf12").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf12").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf12").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol17 = True Then
                             If Not IsDBNull(rs.Fields("opf13").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf13").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf13").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol18 = True Then
                             If Not IsDBNull(rs.Fields("opf14").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf14").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf14").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol19 = True Then
                             If Not IsDBNull(rs.Fields("opf15").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf15").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf15").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol20 = True Then
                             If Not IsDBNull(rs.Fields("opf16").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf16").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf16").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol21 = True Then
                             If Not IsDBNull(rs.Fields("opf17").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf17").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf17").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol22 = True Then
                             If Not IsDBNull(rs.Fields("opf18").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf18").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf18").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol23 = True Then
                             If Not IsDBNull(rs.Fields("opf19").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf19").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf19").Value)
                             End If
                             Colindex = Colindex + 1
 
                         End If
                         If CheckCol24 = True Then
                             If Not IsDBNull(rs.Fields("opf20").Value) Then
-                                ItemArray(Colindex) = AppContext.Masters.MasterOptFldCode2Name(rs.Fields("opf20").Value)
+                                ItemArray(Colindex) = AppGlobals.Masters.MasterOptFldCode2Name(rs.Fields("opf20").Value)
                             End If
                             Colindex = Colindex + 1
 
@@ -1869,7 +1869,7 @@ Partial Public Class AccRepModule
                     End If
 
 
-                    Call ReportHelper.showDBrow(MastList, ItemArray, rs.Fields("Vchcode").Value, 1, 1, 1, 0)
+                    Call showDBrow(MastList, ItemArray, rs.Fields("Vchcode").Value, 1, 1, 1, 0)
                     ' LastVoucher is updated only after the row is built, so every comparison
                     ' above is against the previous row.
                     LastVoucher = rs.Fields("Vchcode").Value
@@ -1896,8 +1896,8 @@ Partial Public Class AccRepModule
 
             ' A finished build leaves reportAbort and tmpentercnt True and the progress bar
             ' hidden, the same state the stop branch sets.
-            ReportHelper.ReportState.reportAbort = True
-            ReportHelper.ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
             PrgressBar.Visible = False
             Application.DoEvents()
 

@@ -25,8 +25,8 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
         ' A second call while refresh is ticked and a load has already run acts as a stop request.
         ' It raises the abort flag and hides the progress bar instead of loading again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            tcd.tmpentercnt = True
-            tcd.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -136,7 +136,7 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
 
             Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
-            If tcd.Comp_CompanyDateType = DatePeriod_Financial Then
+            If AppGlobals.Comp_CompanyDateType = DatePeriod_Financial Then
                 Lbl_Header5.Text = "From : " & FinYearDateFormat(ReportFilters(1)) & " To : " & FinYearDateFormat(ReportFilters(2))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -151,7 +151,7 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
             ProgressCounter = 1
 
             Do While masterrs.EOF = False
-                If tcd.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     masterrs.Close()
                     Exit Sub
@@ -175,7 +175,7 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
                 ' Only the first row of a voucher shows date, number, GST nature and mobile. Later
                 ' rows fill the same slots with blanks so the columns stay aligned.
                 If oldvchcode <> masterrs.Fields("vchcode").Value Then
-                    If tcd.Comp_CompanyDateType = DatePeriod_Financial Then
+                    If AppGlobals.Comp_CompanyDateType = DatePeriod_Financial Then
                         strData(CDbl(clamt)) = FinYearDateFormat(masterrs.Fields("dated").Value)
                         clamt = clamt + 1
                     Else
@@ -312,8 +312,8 @@ ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lb
             MastList.EndUpdate()
             masterrs.Close()
             ' Leaves the same flag state as the stop branch at the top.
-            tcd.tmpentercnt = True
-            tcd.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 

@@ -17,8 +17,8 @@ Partial Public Class AccRepModule
         ' hides the progress bar; otherwise ReportReload is set so that the next refresh is
         ' skipped.
         If RefreshReport.Checked And ReportReload = True Then
-            ReportHelper.ReportOptions.tmpentercnt = True
-            ReportHelper.ReportOptions.reportAbort = True
+            ReportOptions.tmpentercnt = True
+            ReportOptions.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -41,7 +41,7 @@ Partial Public Class AccRepModule
 
         MastList.Refresh()
 
-        Call ReportHelper.funShowHeaderTitle(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        Call funShowHeaderTitle(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
 
         c1 = 0
@@ -71,9 +71,9 @@ Partial Public Class AccRepModule
         MastList.Columns.Add("Credit", 157, HorizontalAlignment.Right)
         MastList.Columns.Add("Short Narration", 297)
 
-        Call ReportHelper.SetListViewItem(MastList)
+        Call SetListViewItem(MastList)
 
-        Call ReportHelper.Get_Column_Width("JournalRegister", MastList)
+        Call Get_Column_Width("JournalRegister", MastList)
 
         ' Eight slots cover the widest layout: Date, Vch No, GST Nature, Mobile No., Account,
         ' Debit, Credit, Short Narration.
@@ -85,7 +85,7 @@ Partial Public Class AccRepModule
         ' flagged as cancelled. Its columns must match the second branch in count and order
         ' because of UNION ALL.
         str = str & " from tran1 where vchcode not in(select vchcode from tran2 where vchtype=16) and vchtype=16 "
-        str = str & "   and dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & ""
+        str = str & "   and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & ""
 
         If ReportFilters(9) = "N" Then
             ' With approval filter "N", vouchers are dropped when ApprovalStatus is nonzero and
@@ -97,7 +97,7 @@ Partial Public Class AccRepModule
         If ReportFilters(0) = "--All Series--" Then
             str = str & ""
         Else
-            str = str & " and seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(0), 16) & "  "
+            str = str & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(0), 16) & "  "
         End If
 
         ' The cancelled filter applies only to this branch, since tran2 rows always carry
@@ -120,7 +120,7 @@ Partial Public Class AccRepModule
         str = str & "  (select t18 from master1 where code=tran2.mastercode1) as mobileno,(select v40 from tran1 where vchcode = tran2.vchcode) as Vchaproval,(select ApprovalStatus from tran1 where vchcode = tran2.vchcode) as Vchaproval1  "
         str = str & "  from tran2 where vchtype=16 "
 
-        str = str & "   and dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & ""
+        str = str & "   and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & ""
 
         If ReportFilters(9) = "N" Then
             str = str & " and vchcode in (select vchcode from Tran1 where (Approvalstatus = 0 or v40 <> 0))"
@@ -130,7 +130,7 @@ Partial Public Class AccRepModule
         If ReportFilters(0) = "--All Series--" Then
             str = str & ""
         Else
-            str = str & " and seriescode = " & AppContext.MasterData.MasterSeriesName2Code(ReportFilters(0), 16) & "  "
+            str = str & " and seriescode = " & AppGlobals.MasterData.MasterSeriesName2Code(ReportFilters(0), 16) & "  "
         End If
 
 
@@ -151,27 +151,27 @@ Partial Public Class AccRepModule
         ' The sentinel never equals a real vchcode, so the first row always starts a new voucher
         ' block.
         ColInteger = "99999999999.99"
-        RdoBal = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+        RdoBal = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
         c4b = ""
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-        If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-            Lbl_Header5.Text = "From : " & ReportHelper.GetSmallDate(ReportFilters(1)) & " To : " & ReportHelper.GetSmallDate(ReportFilters(2))
+        If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+            Lbl_Header5.Text = "From : " & GetSmallDate(ReportFilters(1)) & " To : " & GetSmallDate(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
         End If
 
-        ReportHelper.ProgressCounter = 1
+        ProgressCounter = 1
         MastList.BeginUpdate()
 
         Do While RdoBal.EOF = False
-            If ReportHelper.ReportOptions.reportAbort = True Then
+            If ReportOptions.reportAbort = True Then
                 MastList.EndUpdate()
                 Exit Sub
             End If
             ' Percent done, e.g. row 50 of 200 gives 25.
-            PrgressBar.Value = (ReportHelper.ProgressCounter / (RdoBal.RecordCount)) * 100
-            ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+            PrgressBar.Value = (ProgressCounter / (RdoBal.RecordCount)) * 100
+            ProgressCounter = ProgressCounter + 1
 
             listarr(0) = ""
             listarr(1) = ""
@@ -194,7 +194,7 @@ Partial Public Class AccRepModule
                     tovarNaration1 = "select narration1 from tran1 "
                     tovarNaration1 = tovarNaration1 & " where  vchcode=" & temp_check
                     Dim j As Long = 0
-                    R1 = AppContext.QueryExecutor.RunSqlQueryReturn(tovarNaration1, 1)
+                    R1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(tovarNaration1, 1)
                     While R1.EOF = False
                         listarr(0) = ""
                         listarr(1) = ""
@@ -216,7 +216,7 @@ Partial Public Class AccRepModule
                         listarr(j) = R1!narration1 & ""
                         lstitem = New ListViewItem(listarr)
                         If temp_cancelled <> 0 Then
-                            Call ReportHelper.PlLoadDN(MastList, listarr, temp_check, 1, 1, 1, 0)
+                            Call PlLoadDN(MastList, listarr, temp_check, 1, 1, 1, 0)
                             lstitem.ForeColor = Color.Chocolate
                         End If
                         lstitem.Tag = temp_check & ";" & temp_seriescode & ";"
@@ -232,7 +232,7 @@ Partial Public Class AccRepModule
                     tovarNaration2 = "select narration2 from tran1 "
                     tovarNaration2 = tovarNaration2 & " where  vchcode=" & temp_check
                     Dim k As Long = 0
-                    R1 = AppContext.QueryExecutor.RunSqlQueryReturn(tovarNaration2, 1)
+                    R1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(tovarNaration2, 1)
                     While R1.EOF = False
                         listarr(0) = ""
                         listarr(1) = ""
@@ -267,8 +267,8 @@ Partial Public Class AccRepModule
                 ''End Tran2 narration
 
                 c1 = 0
-                If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                    listarr(0) = ReportHelper.GetSmallDate(CDate(RdoBal!dated))
+                If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                    listarr(0) = GetSmallDate(CDate(RdoBal!dated))
                 Else
                     listarr(0) = Format(RdoBal!dated.Value, "dd-MM-yyyy")
                 End If
@@ -321,19 +321,19 @@ Partial Public Class AccRepModule
             ' as positive values. Both paths leave Ch_1 at Short Narration.
             If RdoBal!Amount >= 0 Then
                 Ch_1 = Ch_1 + 1
-                listarr(Ch_1) = NumberFormatter.FormatAmount(RdoBal!Amount, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                listarr(Ch_1) = NumberToWords.FormatAmount(RdoBal!Amount, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 ' Footer totals are kept per column index. An empty slot starts at 0 before the
                 ' amount is added.
                 If Len(Trim(Throw_Total_Footer(Ch_1))) = 0 Then
                     Throw_Total_Footer(Ch_1) = 0
                 End If
-                Throw_Total_Footer(Ch_1) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(Ch_1)) + CDbl(RdoBal!Amount), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(Ch_1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(Ch_1)) + CDbl(RdoBal!Amount), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
             ElseIf RdoBal!Amount < 0 Then
-                listarr(Ch_1) = NumberFormatter.FormatAmount(RdoBal!Amount * (-1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                listarr(Ch_1) = NumberToWords.FormatAmount(RdoBal!Amount * (-1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 If Len(Trim(Throw_Total_Footer(Ch_1))) = 0 Then
                     Throw_Total_Footer(Ch_1) = 0
                 End If
-                Throw_Total_Footer(Ch_1) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(Ch_1)) + CDbl(RdoBal!Amount * (-1)), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(Ch_1) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(Ch_1)) + CDbl(RdoBal!Amount * (-1)), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
                 Ch_1 = Ch_1 + 1
 
@@ -345,7 +345,7 @@ Partial Public Class AccRepModule
             ' t1 is blank for vouchers without lines.
             listarr(Ch_1) = RdoBal!t1 & ""
 
-            Call ReportHelper.PlLoadDN(MastList, listarr, RdoBal!Vchcode, 1, 1, 1, 0)
+            Call PlLoadDN(MastList, listarr, RdoBal!Vchcode, 1, 1, 1, 0)
 
             lstitem = New ListViewItem(listarr)
             If RdoBal!cancelled <> 0 Then
@@ -368,7 +368,7 @@ Partial Public Class AccRepModule
             tovarNaration1 = "select narration1 from tran1 "
             tovarNaration1 = tovarNaration1 & " where  vchcode=" & temp_check
             Dim j As Long = 0
-            R1 = AppContext.QueryExecutor.RunSqlQueryReturn(tovarNaration1, 1)
+            R1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(tovarNaration1, 1)
             While R1.EOF = False
                 listarr(0) = ""
                 listarr(1) = ""
@@ -397,7 +397,7 @@ Partial Public Class AccRepModule
             tovarNaration2 = "select narration2 from tran1 "
             tovarNaration2 = tovarNaration2 & " where  vchcode=" & temp_check
             Dim k As Long = 0
-            R1 = AppContext.QueryExecutor.RunSqlQueryReturn(tovarNaration2, 1)
+            R1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(tovarNaration2, 1)
             While R1.EOF = False
                 listarr(0) = ""
                 listarr(1) = ""
@@ -415,7 +415,7 @@ Partial Public Class AccRepModule
                     k = k + 1
                 End If
                 listarr(k) = R1!narration2 & ""
-                Call ReportHelper.PlLoadDN(MastList, listarr, 0, 1, 1, 1, 0)
+                Call PlLoadDN(MastList, listarr, 0, 1, 1, 1, 0)
                 lstitem = New ListViewItem(listarr)
                 lstitem.Tag = temp_check & ";" & temp_seriescode & ";"
                 MastList.Items.Add(lstitem)
@@ -426,11 +426,11 @@ Partial Public Class AccRepModule
         ''End Tran2 narration
         MastList.EndUpdate()
         ' The footer array is replaced by the totals computed from the list.
-        Throw_Total_Footer = ReportHelper.ShowListTotal(MastList, Throw_Total_Footer)
+        Throw_Total_Footer = ShowListTotal(MastList, Throw_Total_Footer)
         ' The same flags are set here as on the early exit, so both paths leave the options in the
         ' same state.
-        ReportHelper.ReportOptions.tmpentercnt = True
-        ReportHelper.ReportOptions.reportAbort = True
+        ReportOptions.tmpentercnt = True
+        ReportOptions.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -25,8 +25,8 @@ Partial Public Class AccRepModule
         ' hide the bar and return. With the box clear the report is always rebuilt.
         If (RefreshReport.Checked = True And ReportReload = True) Then
 
-            ReportHelper.ReportOptions.tmpentercnt = True
-            ReportHelper.ReportOptions.reportAbort = True
+            ReportOptions.tmpentercnt = True
+            ReportOptions.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form handle pending messages, so the hidden bar is repainted
             ' before returning.
@@ -45,7 +45,7 @@ Partial Public Class AccRepModule
 
         MastList.Refresh()
 
-        ReportHelper.aa(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        aa(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         ' ReportFilters(6) decides the layout: "All" shows both interest columns, and "Credit" or
         ' "Debit" shows one. Any other value adds no columns, and the loop below adds no rows for
@@ -72,19 +72,19 @@ Partial Public Class AccRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        ReportHelper.aa(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        aa(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         ' Ten slots are allocated, though at most five columns exist. Slots 5 to 9 are never
         ' written and stay empty.
         ReDim Listarray(9)
 
-        ReportHelper.af("InterestLedger", MastList)
+        af("InterestLedger", MastList)
 
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
 
-        If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+        If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
 
-            Lbl_Header3.Text = "From : " & ReportHelper.ap(CDate(ReportFilters(1))) & " To : " & ReportHelper.ap(CDate(ReportFilters(2)))
+            Lbl_Header3.Text = "From : " & ap(CDate(ReportFilters(1))) & " To : " & ap(CDate(ReportFilters(2)))
 
         Else
 
@@ -106,14 +106,14 @@ Partial Public Class AccRepModule
 
         ' GROUP BY on dated gives one row per distinct transaction date in the period, in
         ' ascending order. Each date yields at most one ledger row.
-        ssql = "select dated from tran2 where mastercode1=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  "
-        ssql = ssql & " and dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False)
-        ssql = ssql & " and  dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " "
+        ssql = "select dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "  "
+        ssql = ssql & " and dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False)
+        ssql = ssql & " and  dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " "
         ssql = ssql & " group by dated order by dated "
         ssql = ssql & ""
 
         rsDated = New Recordset
-        rsDated = AppContext.QueryExecutor.RunSqlQueryReturn(ssql, 1)
+        rsDated = AppGlobals.QueryExecutor.RunSqlQueryReturn(ssql, 1)
 
         ' With no transactions in the period, no rows are added and Lbl_Footer3 is not written.
         ' The finish flags below are still set.
@@ -124,19 +124,19 @@ Partial Public Class AccRepModule
                 ' The next date is looked up over this account's transactions up to the To
                 ' date. It ends the span that earns interest at this date's
                 ' balance.
-                ssql = "select top 1 dated from tran2 where mastercode1=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and dated > " & AppContext.MasterData.getLongDate(rsDated.Fields("dated").Value)
-                ssql = ssql & " and dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False)
+                ssql = "select top 1 dated from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & " and dated > " & AppGlobals.MasterData.getLongDate(rsDated.Fields("dated").Value)
+                ssql = ssql & " and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False)
                 ssql = ssql & " group by dated order by dated "
 
                 rsPTYBAL = New Recordset
-                rsPTYBAL = AppContext.QueryExecutor.RunSqlQueryReturn(ssql, 1)
+                rsPTYBAL = AppGlobals.QueryExecutor.RunSqlQueryReturn(ssql, 1)
 
                 If rsPTYBAL.RecordCount > 0 Then
                     ' toDatedB and dateedB are kept as text and converted back at the DateDiff
                     ' call: the dd-MM-yyyy text with that exact pattern, whatever the date
                     ' setting, the company calendar's text with CDate.
-                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                        toDatedB = ReportHelper.ap(CDate(rsPTYBAL.Fields("dated").Value))
+                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                        toDatedB = ap(CDate(rsPTYBAL.Fields("dated").Value))
                     Else
                         toDatedB = Format(rsPTYBAL.Fields("dated").Value, "dd-MM-yyyy")
                     End If
@@ -152,28 +152,28 @@ Partial Public Class AccRepModule
                 ' up to and including that date, so the date's own transactions are in it. When no
                 ' such transaction exists, SUM over no rows gives NULL, the outer SUM skips it,
                 ' and the balance is v12 alone.
-                pty_Bal = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "   "
-                pty_Bal = pty_Bal & " union all select sum(v3) as bal from tran2 where mastercode1=" & AppContext.MasterData.MasterName2Code(ReportFilters(0), 2, 0)
-                pty_Bal = pty_Bal & " and  dated <= " & AppContext.MasterData.getLongDate(rsDated.Fields("dated").Value) & " ) as v  "
+                pty_Bal = " select sum(bal) as partybal from (select v12 as bal from master1 where code=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0) & "   "
+                pty_Bal = pty_Bal & " union all select sum(v3) as bal from tran2 where mastercode1=" & AppGlobals.MasterData.MasterName2Code(ReportFilters(0), 2, 0)
+                pty_Bal = pty_Bal & " and  dated <= " & AppGlobals.MasterData.getLongDate(rsDated.Fields("dated").Value) & " ) as v  "
 
                 rsPTYBAL = New Recordset
-                rsPTYBAL = AppContext.QueryExecutor.RunSqlQueryReturn(pty_Bal, 1)
+                rsPTYBAL = AppGlobals.QueryExecutor.RunSqlQueryReturn(pty_Bal, 1)
 
                 ' The balance query is an aggregate without GROUP BY, so it returns exactly one
                 ' row. The inner loop therefore runs once per date, and the bar is set to 100 each
                 ' time.
-                ReportHelper.ProgressCounter = 1
+                ProgressCounter = 1
 
                 While rsPTYBAL.EOF = False
 
                     ' Leaving here keeps the rows already listed. It skips the net-interest footer
                     ' and the closing steps below, so the progress bar stays visible.
-                    If ReportHelper.ReportOptions.reportAbort Then
+                    If ReportOptions.reportAbort Then
                         Exit Sub
                     End If
-                    PrgressBar.Value = (ReportHelper.ProgressCounter / rsPTYBAL.RecordCount) * 100
+                    PrgressBar.Value = (ProgressCounter / rsPTYBAL.RecordCount) * 100
 
-                    ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                    ProgressCounter = ProgressCounter + 1
                     ' Listarray is reused for every row, and only slots 0 to 4 are reset here.
                     ' Without the reset, a debit row would still carry the previous row's credit
                     ' figure in the other column.
@@ -183,15 +183,15 @@ Partial Public Class AccRepModule
                     Listarray(3) = ""
                     Listarray(4) = ""
 
-                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                        dateedB = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                        dateedB = ap(CDate(rsDated.Fields("dated").Value))
                     Else
                         dateedB = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
                     ' DateDiff counts day boundaries, so the start date counts and the end date
                     ' does not. A date followed by the next transaction a week later gives 7.
-                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
                         days = DateDiff("d", dateedB, CDate(toDatedB))
                     Else
                         days = DateDiff("d", Date.ParseExact(dateedB, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture), Date.ParseExact(toDatedB, "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture))
@@ -215,12 +215,12 @@ Partial Public Class AccRepModule
                         ' credit column.
                         If ReportFilters(10) = "Y" Then
 
-                            If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                Listarray(0) = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                            If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                                Listarray(0) = ap(CDate(rsDated.Fields("dated").Value))
                             Else
                                 Listarray(0) = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                             End If
-                            Listarray(1) = ReportHelper.ah(rsPTYBAL.Fields("partybal").Value, Label11)
+                            Listarray(1) = ah(rsPTYBAL.Fields("partybal").Value, Label11)
                             ' The Days column shows the count less ReportFilters(7). The interest
                             ' above was worked on the unadjusted count, so this adjustment does
                             ' not change any amount.
@@ -230,14 +230,14 @@ Partial Public Class AccRepModule
 
                                 If ReportFilters(9) = "Not Reqd" Then
 
-                                    Listarray(4) = NumberFormatter.FormatAmount((interestAmt * -1), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(4) = NumberToWords.FormatAmount((interestAmt * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
                                     ' The column total is kept as text in Throw_Total_Footer and
                                     ' converted back on each addition, and a blank entry counts as
                                     ' 0. It is rounded to two decimals after every addition,
                                     ' whatever ItemPriceDecimal the row uses.
-                                    Throw_Total_Footer(4) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl((interestAmt * -1)), 2)
+                                    Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl((interestAmt * -1)), 2)
 
                                     ' InterestTillDate keeps the sign, so debits reduce it while
                                     ' the footer columns hold magnitudes. Under "Not Reqd" it gets
@@ -250,10 +250,10 @@ Partial Public Class AccRepModule
                                     ' Math.Round without a mode rounds halves to the even integer.
                                     ' -22.5 becomes -22 and -23.5 becomes -24, so the shown debit
                                     ' is 22 or 24.
-                                    Listarray(4) = NumberFormatter.FormatAmount(Math.Round(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(4) = NumberToWords.FormatAmount(Math.Round(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                                    Throw_Total_Footer(4) = NumberFormatter.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Round(interestAmt) * -1), 2)
+                                    Throw_Total_Footer(4) = NumberToWords.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Round(interestAmt) * -1), 2)
                                     InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
@@ -262,20 +262,20 @@ Partial Public Class AccRepModule
                                     ' For a negative amount Ceiling moves toward zero, so the
                                     ' shown debit has the smaller magnitude: -23.4 becomes -23 and
                                     ' shows as 23.
-                                    Listarray(4) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(4) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                                    Throw_Total_Footer(4) = NumberFormatter.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
+                                    Throw_Total_Footer(4) = NumberToWords.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
                                     InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                 ElseIf ReportFilters(9) = "Always Upper" Then
 
                                     ' For a negative amount Floor moves away from zero, so -23.4
                                     ' becomes -24 and shows as 24.
-                                    Listarray(4) = NumberFormatter.FormatAmount(Math.Floor(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(4) = NumberToWords.FormatAmount(Math.Floor(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                                    Throw_Total_Footer(4) = NumberFormatter.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Floor(interestAmt) * -1), 2)
+                                    Throw_Total_Footer(4) = NumberToWords.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Floor(interestAmt) * -1), 2)
                                     InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                 End If
@@ -285,36 +285,36 @@ Partial Public Class AccRepModule
 
                                 If ReportFilters(9) = "Not Reqd" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount((interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount((interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
 
                                     InterestTillDate = InterestTillDate + interestAmt
 
                                 ElseIf ReportFilters(9) = "Automatic" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Round(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                 ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                 ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Floor(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                 End If
@@ -333,48 +333,48 @@ Partial Public Class AccRepModule
 
                             If (interestAmt <> 0) Then
 
-                                If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    Listarray(0) = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                                If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                                    Listarray(0) = ap(CDate(rsDated.Fields("dated").Value))
                                 Else
                                     Listarray(0) = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                Listarray(1) = ReportHelper.ah(rsPTYBAL.Fields("partybal").Value, Label11)
+                                Listarray(1) = ah(rsPTYBAL.Fields("partybal").Value, Label11)
                                 Listarray(2) = days - ReportFilters(7)
 
                                 If interestAmt < 0 Then
 
                                     If ReportFilters(9) = "Not Reqd" Then
 
-                                        Listarray(4) = NumberFormatter.FormatAmount((interestAmt * -1), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(4) = NumberToWords.FormatAmount((interestAmt * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl((interestAmt * -1)), 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl((interestAmt * -1)), 2)
 
                                         InterestTillDate = InterestTillDate + interestAmt
 
                                     ElseIf ReportFilters(9) = "Automatic" Then
 
-                                        Listarray(4) = NumberFormatter.FormatAmount(Math.Round(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(4) = NumberToWords.FormatAmount(Math.Round(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Round(interestAmt) * -1), 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Round(interestAmt) * -1), 2)
                                         InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                     ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                        Listarray(4) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(4) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
                                         InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                     ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                        Listarray(4) = NumberFormatter.FormatAmount(Math.Floor(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(4) = NumberToWords.FormatAmount(Math.Floor(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Floor(interestAmt) * -1), 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount(Throw_Total_Footer(4) + CDbl(Math.Floor(interestAmt) * -1), 2)
                                         InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                     End If
@@ -384,36 +384,36 @@ Partial Public Class AccRepModule
 
                                     If ReportFilters(9) = "Not Reqd" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount((interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount((interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
 
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
 
                                         InterestTillDate = InterestTillDate + interestAmt
 
                                     ElseIf ReportFilters(9) = "Automatic" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Round(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                     ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                     ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Floor(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                     End If
@@ -440,45 +440,45 @@ Partial Public Class AccRepModule
 
                             If interestAmt > 0 Then
 
-                                If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    Listarray(0) = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                                If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                                    Listarray(0) = ap(CDate(rsDated.Fields("dated").Value))
                                 Else
                                     Listarray(0) = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                Listarray(1) = ReportHelper.ah(rsPTYBAL.Fields("partybal").Value, Label11)
+                                Listarray(1) = ah(rsPTYBAL.Fields("partybal").Value, Label11)
                                 Listarray(2) = days - ReportFilters(7)
 
                                 If ReportFilters(9) = "Not Reqd" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount((interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount((interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
 
                                     InterestTillDate = InterestTillDate + interestAmt
 
                                 ElseIf ReportFilters(9) = "Automatic" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Round(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                 ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                 ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Floor(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
                                     InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                 End If
@@ -497,45 +497,45 @@ Partial Public Class AccRepModule
 
                                 If interestAmt > 0 Then
 
-                                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                        Listarray(0) = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                                        Listarray(0) = ap(CDate(rsDated.Fields("dated").Value))
                                     Else
                                         Listarray(0) = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                                     End If
-                                    Listarray(1) = ReportHelper.ah(rsPTYBAL.Fields("partybal").Value, Label11)
+                                    Listarray(1) = ah(rsPTYBAL.Fields("partybal").Value, Label11)
                                     Listarray(2) = days - ReportFilters(7)
 
                                     If ReportFilters(9) = "Not Reqd" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount((interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount((interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt)), 2)
 
                                         InterestTillDate = InterestTillDate + interestAmt
 
                                     ElseIf ReportFilters(9) = "Automatic" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Round(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                     ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                     ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Floor(interestAmt), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt)), 2)
                                         InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                     End If
@@ -559,12 +559,12 @@ Partial Public Class AccRepModule
 
                             If interestAmt < 0 Then
 
-                                If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                    Listarray(0) = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                                If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                                    Listarray(0) = ap(CDate(rsDated.Fields("dated").Value))
                                 Else
                                     Listarray(0) = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                                 End If
-                                Listarray(1) = ReportHelper.ah(rsPTYBAL.Fields("partybal").Value, Label11)
+                                Listarray(1) = ah(rsPTYBAL.Fields("partybal").Value, Label11)
                                 Listarray(2) = days - ReportFilters(7)
 
                                 ' In Debit mode the debit figure goes into slot 3 and
@@ -572,35 +572,35 @@ Partial Public Class AccRepModule
                                 ' is "Interest debit".
                                 If ReportFilters(9) = "Not Reqd" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount((interestAmt * -1), AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount((interestAmt * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt * -1)), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt * -1)), 2)
 
                                     InterestTillDate = InterestTillDate + interestAmt
 
                                 ElseIf ReportFilters(9) = "Automatic" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Round(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt) * -1), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt) * -1), 2)
                                     InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                 ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
                                     InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                 ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                    Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                    Listarray(3) = NumberToWords.FormatAmount(Math.Floor(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt) * -1), 2)
+                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt) * -1), 2)
                                     InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                 End If
@@ -619,45 +619,45 @@ Partial Public Class AccRepModule
 
                                 If interestAmt < 0 Then
 
-                                    If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                                        Listarray(0) = ReportHelper.ap(CDate(rsDated.Fields("dated").Value))
+                                    If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                                        Listarray(0) = ap(CDate(rsDated.Fields("dated").Value))
                                     Else
                                         Listarray(0) = Format(rsDated.Fields("dated").Value, "dd-MM-yyyy")
                                     End If
-                                    Listarray(1) = ReportHelper.ah(rsPTYBAL.Fields("partybal").Value, Label11)
+                                    Listarray(1) = ah(rsPTYBAL.Fields("partybal").Value, Label11)
                                     Listarray(2) = days - ReportFilters(7)
 
                                     If ReportFilters(9) = "Not Reqd" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount((interestAmt * -1), AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount((interestAmt * -1), AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt * -1)), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(3)) + CDbl((interestAmt * -1)), 2)
 
                                         InterestTillDate = InterestTillDate + interestAmt
 
                                     ElseIf ReportFilters(9) = "Automatic" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Round(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Round(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt) * -1), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Round(interestAmt) * -1), 2)
                                         InterestTillDate = InterestTillDate + Math.Round(interestAmt)
 
 
                                     ElseIf ReportFilters(9) = "Always Lower" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Ceiling(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Ceiling(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Ceiling(interestAmt) * -1), 2)
                                         InterestTillDate = InterestTillDate + Math.Ceiling(interestAmt)
 
                                     ElseIf ReportFilters(9) = "Always Upper" Then
 
-                                        Listarray(3) = NumberFormatter.FormatAmount(Math.Floor(interestAmt) * -1, AppContext.InventorySettings.ItemPriceDecimal)
+                                        Listarray(3) = NumberToWords.FormatAmount(Math.Floor(interestAmt) * -1, AppGlobals.InventorySettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(3))) = 0 Then Throw_Total_Footer(3) = 0
 
-                                        Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt) * -1), 2)
+                                        Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + CDbl(Math.Floor(interestAmt) * -1), 2)
                                         InterestTillDate = InterestTillDate + Math.Floor(interestAmt)
 
                                     End If
@@ -688,9 +688,9 @@ Partial Public Class AccRepModule
             ' The net figure sums only the rows that were listed, so in "Credit" or "Debit" mode
             ' it covers one side. A net of zero is shown as Credit.
             If InterestTillDate < 0 Then
-                Lbl_Footer3.Text = "Nett. Interest : " & NumberFormatter.FormatAmount((InterestTillDate * -1), 2) & " (debit)"
+                Lbl_Footer3.Text = "Nett. Interest : " & NumberToWords.FormatAmount((InterestTillDate * -1), 2) & " (debit)"
             Else
-                Lbl_Footer3.Text = "Nett. Interest : " & NumberFormatter.FormatAmount(InterestTillDate, 2) & " (Credit)"
+                Lbl_Footer3.Text = "Nett. Interest : " & NumberToWords.FormatAmount(InterestTillDate, 2) & " (Credit)"
             End If
 
         End If
@@ -698,8 +698,8 @@ Partial Public Class AccRepModule
         ' reportAbort is left True after a finished run. The loop exits at its first check when
         ' the flag is True, so it has to be set False before the next call or no rows are
         ' produced.
-        ReportHelper.ReportOptions.tmpentercnt = True
-        ReportHelper.ReportOptions.reportAbort = True
+        ReportOptions.tmpentercnt = True
+        ReportOptions.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -33,8 +33,8 @@ Partial Public Class AccRepModule
         ' a stop request. It raises reportAbort, which the group loop checks, and builds
         ' nothing.
         If (RefreshReport.Checked = True) And (ReportReload = True) Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before control returns.
             Application.DoEvents()
@@ -47,7 +47,7 @@ Partial Public Class AccRepModule
             MastList.Columns.Clear()
             MastList.Refresh()
 
-            ReportHelper.FilterHead(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            FilterHead(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             MastList.Columns.Add("Account/Group Detail", 410, HorizontalAlignment.Left)
 
             ' Filter 8 "Y" gives three columns: slot 1 is account debit and slot 2 is account
@@ -67,14 +67,14 @@ Partial Public Class AccRepModule
             MastList.GridLines = True
             MastList.FullRowSelect = True
 
-            ReportHelper.LBreportlayout("ClosingTrialHierarchicalBalanceOnly", MastList)
+            LBreportlayout("ClosingTrialHierarchicalBalanceOnly", MastList)
 
             ' One array feeds every row, so its slots are cleared before each row is filled.
             ' Without that, an amount from the previous row would show again. It has 11 slots,
             ' but only the first five ever match a column.
             Dim CRHide_str_head(10) As String
 
-            ReportHelper.FilterHead(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            FilterHead(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             If ReportFilters(0) = "ALL" Then
                 Lbl_Header2.Text = "All Groups"
             Else
@@ -89,8 +89,8 @@ Partial Public Class AccRepModule
 
             ' The company date type decides the label form. The dd-MM-yyyy path needs
             ' ReportFilters(2) to parse with CDate.
-            If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                Lbl_Header5.Text = "Report as on : " & ReportHelper.CalDateLabeling(ReportFilters(2))
+            If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                Lbl_Header5.Text = "Report as on : " & CalDateLabeling(ReportFilters(2))
             Else
                 Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
             End If
@@ -99,16 +99,16 @@ Partial Public Class AccRepModule
             ' end with its own comma. "-1" is always appended last, so the IN list holds at
             ' least one value.
             Dim StrSQLRes_20A, StrSQLRes_16A, StrSQLRes_4A, StrSQLRes_20B, StrSQLRes_3B, StrSQLRes_6, StrSQLRes_Total As String
-            StrSQLRes_20A = "" & ReportHelper.mastercode1(122) & ""
-            StrSQLRes_16A = "" & ReportHelper.mastercode1(123) & ""
-            StrSQLRes_4A = "" & ReportHelper.mastercode1(124) & ""
-            StrSQLRes_20B = "" & ReportHelper.mastercode1(126) & ""
-            StrSQLRes_3B = "" & ReportHelper.mastercode1(125) & ""
-            StrSQLRes_6 = "" & ReportHelper.mastercode1(127) & ""
-            StrSQLRes_Total = "" & ReportHelper.mastercode1(115) & ""
+            StrSQLRes_20A = "" & mastercode1(122) & ""
+            StrSQLRes_16A = "" & mastercode1(123) & ""
+            StrSQLRes_4A = "" & mastercode1(124) & ""
+            StrSQLRes_20B = "" & mastercode1(126) & ""
+            StrSQLRes_3B = "" & mastercode1(125) & ""
+            StrSQLRes_6 = "" & mastercode1(127) & ""
+            StrSQLRes_Total = "" & mastercode1(115) & ""
 
             Dim SqlResidual As String
-            SqlResidual = "" & ReportHelper.mastercode1(108) & ""
+            SqlResidual = "" & mastercode1(108) & ""
 
             Dim StrSQLRes_AllGroups, StrSQLRes_SubGroups As String
             StrSQLRes_AllGroups = ""
@@ -132,14 +132,14 @@ Partial Public Class AccRepModule
                 ' The 117 and 116 parent exclusions apply only when the matching account
                 ' setting is on and filter 9 or 10 is not "Y". The same pair of checks is
                 ' appended to every query below.
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         ListSQL += " "
                     Else
                         ListSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         ListSQL += " "
                     Else
@@ -150,14 +150,14 @@ Partial Public Class AccRepModule
             Else
                 ' Quotes in the chosen name are doubled so the literal stays closed.
                 ListSQL = ListSQL & " where code in (select code from master1 where mastertype=1 and (name='" & Replace(CStr(ReportFilters(1)), "'", "''") & "') ) "
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         ListSQL += " "
                     Else
                         ListSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         ListSQL += " "
                     Else
@@ -167,22 +167,22 @@ Partial Public Class AccRepModule
             End If
 
             Record1 = New ADODB.Recordset
-            Record1 = AppContext.QueryExecutor2.RunSqlQueryReturn(ListSQL, 1)
+            Record1 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(ListSQL, 1)
             totalop = 0
-            ReportHelper.ProgressCounter = 1
+            ProgressCounter = 1
             While Record1.EOF = False
                 ' Stopping is checked once per top-level group, so a stop request waits for
                 ' the current group to finish. Leaving here keeps the rows and footer sums
                 ' built so far. Nothing in this method sets reportAbort back to False, so it
                 ' must be False on entry or the report stops at the first group.
-                If ReportHelper.ReportState.reportAbort = True Then
+                If ReportState.reportAbort = True Then
                     Exit Sub
                 End If
                 ' RecordCount must be known here. The counter starts at 1, so the bar reaches
                 ' 100 on the last group. With 4 groups it shows 25, 50, 75, 100. With 3 groups
                 ' the first value is 33.
-                PrgressBar.Value = CInt(ReportHelper.ProgressCounter / Record1.RecordCount * 100)
-                ReportHelper.ProgressCounter += 1
+                PrgressBar.Value = CInt(ProgressCounter / Record1.RecordCount * 100)
+                ProgressCounter += 1
 
                 CRHide_str_head(0) = ""
                 CRHide_str_head(1) = ""
@@ -195,7 +195,7 @@ Partial Public Class AccRepModule
                 ' The group total starts fresh for each top-level group.
                 totalop = 0
 
-                GroupparentSql = ReportHelper.removeGrpc_SundryDb(Record1.Fields("name").Value, False)
+                GroupparentSql = removeGrpc_SundryDb(Record1.Fields("name").Value, False)
 
                 CrGroupName = " select * from (select code, " & ReportFilters(3) & " as nam,v12 "
                 CrGroupName += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
@@ -203,9 +203,9 @@ Partial Public Class AccRepModule
                 ' closing balance includes them (<=). Example: for a report date of 01-04, the
                 ' opening balance stops at entries dated 31-03.
                 If ReportFilters(11) = "Opening Balance" Then
-                    CrGroupName = CrGroupName & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    CrGroupName = CrGroupName & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 Else
-                    CrGroupName = CrGroupName & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    CrGroupName = CrGroupName & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 End If
                 ' The correlated subquery gives no row when the account has no entries in
                 ' range. That reaches the reader as NULL and is turned into 0 below.
@@ -215,14 +215,14 @@ Partial Public Class AccRepModule
                 ' itself in StrSQLRes_AllGroups. Its balance is v12 plus every tran2 v8 up to
                 ' the report date, with no lower date bound.
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -236,23 +236,23 @@ Partial Public Class AccRepModule
                     ' Only entries from the books-from day onward are summed here. "Greater
                     ' than books-from minus one day" keeps the books-from day itself. Example:
                     ' books from 01-04 gives dated > 31-03.
-                    CrGroupName = CrGroupName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    CrGroupName = CrGroupName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 Else
-                    CrGroupName = CrGroupName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    CrGroupName = CrGroupName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 End If
                 CrGroupName += " group by mastercode1 ) as bal "
                 ' Part 2 requires parentgrp to be in the sub-group list and also equal to this
                 ' group's code. So it returns rows only when the current group's code is
                 ' itself one of the StrSQLRes_SubGroups codes.
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -263,22 +263,22 @@ Partial Public Class AccRepModule
                 CrGroupName = CrGroupName & " union all select code, " & ReportFilters(3) & " as nam,v12 "
                 CrGroupName += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                 If ReportFilters(11) = "Opening Balance" Then
-                    CrGroupName = CrGroupName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    CrGroupName = CrGroupName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 Else
-                    CrGroupName = CrGroupName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    CrGroupName = CrGroupName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 End If
                 CrGroupName += " group by mastercode1 ) as bal "
                 ' Part 3 takes accounts under SqlResidual. Unlike parts 1 and 2, it has no
                 ' condition on the current group's code.
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -292,23 +292,23 @@ Partial Public Class AccRepModule
                 ' equals books-from as dd-MM-yyyy text, so TodayDateText must produce that
                 ' same form for the match to hold.
                 CrGroupName = CrGroupName & " union all select code, " & ReportFilters(3) & " as nam,"
-                If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom, "dd-MM-yyyy") Then
+                If TodayDateText() = Format(ReportState.Comp_BooksFrom, "dd-MM-yyyy") Then
                     CrGroupName += " v12,"
                 Else
                     CrGroupName += " 0 as v12, "
                 End If
                 CrGroupName += " (select top 1 amount from ClosingStockValuenew  where "
-                CrGroupName = CrGroupName & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom, 0, False) & "   "
+                CrGroupName = CrGroupName & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom, 0, False) & "   "
                 CrGroupName += " and mastercode=master1.code  order by dated desc) as bal "
                 CrGroupName = CrGroupName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & "-1) "
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         CrGroupName += " "
                     Else
                         CrGroupName += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         CrGroupName += " "
                     Else
@@ -320,7 +320,7 @@ Partial Public Class AccRepModule
                 CrGroupName += ") as v order by nam"
 
                 RecordCr = New ADODB.Recordset
-                RecordCr = AppContext.QueryExecutor2.RunSqlQueryReturn(CrGroupName, 1)
+                RecordCr = AppGlobals.QueryExecutor2.RunSqlQueryReturn(CrGroupName, 1)
 
                 While RecordCr.EOF = False
                     If Not IsDBNull(RecordCr.Fields("bal").Value) Then
@@ -338,16 +338,16 @@ Partial Public Class AccRepModule
                 ' Only groups whose parent is in the list from removeGrpc_SundryDb are summed
                 ' into this total. Their own child groups are not walked. The list is joined
                 ' with "-1", so it must be a comma-terminated list of codes.
-                GroupparentSql = ReportHelper.removeGrpc_SundryDb(Record1.Fields("name").Value, False)
+                GroupparentSql = removeGrpc_SundryDb(Record1.Fields("name").Value, False)
                 GroupSQL = " select code, name from master1 where mastertype=1 and parentgrp in (" & GroupparentSql & "-1)"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         GroupSQL += " "
                     Else
                         GroupSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         GroupSQL += " "
                     Else
@@ -356,7 +356,7 @@ Partial Public Class AccRepModule
                 End If
                 GroupSQL += "  order by name"
                 RecordGroups = New ADODB.Recordset
-                RecordGroups = AppContext.QueryExecutor2.RunSqlQueryReturn(GroupSQL, 1)
+                RecordGroups = AppGlobals.QueryExecutor2.RunSqlQueryReturn(GroupSQL, 1)
 
                 While RecordGroups.EOF = False
                     ' This is the same four-part balance query, run for each child group found
@@ -364,20 +364,20 @@ Partial Public Class AccRepModule
                     CrSQL = " select * from (select code," & ReportFilters(3) & " as nam,v12 "
                     CrSQL += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                     If ReportFilters(11) = "Opening Balance" Then
-                        CrSQL = CrSQL & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        CrSQL = CrSQL & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Else
-                        CrSQL = CrSQL & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        CrSQL = CrSQL & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     End If
                     CrSQL += " group by mastercode1 ) as bal  "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & RecordGroups.Fields("code").Value & ")"
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -388,20 +388,20 @@ Partial Public Class AccRepModule
                     CrSQL = CrSQL & " union all select code," & ReportFilters(3) & " as nam,v12 "
                     CrSQL += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                     If ReportFilters(11) = "Opening Balance" Then
-                        CrSQL = CrSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        CrSQL = CrSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Else
-                        CrSQL = CrSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        CrSQL = CrSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     End If
                     CrSQL += " group by mastercode1 ) as bal  "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & RecordGroups.Fields("code").Value & ")"
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -412,20 +412,20 @@ Partial Public Class AccRepModule
                     CrSQL = CrSQL & " union all select code," & ReportFilters(3) & " as nam,v12 "
                     CrSQL += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                     If ReportFilters(11) = "Opening Balance" Then
-                        CrSQL = CrSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        CrSQL = CrSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Else
-                        CrSQL = CrSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        CrSQL = CrSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     End If
                     CrSQL += " group by mastercode1 ) as bal  "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -433,23 +433,23 @@ Partial Public Class AccRepModule
                         End If
                     End If
                     CrSQL = CrSQL & " union all select code," & ReportFilters(3) & " as nam, "
-                    If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom, "dd-MM-yyyy") Then
+                    If TodayDateText() = Format(ReportState.Comp_BooksFrom, "dd-MM-yyyy") Then
                         CrSQL += " v12,"
                     Else
                         CrSQL += " 0 as v12, "
                     End If
                     CrSQL += " (select top 1 amount from ClosingStockValuenew where "
-                    CrSQL = CrSQL & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom, 0, False) & "   "
+                    CrSQL = CrSQL & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom, 0, False) & "   "
                     CrSQL += " and mastercode=master1.code  order by dated desc) as bal "
                     CrSQL = CrSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             CrSQL += " "
                         Else
                             CrSQL += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             CrSQL += " "
                         Else
@@ -459,7 +459,7 @@ Partial Public Class AccRepModule
                     CrSQL += " ) as v order by nam"
 
                     RecordCr2 = New ADODB.Recordset
-                    RecordCr2 = AppContext.QueryExecutor2.RunSqlQueryReturn(CrSQL, 1)
+                    RecordCr2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(CrSQL, 1)
                     While RecordCr2.EOF = False
                         If Not IsDBNull(RecordCr2.Fields("bal").Value) Then
                             GrpOpBal = RecordCr2.Fields("bal").Value
@@ -483,9 +483,9 @@ Partial Public Class AccRepModule
                     CRHide_str_head(0) = Record1.Fields("name").Value
                     If ReportFilters(8) = "N" Then
                         If totalop < 0 Then
-                            CRHide_str_head(1) = NumberFormatter.FormatAmount2(totalop * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                            CRHide_str_head(1) = NumberToWords.FormatAmount2(totalop * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                         ElseIf totalop > 0 Then
-                            CRHide_str_head(3) = NumberFormatter.FormatAmount2(totalop, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                            CRHide_str_head(3) = NumberToWords.FormatAmount2(totalop, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                         Else
                             CRHide_str_head(1) = ""
                             CRHide_str_head(3) = ""
@@ -502,9 +502,9 @@ Partial Public Class AccRepModule
                         CRHide_str_head(0) = Record1.Fields("name").Value
                         If ReportFilters(8) = "N" Then
                             If totalop < 0 Then
-                                CRHide_str_head(1) = NumberFormatter.FormatAmount2(totalop * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(1) = NumberToWords.FormatAmount2(totalop * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                             ElseIf totalop > 0 Then
-                                CRHide_str_head(3) = NumberFormatter.FormatAmount2(totalop, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(3) = NumberToWords.FormatAmount2(totalop, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                             Else
                                 CRHide_str_head(1) = ""
                                 CRHide_str_head(3) = ""
@@ -524,20 +524,20 @@ Partial Public Class AccRepModule
                 AccountSQL = " select * from (select code, " & ReportFilters(3) & " as nam,v12 "
                 AccountSQL += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                 If ReportFilters(11) = "Opening Balance" Then
-                    AccountSQL = AccountSQL & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    AccountSQL = AccountSQL & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 Else
-                    AccountSQL = AccountSQL & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    AccountSQL = AccountSQL & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 End If
                 AccountSQL += " group by mastercode1 ) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ")  and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -550,20 +550,20 @@ Partial Public Class AccRepModule
                 If ReportFilters(11) = "Opening Balance" Then
                     ' The lower bound works as above: the day before Comp_BooksFrom_Roman with
                     ' a strict >, so entries on that day are included.
-                    AccountSQL = AccountSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    AccountSQL = AccountSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 Else
-                    AccountSQL = AccountSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    AccountSQL = AccountSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 End If
                 AccountSQL += " group by mastercode1 ) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record1.Fields("code").Value & ")"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -574,20 +574,20 @@ Partial Public Class AccRepModule
                 AccountSQL = AccountSQL & " union all select code, " & ReportFilters(3) & " as nam,v12 "
                 AccountSQL += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                 If ReportFilters(11) = "Opening Balance" Then
-                    AccountSQL = AccountSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    AccountSQL = AccountSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 Else
-                    AccountSQL = AccountSQL & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                    AccountSQL = AccountSQL & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                 End If
                 AccountSQL += " group by mastercode1 ) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and  parentgrp in (" & SqlResidual & "-1) "
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -595,23 +595,23 @@ Partial Public Class AccRepModule
                     End If
                 End If
                 AccountSQL = AccountSQL & " union all select code, " & ReportFilters(3) & " as nam,"
-                If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
+                If TodayDateText() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
                     AccountSQL += " v12,"
                 Else
                     AccountSQL += " 0 as v12, "
                 End If
                 AccountSQL += " (select top 1 amount from ClosingStockValuenew  where "
-                AccountSQL = AccountSQL & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                AccountSQL = AccountSQL & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                 AccountSQL += " and mastercode=master1.code  order by dated desc) as bal "
                 AccountSQL = AccountSQL & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         AccountSQL += " "
                     Else
                         AccountSQL += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         AccountSQL += " "
                     Else
@@ -621,7 +621,7 @@ Partial Public Class AccRepModule
                 AccountSQL += " ) as v order by nam"
 
                 RecordCr1 = New ADODB.Recordset
-                RecordCr1 = AppContext.QueryExecutor2.RunSqlQueryReturn(AccountSQL, 1)
+                RecordCr1 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(AccountSQL, 1)
 
                 While RecordCr1.EOF = False
                     CRHide_str_head(0) = ""
@@ -633,7 +633,7 @@ Partial Public Class AccRepModule
                     CRHide_str_head(6) = ""
 
                     If Not IsDBNull(RecordCr1.Fields("bal").Value) Then
-                        AccOpBal = NumberFormatter.FormatAmount2(RecordCr1.Fields("bal").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                        AccOpBal = NumberToWords.FormatAmount2(RecordCr1.Fields("bal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                     Else
                         AccOpBal = 0
                     End If
@@ -651,23 +651,23 @@ Partial Public Class AccRepModule
                             ' again with 2 decimals, whatever CurrencyDecimalPlace is.
                             ' Example: "10.50" plus 3.25 is stored as "13.75".
                             If AccOpBal1 < 0 Then
-                                CRHide_str_head(2) = NumberFormatter.FormatAmount2(AccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1 * -1, 2)
+                                Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1 * -1, 2)
                             ElseIf AccOpBal1 > 0 Then
-                                CRHide_str_head(4) = NumberFormatter.FormatAmount2(AccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(4) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + AccOpBal1, 2)
+                                Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + AccOpBal1, 2)
                             End If
                         Else
                             If AccOpBal1 < 0 Then
-                                CRHide_str_head(1) = NumberFormatter.FormatAmount2(AccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(1) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + AccOpBal1 * -1, 2)
+                                Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + AccOpBal1 * -1, 2)
                             ElseIf AccOpBal1 > 0 Then
-                                CRHide_str_head(2) = NumberFormatter.FormatAmount2(AccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1, 2)
+                                Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1, 2)
                             End If
                         End If
                         ListItem1 = New ListViewItem(CRHide_str_head)
@@ -676,35 +676,35 @@ Partial Public Class AccRepModule
                         ' report code, account name, Comp_BooksFrom_Roman, report date, name
                         ' column, then fixed options. Only account rows carry a Tag. Group
                         ' rows have none.
-                        ListItem1.Tag = "Rep5026" & ";" & AppContext.Masters.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportHelper.ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                        ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                         MastList.Items.Add(ListItem1)
                     Else
                         If AccOpBal1 <> 0 Then
                             CRHide_str_head(0) = "|->      " & RecordCr1.Fields("nam").Value
                             If ReportFilters(8) = "N" Then
                                 If AccOpBal1 < 0 Then
-                                    CRHide_str_head(2) = NumberFormatter.FormatAmount2(AccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1 * -1, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1 * -1, 2)
                                 ElseIf AccOpBal1 > 0 Then
-                                    CRHide_str_head(4) = NumberFormatter.FormatAmount2(AccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(4) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                    Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + AccOpBal1, 2)
+                                    Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + AccOpBal1, 2)
                                 End If
                             Else
                                 If AccOpBal1 < 0 Then
-                                    CRHide_str_head(1) = NumberFormatter.FormatAmount2(AccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(1) = NumberToWords.FormatAmount2(AccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                    Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + AccOpBal1 * -1, 2)
+                                    Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + AccOpBal1 * -1, 2)
                                 ElseIf AccOpBal1 > 0 Then
-                                    CRHide_str_head(2) = NumberFormatter.FormatAmount2(AccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                    CRHide_str_head(2) = NumberToWords.FormatAmount2(AccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1, 2)
+                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + AccOpBal1, 2)
                                 End If
                             End If
                             ListItem1 = New ListViewItem(CRHide_str_head)
                             ListItem1.ForeColor = Color.Chocolate
-                            ListItem1.Tag = "Rep5026" & ";" & AppContext.Masters.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportHelper.ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                            ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr1.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                             MastList.Items.Add(ListItem1)
                         End If
                     End If
@@ -714,17 +714,17 @@ Partial Public Class AccRepModule
 
                 ' Lists the same child groups as the total above, each with its own total and
                 ' then its own accounts.
-                GroupparentSql = ReportHelper.removeGrpc_SundryDb(Record1.Fields("name").Value, False)
+                GroupparentSql = removeGrpc_SundryDb(Record1.Fields("name").Value, False)
                 SundryTotal = 0
                 SundryparentSql = " select code, name from master1 where mastertype=1 and parentgrp in (" & GroupparentSql & "-1)"
-                If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                     If ReportFilters(9) = "Y" Then
                         SundryparentSql += " "
                     Else
                         SundryparentSql += " and parentgrp not in(117)"
                     End If
                 End If
-                If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                     If ReportFilters(10) = "Y" Then
                         SundryparentSql += " "
                     Else
@@ -733,7 +733,7 @@ Partial Public Class AccRepModule
                 End If
                 SundryparentSql += " order by name"
                 Record_Sundry_List = New ADODB.Recordset
-                Record_Sundry_List = AppContext.QueryExecutor2.RunSqlQueryReturn(SundryparentSql, 1)
+                Record_Sundry_List = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SundryparentSql, 1)
 
                 While Record_Sundry_List.EOF = False
                     CRHide_str_head(0) = ""
@@ -754,20 +754,20 @@ Partial Public Class AccRepModule
                     SundryName = " select * from (select code," & ReportFilters(3) & " as nam,v12 "
                     SundryName += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                     If ReportFilters(11) = "Opening Balance" Then
-                        SundryName = SundryName & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        SundryName = SundryName & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Else
-                        SundryName = SundryName & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        SundryName = SundryName & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     End If
                     SundryName += " group by mastercode1 ) as bal  "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -777,20 +777,20 @@ Partial Public Class AccRepModule
                     SundryName = SundryName & " union all select code," & ReportFilters(3) & " as nam,v12 "
                     SundryName += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                     If ReportFilters(11) = "Opening Balance" Then
-                        SundryName = SundryName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        SundryName = SundryName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Else
-                        SundryName = SundryName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        SundryName = SundryName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     End If
                     SundryName += " group by mastercode1 ) as bal  "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ")and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -800,20 +800,20 @@ Partial Public Class AccRepModule
                     SundryName = SundryName & " union all select code," & ReportFilters(3) & " as nam,v12 "
                     SundryName += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                     If ReportFilters(11) = "Opening Balance" Then
-                        SundryName = SundryName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        SundryName = SundryName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     Else
-                        SundryName = SundryName & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                        SundryName = SundryName & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                     End If
                     SundryName += " group by mastercode1 ) as bal  "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -821,23 +821,23 @@ Partial Public Class AccRepModule
                         End If
                     End If
                     SundryName = SundryName & " union all select code," & ReportFilters(3) & " as nam,"
-                    If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
+                    If TodayDateText() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
                         SundryName += " v12,"
                     Else
                         SundryName += " 0 as v12, "
                     End If
                     SundryName += " (select top 1 amount from ClosingStockValuenew  where "
-                    SundryName = SundryName & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                    SundryName = SundryName & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                     SundryName += " and mastercode=master1.code  order by dated desc) as bal "
                     SundryName = SundryName & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                    If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                    If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                         If ReportFilters(9) = "Y" Then
                             SundryName += " "
                         Else
                             SundryName += " and parentgrp not in(117)"
                         End If
                     End If
-                    If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                    If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                         If ReportFilters(10) = "Y" Then
                             SundryName += " "
                         Else
@@ -847,7 +847,7 @@ Partial Public Class AccRepModule
                     SundryName += " ) as v order by nam"
 
                     RecordSundryCr = New ADODB.Recordset
-                    RecordSundryCr = AppContext.QueryExecutor2.RunSqlQueryReturn(SundryName, 1)
+                    RecordSundryCr = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SundryName, 1)
 
                     While RecordSundryCr.EOF = False
                         If Not IsDBNull(RecordSundryCr.Fields("bal").Value) Then
@@ -871,45 +871,45 @@ Partial Public Class AccRepModule
                             If SundryTotal < 0 Then
                                 ' The group column here is formatted with a fixed 2 decimals,
                                 ' not CurrencyDecimalPlace.
-                                CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, 2)
+                                CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, 2)
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                     End If
                                 End If
                             ElseIf SundryTotal > 0 Then
-                                CRHide_str_head(3) = NumberFormatter.FormatAmount2(SundryTotal, 2)
+                                CRHide_str_head(3) = NumberToWords.FormatAmount2(SundryTotal, 2)
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                     End If
                                 End If
                             Else
@@ -925,41 +925,41 @@ Partial Public Class AccRepModule
                             If SundryTotal < 0 Then
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
+                                        Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
+                                        Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
+                                        Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                     End If
                                 End If
                             ElseIf SundryTotal > 0 Then
                                 If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
                                 ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                     If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                     End If
                                 End If
                             Else
@@ -974,45 +974,45 @@ Partial Public Class AccRepModule
                             CRHide_str_head(0) = " .  " & Record_Sundry_List.Fields("name").Value
                             If ReportFilters(8) = "N" Then
                                 If SundryTotal < 0 Then
-                                    CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, 2)
+                                    CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, 2)
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal * -1, 2)
                                         End If
                                     End If
                                 ElseIf SundryTotal > 0 Then
-                                    CRHide_str_head(3) = NumberFormatter.FormatAmount2(SundryTotal, 2)
+                                    CRHide_str_head(3) = NumberToWords.FormatAmount2(SundryTotal, 2)
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
+                                            Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
+                                            Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(4) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
+                                            Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SundryTotal, 2)
                                         End If
                                     End If
                                 Else
@@ -1025,41 +1025,41 @@ Partial Public Class AccRepModule
                                 If SundryTotal < 0 Then
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                            Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
+                                            Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                            Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
+                                            Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(1) = NumberFormatter.FormatAmount2(SundryTotal * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SundryTotal * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                            Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
+                                            Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SundryTotal * -1, 2)
                                         End If
                                     End If
                                 ElseIf SundryTotal > 0 Then
                                     If ReportFilters(6) = "Y" And ReportFilters(7) = "N" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "N" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
                                     ElseIf ReportFilters(6) = "Y" And ReportFilters(7) = "Y" Then
                                         If Record_Sundry_List.Fields("code").Value = 116 Or Record_Sundry_List.Fields("code").Value = 117 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SundryTotal, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SundryTotal, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SundryTotal, 2)
                                         End If
                                     End If
                                 Else
@@ -1082,20 +1082,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = " select * from (select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1106,20 +1106,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1130,20 +1130,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & " -1)"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1151,23 +1151,23 @@ Partial Public Class AccRepModule
                                 End If
                             End If
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,"
-                            If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
+                            If TodayDateText() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
                                 StrSQLRes_20A_16A += " v12,"
                             Else
                                 StrSQLRes_20A_16A += " 0 as v12, "
                             End If
                             StrSQLRes_20A_16A += " (select top 1 amount from ClosingStockValuenew where "
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                             StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1185,20 +1185,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = " select * from (select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += "  group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1209,20 +1209,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += "  group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1233,20 +1233,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += "  group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1254,23 +1254,23 @@ Partial Public Class AccRepModule
                                 End If
                             End If
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam, "
-                            If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
+                            If TodayDateText() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
                                 StrSQLRes_20A_16A += " v12,"
                             Else
                                 StrSQLRes_20A_16A += " 0 as v12, "
                             End If
                             StrSQLRes_20A_16A += " (select top 1 amount from ClosingStockValuenew  where "
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                             StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1289,20 +1289,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = " select * from (select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1313,20 +1313,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ")"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1337,20 +1337,20 @@ Partial Public Class AccRepModule
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                             StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code "
                             If ReportFilters(11) = "Opening Balance" Then
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             Else
-                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                                StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                             End If
                             StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1358,23 +1358,23 @@ Partial Public Class AccRepModule
                                 End If
                             End If
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,"
-                            If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
+                            If TodayDateText() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
                                 StrSQLRes_20A_16A += " v12,"
                             Else
                                 StrSQLRes_20A_16A += " 0 as v12, "
                             End If
                             StrSQLRes_20A_16A += " (select top 1 amount from ClosingStockValuenew  where "
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                             StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                             StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                            If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                            If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                                 If ReportFilters(9) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
                                     StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                                 End If
                             End If
-                            If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                            If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                                 If ReportFilters(10) = "Y" Then
                                     StrSQLRes_20A_16A += "  "
                                 Else
@@ -1391,20 +1391,20 @@ Partial Public Class AccRepModule
                         StrSQLRes_20A_16A = " select * from (select code," & ReportFilters(3) & " as nam,v12 "
                         StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code"
                         If ReportFilters(11) = "Opening Balance" Then
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Else
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         End If
                         StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp not in (" & StrSQLRes_AllGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ") "
-                        If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1415,20 +1415,20 @@ Partial Public Class AccRepModule
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                         StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code"
                         If ReportFilters(11) = "Opening Balance" Then
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Else
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         End If
                         StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_SubGroups & ") and parentgrp in (" & Record_Sundry_List.Fields("code").Value & ") "
-                        If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1439,20 +1439,20 @@ Partial Public Class AccRepModule
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,v12 "
                         StrSQLRes_20A_16A += " ,(select sum(v8) from tran2 where tran2.mastercode1=master1.code"
                         If ReportFilters(11) = "Opening Balance" Then
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated < " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         Else
-                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & DateFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & DateFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
+                            StrSQLRes_20A_16A = StrSQLRes_20A_16A & " and dated >  " & SqlFormatter.FormatDate(DateAdd(DateInterval.Day, -1, ReportState.Comp_BooksFrom_Roman), 0, False) & " and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(2)), 0, False) & " "
                         End If
                         StrSQLRes_20A_16A += " group by mastercode1 ) as bal  "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & SqlResidual & "-1) "
-                        If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1460,23 +1460,23 @@ Partial Public Class AccRepModule
                             End If
                         End If
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " union all select code," & ReportFilters(3) & " as nam,"
-                        If ReportHelper.TodayDateText() = Format(ReportHelper.ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
+                        If TodayDateText() = Format(ReportState.Comp_BooksFrom_Roman, "dd-MM-yyyy") Then
                             StrSQLRes_20A_16A += " v12,"
                         Else
                             StrSQLRes_20A_16A += " 0 as v12, "
                         End If
                         StrSQLRes_20A_16A += " (select top 1 amount from ClosingStockValuenew  where "
-                        StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & DateFormatter.FormatDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
+                        StrSQLRes_20A_16A = StrSQLRes_20A_16A & "  dated < " & SqlFormatter.FormatDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "   "
                         StrSQLRes_20A_16A += " and mastercode=master1.code  order by dated desc) as bal "
                         StrSQLRes_20A_16A = StrSQLRes_20A_16A & " from master1 where mastertype=2 and parentgrp in (" & StrSQLRes_Total & " -1)"
-                        If AppContext.AccountConfig.CreditBalUnderCrGrp = True Then
+                        If AppGlobals.AccountConfig.CreditBalUnderCrGrp = True Then
                             If ReportFilters(9) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
                                 StrSQLRes_20A_16A += "  and parentgrp not in(117)"
                             End If
                         End If
-                        If AppContext.AccountConfig.DebitBalUnderDrGrp = True Then
+                        If AppGlobals.AccountConfig.DebitBalUnderDrGrp = True Then
                             If ReportFilters(10) = "Y" Then
                                 StrSQLRes_20A_16A += "  "
                             Else
@@ -1489,7 +1489,7 @@ Partial Public Class AccRepModule
 
                     If Len(StrSQLRes_20A_16A) > 0 Then
                         RecordCr3 = New ADODB.Recordset
-                        RecordCr3 = AppContext.QueryExecutor2.RunSqlQueryReturn(StrSQLRes_20A_16A, 1)
+                        RecordCr3 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(StrSQLRes_20A_16A, 1)
 
                         While RecordCr3.EOF = False
                             CRHide_str_head(0) = ""
@@ -1501,7 +1501,7 @@ Partial Public Class AccRepModule
                             CRHide_str_head(6) = ""
 
                             If Not IsDBNull(RecordCr3.Fields("bal").Value) Then
-                                SubAccOpBal = NumberFormatter.FormatAmount2(RecordCr3.Fields("bal").Value, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                SubAccOpBal = NumberToWords.FormatAmount2(RecordCr3.Fields("bal").Value, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                             Else
                                 SubAccOpBal = 0
                             End If
@@ -1513,56 +1513,56 @@ Partial Public Class AccRepModule
                                 CRHide_str_head(0) = "|->         " & RecordCr3.Fields("nam").Value
                                 If ReportFilters(8) = "N" Then
                                     If SubAccOpBal1 < 0 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SubAccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1 * -1, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1 * -1, 2)
                                     ElseIf SubAccOpBal1 > 0 Then
-                                        CRHide_str_head(4) = NumberFormatter.FormatAmount2(SubAccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(4) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                        Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SubAccOpBal1, 2)
+                                        Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SubAccOpBal1, 2)
                                     End If
                                 Else
                                     If SubAccOpBal1 < 0 Then
-                                        CRHide_str_head(1) = NumberFormatter.FormatAmount2(SubAccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(1) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                        Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SubAccOpBal1 * -1, 2)
+                                        Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SubAccOpBal1 * -1, 2)
                                     ElseIf SubAccOpBal1 > 0 Then
-                                        CRHide_str_head(2) = NumberFormatter.FormatAmount2(SubAccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                        CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                        Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1, 2)
+                                        Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1, 2)
                                     End If
                                 End If
                                 ListItem1 = New ListViewItem(CRHide_str_head)
                                 ListItem1.ForeColor = Color.Chocolate
-                                ListItem1.Tag = "Rep5026" & ";" & AppContext.Masters.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportHelper.ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                                ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                                 MastList.Items.Add(ListItem1)
                             Else
                                 If SubAccOpBal1 <> 0 Then
                                     CRHide_str_head(0) = "|->         " & RecordCr3.Fields("nam").Value
                                     If ReportFilters(8) = "N" Then
                                         If SubAccOpBal1 < 0 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SubAccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1 * -1, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1 * -1, 2)
                                         ElseIf SubAccOpBal1 > 0 Then
-                                            CRHide_str_head(4) = NumberFormatter.FormatAmount2(SubAccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(4) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
-                                            Throw_Total_Footer(4) = NumberFormatter.FormatAmount2(Throw_Total_Footer(4) + SubAccOpBal1, 2)
+                                            Throw_Total_Footer(4) = NumberToWords.FormatAmount2(Throw_Total_Footer(4) + SubAccOpBal1, 2)
                                         End If
                                     Else
                                         If SubAccOpBal1 < 0 Then
-                                            CRHide_str_head(1) = NumberFormatter.FormatAmount2(SubAccOpBal1 * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(1) = NumberToWords.FormatAmount2(SubAccOpBal1 * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                                            Throw_Total_Footer(1) = NumberFormatter.FormatAmount2(Throw_Total_Footer(1) + SubAccOpBal1 * -1, 2)
+                                            Throw_Total_Footer(1) = NumberToWords.FormatAmount2(Throw_Total_Footer(1) + SubAccOpBal1 * -1, 2)
                                         ElseIf SubAccOpBal1 > 0 Then
-                                            CRHide_str_head(2) = NumberFormatter.FormatAmount2(SubAccOpBal1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                                            CRHide_str_head(2) = NumberToWords.FormatAmount2(SubAccOpBal1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then Throw_Total_Footer(2) = 0
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1, 2)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount2(Throw_Total_Footer(2) + SubAccOpBal1, 2)
                                         End If
                                     End If
                                     ListItem1 = New ListViewItem(CRHide_str_head)
                                     ListItem1.ForeColor = Color.Chocolate
-                                    ListItem1.Tag = "Rep5026" & ";" & AppContext.Masters.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportHelper.ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                                    ListItem1.Tag = "Rep5026" & ";" & AppGlobals.Masters.MasterCode2Name(RecordCr3.Fields("code").Value) & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "All Entries" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                                     MastList.Items.Add(ListItem1)
                                 End If
                             End If
@@ -1581,8 +1581,8 @@ Partial Public Class AccRepModule
             ' Both flags are left True after a full run, the same as in the stop branch.
             ' ReportReload also stays True, so with RefreshReport checked the next call stops
             ' rather than rebuilds unless the caller resets it.
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
 
             ' Lets the finished list and the hidden progress bar repaint.

@@ -4,8 +4,8 @@ Partial Public Class AccRepModule
                                      ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label,
                                      ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -14,7 +14,7 @@ Partial Public Class AccRepModule
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            ReportHelper.FrameVisibility(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            FrameVisibility(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             MastList.Columns.Add("Account/Group Detail", 410, HorizontalAlignment.Left)
             If ReportFilters(5) = "Y" Then
                 MastList.Columns.Add("Opening Bal (Dr.)", 200, HorizontalAlignment.Right)
@@ -31,19 +31,19 @@ Partial Public Class AccRepModule
                 MastList.Columns.Add("Closing Balance", 200, HorizontalAlignment.Right)
             End If
 
-            ReportHelper.SetDoubleBuffers(MastList)
+            SetDoubleBuffers(MastList)
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
-            ReportHelper.ReportLayoutAppliedOrder("ClosingTrialHierarchicalDetailed", MastList)
+            ReportLayoutAppliedOrder("ClosingTrialHierarchicalDetailed", MastList)
 
             Dim Master_Details(10) As String
             If ReportFilters(0) = "ALL" Then Lbl_Header4.Text = "All Groups"
             If ReportFilters(0) <> "ALL" Then Lbl_Header4.Text = "Group Name : " & ReportFilters(1)
 
             'Prepare Report Header
-            If ReportHelper.ReportState.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                Lbl_Header5.Text = "From : " & ReportHelper.ReportDateFormat(ReportFilters(2)) & " To : " & ReportHelper.ReportDateFormat(ReportFilters(3))
+            If ReportState.Comp_CompanyDateType = DateFormatTag Then
+                Lbl_Header5.Text = "From : " & ReportDateFormat(ReportFilters(2)) & " To : " & ReportDateFormat(ReportFilters(3))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
             End If
@@ -53,7 +53,7 @@ Partial Public Class AccRepModule
             Dim SQLString As String
             Dim Master_RecordSet As ADODB.Recordset
             Dim Master_RecordSet2 As ADODB.Recordset
-            If Database.ActiveModel = "Acc_Model" Then
+            If DatabaseHandles.ActiveModel = "Acc_Model" Then
                 SQLString = "  select  * from (SELECT "
                 SQLString = SQLString & " iif(grp.Name is null, '',' > ' &  grp.Name) "
                 SQLString = SQLString & " & IIf(iif(sg1.Name is null, '',sg1.Name) <> '', ' > ' & sg1.Name, '') "
@@ -73,7 +73,7 @@ Partial Public Class AccRepModule
                 SQLString = SQLString & " LEFT JOIN master1 AS grp ON sg1.parentgrp = grp.Code)"
                 SQLString = SQLString & "       WHERE "
                 SQLString = SQLString & " itm.MasterType in ( 1,2) "
-                If ReportFilters(0) = "GROUP" Then SQLString = SQLString & " and ( itm.code in ( " & ReportHelper.Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1) or itm.parentgrp  in (" & ReportHelper.Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1))"
+                If ReportFilters(0) = "GROUP" Then SQLString = SQLString & " and ( itm.code in ( " & Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1) or itm.parentgrp  in (" & Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1))"
                 SQLString = SQLString & " ) as vvk"
                 SQLString = SQLString & "       ORDER BY"
                 SQLString = SQLString & "       FullPath,  Code"
@@ -88,7 +88,7 @@ Partial Public Class AccRepModule
                 SQLString = SQLString & " 0 AS Level"
                 SQLString = SQLString & " FROM master1 as m WHERE "
                 If ReportFilters(0) = "GROUP" Then
-                    SQLString = SQLString & "    m.code =  " & AppContext.Masters.MasterName2Code(CStr(ReportFilters(1)), 1, 0L)
+                    SQLString = SQLString & "    m.code =  " & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(1)), 1, 0L)
                 Else
                     SQLString = SQLString & "         (ParentGrp = 0 Or ParentGrp Is NULL)"
                 End If
@@ -105,7 +105,7 @@ Partial Public Class AccRepModule
                 SQLString = SQLString & " FROM master1 as m"
                 SQLString = SQLString & " INNER JOIN HierarchyCTE as h ON m.ParentGrp = h.Code"
                 SQLString = SQLString & " WHERE m.MasterType IN (1, 2)"
-                If ReportFilters(0) = "GROUP" Then SQLString = SQLString & " and ( m.code in ( " & ReportHelper.Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1) or m.parentgrp  in (" & ReportHelper.Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1))"
+                If ReportFilters(0) = "GROUP" Then SQLString = SQLString & " and ( m.code in ( " & Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1) or m.parentgrp  in (" & Remove_Last_Character_Pass_Departmentcode(CStr(ReportFilters(1)), False) & "-1))"
                 SQLString = SQLString & " )"
                 SQLString = SQLString & " SELECT *"
                 SQLString = SQLString & " FROM HierarchyCTE   h    inner join master2 m2  on m2.code = h.code "
@@ -116,9 +116,9 @@ Partial Public Class AccRepModule
             Dim SPCE As String = ""
             Master_RecordSet = New ADODB.Recordset
             Master_RecordSet2 = New ADODB.Recordset
-            Master_RecordSet = AppContext.QueryExecutor2.RunSqlQueryReturn(SQLString, 1)
+            Master_RecordSet = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SQLString, 1)
 
-            ReportHelper.ProgressCounter = 1
+            ProgressCounter = 1
 
             Dim List_Index As Integer = 0
             Dim Debit As Double
@@ -128,9 +128,9 @@ Partial Public Class AccRepModule
             MastList.BeginUpdate()
 
             While Not Master_RecordSet.EOF
-                If ReportHelper.ReportState.reportAbort Then MastList.EndUpdate() : Exit Sub
-                PrgressBar.Value = (ReportHelper.ProgressCounter / Master_RecordSet.RecordCount) * 100
-                ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                If ReportState.reportAbort Then MastList.EndUpdate() : Exit Sub
+                PrgressBar.Value = (ProgressCounter / Master_RecordSet.RecordCount) * 100
+                ProgressCounter = ProgressCounter + 1
                 Master_Details(0) = ""
                 Master_Details(1) = ""
                 Master_Details(2) = ""
@@ -147,7 +147,7 @@ Partial Public Class AccRepModule
                 Opening = 0
                 Closing = 0
                 SPCE = ""
-                If Database.ActiveModel = "Acc_Model" Then
+                If DatabaseHandles.ActiveModel = "Acc_Model" Then
                     For i As Object = 0 To Master_RecordSet.Fields("levels").Value
                         SPCE &= " "
                     Next
@@ -158,22 +158,22 @@ Partial Public Class AccRepModule
                 End If
                 If Master_RecordSet.Fields("mastertype").Value = 1 Then
                     If ReportFilters(11) = "N" Then
-                        MastSplit = Split(ReportHelper.ClosingAmount(Master_RecordSet.Fields("code").Value, ReportFilters(3), True, ReportFilters(2)), ";")
+                        MastSplit = Split(ClosingAmount(Master_RecordSet.Fields("code").Value, ReportFilters(3), True, ReportFilters(2)), ";")
                         Closing = MastSplit(0)
                         Opening = MastSplit(1)
                         Debit = MastSplit(2)
                         Credit = MastSplit(3)
                     End If
-                    If ReportFilters(7) = "N" AndAlso NumberFormatter.FormatAmount2(Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberFormatter.FormatAmount2(Debit, AppContext.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberFormatter.FormatAmount2(Credit, AppContext.CompanyInfo2.CurrencyDecimalPlace) = 0 Then
+                    If ReportFilters(7) = "N" AndAlso NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 Then
                         GoTo CHK
                     End If
                 Else
-                    MastSplit = Split(ReportHelper.GroupClosing(CDbl(Master_RecordSet.Fields("code").Value), CDate(ReportFilters(3)), CDbl(Master_RecordSet.Fields("ParentGrp").Value), True, CDate(ReportFilters(2))), ";")
+                    MastSplit = Split(GroupClosing(CDbl(Master_RecordSet.Fields("code").Value), CDate(ReportFilters(3)), CDbl(Master_RecordSet.Fields("ParentGrp").Value), True, CDate(ReportFilters(2))), ";")
                     Closing = MastSplit(0)
                     Opening = MastSplit(1)
                     Debit = MastSplit(2)
                     Credit = MastSplit(3)
-                    If ReportFilters(6) = "N" AndAlso NumberFormatter.FormatAmount2(Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberFormatter.FormatAmount2(Debit, AppContext.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberFormatter.FormatAmount2(Credit, AppContext.CompanyInfo2.CurrencyDecimalPlace) = 0 Then
+                    If ReportFilters(6) = "N" AndAlso NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 AndAlso NumberToWords.FormatAmount2(Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) = 0 Then
                         GoTo CHK2
                     End If
                 End If
@@ -182,98 +182,98 @@ Partial Public Class AccRepModule
                 If ReportFilters(5) = "Y" Then
                     If Master_RecordSet.Fields("mastertype").Value = 1 Then
                         If ReportFilters(11) = "N" Then
-                            If NumberFormatter.FormatAmount2(Opening, AppContext.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                                Master_Details(List_Index) = NumberFormatter.FormatAmount2(Opening * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                            If NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 List_Index = List_Index + 2
                             Else
                                 List_Index = List_Index + 1
-                                Master_Details(List_Index) = NumberFormatter.FormatAmount2(Opening, AppContext.CompanyInfo2.CurrencyDecimalPlace)  ' Opening
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)  ' Opening
                                 List_Index = List_Index + 1
                             End If
                         Else
                             List_Index = List_Index + 2
                         End If
                     Else
-                        If NumberFormatter.FormatAmount2(Opening, AppContext.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                            Master_Details(List_Index) = NumberFormatter.FormatAmount2(Opening * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                        If NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + (Opening * -1), AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + (Opening * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 2
                         Else
                             List_Index = List_Index + 1
-                            Master_Details(List_Index) = NumberFormatter.FormatAmount2(Opening, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' Opening
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' Opening
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 1
                         End If
                     End If
                 Else
                     If Master_RecordSet.Fields("mastertype").Value = 1 Then
                         If ReportFilters(11) = "N" Then
-                            Master_Details(List_Index) = ReportHelper.AccountRepLoadCrDr(Opening, Label11) 'Account Balance
+                            Master_Details(List_Index) = AccountRepLoadCrDr(Opening, Label11) 'Account Balance
                             List_Index = List_Index + 1
                         Else
                             List_Index = List_Index + 1
                         End If
                     Else
-                        Master_Details(List_Index) = ReportHelper.AccountRepLoadCrDr(Opening, Label11)  ' Opening 
+                        Master_Details(List_Index) = AccountRepLoadCrDr(Opening, Label11)  ' Opening 
                         If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                        Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                        Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Opening, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                         List_Index = List_Index + 1
                     End If
                 End If
-                Master_Details(List_Index) = NumberFormatter.FormatAmount2(Credit, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                Master_Details(List_Index) = NumberToWords.FormatAmount2(Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                 If Master_RecordSet.Fields("mastertype").Value = 2 Then ' cr 
                     If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                    Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Credit, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                    Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Credit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                 End If
                 List_Index = List_Index + 1
-                Master_Details(List_Index) = NumberFormatter.FormatAmount2(Debit, AppContext.CompanyInfo2.CurrencyDecimalPlace)
+                Master_Details(List_Index) = NumberToWords.FormatAmount2(Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                 If Master_RecordSet.Fields("mastertype").Value = 2 Then ' dr 
                     If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                    Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Debit, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                    Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Debit, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                 End If
                 List_Index = List_Index + 1
                 If ReportFilters(5) = "Y" Then
                     If Master_RecordSet.Fields("mastertype").Value = 1 Then
                         If ReportFilters(11) = "N" Then
-                            If NumberFormatter.FormatAmount2(Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                                Master_Details(List_Index) = NumberFormatter.FormatAmount2(Closing * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                            If NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
                                 List_Index = List_Index + 2
                             Else
                                 List_Index = List_Index + 1
-                                Master_Details(List_Index) = NumberFormatter.FormatAmount2(Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                                Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
                                 List_Index = List_Index + 1
                             End If
                         Else
                             List_Index = List_Index + 2
                         End If
                     Else
-                        If NumberFormatter.FormatAmount2(Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
-                            Master_Details(List_Index) = NumberFormatter.FormatAmount2(Closing * -1, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                        If NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) < 0 Then
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing * -1, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + (Closing * -1), AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + (Closing * -1), AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 2
                         Else
                             List_Index = List_Index + 1
-                            Master_Details(List_Index) = NumberFormatter.FormatAmount2(Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' closing
+                            Master_Details(List_Index) = NumberToWords.FormatAmount2(Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' closing
                             If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                            Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                            Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                             List_Index = List_Index + 1
                         End If
                     End If
                 Else
                     If Master_RecordSet.Fields("mastertype").Value = 1 Then
                         If ReportFilters(11) = "N" Then
-                            Master_Details(List_Index) = ReportHelper.AccountRepLoadCrDr(Closing, Label11) ' closing
+                            Master_Details(List_Index) = AccountRepLoadCrDr(Closing, Label11) ' closing
                             List_Index = List_Index + 1
                         Else
                             List_Index = List_Index + 1
                         End If
                     Else
-                        Master_Details(List_Index) = ReportHelper.AccountRepLoadCrDr(Closing, Label11) ' closing
+                        Master_Details(List_Index) = AccountRepLoadCrDr(Closing, Label11) ' closing
                         If Len(Trim(Throw_Total_Footer(List_Index))) = 0 Then Throw_Total_Footer(List_Index) = 0
-                        Throw_Total_Footer(List_Index) = NumberFormatter.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppContext.CompanyInfo2.CurrencyDecimalPlace) ' total
+                        Throw_Total_Footer(List_Index) = NumberToWords.FormatAmount2(Throw_Total_Footer(List_Index) + Closing, AppGlobals.CompanyInfo2.CurrencyDecimalPlace) ' total
                         List_Index = List_Index + 1
                     End If
                 End If
@@ -301,13 +301,13 @@ Partial Public Class AccRepModule
                     SQLString = SQLString & "  WHERE (ParentGrp = 0 OR ParentGrp IS NULL)        AND MasterType = 1    UNION ALL    SELECT         m.Code,        m.Name,        m.ParentGrp, CAST(h.FullPath + ' > ' + m.Name AS VARCHAR(MAX)),        h.Level + 1    FROM master1 m    INNER JOIN HierarchyCTE h ON m.ParentGrp = h.Code  "
                     SQLString = SQLString & "  WHERE m.MasterType IN (1,2))SELECT     h.FullPath,    h.Level,    h.Code,    h.Name,    f.opening AS TrailTotal,    f.bal AS TrailTotal2 FROM HierarchyCTE h INNER JOIN FilteredData f ON h.Code = f.pcode1 ORDER BY h.FullPath, h.Level, h.Code;"
 
-                    Master_RecordSet2 = AppContext.QueryExecutor2.RunSqlQueryReturn(SQLString, 1)
+                    Master_RecordSet2 = AppGlobals.QueryExecutor2.RunSqlQueryReturn(SQLString, 1)
                     If Master_RecordSet2.RecordCount > 0 Then
                         While Not Master_RecordSet2.EOF
                             If Master_RecordSet2.Fields("TrailTotal").Value < 0 Then
-                                Master_Details(0) = SPCE & Master_RecordSet2.Fields("name").Value & " : " & NumberFormatter.FormatAmount2(CDbl(Master_RecordSet2.Fields("TrailTotal").Value) * -1, 2)
+                                Master_Details(0) = SPCE & Master_RecordSet2.Fields("name").Value & " : " & NumberToWords.FormatAmount2(CDbl(Master_RecordSet2.Fields("TrailTotal").Value) * -1, 2)
                             Else
-                                Master_Details(0) = SPCE & Master_RecordSet2.Fields("name").Value & " : " & NumberFormatter.FormatAmount2(CDbl(Master_RecordSet2.Fields("TrailTotal").Value), 2)
+                                Master_Details(0) = SPCE & Master_RecordSet2.Fields("name").Value & " : " & NumberToWords.FormatAmount2(CDbl(Master_RecordSet2.Fields("TrailTotal").Value), 2)
                             End If
                             lst = New ListViewItem(Master_Details)
                             lst.ForeColor = Color.Red
@@ -324,13 +324,13 @@ CHK:
                 If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
                 If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-                Throw_Total_Footer(1) = ReportHelper.AccountRepLoadCrDr(Throw_Total_Footer(1), Label11)
-                Throw_Total_Footer(4) = ReportHelper.AccountRepLoadCrDr(Throw_Total_Footer(4), Label11)
+                Throw_Total_Footer(1) = AccountRepLoadCrDr(Throw_Total_Footer(1), Label11)
+                Throw_Total_Footer(4) = AccountRepLoadCrDr(Throw_Total_Footer(4), Label11)
             End If
-            Throw_Total_Footer = ReportHelper.AccountDrCrTotDiff(MastList, Throw_Total_Footer)
+            Throw_Total_Footer = AccountDrCrTotDiff(MastList, Throw_Total_Footer)
             MastList.EndUpdate()
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

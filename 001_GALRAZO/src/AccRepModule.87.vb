@@ -17,8 +17,8 @@ Partial Public Class AccRepModule
         ' raises reportAbort, which every row loop checks, and hides the progress bar. DoEvents
         ' lets the running loop see the flag.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportOptions.tmpentercnt = True
-            ReportHelper.ReportOptions.reportAbort = True
+            ReportOptions.tmpentercnt = True
+            ReportOptions.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -43,7 +43,7 @@ Partial Public Class AccRepModule
             MastList.Items.Clear()
             MastList.Refresh()
             MastList.Columns.Clear()
-            Call ReportHelper.assignheading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            Call assignheading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             MastList.Columns.Add("Particular", 350, HorizontalAlignment.Left)
             MastList.Columns.Add("Type", 200, HorizontalAlignment.Left)
             MastList.Columns.Add("Debit Balance", 250, HorizontalAlignment.Right)
@@ -51,15 +51,15 @@ Partial Public Class AccRepModule
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
-            Call ReportHelper.resetList("OnenterGrpTradingProfitLossbal", MastList)
+            Call resetList("OnenterGrpTradingProfitLossbal", MastList)
             ' Only slots 0 to 3 are cleared and filled for each row: Particular, Type, Debit
             ' Balance and Credit Balance, in the column order added above.
             Dim MastItem(10) As String
             Lbl_Header4.Text = "Group Name : " & ReportFilters(0)
-            If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
+            If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
                 ' The header shows dates in the company format, or as dd-MM-yyyy when the company
                 ' date type differs.
-                Lbl_Header5.Text = "From : " & ReportHelper.StrDate(CDate(ReportFilters(1))) & " To : " & ReportHelper.StrDate(CDate(ReportFilters(2)))
+                Lbl_Header5.Text = "From : " & StrDate(CDate(ReportFilters(1))) & " To : " & StrDate(CDate(ReportFilters(2)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
             End If
@@ -78,14 +78,14 @@ Partial Public Class AccRepModule
             Dim OtherField As String
             OtherField = " and Vchtype not in (27,26,31,36 "
 
-            If AppContext.InventorySettings.AccountingPureInventoryVch Then
-                If AppContext.InventorySettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then
+            If AppGlobals.InventorySettings.AccountingPureInventoryVch Then
+                If AppGlobals.InventorySettings.udtInvPureInventoryDet.EnablePureInvMatIssue = False Then
                     OtherField += ",11"
                 End If
-                If AppContext.InventorySettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then
+                If AppGlobals.InventorySettings.udtInvPureInventoryDet.EnablePureInvMatRece = False Then
                     OtherField += ",4"
                 End If
-                If AppContext.InventorySettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then
+                If AppGlobals.InventorySettings.udtInvPureInventoryDet.EnablePureInvStkTrans = False Then
                     OtherField += ",5"
                 End If
             Else
@@ -98,8 +98,8 @@ Partial Public Class AccRepModule
             xTrafilter2 = ""
 
 
-            xtrafilter1 = " dated >= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " "
-            xTrafilter2 = " dated < " & DateFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & " "
+            xtrafilter1 = " dated >= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & "  and dated <= " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(2)), 0, False) & " "
+            xTrafilter2 = " dated < " & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(1)), 0, False) & " "
 
 
             xstartdate = ""
@@ -109,17 +109,17 @@ Partial Public Class AccRepModule
             xEnddate = ReportFilters(2)
 
 
-            Dim mcode As Long = AppContext.MasterData.MasterName2Code(CStr(ReportFilters(0)), 1, 0)
+            Dim mcode As Long = AppGlobals.MasterData.MasterName2Code(CStr(ReportFilters(0)), 1, 0)
             Dim openStartDay As Integer = 0
-            openStartDay = DateDiff(DateInterval.Day, ReportHelper.ReportOptions.Comp_BooksFrom, CDate(ReportFilters(1)))
+            openStartDay = DateDiff(DateInterval.Day, ReportOptions.Comp_BooksFrom, CDate(ReportFilters(1)))
             Dim FromDate, EndDate As Object
             Dim SpecialCaption, xgrpWithParentName As String
             ' These display forms go only into Monthlysummary tags. They are short date text under
             ' the company date type, and month names otherwise. For example, a range from 15-04 to
             ' 20-06 becomes "April" and "June", which loses the day.
-            If ReportHelper.ReportOptions.Comp_CompanyDateType = ReportHelper.DateFormatTag Then
-                FromDate = ReportHelper.ShortDateText(ReportHelper.ConvDate(ReportFilters(1)))
-                EndDate = ReportHelper.ShortDateText(ReportHelper.ConvDate(ReportFilters(2)))
+            If ReportOptions.Comp_CompanyDateType = DateFormatTag Then
+                FromDate = ShortDateText(ConvDate(ReportFilters(1)))
+                EndDate = ShortDateText(ConvDate(ReportFilters(2)))
             Else
                 FromDate = MonthName(Month(CDate(ReportFilters.Item(1))))
                 EndDate = MonthName(Month(CDate(ReportFilters.Item(2))))
@@ -159,8 +159,8 @@ Partial Public Class AccRepModule
             ' The counter and abort flag are reset here, before any loop. The end of the method
             ' leaves reportAbort True, so skipping this reset would end the next load after its
             ' first row.
-            ReportHelper.ProgressCounter = 1
-            ReportHelper.ReportOptions.reportAbort = False
+            ProgressCounter = 1
+            ReportOptions.reportAbort = False
 
             Dim xaddItem As Boolean = True
             Dim str As String
@@ -173,9 +173,9 @@ Partial Public Class AccRepModule
             str = ""
             str += "select sum(v8) as m from tran2 "
             str += " where vchcode in (select vchcode from tran1 where ExternalVchId = 'ProfitLossAdjust')"
-            str += " and mastercode1=2 and dated>=" & DateFormatter.FormatDateLiteral(ReportHelper.ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated<=" & DateFormatter.FormatDateLiteral(CDate(xEnddate), 0, False) & ""
+            str += " and mastercode1=2 and dated>=" & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom_Roman, 0, False) & " and dated<=" & SqlFormatter.FormatDateLiteral(CDate(xEnddate), 0, False) & ""
 
-            Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+            Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
             If Rrecd.RecordCount > 0 Then
                 While Rrecd.EOF = False
                     If Not IsDBNull(Rrecd.Fields("m").Value) Then
@@ -213,7 +213,7 @@ Partial Public Class AccRepModule
                         ' other v16 to 0, so only v16 = 1 removes a member. Sorting by mastertype
                         ' lists groups before accounts.
                         str += " where  m1.Mastertype in (2,1) and parentgrp in (" & mcode & ") )as rpt  where (vchcount > 0 or v12 <> 0 ) and vv16 = 0  group by code,name,MasterType,v55,vchcount,v12,vv16  order by mastertype,name "
-                        Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                        Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                         If Rrecd.RecordCount > 0 Then
                             MastList.BeginUpdate()
                             While Not Rrecd.EOF
@@ -221,7 +221,7 @@ Partial Public Class AccRepModule
                                 ' An abort returns at once. Rows already added stay in the list,
                                 ' and the closing-balance footer and the final flag reset at the
                                 ' end of the method are not reached.
-                                If ReportHelper.ReportOptions.reportAbort = True Then
+                                If ReportOptions.reportAbort = True Then
                                     MastList.EndUpdate()
                                     Rrecd.Close()
                                     Exit Sub
@@ -230,8 +230,8 @@ Partial Public Class AccRepModule
                                     ' at 1, so row 3 of 12 shows 25 and the last row shows exactly
                                     ' 100. Only one row loop runs per call, so the counter never
                                     ' passes the row count.
-                                    PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
-                                    ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                                    PrgressBar.Value = (ProgressCounter / Rrecd.RecordCount) * 100
+                                    ProgressCounter = ProgressCounter + 1
                                 End If
                                 MastItem.SetValue("", 0)
                                 MastItem.SetValue("", 1)
@@ -246,7 +246,7 @@ Partial Public Class AccRepModule
                                     ' which goes in the credit column.
                                     If Rrecd.Fields("code").Value = 115 Then
                                         str = " select code,name from master1 where Mastertype in (2) and parentgrp in (115) order by name "
-                                        Yrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                                        Yrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
 
                                         xTrailTotal = 0
                                         xTrailBal = 0
@@ -258,8 +258,8 @@ Partial Public Class AccRepModule
                                                 ' An account with no row on that exact date, or with
                                                 ' a NULL amount, counts as 0; there is no fallback
                                                 ' to an earlier date.
-                                                str = "select amount,mastercode from ClosingStockValuenew where    mastercode=" & Yrecd.Fields("Code").Value & " and  Dated = " & DateFormatter.FormatDateLiteral(ReportFilters(2), 0, False) & " "
-                                                Arecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                                                str = "select amount,mastercode from ClosingStockValuenew where    mastercode=" & Yrecd.Fields("Code").Value & " and  Dated = " & SqlFormatter.FormatDateLiteral(ReportFilters(2), 0, False) & " "
+                                                Arecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                                                 If Arecd.RecordCount > 0 Then
                                                     If Not IsDBNull(Arecd.Fields("amount").Value) Then
                                                         xTrailBal = Arecd.Fields("amount").Value
@@ -284,7 +284,7 @@ Partial Public Class AccRepModule
 
                                         ' The zero test and the debit/credit choice use the
                                         ' formatted value, not the raw sum.
-                                        xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                        xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                                         xaddItem = True
@@ -308,7 +308,7 @@ Partial Public Class AccRepModule
                                             ' -250 shows 250 under Debit, and a debit footer of
                                             ' 1000 becomes 1250.
                                             If xTrailTotal < 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                 ' A blank footer slot is set to 0 first, because
                                                 ' adding a number to an empty string raises a
@@ -317,13 +317,13 @@ Partial Public Class AccRepModule
                                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                     Throw_Total_Footer(2) = 0
                                                 End If
-                                                Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             ElseIf xTrailTotal >= 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                     Throw_Total_Footer(3) = 0
                                                 End If
-                                                Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             End If
 
                                             ' Group rows are blue, and their Tag reopens this same
@@ -360,12 +360,12 @@ Partial Public Class AccRepModule
                                         ' the end date alone, so the from date does not affect
                                         ' them.
                                         If Rrecd.Fields("v55").Value = 109 Then
-                                            xTrailTotal = ReportHelper.closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                            xTrailTotal = closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                         Else
-                                            xTrailTotal = ReportHelper.Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                            xTrailTotal = Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
                                         End If
 
-                                        xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                        xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         MastItem.SetValue("", 0)
                                         MastItem.SetValue("", 1)
                                         MastItem.SetValue("", 2)
@@ -384,18 +384,18 @@ Partial Public Class AccRepModule
                                             MastItem.SetValue("Group", 1)
 
                                             If xTrailTotal < 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                     Throw_Total_Footer(2) = 0
                                                 End If
-                                                Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             ElseIf xTrailTotal >= 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                     Throw_Total_Footer(3) = 0
                                                 End If
-                                                Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             End If
 
                                             Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -422,9 +422,9 @@ Partial Public Class AccRepModule
                                     xTrailTotal = 0
 
                                     If Rrecd.Fields("v55").Value = 109 Then
-                                        xTrailTotal = ReportHelper.closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                        xTrailTotal = closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                     Else
-                                        xTrailTotal = ReportHelper.Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                        xTrailTotal = Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
                                         ' Only account 1530, and only when its v55 is not 109,
                                         ' gets the profit-adjust sum from the start of the books
                                         ' added on top of its trial balance. The 122-127 path and
@@ -434,7 +434,7 @@ Partial Public Class AccRepModule
                                         End If
                                     End If
 
-                                    xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     MastItem.SetValue("", 0)
                                     MastItem.SetValue("", 1)
                                     MastItem.SetValue("", 2)
@@ -453,18 +453,18 @@ Partial Public Class AccRepModule
                                         MastItem.SetValue("Account", 1)
 
                                         If xTrailTotal < 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                 Throw_Total_Footer(2) = 0
                                             End If
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf xTrailTotal >= 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                 Throw_Total_Footer(3) = 0
                                             End If
-                                            Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
 
                                         ' Account rows keep the default colour. Without the "Y"
@@ -504,7 +504,7 @@ Partial Public Class AccRepModule
                         ' credit column.
                         If mcode = 115 Then
                             str = " select code,name from master1 where Mastertype in (2) and parentgrp in (115) order by name "
-                            Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                            Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
 
                             xTrailTotal = 0
                             xTrailBal = 0
@@ -513,8 +513,8 @@ Partial Public Class AccRepModule
                                 While Not Rrecd.EOF
                                     xTrailTotal = 0
                                     xTrailBal = 0
-                                    str = "select amount,mastercode from ClosingStockValuenew where    mastercode=" & Rrecd.Fields("Code").Value & " and  Dated = " & DateFormatter.FormatDateLiteral(ReportFilters(2), 0, False) & " "
-                                    Arecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                                    str = "select amount,mastercode from ClosingStockValuenew where    mastercode=" & Rrecd.Fields("Code").Value & " and  Dated = " & SqlFormatter.FormatDateLiteral(ReportFilters(2), 0, False) & " "
+                                    Arecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                                     If Arecd.RecordCount > 0 Then
                                         If Not IsDBNull(Arecd.Fields("amount").Value) Then
                                             xTrailBal = Arecd.Fields("amount").Value
@@ -531,7 +531,7 @@ Partial Public Class AccRepModule
                                     MastItem.SetValue("", 2)
                                     MastItem.SetValue("", 3)
 
-                                    xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                                     xaddItem = True
@@ -542,18 +542,18 @@ Partial Public Class AccRepModule
                                         MastItem.SetValue("Account", 1)
 
                                         If xTrailTotal < 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                 Throw_Total_Footer(2) = 0
                                             End If
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf xTrailTotal >= 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                 Throw_Total_Footer(3) = 0
                                             End If
-                                            Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
 
                                         Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -576,17 +576,17 @@ Partial Public Class AccRepModule
                                 str = "select code,name,mastertype,v55,vchcount, v12  from( select code,name,mastertype,v55,iif(mastertype = 2,(select count(vchcode) from tran2 where mastercode1 = master1.code and trantype in (0,1000) ),1) as vchcount,v12 "
                                 str += "  from master1 where  Mastertype in (2,1) and parentgrp in (" & mcode & ") )as rpt  where (vchcount > 0 or v12 <> 0 ) group by code,name,MasterType,v55,vchcount,v12  order by mastertype,name "
 
-                                Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                                Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                                 If Rrecd.RecordCount > 0 Then
                                     MastList.BeginUpdate()
                                     While Not Rrecd.EOF
-                                        If ReportHelper.ReportOptions.reportAbort = True Then
+                                        If ReportOptions.reportAbort = True Then
                                             MastList.EndUpdate()
                                             Rrecd.Close()
                                             Exit Sub
                                         Else
-                                            PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
-                                            ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                                            PrgressBar.Value = (ProgressCounter / Rrecd.RecordCount) * 100
+                                            ProgressCounter = ProgressCounter + 1
                                         End If
                                         MastItem.SetValue("", 0)
                                         MastItem.SetValue("", 1)
@@ -597,12 +597,12 @@ Partial Public Class AccRepModule
                                             xTrailTotal = 0
 
                                             If Rrecd.Fields("v55").Value = 109 Then
-                                                xTrailTotal = ReportHelper.closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                                xTrailTotal = closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                             Else
-                                                xTrailTotal = ReportHelper.Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                                xTrailTotal = Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
                                             End If
 
-                                            xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             MastItem.SetValue("", 0)
                                             MastItem.SetValue("", 1)
                                             MastItem.SetValue("", 2)
@@ -621,18 +621,18 @@ Partial Public Class AccRepModule
                                                 MastItem.SetValue("Group", 1)
 
                                                 If xTrailTotal < 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                         Throw_Total_Footer(2) = 0
                                                     End If
-                                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 ElseIf xTrailTotal >= 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                         Throw_Total_Footer(3) = 0
                                                     End If
-                                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 End If
 
                                                 Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -656,12 +656,12 @@ Partial Public Class AccRepModule
                                             xTrailTotal = 0
 
                                             If Rrecd.Fields("v55").Value = 109 Then
-                                                xTrailTotal = ReportHelper.closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                                xTrailTotal = closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                             Else
-                                                xTrailTotal = ReportHelper.Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                                xTrailTotal = Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
                                             End If
 
-                                            xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             MastItem.SetValue("", 0)
                                             MastItem.SetValue("", 1)
                                             MastItem.SetValue("", 2)
@@ -680,18 +680,18 @@ Partial Public Class AccRepModule
                                                 MastItem.SetValue("Account", 1)
 
                                                 If xTrailTotal < 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                         Throw_Total_Footer(2) = 0
                                                     End If
-                                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 ElseIf xTrailTotal >= 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                         Throw_Total_Footer(3) = 0
                                                     End If
-                                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 End If
 
                                                 Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -732,17 +732,17 @@ Partial Public Class AccRepModule
 
                         str = "select code,name,mastertype,v55,vchcount, v12  from( select code,name,mastertype,v55,iif(mastertype = 2,(select count(vchcode) from tran2 where mastercode1 = master1.code and trantype in (0,1000) ),1) as vchcount,v12 "
                         str += "  from master1 where  Mastertype in (2,1) and parentgrp in (" & mcode & ") )as rpt  where (vchcount > 0 or v12 <> 0 ) group by code,name,MasterType,v55,vchcount,v12  order by mastertype,name "
-                        Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                        Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                         If Rrecd.RecordCount > 0 Then
                             MastList.BeginUpdate()
                             While Not Rrecd.EOF
-                                If ReportHelper.ReportOptions.reportAbort = True Then
+                                If ReportOptions.reportAbort = True Then
                                     MastList.EndUpdate()
                                     Rrecd.Close()
                                     Exit Sub
                                 Else
-                                    PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
-                                    ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                                    PrgressBar.Value = (ProgressCounter / Rrecd.RecordCount) * 100
+                                    ProgressCounter = ProgressCounter + 1
                                 End If
                                 MastItem.SetValue("", 0)
                                 MastItem.SetValue("", 1)
@@ -753,12 +753,12 @@ Partial Public Class AccRepModule
                                     xTrailTotal = 0
 
                                     If Rrecd.Fields("v55").Value = 109 Then
-                                        xTrailTotal = ReportHelper.closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                        xTrailTotal = closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                     Else
-                                        xTrailTotal = ReportHelper.Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                        xTrailTotal = Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
                                     End If
 
-                                    xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     MastItem.SetValue("", 0)
                                     MastItem.SetValue("", 1)
                                     MastItem.SetValue("", 2)
@@ -771,18 +771,18 @@ Partial Public Class AccRepModule
                                         MastItem.SetValue("Group", 1)
 
                                         If xTrailTotal < 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                 Throw_Total_Footer(2) = 0
                                             End If
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf xTrailTotal > 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                 Throw_Total_Footer(3) = 0
                                             End If
-                                            Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
 
                                         Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -806,12 +806,12 @@ Partial Public Class AccRepModule
                                     xTrailTotal = 0
 
                                     If Rrecd.Fields("v55").Value = 109 Then
-                                        xTrailTotal = ReportHelper.closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                        xTrailTotal = closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                     Else
-                                        xTrailTotal = ReportHelper.Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                        xTrailTotal = Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
                                     End If
 
-                                    xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                    xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                     MastItem.SetValue("", 0)
                                     MastItem.SetValue("", 1)
                                     MastItem.SetValue("", 2)
@@ -822,18 +822,18 @@ Partial Public Class AccRepModule
                                         MastItem.SetValue("Account", 1)
 
                                         If xTrailTotal < 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                             If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                 Throw_Total_Footer(2) = 0
                                             End If
-                                            Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         ElseIf xTrailTotal > 0 Then
-                                            MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                            MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                             If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                 Throw_Total_Footer(3) = 0
                                             End If
-                                            Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         End If
 
                                         Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -874,13 +874,13 @@ Partial Public Class AccRepModule
                                 str += " 0 as v12, "
 
                                 str += "  (select top 1 amount from ClosingStockValuenew  where "
-                                str += "  dated < " & DateFormatter.FormatDateLiteral(ReportHelper.ReportOptions.Comp_BooksFrom, 0, False) & "   "
+                                str += "  dated < " & SqlFormatter.FormatDateLiteral(ReportOptions.Comp_BooksFrom, 0, False) & "   "
                                 str += " and mastercode=master1.code  order by dated desc) as TrailTotal "
                                 str += " from master1 where Mastertype in (2) and parentgrp in (115) order by  name "
                             Else
                                 str = " select code,name from master1 where Mastertype in (2) and parentgrp in (115) order by name "
                             End If
-                            Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                            Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
 
                             If Rrecd.RecordCount > 0 Then
                                 MastList.BeginUpdate()
@@ -899,25 +899,25 @@ Partial Public Class AccRepModule
                                         MastItem.SetValue("", 1)
                                         MastItem.SetValue("", 2)
                                         MastItem.SetValue("", 3)
-                                        xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                        xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                         xaddItem = True
                                         If xaddItem = True Then
                                             MastItem.SetValue(Rrecd.Fields("Name").Value, 0)
                                             MastItem.SetValue("Account", 1)
 
                                             If xTrailTotal < 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                     Throw_Total_Footer(2) = 0
                                                 End If
-                                                Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             ElseIf xTrailTotal > 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                     Throw_Total_Footer(3) = 0
                                                 End If
-                                                Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             End If
 
                                             Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -938,8 +938,8 @@ Partial Public Class AccRepModule
                                         xTrailTotal = 0
                                         xTrailBal = 0
 
-                                        str = "select amount,mastercode from ClosingStockValuenew where    mastercode=" & Rrecd.Fields("Code").Value & " and  Dated = " & DateFormatter.FormatDateLiteral(ReportFilters(2), 0, False) & " "
-                                        Arecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                                        str = "select amount,mastercode from ClosingStockValuenew where    mastercode=" & Rrecd.Fields("Code").Value & " and  Dated = " & SqlFormatter.FormatDateLiteral(ReportFilters(2), 0, False) & " "
+                                        Arecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                                         If Arecd.RecordCount > 0 Then
                                             If Not IsDBNull(Arecd.Fields("amount").Value) Then
                                                 xTrailBal = Arecd.Fields("amount").Value
@@ -956,7 +956,7 @@ Partial Public Class AccRepModule
                                         MastItem.SetValue("", 2)
                                         MastItem.SetValue("", 3)
 
-                                        xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                        xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
                                         xaddItem = True
@@ -967,18 +967,18 @@ Partial Public Class AccRepModule
                                             MastItem.SetValue("Account", 1)
 
                                             If xTrailTotal < 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                 If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                     Throw_Total_Footer(2) = 0
                                                 End If
-                                                Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             ElseIf xTrailTotal > 0 Then
-                                                MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                 If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                     Throw_Total_Footer(3) = 0
                                                 End If
-                                                Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             End If
 
                                             Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -1001,17 +1001,17 @@ Partial Public Class AccRepModule
                                 str = "select code,name,mastertype,v55,vchcount, v12  from( select code,name,mastertype,v55,iif(mastertype = 2,(select count(vchcode) from tran2 where mastercode1 = master1.code and trantype in (0,1000) ),1) as vchcount,v12 "
                                 str += "  from master1 where  Mastertype in (2,1) and parentgrp in (" & mcode & ") )as rpt  where (vchcount > 0 or v12 <> 0 ) group by code,name,MasterType,v55,vchcount,v12  order by mastertype,name "
 
-                                Rrecd = AppContext.QueryExecutor.RunSqlQueryReturn(str, 1)
+                                Rrecd = AppGlobals.QueryExecutor.RunSqlQueryReturn(str, 1)
                                 If Rrecd.RecordCount > 0 Then
                                     MastList.BeginUpdate()
                                     While Not Rrecd.EOF
-                                        If ReportHelper.ReportOptions.reportAbort = True Then
+                                        If ReportOptions.reportAbort = True Then
                                             MastList.EndUpdate()
                                             Rrecd.Close()
                                             Exit Sub
                                         Else
-                                            PrgressBar.Value = (ReportHelper.ProgressCounter / Rrecd.RecordCount) * 100
-                                            ReportHelper.ProgressCounter = ReportHelper.ProgressCounter + 1
+                                            PrgressBar.Value = (ProgressCounter / Rrecd.RecordCount) * 100
+                                            ProgressCounter = ProgressCounter + 1
                                         End If
                                         MastItem.SetValue("", 0)
                                         MastItem.SetValue("", 1)
@@ -1022,12 +1022,12 @@ Partial Public Class AccRepModule
                                             xTrailTotal = 0
 
                                             If Rrecd.Fields("v55").Value = 109 Then
-                                                xTrailTotal = ReportHelper.closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                                xTrailTotal = closingAmt(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                             Else
-                                                xTrailTotal = ReportHelper.Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                                xTrailTotal = Trialbalance(Rrecd.Fields("code").Value, CDate(xEnddate))
                                             End If
 
-                                            xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             MastItem.SetValue("", 0)
                                             MastItem.SetValue("", 1)
                                             MastItem.SetValue("", 2)
@@ -1038,18 +1038,18 @@ Partial Public Class AccRepModule
                                                 MastItem.SetValue("Group", 1)
 
                                                 If xTrailTotal < 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                         Throw_Total_Footer(2) = 0
                                                     End If
-                                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 ElseIf xTrailTotal > 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                         Throw_Total_Footer(3) = 0
                                                     End If
-                                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 End If
 
                                                 Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -1073,12 +1073,12 @@ Partial Public Class AccRepModule
                                             xTrailTotal = 0
 
                                             If Rrecd.Fields("v55").Value = 109 Then
-                                                xTrailTotal = ReportHelper.closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
+                                                xTrailTotal = closingAmtgroupsearch(Rrecd.Fields("code").Value, CDate(xstartdate), CDate(xEnddate))
                                             Else
-                                                xTrailTotal = ReportHelper.Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
+                                                xTrailTotal = Trialbalancegroup(Rrecd.Fields("code").Value, CDate(xEnddate))
                                             End If
 
-                                            xTrailTotal = NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                            xTrailTotal = NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                             MastItem.SetValue("", 0)
                                             MastItem.SetValue("", 1)
                                             MastItem.SetValue("", 2)
@@ -1089,18 +1089,18 @@ Partial Public Class AccRepModule
                                                 MastItem.SetValue("Account", 1)
 
                                                 If xTrailTotal < 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal * -1, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 2)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 2)
 
                                                     If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                                                         Throw_Total_Footer(2) = 0
                                                     End If
-                                                    Throw_Total_Footer(2) = NumberFormatter.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(2) = NumberToWords.FormatAmount(Throw_Total_Footer(2) + (xTrailTotal * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 ElseIf xTrailTotal > 0 Then
-                                                    MastItem.SetValue(NumberFormatter.FormatAmount(xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace), 3)
+                                                    MastItem.SetValue(NumberToWords.FormatAmount(xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace), 3)
                                                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                                                         Throw_Total_Footer(3) = 0
                                                     End If
-                                                    Throw_Total_Footer(3) = NumberFormatter.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+                                                    Throw_Total_Footer(3) = NumberToWords.FormatAmount(Throw_Total_Footer(3) + xTrailTotal, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                                                 End If
 
                                                 Dim eachItemRow1 As New ListViewItem(MastItem)
@@ -1159,14 +1159,14 @@ Partial Public Class AccRepModule
             If OpFsB < 0 Then OpFsB *= -1
             ' When the formatted difference is zero the label is not written, so it keeps the text
             ' set earlier.
-            If NumberFormatter.FormatAmount(OpFsB, AppContext.DefaultInfoSettings.CurrencyDecimalPlace) > 0 Then
-                Lbl_Footer2.Text = "Closing Bal : " & NumberFormatter.FormatAmount(OpFsB, AppContext.DefaultInfoSettings.CurrencyDecimalPlace)
+            If NumberToWords.FormatAmount(OpFsB, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace) > 0 Then
+                Lbl_Footer2.Text = "Closing Bal : " & NumberToWords.FormatAmount(OpFsB, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
             End If
 
             ' Clearing the in-flight state mirrors the abort path at the top. reportAbort is left
             ' True, and the reset before the loops is what clears it for the next load.
-            ReportHelper.ReportOptions.tmpentercnt = True
-            ReportHelper.ReportOptions.reportAbort = True
+            ReportOptions.tmpentercnt = True
+            ReportOptions.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

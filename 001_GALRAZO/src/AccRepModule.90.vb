@@ -4,8 +4,8 @@ Partial Public Class AccRepModule
         ' A call while a refresh is pending does not rebuild. It raises the abort flag that
         ' the row loop checks, and hides the bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         Else
@@ -15,7 +15,7 @@ Partial Public Class AccRepModule
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            ReportHelper.envelopline(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            envelopline(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             MastList.Columns.Add("Srno.", 70, Windows.Forms.HorizontalAlignment.Left)
             MastList.Columns.Add("Fixed Assets Acc", 150, Windows.Forms.HorizontalAlignment.Left)
             MastList.Columns.Add("Dep. %", 90, Windows.Forms.HorizontalAlignment.Right)
@@ -33,7 +33,7 @@ Partial Public Class AccRepModule
             ' ReportFilters must hold at least one entry.
             Lbl_Header4.Text = "Depreciation ACC : " & ReportFilters(0)
             ReDim row(20)
-            ReportHelper.FetchFromDB("DepreciationReport", MastList)
+            FetchFromDB("DepreciationReport", MastList)
             Dim mastRs As New ADODB.Recordset
             Dim tmpRs As New ADODB.Recordset
             Dim FaRs As New ADODB.Recordset
@@ -41,12 +41,12 @@ Partial Public Class AccRepModule
             mastQuery = "select code,name,v12 as opb"
             ' Opening amount is the net v8 movement before the books' start. Vouchers that
             ' also post to master code 1090 are left out.
-            mastQuery = mastQuery & ",(select sum(v8) from tran2 where mastercode1=master1.code and trantype=0 and dated<" & DateFormatter.funcGetStartDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & "  and vchcode not in (select t2.vchcode from tran2 as t2 where t2.mastercode1=1090 group by t2.vchcode)) as opnAmt "
+            mastQuery = mastQuery & ",(select sum(v8) from tran2 where mastercode1=master1.code and trantype=0 and dated<" & SqlFormatter.funcGetStartDate(ReportState.Comp_BooksFrom_Roman, 0, False) & "  and vchcode not in (select t2.vchcode from tran2 as t2 where t2.mastercode1=1090 group by t2.vchcode)) as opnAmt "
             ' The literal -1 ends the IN list, so the helper's output must be empty or end
             ' with a comma.
-            mastQuery = mastQuery & ",v26,v27 from master1 where parentGrp in (" & ReportHelper.FetchIndirectExpGrp(104) & "-1) and mastertype=2 order by name "
-            mastRs = AppContext.g_dbRoutines.RunSqlQueryReturn(mastQuery, 1)
-            ReportHelper.tmpCntr = 1
+            mastQuery = mastQuery & ",v26,v27 from master1 where parentGrp in (" & FetchIndirectExpGrp(104) & "-1) and mastertype=2 order by name "
+            mastRs = AppGlobals.g_dbRoutines.RunSqlQueryReturn(mastQuery, 1)
+            tmpCntr = 1
             Dim srNo As Integer = 1
             Dim OpeningBalace, CurMonth_Inc, Nxt_Mon_Inc, Curyr_Dep_Amt, addition, Prev_Sold As Double
             Dim tot_DepAmt, tot_balance, tot_sold, tot_wdvbal As Double
@@ -63,13 +63,13 @@ Partial Public Class AccRepModule
             If mastRs.RecordCount > 0 Then
                 While mastRs.EOF = False
                     ' Checked once per account. Rows already added stay in the list.
-                    If ReportHelper.ReportState.reportAbort Then
+                    If ReportState.reportAbort Then
                         Exit Sub
                     End If
                     ' Counter starts at 1, so the bar reaches 100 on the last account. With 3
                     ' accounts it shows 33, 67 and 100 after rounding to the Integer property.
-                    PrgressBar.Value = (ReportHelper.tmpCntr / mastRs.RecordCount) * 100
-                    ReportHelper.tmpCntr = ReportHelper.tmpCntr + 1
+                    PrgressBar.Value = (tmpCntr / mastRs.RecordCount) * 100
+                    tmpCntr = tmpCntr + 1
                     For j As Integer = 0 To 19
                         row(j) = ""
                     Next
@@ -104,15 +104,15 @@ Partial Public Class AccRepModule
                     tmpQuery = " select dated,sum(v6) as Dramt,sum(v7) as Cramt from tran2 where mastercode1=" & mastRs.Fields("code").Value & ""
                     ' Period runs from the books' start up to, but excluding, the same start a
                     ' year later.
-                    tmpQuery = tmpQuery & " and dated >= " & DateFormatter.funcGetStartDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & DateFormatter.funcGetStartDate(DateAdd(DateInterval.Year, 1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & ""
+                    tmpQuery = tmpQuery & " and dated >= " & SqlFormatter.funcGetStartDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.funcGetStartDate(DateAdd(DateInterval.Year, 1, ReportState.Comp_BooksFrom_Roman), 0, False) & ""
                     tmpQuery = tmpQuery & " and trantype=0 and vchcode not in (select t2.vchcode from tran2 as t2 where t2.mastercode1=1090 group by t2.vchcode) group by dated order by dated"
-                    tmpRs = AppContext.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
+                    tmpRs = AppGlobals.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
                     While tmpRs.EOF = False
                         ' Debits dated before six months from the books' start count as
                         ' first-half additions. Later debits land in Prev_Sold, which fills
                         ' the second-half column. Credits from the whole year go to
                         ' Sold/Removed.
-                        If tmpRs.Fields("dated").Value < DateAdd(DateInterval.Month, 6, ReportHelper.ReportState.Comp_BooksFrom_Roman) Then
+                        If tmpRs.Fields("dated").Value < DateAdd(DateInterval.Month, 6, ReportState.Comp_BooksFrom_Roman) Then
                             If Not IsDBNull(tmpRs.Fields("Dramt").Value) Then
                                 addition = addition + tmpRs.Fields("Dramt").Value
                             End If
@@ -130,9 +130,9 @@ Partial Public Class AccRepModule
                     ' asset. These are the same vouchers left out of the opening and addition
                     ' queries.
                     tmpQuery = " select sum(v8) as Dramt from tran2 where mastercode1=1090"
-                    tmpQuery = tmpQuery & " and dated >= " & DateFormatter.funcGetStartDate(ReportHelper.ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & DateFormatter.funcGetStartDate(DateAdd(DateInterval.Year, 1, ReportHelper.ReportState.Comp_BooksFrom_Roman), 0, False) & ""
+                    tmpQuery = tmpQuery & " and dated >= " & SqlFormatter.funcGetStartDate(ReportState.Comp_BooksFrom_Roman, 0, False) & " and dated < " & SqlFormatter.funcGetStartDate(DateAdd(DateInterval.Year, 1, ReportState.Comp_BooksFrom_Roman), 0, False) & ""
                     tmpQuery = tmpQuery & " and trantype=0 and vchcode in (select t2.vchcode from tran2 as t2 where t2.mastercode1=" & mastRs.Fields("code").Value & " group by t2.vchcode) group by dated order by dated"
-                    FaRs = AppContext.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
+                    FaRs = AppGlobals.g_dbRoutines.RunSqlQueryReturn(tmpQuery, 1)
                     While FaRs.EOF = False
                         If Not IsDBNull(FaRs.Fields("Dramt").Value) Then
                             Curyr_Dep_Amt = Curyr_Dep_Amt + FaRs.Fields("Dramt").Value
@@ -143,41 +143,41 @@ Partial Public Class AccRepModule
                     row(0) = srNo
                     srNo = srNo + 1
                     row(1) = mastRs.Fields("Name").Value
-                    row(2) = NumberFormatter.funcCurrformat(CurMonth_Inc, AppContext.CompanySettings.CurrencyDecimalPlace) & " %"
+                    row(2) = NumberToWords.funcCurrformat(CurMonth_Inc, AppGlobals.CompanySettings.CurrencyDecimalPlace) & " %"
                     ' Sign is flipped before display, totals and the balance below, the same
                     ' as the charged amount above.
                     OpeningBalace = OpeningBalace * -1
-                    row(3) = NumberFormatter.funcCurrformat(OpeningBalace, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    row(3) = NumberToWords.funcCurrformat(OpeningBalace, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     ' Each footer total is kept as a formatted string and converted back to a
                     ' number when the next row is added. A blank slot starts at zero, and the
                     ' currency format must stay convertible to Double.
                     If Len(Trim(Throw_Total_Footer(3))) = 0 Then
                         Throw_Total_Footer(3) = 0
                     End If
-                    Throw_Total_Footer(3) = NumberFormatter.funcCurrformat(Throw_Total_Footer(3) + OpeningBalace, AppContext.CompanySettings.CurrencyDecimalPlace)
-                    row(4) = NumberFormatter.funcCurrformat(addition, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(3) = NumberToWords.funcCurrformat(Throw_Total_Footer(3) + OpeningBalace, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(4) = NumberToWords.funcCurrformat(addition, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(4))) = 0 Then
                         Throw_Total_Footer(4) = 0
                     End If
-                    Throw_Total_Footer(4) = NumberFormatter.funcCurrformat(Throw_Total_Footer(4) + addition, AppContext.CompanySettings.CurrencyDecimalPlace)
-                    row(5) = NumberFormatter.funcCurrformat(Prev_Sold, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(4) = NumberToWords.funcCurrformat(Throw_Total_Footer(4) + addition, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(5) = NumberToWords.funcCurrformat(Prev_Sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(5))) = 0 Then
                         Throw_Total_Footer(5) = 0
                     End If
-                    Throw_Total_Footer(5) = NumberFormatter.funcCurrformat(Throw_Total_Footer(5) + Prev_Sold, AppContext.CompanySettings.CurrencyDecimalPlace)
-                    row(6) = NumberFormatter.funcCurrformat(tot_sold, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(5) = NumberToWords.funcCurrformat(Throw_Total_Footer(5) + Prev_Sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(6) = NumberToWords.funcCurrformat(tot_sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then
                         Throw_Total_Footer(6) = 0
                     End If
-                    Throw_Total_Footer(6) = NumberFormatter.funcCurrformat(Throw_Total_Footer(6) + tot_sold, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(6) = NumberToWords.funcCurrformat(Throw_Total_Footer(6) + tot_sold, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     ' Balance uses the sign-flipped opening, e.g. 100000 + 20000 + 10000 -
                     ' 5000 = 125000.
                     tot_balance = OpeningBalace + addition + Prev_Sold - tot_sold
-                    row(7) = NumberFormatter.funcCurrformat(tot_balance, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    row(7) = NumberToWords.funcCurrformat(tot_balance, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then
                         Throw_Total_Footer(7) = 0
                     End If
-                    Throw_Total_Footer(7) = NumberFormatter.funcCurrformat(Throw_Total_Footer(7) + tot_balance, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(7) = NumberToWords.funcCurrformat(Throw_Total_Footer(7) + tot_balance, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     ' When opening balance plus first-half additions is nonzero, the full rate
                     ' applies to that sum less everything sold, e.g. (100000 + 20000 - 5000) *
                     ' 15% = 17250.
@@ -192,38 +192,38 @@ Partial Public Class AccRepModule
                     Else
                         tot_DepAmt = tot_DepAmt + (Prev_Sold * (Nxt_Mon_Inc / 100))
                     End If
-                    row(8) = NumberFormatter.funcCurrformat(tot_DepAmt, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    row(8) = NumberToWords.funcCurrformat(tot_DepAmt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then
                         Throw_Total_Footer(8) = 0
                     End If
-                    Throw_Total_Footer(8) = NumberFormatter.funcCurrformat(Throw_Total_Footer(8) + tot_DepAmt, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(8) = NumberToWords.funcCurrformat(Throw_Total_Footer(8) + tot_DepAmt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     ' Written-down value subtracts the computed depreciation, not the charged
                     ' amount, e.g. 125000 - 18000 = 107000.
                     tot_wdvbal = tot_balance - tot_DepAmt
                     ' Charged depreciation comes from the ledger and can differ from the
                     ' computed column.
-                    row(9) = NumberFormatter.funcCurrformat(Curyr_Dep_Amt, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    row(9) = NumberToWords.funcCurrformat(Curyr_Dep_Amt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then
                         Throw_Total_Footer(9) = 0
                     End If
-                    Throw_Total_Footer(9) = NumberFormatter.funcCurrformat(Throw_Total_Footer(9) + Curyr_Dep_Amt, AppContext.CompanySettings.CurrencyDecimalPlace)
-                    row(10) = NumberFormatter.funcCurrformat(tot_wdvbal, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(9) = NumberToWords.funcCurrformat(Throw_Total_Footer(9) + Curyr_Dep_Amt, AppGlobals.CompanySettings.CurrencyDecimalPlace)
+                    row(10) = NumberToWords.funcCurrformat(tot_wdvbal, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then
                         Throw_Total_Footer(10) = 0
                     End If
-                    Throw_Total_Footer(10) = NumberFormatter.funcCurrformat(Throw_Total_Footer(10) + tot_wdvbal, AppContext.CompanySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(10) = NumberToWords.funcCurrformat(Throw_Total_Footer(10) + tot_wdvbal, AppGlobals.CompanySettings.CurrencyDecimalPlace)
                     ListItm = New ListViewItem(row)
                     ' Tag carries the account name and a period from the books' start through
                     ' the day before the next year's start.
-                    ListItm.Tag = "OpenOptionalBox;ONE;;" & mastRs.Fields("Name").Value & ";" & ReportHelper.ReportState.Comp_BooksFrom_Roman & ";" & ReportHelper.ReportState.Comp_BooksFrom_Roman.AddYears(1).AddDays(-1) & ";Name;Full Voucher Details;Y;Y;Y;Y;Y;Y;Y;Y;Y;All Entries;"
+                    ListItm.Tag = "OpenOptionalBox;ONE;;" & mastRs.Fields("Name").Value & ";" & ReportState.Comp_BooksFrom_Roman & ";" & ReportState.Comp_BooksFrom_Roman.AddYears(1).AddDays(-1) & ";Name;Full Voucher Details;Y;Y;Y;Y;Y;Y;Y;Y;Y;All Entries;"
                     MastList.Items.Add(ListItm)
                     mastRs.MoveNext()
                 End While
             End If
             ' Same flags as the stop branch, so a finished load is marked ended just like an
             ' aborted one.
-            ReportHelper.ReportState.tmpentercnt = True
-            ReportHelper.ReportState.reportAbort = True
+            ReportState.tmpentercnt = True
+            ReportState.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         End If

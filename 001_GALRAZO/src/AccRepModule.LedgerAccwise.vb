@@ -4,7 +4,7 @@ Partial Public Class AccRepModule
         ' raises the abort flags and returns. Any other call sets ReportReload, so a later call
         ' can abort this load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportHelper.ReportState.tmpentercnt = True : ReportHelper.ReportState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+            ReportState.tmpentercnt = True : ReportState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         Else : ReportReload = True : End If
 
         LableHading.Text = "Ledger"
@@ -13,7 +13,7 @@ Partial Public Class AccRepModule
         MastList.Columns.Clear()
         MastList.Refresh()
 
-        ReportHelper.ClearAllReportHeaders(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        ClearAllReportHeaders(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         ' Any value other than "ONE" builds the multi-party ledger. An empty ReportFilters throws
         ' here.

@@ -10,8 +10,8 @@ Partial Public Class AdvInvRepModule
         Dim temp_initialcount As Long
 
         If RefreshReport.Checked And ReportReload Then
-            ClsMain.tmpentercnt = True
-            ClsMain.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -29,7 +29,7 @@ Partial Public Class AdvInvRepModule
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
 
-        If ClsMain.Comp_CompanyDateType = CompanyDateTypeCP Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeCP Then
             Lbl_Header5.Text = "From : " & Disp_Date(CDate(ReportFilters(4))) & " To : " & Disp_Date(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -78,7 +78,7 @@ Partial Public Class AdvInvRepModule
         ElseIf ReportFilters(0) = "ONE" Then
             StrCmd &= "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
         ElseIf ReportFilters(0) = "SELECTED" Then
-            StrCmd &= "  and partycode in (" & ClsMain.TempSelectedAccount & ")"
+            StrCmd &= "  and partycode in (" & AppGlobals.TempSelectedAccount & ")"
         End If
 
         If ReportFilters(3) = "--All Series--" Then
@@ -99,7 +99,7 @@ Partial Public Class AdvInvRepModule
         temp_initialcount = 1
         Dim DbFlag As Boolean
         While Pendinglist.EOF = False
-            If ClsMain.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
 
@@ -124,7 +124,7 @@ Partial Public Class AdvInvRepModule
             End If
 
             If DbFlag = True Then
-                If ClsMain.Comp_CompanyDateType = CompanyDateTypeCP Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeCP Then
                     tempArr(CInt(x)) = Disp_Date(CDate(Pendinglist.Fields("dated").Value))
                 Else
                     tempArr(CInt(x)) = Format(Pendinglist.Fields("dated").Value, "dd-MM-yyyy")
@@ -185,8 +185,8 @@ Partial Public Class AdvInvRepModule
             Pendinglist.MoveNext()
         End While
 
-        ClsMain.tmpentercnt = True
-        ClsMain.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -21,7 +21,7 @@ Partial Public Class AdvInvRepModule
         ' and only runs the ReportEnd cleanup. Any other call marks ReportReload, so the next
         ' checked call stops here.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalState.tmpentercnt = True : GlobalState.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -171,7 +171,7 @@ Partial Public Class AdvInvRepModule
         Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
         ' With the custom date type the filter dates go through FormatCustomDate. Otherwise they
         ' must parse with CDate.
-        If GlobalState.Comp_CompanyDateType = CustomDateType Then
+        If AppGlobals.Comp_CompanyDateType = CustomDateType Then
             Lbl_Header5.Text = "From : " & FormatCustomDate(ReportFilters(4)) & " To : " & FormatCustomDate(ReportFilters(5))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -221,7 +221,7 @@ Partial Public Class AdvInvRepModule
             SqlStr = SqlStr & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedAccount must already hold a comma-separated list of party codes.
-            SqlStr = SqlStr & " and partycode in (" & GlobalState.TempSelectedAccount & ")"
+            SqlStr = SqlStr & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
         End If
         ' This sentinel text must match the all-series entry exactly, or it is looked up as a
         ' series name.
@@ -239,7 +239,7 @@ Partial Public Class AdvInvRepModule
         Do While tmpArrayRecords.EOF = False
             ' reportAbort is never cleared in this method, and ReportEnd always sets it. The
             ' caller must reset it before each run, or the loop stops at its first row.
-            If GlobalState.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             ' Progress is the current row over RecordCount as a percentage. Row 50 of 200 gives
             ' 25, and the last row gives 100, so RecordCount must be the real row count.
             PrgressBar.Value = (ReportProgressCount / tmpArrayRecords.RecordCount) * 100
@@ -390,7 +390,7 @@ Partial Public Class AdvInvRepModule
                 Do While tmpArrayRecAdjust.EOF = False
                     ' An abort inside the adjustment loop jumps straight to the cleanup and skips
                     ' the remaining outer rows.
-                    If GlobalState.reportAbort = True Then GoTo ReportEnd
+                    If AppGlobals.reportAbort = True Then GoTo ReportEnd
                     tmpItemDetail(0) = "" : tmpItemDetail(1) = "" : tmpItemDetail(2) = "" : tmpItemDetail(3) = "" : tmpItemDetail(4) = "" : tmpItemDetail(5) = "" : tmpItemDetail(6) = "" : tmpItemDetail(7) = "" : tmpItemDetail(8) = "" : tmpItemDetail(9) = "" : tmpItemDetail(10) = "" : tmpItemDetail(11) = "" : tmpItemDetail(12) = "" : tmpItemDetail(13) = "" : tmpItemDetail(14) = "" : tmpItemDetail(15) = "" : tmpItemDetail(16) = "" : tmpItemDetail(17) = "" : tmpItemDetail(18) = "" : tmpItemDetail(19) = "" : tmpItemDetail(20) = "" : tmpItemDetail(21) = ""
                     tmpCount2 = 0
                     tmpadjdate = "" : tmpadjvchno = "" : tmpadjvchtype = "" : tmpadjqty = 0 : tmpadjamt = 0
@@ -457,7 +457,7 @@ Partial Public Class AdvInvRepModule
 ' This is reached on normal completion, on abort and on the refresh skip, so the flags and
 ' progress bar end the same way in each case.
 ReportEnd:
-        GlobalState.tmpentercnt = True : GlobalState.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -4,8 +4,8 @@ Partial Public Class AdvInvRepModule
 	Public Sub loadPendingGatePassOutlist(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim Int_Countrec As Long
 		If RefreshReport.Checked = True And ReportReload = True Then
-			GlobalVars.tmpentercnt = True
-			GlobalVars.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			Application.DoEvents()
 			GoTo LastLine
@@ -18,7 +18,7 @@ Partial Public Class AdvInvRepModule
 		reportHeading_footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
 		Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-		If GlobalVars.Comp_CompanyDateType = CalMonth Then
+		If AppGlobals.Comp_CompanyDateType = CalMonth Then
 			Lbl_Header5.Text = "From : " & dtlSimpleDBDate(CType(ReportFilters(4), Date)) & " To : " & dtlSimpleDBDate(CType(ReportFilters(5), Date))
 		Else
 			Lbl_Header5.Text = "From : " & Format(CType(ReportFilters(4), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(5), Date), "dd-MM-yyyy")
@@ -77,20 +77,20 @@ Partial Public Class AdvInvRepModule
 		ElseIf ReportFilters(0) = "ONE" Then
 			Sql = Sql & "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
 		ElseIf ReportFilters(0) = "SELECTED" Then
-			Sql = Sql & "  and partycode in (" & GlobalVars.TempSelectedAccount & ")"
+			Sql = Sql & "  and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 		End If
 		If ReportFilters(3) = "--All Series--" Then
 			Sql = Sql & ""
 		Else
-			Sql = Sql & " and vchcode in(select vchcode from tran1 as t where t.seriescode = " & ObjGlobal.ObjMaster.MasterSeriesName2Code(ReportFilters(3), 29) & ")  "
+			Sql = Sql & " and vchcode in(select vchcode from tran1 as t where t.seriescode = " & AppGlobals.ObjMaster.MasterSeriesName2Code(ReportFilters(3), 29) & ")  "
 		End If
 		Sql = Sql & " and dated >= " & funcDatePickerString(CType(ReportFilters(4), Date), 0, False) & "  and dated <= " & funcDatePickerString(CType(ReportFilters(5), Date), 0, False) & "  "
 		Sql = Sql & "  order by dated,vchcode"
 		Dim rs As New Recordset
-		rs = ObjGlobal.ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
+		rs = AppGlobals.ObjExecuteQuery.RunSqlQueryReturn(Sql, 1)
 		Int_Countrec = 1
 		Do While Not rs.EOF()
-			If GlobalVars.reportAbort = True Then
+			If AppGlobals.reportAbort = True Then
 				Exit Do
 			End If
 			If CDbl(rs.Fields("PendingQTY").Value) = 0 Then GoTo Nextrec
@@ -120,7 +120,7 @@ Partial Public Class AdvInvRepModule
 			Rowstr(i) = "" : i = i + 1
 			i = 0.0
 			i = 0.0
-			If GlobalVars.Comp_CompanyDateType = CalMonth Then
+			If AppGlobals.Comp_CompanyDateType = CalMonth Then
 				Rowstr(i) = dtlSimpleDBDate(CType(rs.Fields("dated").Value, Date))
 			Else
 				Rowstr(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -128,31 +128,31 @@ Partial Public Class AdvInvRepModule
 			i = i + 1
 			Rowstr(i) = Trim(rs.Fields("vchno").Value) : i = i + 1
 			If Not IsDBNull(rs.Fields("Vchtype").Value) Then
-				Rowstr(i) = ObjGlobal.ObjMaster.Vchtype2ShortName(CLng(rs.Fields("Vchtype").Value))
+				Rowstr(i) = AppGlobals.ObjMaster.Vchtype2ShortName(CLng(rs.Fields("Vchtype").Value))
 			End If
 			i = i + 1
 			Rowstr(i) = rs.Fields("party_name").Value : i = i + 1
 			Rowstr(i) = rs.Fields("item_name").Value : i = i + 1
-			Rowstr(i) = NumberFormat(rs.Fields("MainQty").Value, ObjGlobal.ObjItemClass.QtyDecimal)
+			Rowstr(i) = NumberFormat(rs.Fields("MainQty").Value, AppGlobals.ObjItemClass.QtyDecimal)
 			If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 			Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("MainQty").Value), 2)
 			i = i + 1
 			If Not IsDBNull(rs.Fields("AdjQTY").Value) Then
-				Rowstr(i) = NumberFormat(rs.Fields("AdjQTY").Value * -1, ObjGlobal.ObjItemClass.QtyDecimal)
+				Rowstr(i) = NumberFormat(rs.Fields("AdjQTY").Value * -1, AppGlobals.ObjItemClass.QtyDecimal)
 				If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 				Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("AdjQTY").Value * -1), 2)
 				i = i + 1
 			Else
 				Rowstr(i) = "" : i = i + 1
 			End If
-			Rowstr(i) = NumberFormat(rs.Fields("PendingQTY").Value, ObjGlobal.ObjItemClass.QtyDecimal)
+			Rowstr(i) = NumberFormat(rs.Fields("PendingQTY").Value, AppGlobals.ObjItemClass.QtyDecimal)
 			If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 			Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("PendingQTY").Value), 2)
 			i = i + 1
 			Rowstr(i) = rs.Fields("unit").Value : i = i + 1
 
 			If ReportFilters(8) = "Y" Then
-				Rowstr(i) = DblDecFix(rs.Fields("amt").Value, ObjGlobal.ObjCurrency.CurrencyDecimalPlace)
+				Rowstr(i) = DblDecFix(rs.Fields("amt").Value, AppGlobals.ObjCurrency.CurrencyDecimalPlace)
 				If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 				Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("amt").Value), 2)
 				i = i + 1
@@ -184,10 +184,10 @@ Partial Public Class AdvInvRepModule
 			MastList.Items.Add(lvitem)
 			Sql2 = "select *,(select seriescode from Tran1 as t where t.vchcode=VchItemRef_GatePass.vchcode) as seriescode from VchItemRef_GatePass where  refcode = " & rs.Fields("Refcode").Value & " and Method = 2"
 			If rsCopy IsNot Nothing AndAlso rsCopy.State = ObjectStateEnum.adStateOpen Then rsCopy.Close()
-			rsCopy = ObjGlobal.ObjExecuteQuery.RunSqlQueryReturn(Sql2, 1)
+			rsCopy = AppGlobals.ObjExecuteQuery.RunSqlQueryReturn(Sql2, 1)
 
 			Do While Not rsCopy.EOF()
-				If GlobalVars.reportAbort = True Then
+				If AppGlobals.reportAbort = True Then
 					GoTo LastLine
 				End If
 				i = 0.0
@@ -234,7 +234,7 @@ Partial Public Class AdvInvRepModule
 				If Not IsDBNull(rsCopy.Fields("Vchno").Value) Then Rowstr(i) = Trim(rsCopy.Fields("Vchno").Value)
 				i = i + 1
 				If Not IsDBNull(rsCopy.Fields("MainQty").Value) Then
-					Rowstr(i) = NumberFormat(rsCopy.Fields("MainQty").Value * -1, ObjGlobal.ObjItemClass.QtyDecimal)
+					Rowstr(i) = NumberFormat(rsCopy.Fields("MainQty").Value * -1, AppGlobals.ObjItemClass.QtyDecimal)
 					If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
 					Throw_Total_Footer(i) = DblDecFix(CDbl(Throw_Total_Footer(i)) + CDbl(rsCopy.Fields("MainQty").Value * -1), 2)
 					i = i + 1
@@ -244,7 +244,7 @@ Partial Public Class AdvInvRepModule
 				If Len(rsCopy.Fields("Vchtype").Value) > 0 Then
 					If Not IsDBNull(rsCopy.Fields("Vchtype").Value) Then
 						If Not IsDBNull(rsCopy.Fields("Vchtype").Value) Then
-							Rowstr(i) = ObjGlobal.ObjMaster.Vchtype2ShortName(CLng(rsCopy.Fields("Vchtype").Value))
+							Rowstr(i) = AppGlobals.ObjMaster.Vchtype2ShortName(CLng(rsCopy.Fields("Vchtype").Value))
 						End If
 					Else
 						Rowstr(i) = ""
@@ -266,8 +266,8 @@ LastLine:
 		If rsCopy IsNot Nothing AndAlso rsCopy.State = ObjectStateEnum.adStateOpen Then rsCopy.Close()
 		If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
 		Throw_Total_Footer = GetListviewColumnTotal(MastList, Throw_Total_Footer)
-		GlobalVars.tmpentercnt = True
-		GlobalVars.reportAbort = True
+		AppGlobals.tmpentercnt = True
+		AppGlobals.reportAbort = True
 		PrgressBar.Visible = False
 		Application.DoEvents()
 	End Sub

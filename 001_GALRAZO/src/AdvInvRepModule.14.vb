@@ -23,8 +23,8 @@ Partial Public Class AdvInvRepModule
         ' check reportAbort on every record and stop. DoEvents lets the form process pending
         ' messages before returning.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalState.tmpentercnt = True
-            GlobalState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -233,7 +233,7 @@ Partial Public Class AdvInvRepModule
 
             Lbl_Header2.Text = "Unit : " & ReportFilters(10) & ""
 
-            If GlobalState.Comp_CompanyDateType = SeasonDate Then
+            If AppGlobals.Comp_CompanyDateType = SeasonDate Then
                 ' With season dates, both ends of the range show as season codes instead of
                 ' calendar dates.
                 Lbl_Header3.Text = "From : " & GetSeasonCode(CDate(ReportFilters(7))) & " To : " & GetSeasonCode(CDate(ReportFilters(8)))
@@ -344,7 +344,7 @@ Partial Public Class AdvInvRepModule
             ' TempSelectedItem is inserted as a comma-separated list of item codes. It must hold
             ' at least one code, or the statement keeps an empty "in ( )".
             If ReportFilters(3) = "SELECTED" Then
-                sqlStr = sqlStr & " and itemcode in ( " & GlobalState.TempSelectedItem & ") "
+                sqlStr = sqlStr & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
 
             If ReportFilters(3) = "CATEGORY" Then
@@ -364,7 +364,7 @@ Partial Public Class AdvInvRepModule
             End If
             If ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedMC must hold at least one MC code, as with the selected items.
-                sqlStr = sqlStr & " and partycode in (" & GlobalState.TempSelectedMC & ")"
+                sqlStr = sqlStr & " and partycode in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
             sqlStr = sqlStr & " ) as v"
@@ -381,7 +381,7 @@ Partial Public Class AdvInvRepModule
             Dim tempvchCode As Long = -999
             While rsItem.EOF = False
 
-                If GlobalState.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit While
                 End If
 
@@ -418,7 +418,7 @@ Partial Public Class AdvInvRepModule
                 ' them.
                 If rsItem.Fields("vchcode").Value <> tempvchCode Then
                     If IsDBNull(rsItem.Fields("dated").Value) = False Then
-                        If GlobalState.Comp_CompanyDateType = SeasonDate Then
+                        If AppGlobals.Comp_CompanyDateType = SeasonDate Then
                             tempStr(rowcnt) = GetSeasonCode(CDate(rsItem.Fields("dated").Value))
                         Else
                             tempStr(rowcnt) = Format(rsItem.Fields("dated").Value, "dd-MM-yyyy")
@@ -990,7 +990,7 @@ Partial Public Class AdvInvRepModule
                     rec = 1
                     rsItem2 = exeQuery.RunSqlQueryReturn(sqlStr2, rec)
                     While rsItem2.EOF = False
-                        If GlobalState.reportAbort Then
+                        If AppGlobals.reportAbort Then
                             Exit While
                         End If
                         tempStr(0) = "" : tempStr(1) = "" : tempStr(2) = "" : tempStr(3) = "" : tempStr(4) = ""
@@ -1141,7 +1141,7 @@ Partial Public Class AdvInvRepModule
         End If
         ' This runs on both paths. reportAbort is True after every call, and the progress bar is
         ' hidden whether the load finished, was aborted or only requested an abort.
-        GlobalState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -15,8 +15,8 @@ Partial Public Class AdvInvRepModule
         ' running build instead of starting a new one. It raises the abort flag that the row
         ' loops check, hides the progress bar and adds no rows.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gAppVars.tmpentercnt = True
-            gAppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -121,12 +121,12 @@ Partial Public Class AdvInvRepModule
                 ' Any scope value other than ONE, GROUP or ALL is rewritten to SELECTED. This
                 ' makes the query branch below use the selected-account list.
                 ReportFilters.Item(0) = "SELECTED"
-                Lbl_Header2.Text = ("Party Selected : " & gAppVars.TempSelectedItem)
+                Lbl_Header2.Text = ("Party Selected : " & AppGlobals.TempSelectedItem)
             End If
 
             ' ADEY dates are shown through GetAD. Any other date type is shown as dd-MM-yyyy,
             ' and the voucher rows use the same rule.
-            If gAppVars.Comp_CompanyDateType = ADEY Then
+            If AppGlobals.Comp_CompanyDateType = ADEY Then
                 Lbl_Header5.Text = ("From : " & GetAD(ReportFilters.Item(3)) & " To : " & GetAD(ReportFilters.Item(4)))
             Else
                 Lbl_Header5.Text = ("From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy"))
@@ -161,7 +161,7 @@ Partial Public Class AdvInvRepModule
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount is placed straight into IN (...), so it must be a
                 ' non-empty comma-separated list of codes.
-                strFetchingRecord = strFetchingRecord & " and vchcode in (select vchcode from tran1 where v1 in (" & gAppVars.TempSelectedAccount & "))  "
+                strFetchingRecord = strFetchingRecord & " and vchcode in (select vchcode from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & "))  "
             End If
             ' Both ends of the date range are inclusive.
             strFetchingRecord = strFetchingRecord & " and dated >= " & g_Date(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & g_Date(CDate(ReportFilters.Item(4)), 0, False) & ""
@@ -177,7 +177,7 @@ Partial Public Class AdvInvRepModule
             Do While Txn_Rst.EOF = False
                 ' The abort flag is checked once per row. A stop request only takes effect
                 ' between rows, and rows added so far stay in the list.
-                If gAppVars.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
 
                 ' TotRecords starts at 1, so the bar reaches 100 on the last row. For example,
                 ' with 4 rows the values are 25, 50, 75 and 100.
@@ -211,7 +211,7 @@ Partial Public Class AdvInvRepModule
                 ' The query orders by dated only, so merging depends on each voucher's lines
                 ' coming back together.
                 If OldVchCode <> Txn_Rst.Fields("vchcode").Value Then
-                    If gAppVars.Comp_CompanyDateType = ADEY Then
+                    If AppGlobals.Comp_CompanyDateType = ADEY Then
                         vchArr(Counter) = GetAD(Txn_Rst.Fields("dated").Value)
                     Else
                         vchArr(Counter) = Format(Txn_Rst.Fields("dated").Value, "dd-MM-yyyy")
@@ -355,7 +355,7 @@ Partial Public Class AdvInvRepModule
                     ' packing lines.
                     Do While Txn_Rs2.EOF = False
 
-                        If gAppVars.reportAbort = True Then Exit Do
+                        If AppGlobals.reportAbort = True Then Exit Do
 
                         ' A packed-item row leaves every packing-line column blank. Its own
                         ' fields then land in the columns added after them at the header
@@ -532,8 +532,8 @@ Partial Public Class AdvInvRepModule
         ' These lines run after a finished build and after a stop request. reportAbort is left
         ' True, so it must be cleared before the next build, or the loop exits on its first
         ' row.
-        gAppVars.tmpentercnt = True
-        gAppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -6,8 +6,8 @@ Partial Public Class AdvInvRepModule
         ' rebuild the list. It sets both flags, hides the bar and jumps straight to the exit
         ' block. The first call only flags the reload and builds normally.
         If RefreshReport.Checked = True And ReportReload = True Then
-            DataBaseName.tmpentercnt = True
-            DataBaseName.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form process pending messages so the hidden progress bar repaints at once.
             Application.DoEvents()
@@ -211,7 +211,7 @@ Partial Public Class AdvInvRepModule
 
         Lbl_Header2.Text = "Series Name : " & ReportFilters(0)
 
-        If DataBaseName.Comp_CompanyDateType = CmbValApp Then
+        If AppGlobals.Comp_CompanyDateType = CmbValApp Then
             Lbl_Header3.Text = "From : " & ConvDateForApp(ReportFilters(1)) & " To : " & ConvDateForApp(ReportFilters(2))
         Else
             ' CDate parses the filter strings using the current culture before they are
@@ -238,7 +238,7 @@ Partial Public Class AdvInvRepModule
 
             ' The loop stops before the next row once the flag is set. Rows already added stay in
             ' the list.
-            If DataBaseName.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
 
             ' For example, the 25th of 200 rows gives CInt(12.5), which is 12, because CInt rounds
             ' halves to even.
@@ -267,7 +267,7 @@ Partial Public Class AdvInvRepModule
                 tmpentercnt = 1
                 Do While rTempSec.EOF = False
                     ' This jumps past both loops to the common exit.
-                    If DataBaseName.reportAbort = True Then GoTo 1001
+                    If AppGlobals.reportAbort = True Then GoTo 1001
                     PrgressBar.Value = CInt(tmpentercnt / rTempSec.RecordCount * 100)
                     tmpentercnt = tmpentercnt + 1
 
@@ -321,7 +321,7 @@ Partial Public Class AdvInvRepModule
             ' the remaining cells stay under the right columns.
             If LastTmpVchcode <> RSec1.Fields("vchcode").Value Then
 
-                If DataBaseName.Comp_CompanyDateType = CmbValApp Then
+                If AppGlobals.Comp_CompanyDateType = CmbValApp Then
                     TmpHeading(Tmplng1) = ConvDateForApp(RSec1.Fields("dated").Value)
                 Else
                     TmpHeading(Tmplng1) = Format(RSec1.Fields("dated").Value, "dd-MM-yyyy")
@@ -456,8 +456,8 @@ Partial Public Class AdvInvRepModule
 1001:
         ' Normal completion, abort and refresh all end here, leaving both flags True and the
         ' progress bar hidden.
-        DataBaseName.tmpentercnt = True
-        DataBaseName.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         Application.DoEvents()

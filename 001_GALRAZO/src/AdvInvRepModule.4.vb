@@ -17,8 +17,8 @@ Partial Public Class AdvInvRepModule
         ' Re-entry guard. When Refresh is ticked and a load has already run, the list is left as
         ' it is. Only the end-of-report state from ExitThisReport is applied.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            CurrentSession.tmpentercnt = True      '''force the report list to check enter key
-            CurrentSession.reportAbort = True  ''set report force abort
+            AppGlobals.tmpentercnt = True      '''force the report list to check enter key
+            AppGlobals.reportAbort = True  ''set report force abort
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ExitThisReport
@@ -114,7 +114,7 @@ Partial Public Class AdvInvRepModule
 
                 ' ReportFilters(2) and (3) must parse with CDate, or the header fails before any
                 ' row is read. This replaces the raw-text header set just above.
-                If CurrentSession.Comp_CompanyDateType = IndianDateType Then
+                If AppGlobals.Comp_CompanyDateType = IndianDateType Then
                     Lbl_Header3.Text = "From : " & ToIndianDate(CDate(ReportFilters(2))) & " To : " & ToIndianDate(CDate(ReportFilters(3)))
                 Else
                     Lbl_Header3.Text = "From : " & VB.Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -194,7 +194,7 @@ Partial Public Class AdvInvRepModule
                     ' reportAbort is set True at every exit of this method and is never cleared
                     ' here. The caller must clear it before a run, or the first row ends the
                     ' report.
-                    If CurrentSession.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         CloseJobWorkRs(RSDispatch)
                         GoTo ExitThisReport
                     End If
@@ -219,7 +219,7 @@ Partial Public Class AdvInvRepModule
                     ' A null date leaves cell 0 blank, but fillindex still moves on so Vch. No.
                     ' stays in column 1.
                     If IsDBNull(RSDispatch.Fields("Dated").Value) = False Then
-                        If CurrentSession.Comp_CompanyDateType = IndianDateType Then
+                        If AppGlobals.Comp_CompanyDateType = IndianDateType Then
                             Throw_Vch_Rcds(fillindex) = ToIndianDate(RSDispatch.Fields("Dated").Value)
                         Else
                             Throw_Vch_Rcds(fillindex) = VB.Format(RSDispatch.Fields("Dated").Value, "dd-MM-yyyy")
@@ -389,7 +389,7 @@ Partial Public Class AdvInvRepModule
                     While Not RsTemp.EOF
 
 
-                        If CurrentSession.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             CloseJobWorkRs(RSDispatch)
                             GoTo ExitThisReport
                         End If
@@ -403,7 +403,7 @@ Partial Public Class AdvInvRepModule
                         fillindex = 0
 
                         If IsDBNull(RsTemp.Fields("Dated").Value) = False Then
-                            If CurrentSession.Comp_CompanyDateType = IndianDateType Then
+                            If AppGlobals.Comp_CompanyDateType = IndianDateType Then
                                 Throw_Vch_Rcds(fillindex) = ToIndianDate(RsTemp.Fields("Dated").Value)
                             Else
                                 Throw_Vch_Rcds(fillindex) = VB.Format(RsTemp.Fields("Dated").Value, "dd-MM-yyyy")
@@ -623,7 +623,7 @@ Partial Public Class AdvInvRepModule
             Call AdjustColumnAlignment("job_work_statementfg2", MastList)
 
             ' Dates follow the company date type. Both filters must parse with CDate.
-            If CurrentSession.Comp_CompanyDateType = IndianDateType Then
+            If AppGlobals.Comp_CompanyDateType = IndianDateType Then
                 Lbl_Header3.Text = "From : " & ToIndianDate(CDate(ReportFilters(2))) & " To : " & ToIndianDate(CDate(ReportFilters(3)))
             Else
                 Lbl_Header3.Text = "From : " & VB.Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -686,7 +686,7 @@ Partial Public Class AdvInvRepModule
 
                 ' Exit While falls through to ExitThisReport, giving the same end state as the
                 ' GoTo used elsewhere.
-                If CurrentSession.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -705,7 +705,7 @@ Partial Public Class AdvInvRepModule
                 itemamt = 0
 
                 If IsDBNull(RSDispatch.Fields("Dated").Value) = False Then
-                    If CurrentSession.Comp_CompanyDateType = IndianDateType Then
+                    If AppGlobals.Comp_CompanyDateType = IndianDateType Then
                         Throw_Vch_Rcds(fillindex) = ToIndianDate(RSDispatch.Fields("Dated").Value)
                     Else
                         Throw_Vch_Rcds(fillindex) = VB.Format(RSDispatch.Fields("Dated").Value, "dd-MM-yyyy")
@@ -790,7 +790,7 @@ Partial Public Class AdvInvRepModule
                 While Not RsTemp.EOF
 
 
-                    If CurrentSession.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         CloseJobWorkRs(RSDispatch)
                         GoTo ExitThisReport
                     End If
@@ -804,7 +804,7 @@ Partial Public Class AdvInvRepModule
                     fillindex = 0
 
                     If IsDBNull(RsTemp.Fields("Dated").Value) = False Then
-                        If CurrentSession.Comp_CompanyDateType = IndianDateType Then
+                        If AppGlobals.Comp_CompanyDateType = IndianDateType Then
                             Throw_Vch_Rcds(fillindex) = ToIndianDate(RsTemp.Fields("Dated").Value)
                         Else
                             Throw_Vch_Rcds(fillindex) = VB.Format(RsTemp.Fields("Dated").Value, "dd-MM-yyyy")
@@ -920,10 +920,10 @@ Partial Public Class AdvInvRepModule
 ' jumping. The report is marked finished, the progress bar is hidden and pending messages are
 ' pumped.
 ExitThisReport:
-        CurrentSession.tmpentercnt = True      '''force the report list to check enter key
+        AppGlobals.tmpentercnt = True      '''force the report list to check enter key
         ' Left True after every run. The abort checks in the loops stop at once unless it is
         ' cleared before the next load.
-        CurrentSession.reportAbort = True  ''set report force abort
+        AppGlobals.reportAbort = True  ''set report force abort
         PrgressBar.Visible = False
         Application.DoEvents()
         CloseJobWorkRs(RsTemp)

@@ -26,8 +26,8 @@ Partial Public Class AdvInvRepModule
         Dim IsAdd As Boolean
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before returning.
             Application.DoEvents()
@@ -54,9 +54,9 @@ Partial Public Class AdvInvRepModule
             ' M1 is loaded only for ONE and GROUP. For ONE it is the parent group of the named
             ' item, so the parameter headers come from that item's group.
             If ReportFilters(3) = "ONE" Then
-                M1 = AppObjects.MasterCfg.LoadItemGrpMaster(AppObjects.MasterSvc.MasterCode2ParGrpCode(AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0)))
+                M1 = AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterCode2ParGrpCode(AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0)))
             ElseIf ReportFilters(3) = "GROUP" Then
-                M1 = AppObjects.MasterCfg.LoadItemGrpMaster(AppObjects.MasterSvc.MasterName2Code(ReportFilters(4), 5, 0))
+                M1 = AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterName2Code(ReportFilters(4), 5, 0))
             End If
 
 
@@ -68,7 +68,7 @@ Partial Public Class AdvInvRepModule
                 If M1.ParameterConfigType = 0 Then
                     Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
-                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(" & AppObjects.MasterSvc.MasterName2Code(ReportFilters(4), 5, 0) & ")"
+                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(4), 5, 0) & ")"
 
                 End If
 
@@ -77,7 +77,7 @@ Partial Public Class AdvInvRepModule
                     Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(-1)"
                 Else
                     ' Selects by the item's parentgrp, the same group M1 was loaded from at 46.
-                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ")"
+                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ")"
                 End If
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 If M1.ParameterConfigType = 0 Then
@@ -85,12 +85,12 @@ Partial Public Class AdvInvRepModule
                 Else
                     ' Can match the groups of several items at once, giving more than one row for
                     ' the loop at 79.
-                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
+                    Sqlstring = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
                 End If
             End If
 
             RS = New ADODB.Recordset
-            RS = AppObjects.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
+            RS = AppGlobals.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
 
             ' Each parameterconfig row adds its own full column set and reruns the voucher query,
             ' while the columns were cleared only once, at 38. If no row matches, the list ends
@@ -258,7 +258,7 @@ Partial Public Class AdvInvRepModule
 
                 ' For Nepali-dated companies, the raw filter text goes through NepaliDate. Others
                 ' parse it with CDate and show it as dd-MM-yyyy.
-                If SessionInfo.Comp_CompanyDateType = NepaliDateType Then
+                If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
                     Lbl_Header5.Text = "From : " & NepaliDate(ReportFilters(6)) & " To : " & NepaliDate(ReportFilters(7))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -324,15 +324,15 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(0) = "ONE" Then
-                    Sqlstring += " and Partycode = " & AppObjects.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                    Sqlstring += " and Partycode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
                 End If
                 If ReportFilters(0) = "SELECTED" Then
                     ' TempSelectedAccount is pasted into the IN list as it stands. It must be a
                     ' non-empty, comma-separated list of codes, or the statement will not parse.
-                    Sqlstring += " and Partycode in (" & SessionInfo.TempSelectedAccount & ")"
+                    Sqlstring += " and Partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
                 If ReportFilters(0) = "CATEGORY" Then
-                    Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppObjects.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))"
+                    Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))"
                 End If
 
                 If ReportFilters(3) = "ALL" Then
@@ -346,26 +346,26 @@ Partial Public Class AdvInvRepModule
                 End If
 
                 If ReportFilters(3) = "ONE" Then
-                    Sqlstring += " and itemcode = " & AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
+                    Sqlstring += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
                 End If
 
                 If ReportFilters(3) = "SELECTED" Then
                     ' Same rule as 288 for TempSelectedItem.
-                    Sqlstring += " and itemcode in ( " & SessionInfo.TempSelectedItem & ") "
+                    Sqlstring += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
                 End If
 
                 If ReportFilters(3) = "CATEGORY" Then
-                    Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
+                    Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
                 End If
                 ' Rows are listed in voucher-date order.
                 Sqlstring += "  order by dated"
                 myRecordset = New ADODB.Recordset
-                myRecordset = AppObjects.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
+                myRecordset = AppGlobals.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
                 ReportRowNo = 1
 
                 Do Until myRecordset.EOF
                     ' GoTo leaves both this row loop and the outer parameterconfig loop.
-                    If SessionInfo.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         GoTo ReportDone
                     End If
                     ' Progress is the 1-based row position over the record total, e.g. row 3 of 12
@@ -426,7 +426,7 @@ Partial Public Class AdvInvRepModule
 
                             If Not IsDBNull(myRecordset.Fields("Dated").Value) Then
 
-                                If SessionInfo.Comp_CompanyDateType = NepaliDateType Then
+                                If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
                                     Fields(j) = NepaliDate(myRecordset.Fields("Dated").Value)
                                 Else
                                     Fields(j) = Format(myRecordset.Fields("Dated").Value, "dd-MM-yyyy")
@@ -439,7 +439,7 @@ Partial Public Class AdvInvRepModule
 
                             Fields(j) = Trim(myRecordset.Fields("jobid").Value)
                             j = j + 1
-                            Fields(j) = AppObjects.MasterSvc.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
+                            Fields(j) = AppGlobals.MasterSvc.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
                             j = j + 1
                             Fields(j) = myRecordset.Fields("Partyname").Value
                             j = j + 1
@@ -448,333 +448,333 @@ Partial Public Class AdvInvRepModule
 
                             If RS.Fields("numberofparameter").Value = 1 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 2 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 3 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 4 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 5 Then
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 6 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 7 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 8 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 9 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 10 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter10").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 11 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter10").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter11").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
                                 End If
                                 j = j + 1
                             ElseIf RS.Fields("numberofparameter").Value = 12 Then
 
                                 If Not IsDBNull(myRecordset.Fields("parameter1").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter1").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter2").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter2").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter3").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter3").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter4").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter4").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter5").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter5").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter6").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter6").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter7").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter7").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter8").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter8").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter9").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter9").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter10").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter10").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter11").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter11").Value))
                                 End If
                                 j = j + 1
                                 If Not IsDBNull(myRecordset.Fields("parameter12").Value) Then
-                                    Fields(j) = AppObjects.MasterSvc.MasterParameterCode2Name(AppObjects.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter12").Value))
+                                    Fields(j) = AppGlobals.MasterSvc.MasterParameterCode2Name(AppGlobals.MasterSvc.MasterParameterCode2Name(myRecordset.Fields("parameter12").Value))
                                 End If
                                 j = j + 1
 
@@ -917,7 +917,7 @@ Partial Public Class AdvInvRepModule
                 Lbl_Header3.Text = "Category Name : " & ReportFilters(5)
             End If
 
-            If SessionInfo.Comp_CompanyDateType = NepaliDateType Then
+            If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
                 Lbl_Header5.Text = "From : " & NepaliDate(ReportFilters(6)) & " To : " & NepaliDate(ReportFilters(7))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -972,15 +972,15 @@ Partial Public Class AdvInvRepModule
             End If
 
             If ReportFilters(0) = "ONE" Then
-                Sqlstring += " and Partycode = " & AppObjects.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
+                Sqlstring += " and Partycode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
             End If
 
             If ReportFilters(0) = "SELECTED" Then
-                Sqlstring += " and Partycode in (" & SessionInfo.TempSelectedAccount & ")"
+                Sqlstring += " and Partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             If ReportFilters(0) = "CATEGORY" Then
-                Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppObjects.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))"
+                Sqlstring += " and Partycode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))"
             End If
 
             If ReportFilters(3) = "ALL" Then
@@ -992,25 +992,25 @@ Partial Public Class AdvInvRepModule
             End If
 
             If ReportFilters(3) = "ONE" Then
-                Sqlstring += " and itemcode = " & AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
+                Sqlstring += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
             End If
 
             If ReportFilters(3) = "SELECTED" Then
-                Sqlstring += " and itemcode in ( " & SessionInfo.TempSelectedItem & ") "
+                Sqlstring += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(3) = "CATEGORY" Then
-                Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppObjects.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
+                Sqlstring += " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & "))"
             End If
             Sqlstring += "  order by dated"
             myRecordset = New ADODB.Recordset
-            myRecordset = AppObjects.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
+            myRecordset = AppGlobals.QueryExec.RunSqlQueryReturn(Sqlstring, 1)
             ReportRowNo = 1
             Dim tmpValue As Integer
 
             Dim diffQty As Double = 0
             ' Exit Do falls through to ReportDone, the same finish as the GoTo at 320.
             Do Until myRecordset.EOF
-                If SessionInfo.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit Do
                 End If
                 PrgressBar.Value = (ReportRowNo / myRecordset.RecordCount) * 100
@@ -1054,7 +1054,7 @@ Partial Public Class AdvInvRepModule
 
                     If Not IsDBNull(myRecordset.Fields("Dated").Value) Then
 
-                        If SessionInfo.Comp_CompanyDateType = NepaliDateType Then
+                        If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
                             Fields(tmpValue) = NepaliDate(myRecordset.Fields("Dated").Value)
                         Else
                             Fields(tmpValue) = Format(myRecordset.Fields("Dated").Value, "dd-MM-yyyy")
@@ -1065,7 +1065,7 @@ Partial Public Class AdvInvRepModule
 
                     Fields(tmpValue) = Trim(myRecordset.Fields("jobid").Value)
                     tmpValue = tmpValue + 1
-                    Fields(tmpValue) = AppObjects.MasterSvc.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
+                    Fields(tmpValue) = AppGlobals.MasterSvc.Vchtype2ShortName(myRecordset.Fields("vchtype").Value)
                     tmpValue = tmpValue + 1
                     Fields(tmpValue) = myRecordset.Fields("Partyname").Value
                     tmpValue = tmpValue + 1
@@ -1181,8 +1181,8 @@ Partial Public Class AdvInvRepModule
 ReportDone:
         If Not myRecordset Is Nothing AndAlso myRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then myRecordset.Close()
         If Not RS Is Nothing AndAlso RS.State = ADODB.ObjectStateEnum.adStateOpen Then RS.Close()
-        SessionInfo.tmpentercnt = True
-        SessionInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

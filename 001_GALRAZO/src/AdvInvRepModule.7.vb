@@ -7,8 +7,8 @@ Partial Public Class AdvInvRepModule
     Public Sub loadWeighBridgeInlist(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim ProgPercent As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            SysInfo.tmpentercnt = True
-            SysInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -30,7 +30,7 @@ Partial Public Class AdvInvRepModule
             Call GetGridHeader("WeighBridgeInlist", MastList)
 
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(5)
-            If SysInfo.Comp_CompanyDateType = CompanyDateTypeLong Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeLong Then
                 Lbl_Header5.Text = "From : " & FormatLongDate(CDate(ReportFilters.Item(3))) & " To : " & FormatLongDate(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -88,7 +88,7 @@ Partial Public Class AdvInvRepModule
             ElseIf ReportFilters.Item(0) = "ONE" Then
                 TmpStr = TmpStr & "  and partycode in (select code from master1 where  mastertype=2   and (name='" & Replace(ReportFilters.Item(2), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2), "'", "''") & "') )"
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                TmpStr = TmpStr & "  and partycode in (" & SysInfo.TempSelectedAccount & ")"
+                TmpStr = TmpStr & "  and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             If ReportFilters.Item(5) = "--All Series--" Then
@@ -104,7 +104,7 @@ Partial Public Class AdvInvRepModule
             If m_rs.RecordCount > 0 Then
                 ProgPercent = 1
                 While m_rs.EOF <> True
-                    If SysInfo.reportAbort = True Then Exit While
+                    If AppGlobals.reportAbort = True Then Exit While
                     PrgressBar.Value = (ProgPercent / m_rs.RecordCount) * 100
                     ProgPercent = ProgPercent + 1
 
@@ -207,8 +207,8 @@ Partial Public Class AdvInvRepModule
             m_rs.Close()
         End If
 
-        SysInfo.tmpentercnt = True
-        SysInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -338,7 +338,7 @@ Partial Public Class AdvInvRepModule
         ' A second call while the refresh box is checked only raises the abort flag and hides the
         ' bar, which stops a run still in its row loop.
         If RefreshReport.Checked And ReportReload = True Then
-            ReportGlobals.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -401,7 +401,7 @@ Partial Public Class AdvInvRepModule
             ' -1 ).
             SqlQueryString = SqlQueryString & "  and   (select m1.ParentGrp from master1 as m1 where m1.code =  vir.PartyCode) in ( " & GetGroupChildListFromParent(ReportFilters(1), False) & " -1 ) "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            SqlQueryString = SqlQueryString + " and  vir.PartyCode in (" + ReportGlobals.TempSelectedAccount + ")"
+            SqlQueryString = SqlQueryString + " and  vir.PartyCode in (" + AppGlobals.TempSelectedAccount + ")"
         End If
 
         If ReportFilters(3) = "ALL" Then
@@ -411,7 +411,7 @@ Partial Public Class AdvInvRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             SqlQueryString = SqlQueryString & "  and   (select m1.ParentGrp from master1 as m1 where m1.code =  vir.ItemCode) in ( " & GetChildGroup(ReportFilters(4)) & " -1 ) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            SqlQueryString = SqlQueryString + " and  vir.ItemCode in (" + ReportGlobals.TempSelectedItem + ")"
+            SqlQueryString = SqlQueryString + " and  vir.ItemCode in (" + AppGlobals.TempSelectedItem + ")"
         End If
         ' The derived table lets the outer ORDER BY use the party_name alias.
         SqlQueryString += "  ) as vv order by vv.Dated, vv.party_name"
@@ -440,7 +440,7 @@ Partial Public Class AdvInvRepModule
         ' This guard also keeps RecordCount from being zero in the progress division.
         If mrsToReport.RecordCount > 0 Then
             Do Until mrsToReport.EOF
-                If ReportGlobals.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -583,7 +583,7 @@ nevg:
 
 ReportEnd:
         MastList.EndUpdate()
-        ReportGlobals.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

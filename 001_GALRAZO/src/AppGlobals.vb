@@ -1292,7 +1292,7 @@ Public Module AppGlobals
             Return DefaultInfoSettings
         End Get
     End Property
-    ''' <summary>QueryExecutor as the VAT ledger report reaches it (AgL.Dbase).</summary>
+    ''' <summary>QueryExecutor as the VAT ledger report reaches it (AppGlobals.Dbase).</summary>
     Public Dbase As GALRAZO.ExecuteQuery = QueryExecutor
     ''' <summary>The database model (DatabaseHandles.ActiveModel) as the sale analysis reports read it.</summary>
     Public ReadOnly Property servername As String
@@ -1301,7 +1301,7 @@ Public Module AppGlobals
         End Get
     End Property
     Public Const Comp_CompDateType_AD As String = CompanyDateTypeAD
-    ''' <summary>NumberToWords.FormatAmount as MixReport.104 reaches it through this module (xrep).</summary>
+    ''' <summary>NumberToWords.FormatAmount as MixReport.104 reaches it through this module.</summary>
     Public Function xformatnumber(ByVal amount As Double, ByVal decimals As Double) As String
         Return NumberToWords.FormatAmount(amount, decimals)
     End Function
@@ -1314,30 +1314,30 @@ Public Module AppGlobals
     Public ReportSerialNo As Long
     ''' <summary>
     ''' The report flags and company values of this module as an object, the way the report files
-    ''' reach them through it (Common.Session, ReportGlobals.Session, cmn.gv).
+    ''' reach them through it (AppGlobals.Session, AppGlobals.gv).
     ''' </summary>
     Friend ReadOnly Session As New StockValuationReport.ReportOptions
     Friend ReadOnly gv As StockValuationReport.ReportOptions = Session
-    ''' <summary>InventorySettings as MixReport.28 reaches it (mdlTrinity.Trinity).</summary>
+    ''' <summary>InventorySettings as MixReport.28 reaches it (AppGlobals.Trinity).</summary>
     Public ReadOnly Property Trinity As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
         Get
             Return InventorySettings
         End Get
     End Property
-    ''' <summary>InventorySettings as MixReport.3 reaches it (EntryPoint.StockMaintains).</summary>
+    ''' <summary>InventorySettings as MixReport.3 reaches it (AppGlobals.StockMaintains).</summary>
     Public ReadOnly Property StockMaintains As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
         Get
             Return InventorySettings
         End Get
     End Property
-    ''' <summary>MasterData as the stock reports reach it (EntryPoint.MasterServicex, ClsMain.StockValuation).</summary>
+    ''' <summary>MasterData as the stock reports reach it (AppGlobals.MasterServicex, AppGlobals.StockValuation).</summary>
     Public MasterServicex As GALRAZO.MasterService = MasterData
     Public StockValuation As GALRAZO.MasterService = MasterData
-    ''' <summary>QueryExecutor as MixReport.4, .54 and .67 reach it (ClsMain.rsDBTmp, Gbl.gQueryExecuteService, General.mydb).</summary>
+    ''' <summary>QueryExecutor as MixReport.4, .54 and .67 reach it (AppGlobals.rsDBTmp, Gbl.gQueryExecuteService, AppGlobals.mydb).</summary>
     Public rsDBTmp As GALRAZO.ExecuteQuery = QueryExecutor
     Public gQueryExecuteService As GALRAZO.ExecuteQuery = QueryExecutor
     Public mydb As GALRAZO.ExecuteQuery = QueryExecutor
-    ''' <summary>Configuration as MixReport.5 reaches it (ClsMain.ObjVchSerCon).</summary>
+    ''' <summary>Configuration as MixReport.5 reaches it (AppGlobals.ObjVchSerCon).</summary>
     Public ObjVchSerCon As GALRAZO.ConfigurationInfo = Configuration
     Public Function SaveDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)

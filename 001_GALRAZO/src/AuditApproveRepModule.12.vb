@@ -18,10 +18,10 @@ Partial Public Class AuditApproveRepModule
         ' next checked call becomes the stop request.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            BaseProcessControl.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' The row loop below tests this flag before each row. Once it is set, the loop ends
             ' and the rows already added stay in the list.
-            BaseProcessControl.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets pending UI messages run before control returns, so the hidden progress
             ' bar is repainted.
@@ -62,7 +62,7 @@ Partial Public Class AuditApproveRepModule
             Lbl_Header4.Text = "Voucher Type : " & ReportFilters(0) & " ;" & "Series : " & ReportFilters(1)
             ' The same company date type test is used for each row at 215, so the header dates and
             ' the row dates use the same calendar.
-            If BaseProcessControl.Comp_CompanyDateType = BSDATE Then
+            If AppGlobals.Comp_CompanyDateType = BSDATE Then
                 Lbl_Header5.Text = "From : " & BS_Date(CDate(ReportFilters(2))) & " To : " & BS_Date(CDate(ReportFilters(3)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -234,7 +234,7 @@ Partial Public Class AuditApproveRepModule
             ' row.
             tranCnt = 1
             While rscn.EOF = False
-                If BaseProcessControl.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' This is the percentage of rows read so far. For example, the 3rd of 12 records
@@ -248,7 +248,7 @@ Partial Public Class AuditApproveRepModule
                 ' This layout must match the headers added at 30 to 40. Without the series column,
                 ' party moves to slot 2 and material center moves to slot 3.
                 If ReportFilters(1) = "--All Series--" Then
-                    If BaseProcessControl.Comp_CompanyDateType = BSDATE Then
+                    If AppGlobals.Comp_CompanyDateType = BSDATE Then
                         item(0) = BS_Date(rscn.Fields("dated").Value)
                     Else
                         item(0) = Format(rscn.Fields("dated").Value, "dd-MM-yyyy")
@@ -261,7 +261,7 @@ Partial Public Class AuditApproveRepModule
 
                 Else
 
-                    If BaseProcessControl.Comp_CompanyDateType = BSDATE Then
+                    If AppGlobals.Comp_CompanyDateType = BSDATE Then
                         item(0) = BS_Date(rscn.Fields("dated").Value)
                     Else
                         item(0) = Format(rscn.Fields("dated").Value, "dd-MM-yyyy")
@@ -283,8 +283,8 @@ Partial Public Class AuditApproveRepModule
 
         ' Both paths end here, after a full or stopped load and after a stop request. The abort
         ' flag is left set and the progress bar hidden either way.
-        BaseProcessControl.tmpentercnt = True
-        BaseProcessControl.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

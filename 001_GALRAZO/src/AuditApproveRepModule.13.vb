@@ -11,8 +11,8 @@ Partial Public Class AuditApproveRepModule
         ' A second call with Refresh checked takes this short path. ReportReload is set below on
         ' the first full load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            REPORTAPPLICATION.tmpentercnt = True
-            REPORTAPPLICATION.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before control returns to the caller.
             Application.DoEvents()
@@ -52,7 +52,7 @@ Partial Public Class AuditApproveRepModule
             Lbl_Header4.Text = "Voucher Type : " & ReportFilters(0) & " ;Series : " & ReportFilters(1)
             ' Under AssessmentYear dating, dates are shown through Navigate. Otherwise they use
             ' day-month-year with dashes. Rows below follow the same rule.
-            If REPORTAPPLICATION.Comp_CompanyDateType = AssessmentYear Then
+            If AppGlobals.Comp_CompanyDateType = AssessmentYear Then
                 Lbl_Header5.Text = "From : " + Navigate(ReportFilters(4)) + " To : " + Navigate(ReportFilters(5))
             Else
                 Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy") + " To : " + _
@@ -238,7 +238,7 @@ Partial Public Class AuditApproveRepModule
                         End If
                         ' Date formatting must match the header's rule above, so the grid and
                         ' header agree.
-                        If REPORTAPPLICATION.Comp_CompanyDateType = AssessmentYear Then
+                        If AppGlobals.Comp_CompanyDateType = AssessmentYear Then
                             values(1) = Navigate(rssearch.Fields.Item("dated").Value)
                         Else
                             values(1) = Format(rssearch.Fields.Item("dated").Value, "dd-MM-yyyy")
@@ -253,7 +253,7 @@ Partial Public Class AuditApproveRepModule
                     Else
                         ' Single-series layout: there is no series column, so the date, number and
                         ' reason move to slots 0 to 2.
-                        If REPORTAPPLICATION.Comp_CompanyDateType = AssessmentYear Then
+                        If AppGlobals.Comp_CompanyDateType = AssessmentYear Then
                             values(0) = Navigate(rssearch.Fields.Item("dated").Value)
                         Else
                             values(0) = Format(rssearch.Fields.Item("dated").Value, "dd-MM-yyyy")
@@ -275,8 +275,8 @@ Partial Public Class AuditApproveRepModule
         ' Runs after both the full build and the refresh path. The abort flags and the hidden
         ' progress bar are reset either way.
         MastList.EndUpdate()
-        REPORTAPPLICATION.tmpentercnt = True
-        REPORTAPPLICATION.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

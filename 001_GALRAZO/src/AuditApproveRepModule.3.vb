@@ -16,8 +16,8 @@ Partial Public Class AuditApproveRepModule
         ' A checked refresh box on a second call, after ReportReload was set True below, skips the
         ' rebuild. It only runs the ReportEnd cleanup and leaves the current list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -140,7 +140,7 @@ Partial Public Class AuditApproveRepModule
             ' The loop stops at the first row checked while reportAbort is True, and ReportEnd
             ' always leaves it True. The caller must clear it before each run, or the list stays
             ' empty.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo ReportEnd
             End If
 
@@ -185,7 +185,7 @@ Partial Public Class AuditApproveRepModule
                 masterStr(3) = mastrs("username").Value
             End If
             If IsDBNull(mastrs("Dated").Value) = False Then
-                If GlobalVars.Comp_CompanyDateType = DateTypeac Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeac Then
                     masterStr(4) = AssignDatein(mastrs("Dated").Value)
                 Else
                     ' In the Acc_Model dialect the date comes back as text from CStr, so CDate
@@ -213,8 +213,8 @@ Partial Public Class AuditApproveRepModule
 ' Every path ends here, whether normal end, abort or skipped refresh. DoEvents lets the hidden
 ' progress bar and the filled list repaint before returning.
 ReportEnd:
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -231,8 +231,8 @@ ReportEnd:
         Dim rowcnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -264,7 +264,7 @@ ReportEnd:
 
 
         Lbl_Header2.Text = " Voucher Type : " & ReportFilters(2)
-        If GlobalVars.Comp_CompanyDateType = DateTypeac Then
+        If AppGlobals.Comp_CompanyDateType = DateTypeac Then
             Lbl_Header3.Text = "From : " & AssignDatein(ReportFilters(0)) & " To : " & AssignDatein(ReportFilters(1))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -338,7 +338,7 @@ ReportEnd:
         rowcnt = 1
         Do While stockrs.EOF = False
 
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo ReportEnd
             End If
             PrgressBar.Value = (rowcnt / stockrs.RecordCount) * 100
@@ -351,7 +351,7 @@ ReportEnd:
             masterStr(5) = ""
             masterStr(6) = ""
 
-            If GlobalVars.Comp_CompanyDateType = DateTypeac Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeac Then
                 masterStr(0) = AssignDatein(stockrs("Dated").Value)
             Else
                 masterStr(0) = Format(stockrs("Dated").Value, "dd-MM-yyyy")
@@ -397,8 +397,8 @@ ReportEnd:
         Lbl_Footer3.ForeColor = Color.Red
 
 ReportEnd:
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -11,8 +11,8 @@ Partial Public Class AuditApproveRepModule
         ' and goes straight to cleanup. Otherwise ReportReload is set True through ByRef, so the
         ' next such call takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo AbortProcedure
@@ -41,7 +41,7 @@ Partial Public Class AuditApproveRepModule
         MastList.FullRowSelect = True
         Lbl_Header2.Text = " Voucher Type : " & ReportFilters(2)
 
-        If AppState.Comp_CompanyDateType = BSDATE Then
+        If AppGlobals.Comp_CompanyDateType = BSDATE Then
             Lbl_Header3.Text = "From : " & as_bs(CType(ReportFilters(0), Date)) & " To : " & as_bs(CType(ReportFilters(1), Date))
         Else
             Lbl_Header3.Text = "From : " & Format(CType(ReportFilters(0), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(1), Date), "dd-MM-yyyy")
@@ -134,7 +134,7 @@ TmpFolder:
 
         Do While rsmast.EOF = False
 
-            If AppState.reportAbort Then
+            If AppGlobals.reportAbort Then
                 GoTo AbortProcedure
             End If
 
@@ -154,7 +154,7 @@ TmpFolder:
             Tmp_Entries_Detailed(6) = ""
             Tmp_Entries_Detailed(7) = ""
 
-            If AppState.Comp_CompanyDateType = BSDATE Then
+            If AppGlobals.Comp_CompanyDateType = BSDATE Then
                 Tmp_Entries_Detailed(0) = as_bs(rsmast.Fields("Dated").Value)
             Else
                 Tmp_Entries_Detailed(0) = Format(rsmast.Fields("Dated").Value, "dd-MM-yyyy")
@@ -197,8 +197,8 @@ TmpFolder:
 ' hidden either way.
 AbortProcedure:
         If rsmast IsNot Nothing AndAlso rsmast.State = ADODB.ObjectStateEnum.adStateOpen Then rsmast.Close()
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

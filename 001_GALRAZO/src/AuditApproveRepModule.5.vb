@@ -11,8 +11,8 @@ Partial Public Class AuditApproveRepModule
         ' If refresh is checked and a report has already loaded, this call stops the running load
         ' by raising the abort flag instead of loading again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            redimp.tmpentercnt = True
-            redimp.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -36,7 +36,7 @@ Partial Public Class AuditApproveRepModule
         MastList.FullRowSelect = True
         addGridColor("MasterApproval6", MastList)
         Lbl_Header2.Text = " Voucher Type : " & ReportFilters(2)
-        If redimp.Comp_CompanyDateType = eracDateType Then
+        If AppGlobals.Comp_CompanyDateType = eracDateType Then
             Lbl_Header3.Text = "From : " & FormatEracDate(CDate(ReportFilters(0))) & " To : " & FormatEracDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -55,7 +55,7 @@ Partial Public Class AuditApproveRepModule
         End If
 
         tmpsql = tmpsql & "   from tran1 where "
-        tmpsql = tmpsql & "   dated >= " & mSupport.ConvDateValue(CDate(ReportFilters(0)), 0, False) & " And dated <= " & mSupport.ConvDateValue(CDate(ReportFilters(1)), 0, False)
+        tmpsql = tmpsql & "   dated >= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(0)), 0, False) & " And dated <= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(1)), 0, False)
         ' These names map to approvalstatus codes 0 to 6 and must match the labels set from the
         ' same codes further down. A name not listed adds no condition, which is the same as "All
         ' Status".
@@ -141,7 +141,7 @@ Partial Public Class AuditApproveRepModule
         Do While Not UsrRs.EOF
             ' Checked once per row. Jumping to the label skips the F4 footer hint but still hides
             ' the progress bar.
-            If redimp.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 UsrRs.Close()
                 GoTo finishloaddis
             End If
@@ -157,7 +157,7 @@ Partial Public Class AuditApproveRepModule
             VchInRange(5) = ""
             VchInRange(6) = ""
             VchInRange(7) = ""
-            If redimp.Comp_CompanyDateType = eracDateType Then
+            If AppGlobals.Comp_CompanyDateType = eracDateType Then
                 VchInRange(0) = FormatEracDate(CDate(UsrRs.Fields("Dated").Value))
             Else
                 VchInRange(0) = Format(UsrRs.Fields("Dated").Value, "dd-MM-yyyy")
@@ -204,8 +204,8 @@ Partial Public Class AuditApproveRepModule
         End If
 ' Both the stop path and a finished or aborted load end here.
 finishloaddis:
-        redimp.tmpentercnt = True
-        redimp.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

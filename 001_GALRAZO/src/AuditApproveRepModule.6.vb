@@ -6,8 +6,8 @@ Partial Public Class AuditApproveRepModule
         ' it only raises the abort flag that the row loop checks, so a second press acts as a stop
         ' rather than a reload.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gCompInfo.tmpentercnt = True
-            gCompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint with the progress bar hidden before control returns.
             Application.DoEvents()
@@ -32,13 +32,13 @@ Partial Public Class AuditApproveRepModule
 
             ' Companies whose date type matches CompanyDateType get their dates through
             ' convertodate. All others show the fixed dd-MM-yyyy pattern.
-            If gCompInfo.Comp_CompanyDateType = CompanyDateType Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType Then
                 ' The fiscal-year end is the begin date plus one year minus one day. A year
                 ' beginning on the 1st of a month therefore ends on the last day of the previous
                 ' month, one year later.
-                Lbl_Header2.Text = " Fiscal Year from : " & convertodate(gCompInfo.Comp_FYBegin_Roman) & "  to  " & convertodate(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, gCompInfo.Comp_FYBegin_Roman)))
+                Lbl_Header2.Text = " Fiscal Year from : " & convertodate(AppGlobals.Comp_FYBegin_Roman) & "  to  " & convertodate(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)))
             Else
-                Lbl_Header2.Text = " Fiscal Year from : " & Format(gCompInfo.Comp_FYBegin_Roman, "dd-MM-yyyy") & "  to  " & Format(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, gCompInfo.Comp_FYBegin_Roman)), "dd-MM-yyyy")
+                Lbl_Header2.Text = " Fiscal Year from : " & Format(AppGlobals.Comp_FYBegin_Roman, "dd-MM-yyyy") & "  to  " & Format(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)), "dd-MM-yyyy")
             End If
 
             ' The array has ten slots, indices 0 to 9, but only slots 0 and 1 are ever filled. The
@@ -47,7 +47,7 @@ Partial Public Class AuditApproveRepModule
             FillControlHeading("MasterStatistic", MastList)
             ' The abort flag is cleared only after the grid and headings are rebuilt, so an abort
             ' raised by an earlier run cannot stop this one before it reads a row.
-            gCompInfo.reportAbort = False
+            AppGlobals.reportAbort = False
             Dim item1 As ListViewItem
             ' Grouping by mastertype gives one row per type with its record count in cnmt. The
             ' ORDER BY makes the list appear in ascending type code, not in the order the blocks
@@ -64,7 +64,7 @@ Partial Public Class AuditApproveRepModule
                 ' The abort check comes before MoveNext and before anything is added, so a stopped
                 ' run keeps the rows and footer total built so far. MoveNext is skipped for the
                 ' row being read.
-                If gCompInfo.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' Progress is counter over RecordCount times 100, and the counter starts at 1, so
                 ' the last row gives exactly 100. With 3 rows the bar shows 33, 67 and 100. This
                 ' needs RecordCount to be the real row count, because ProgressBar.Value only
@@ -233,7 +233,7 @@ Partial Public Class AuditApproveRepModule
                 End If
                 ' Sale types, purchase types and tax categories are listed only when GST is
                 ' enabled.
-                If gCompInfo.Comp_EnableGST = True Then
+                If AppGlobals.Comp_EnableGST = True Then
                     If gUserRights.MasterDetails.SaleType = True Then
                         If Len(rptdb1.Fields("mastertype").Value) <> 0 And rptdb1.Fields("mastertype").Value = 13 Then
                             grouptype(0) = RetrieveMasterTypeString(rptdb1.Fields("mastertype").Value)
@@ -250,7 +250,7 @@ Partial Public Class AuditApproveRepModule
                     ' Purchase types are counted only when GST is enabled, the right is set, and
                     ' the edition is not ProfessionalGoldEdition. Sale types and tax categories
                     ' have no edition check.
-                    If gUserRights.MasterDetails.PurchaseType = True And gCompInfo.CurrentEdition <> ProfessionalGoldEdition Then
+                    If gUserRights.MasterDetails.PurchaseType = True And AppGlobals.CurrentEdition <> ProfessionalGoldEdition Then
                         If Len(rptdb1.Fields("mastertype").Value) <> 0 And rptdb1.Fields("mastertype").Value = 14 Then
                             grouptype(0) = RetrieveMasterTypeString(rptdb1.Fields("mastertype").Value)
                             grouptype(1) = rptdb1.Fields("cnmt").Value
@@ -402,7 +402,7 @@ Partial Public Class AuditApproveRepModule
                     ' The manufacturing and process masters below are listed only for
                     ' ProfessionalEdition or a higher edition value. Each one also needs its own
                     ' feature switch and its own right.
-                    If gCompInfo.CurrentEdition >= ProfessionalEdition Then
+                    If AppGlobals.CurrentEdition >= ProfessionalEdition Then
                         If gInventoryConfig.EnableManufactureFeatures = True Then
                             If gUserRights.MasterDetails.BOM = True Then
                                 If Len(rptdb1.Fields("mastertype").Value) <> 0 And rptdb1.Fields("mastertype").Value = 15 Then
@@ -624,8 +624,8 @@ Partial Public Class AuditApproveRepModule
 
         ' This runs after both branches. It raises the abort flag and hides the progress bar, so a
         ' finished run also leaves reportAbort True until the next build clears it.
-        gCompInfo.tmpentercnt = True
-        gCompInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

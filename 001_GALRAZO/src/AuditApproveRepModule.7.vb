@@ -19,7 +19,7 @@ Partial Public Class AuditApproveRepModule
         If RefreshReport.Checked = True And ReportReload = True Then
             ' A load still running in an earlier call sees reportAbort at its next record check
             ' and leaves its type loop.
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else : ReportReload = True
@@ -35,102 +35,102 @@ Partial Public Class AuditApproveRepModule
             Dim VcharType(30) As Object, VcharTypeNo(30) As Object, VchCnt As Integer = 0
             ' VcharTypeNo holds the vchtype value matched in tran1 and put in each row's Tag, so
             ' it must stay paired with the name at the same index.
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnableSalePurcQuotation = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnableSalePurcQuotation = True Then
                 VcharType(VchCnt) = Sale_Voucher_Quotation : VcharTypeNo(VchCnt) = 26 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnableSalePurOrder = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnableSalePurOrder = True Then
                 VcharType(VchCnt) = Sale_Voucher_Order : VcharTypeNo(VchCnt) = 12 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition Then
+            If Edition_Standard <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Sale_Voucher : VcharTypeNo(VchCnt) = 11 : VchCnt = VchCnt + 1
             End If
-            If Edition_Lite <= GlobalVars.CurrentEdition Then
+            If Edition_Lite <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Credit_NOte_Sale_Return : VcharTypeNo(VchCnt) = 9 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Receipt_Voucher : VcharTypeNo(VchCnt) = 3 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnablePurcQuotation = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnablePurcQuotation = True Then
                 VcharType(VchCnt) = Purchase_Voucher_Quotation : VcharTypeNo(VchCnt) = 27 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnablePurcOrder = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnablePurcOrder = True Then
                 VcharType(VchCnt) = Purchase_Voucher_Order : VcharTypeNo(VchCnt) = 13 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableGatePassSystem = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableGatePassSystem = True Then
                 VcharType(VchCnt) = Gate_Pass_Inwards : VcharTypeNo(VchCnt) = 29 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableGatePassSystem = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableGatePassSystem = True Then
                 VcharType(VchCnt) = Gate_Pass_Outwards : VcharTypeNo(VchCnt) = 28 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition Then
+            If Edition_Standard <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Sales_Challan_Voucher : VcharTypeNo(VchCnt) = 4 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition Then
+            If Edition_Standard <= AppGlobals.CurrentEdition Then
                 If ObjFeatures.EnableJobWorkOutSite = True And ObjFeatures.udtInvJobworkOutDet.EnableJobWorkOutDirectTransfer = True Then
                     VcharType(VchCnt) = Sales_Challan_Voucher_Direct_Transfer : VcharTypeNo(VchCnt) = 39 : VchCnt = VchCnt + 1
                 End If
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Purchase_Voucher : VcharTypeNo(VchCnt) = 2 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Debit_Note_Purchase_Return : VcharTypeNo(VchCnt) = 10 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Payment_Voucher : VcharTypeNo(VchCnt) = 14 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Journal_Voucher : VcharTypeNo(VchCnt) = 19 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Sales_Tran_Without_Inv : VcharTypeNo(VchCnt) = 16 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Purc_Tran_Without_Inv : VcharTypeNo(VchCnt) = 15 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Contra_Voucher : VcharTypeNo(VchCnt) = 17 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Delivery : VcharTypeNo(VchCnt) = 18 : VchCnt = VchCnt + 1
             End If
-            If Edition_Basic <= GlobalVars.CurrentEdition Then
+            If Edition_Basic <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Purchase_Challan_Voucher : VcharTypeNo(VchCnt) = 5 : VchCnt = VchCnt + 1
             End If
-            If Edition_Lite <= GlobalVars.CurrentEdition Then
+            If Edition_Lite <= AppGlobals.CurrentEdition Then
                 VcharType(VchCnt) = Stock_Journal_Voucher : VcharTypeNo(VchCnt) = 8 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnableManufactureFeatures = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnableManufactureFeatures = True Then
                 VcharType(VchCnt) = Production_Voucher : VcharTypeNo(VchCnt) = 6 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnableManufactureFeatures = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnableManufactureFeatures = True Then
                 VcharType(VchCnt) = Raw_Material_Requisition : VcharTypeNo(VchCnt) = 7 : VchCnt = VchCnt + 1
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition Then
+            If Edition_Standard <= AppGlobals.CurrentEdition Then
                 If ObjTrans.TransactionDetails.PStk_Verification = True Then
                     VcharType(VchCnt) = Stock_Verification_Voucher : VcharTypeNo(VchCnt) = 36 : VchCnt = VchCnt + 1
                 End If
             End If
-            If Edition_Standard <= GlobalVars.CurrentEdition And ObjFeatures.EnablePackingList = True Then
+            If Edition_Standard <= AppGlobals.CurrentEdition And ObjFeatures.EnablePackingList = True Then
                 VcharType(VchCnt) = Packing_List : VcharTypeNo(VchCnt) = 35 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableIndent = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableIndent = True Then
                 VcharType(VchCnt) = Master_Indent : VcharTypeNo(VchCnt) = 31 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableWorkOrder = True And ObjFeatures.EnableManufactureFeatures = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableWorkOrder = True And ObjFeatures.EnableManufactureFeatures = True Then
                 VcharType(VchCnt) = Work_Order : VcharTypeNo(VchCnt) = 30 : VchCnt = VchCnt + 1
             End If
             ' This type depends only on the feature flag, with no edition check.
             If ObjFeatures.EnableJobCardNo = True Then
                 VcharType(VchCnt) = "Open Job Card Creation" : VcharTypeNo(VchCnt) = 42 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableInternalChalanSystem = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableInternalChalanSystem = True Then
                 VcharType(VchCnt) = "Internal Challan Issue" : VcharTypeNo(VchCnt) = 40 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableInternalChalanSystem = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableInternalChalanSystem = True Then
                 VcharType(VchCnt) = "Internal Challan Receipt" : VcharTypeNo(VchCnt) = 41 : VchCnt = VchCnt + 1
             End If
-            If Edition_Enterprise <= GlobalVars.CurrentEdition And ObjFeatures.EnableWeighBridge = True Then
+            If Edition_Enterprise <= AppGlobals.CurrentEdition And ObjFeatures.EnableWeighBridge = True Then
                 VcharType(VchCnt) = "Weigh Bridge" : VcharTypeNo(VchCnt) = 43 : VchCnt = VchCnt + 1
             End If
 
@@ -138,7 +138,7 @@ Partial Public Class AuditApproveRepModule
             MastList.Columns.Add("Total", 100, HorizontalAlignment.Right)
             ' The month columns run in fiscal order starting at month 4. Column index 2 holds
             ' month 4 and column 13 holds month 3, matching MastData and Throw_Total_Footer below.
-            If GlobalVars.Comp_CompanyDateType = Nepali_Calendar Then
+            If AppGlobals.Comp_CompanyDateType = Nepali_Calendar Then
                 MastList.Columns.Add("Shrawan", 70, HorizontalAlignment.Right)
                 MastList.Columns.Add("Bhadra", 70, HorizontalAlignment.Right)
                 MastList.Columns.Add("Aswin", 70, HorizontalAlignment.Right)
@@ -175,7 +175,7 @@ Partial Public Class AuditApproveRepModule
 
             ' Cleared only now, after the setup, so the row loop starts unaborted even though the
             ' end of the previous run left it True.
-            GlobalVars.reportAbort = False
+            AppGlobals.reportAbort = False
             ' Both bounds are inclusive. The clause is appended after the vchtype condition of
             ' each query.
             Dim tmpCriteria() As String = {" and dated>=",
@@ -199,7 +199,7 @@ Partial Public Class AuditApproveRepModule
                 ' and summed. For the Gregorian calendar, SQL groups by month, giving at most one
                 ' row per month number. If the period spans more than twelve months, the same
                 ' month of different years falls in one row.
-                If GlobalVars.Comp_CompanyDateType = Nepali_Calendar Then
+                If AppGlobals.Comp_CompanyDateType = Nepali_Calendar Then
                     StrQuery = "select dated,count(vchcode) as cnt1,vchtype from tran1 where vchtype=" & VcharTypeNo(i) & " " & Search & "  group by dated ,vchtype"
                 Else
                     StrQuery = "select month(dated),count(vchcode) as cnt1,vchtype from tran1 where vchtype=" & VcharTypeNo(i) & " " & Search & "  group by month(dated) ,vchtype"
@@ -216,12 +216,12 @@ Partial Public Class AuditApproveRepModule
                         ' Exit For leaves the voucher-type loop, not just this recordset. The
                         ' current type gets no row, later types are skipped, and rows already
                         ' added stay.
-                        If GlobalVars.reportAbort = True Then Exit For
+                        If AppGlobals.reportAbort = True Then Exit For
                         ' With 4 rows, the bar shows 25, 50, 75 and 100. Starting at 1 makes the
                         ' last row reach exactly 100.
                         PrgressBar.Value = ((tmpentercnt) / rsMoth.RecordCount) * 100 : tmpentercnt = tmpentercnt + 1
 
-                        If GlobalVars.Comp_CompanyDateType = Nepali_Calendar Then
+                        If AppGlobals.Comp_CompanyDateType = Nepali_Calendar Then
                             Dim ItemMonth As Integer = 0
                             ItemMonth = Get_Miti_Month_Value(CDate(rsMoth.Fields("dated").Value))
                             ' Nepali rows are per date, so several rows can share a month and must
@@ -352,7 +352,7 @@ Partial Public Class AuditApproveRepModule
         End If
         ' Runs on both the build and the cancel path, leaving the abort flag set and the progress
         ' bar hidden. DoEvents lets the form repaint before control returns.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -34,7 +34,7 @@ Partial Public Class AuditApproveRepModule
 			If AppGlobals.Comp_CompanyDateType = LeapDate Then
 				' The range ends one day before the start date plus one year. In the LeapDate date
 				' type both dates go through Roman2Eng for display; otherwise they use dd-MM-yyyy.
-				Lbl_Header2.Text = " Fiscal Year from : " & Cmn_Menupage.Roman2Eng(AppGlobals.Comp_FYBegin_Roman) & "  to  " & Cmn_Menupage.Roman2Eng(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)))
+				Lbl_Header2.Text = " Fiscal Year from : " & SqlFormatter.Roman2Eng(AppGlobals.Comp_FYBegin_Roman) & "  to  " & SqlFormatter.Roman2Eng(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)))
 			Else
 				Lbl_Header2.Text = " Fiscal Year from : " & Format(AppGlobals.Comp_FYBegin_Roman, "dd-MM-yyyy") & "  to  " & Format(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)), "dd-MM-yyyy")
 			End If
@@ -128,7 +128,7 @@ Partial Public Class AuditApproveRepModule
 			Call PrintHeaders_or_Footers(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 			'DATED
 			If AppGlobals.Comp_CompanyDateType = LeapDate Then
-				Lbl_Header2.Text = " Fiscal Year from : " & Cmn_Menupage.Roman2Eng(AppGlobals.Comp_FYBegin_Roman) & "  to  " & Cmn_Menupage.Roman2Eng(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)))
+				Lbl_Header2.Text = " Fiscal Year from : " & SqlFormatter.Roman2Eng(AppGlobals.Comp_FYBegin_Roman) & "  to  " & SqlFormatter.Roman2Eng(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)))
 			Else
 				Lbl_Header2.Text = " Fiscal Year from : " & Format(AppGlobals.Comp_FYBegin_Roman, "dd-MM-yyyy") & "  to  " & Format(DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Year, 1, AppGlobals.Comp_FYBegin_Roman)), "dd-MM-yyyy")
 			End If

@@ -21,8 +21,8 @@ Partial Public Class AuditApproveRepModule
         ' With RefreshReport checked, a call made after a load has started acts as a stop. It
         ' raises the abort flag that the row loop below checks, and it does not query again.
         If RefreshReport.Checked And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -61,7 +61,7 @@ Partial Public Class AuditApproveRepModule
             MastList.FullRowSelect = True
 
             Lbl_Header4.Text = "Voucher Type : " & ReportFilters.Item(0) & " ;Series : " & ReportFilters.Item(1)
-            If AppState.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "From : " + FormatAltDate(CDate(ReportFilters.Item(2))) + " To : " + FormatAltDate(CDate(ReportFilters.Item(3)))
             Else
                 Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -232,7 +232,7 @@ Partial Public Class AuditApproveRepModule
             While (Not rs.EOF)
                 ' The abort flag is checked once per row. When it is raised, the rows already
                 ' added stay in the list and the rest are not read.
-                If AppState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 Else
                     PrgressBar.Value = ((slnoM / rs.RecordCount) * 100)
@@ -251,14 +251,14 @@ Partial Public Class AuditApproveRepModule
                     laagirlMaster(0) = Convert.ToString(rs.Fields("series").Value)
                     ' Dates use the same company date setting as the From/To header, so the header
                     ' and the rows read alike.
-                    If AppState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         laagirlMaster(1) = FormatAltDate(CDate(rs.Fields("dated").Value))
                     Else
                         laagirlMaster(1) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     laagirlMaster(2) = Convert.ToString(rs.Fields("party").Value)
                 Else
-                    If AppState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         laagirlMaster(0) = FormatAltDate(CDate(rs.Fields("dated").Value))
                     Else
                         laagirlMaster(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -274,8 +274,8 @@ Partial Public Class AuditApproveRepModule
         End If
         ' This runs after both a finished load and a stop. The report is flagged as ended and the
         ' progress bar is hidden. DoEvents lets the form repaint before control returns.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

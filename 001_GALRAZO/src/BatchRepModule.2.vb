@@ -155,7 +155,7 @@ Partial Public Class BatchRepModule
             GetHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             ' Item 1 selects the item scope: ALL, GROUP (group name in item 2), ONE or CATEGORY
-            ' (name in item 3), or SELECTED (codes in ReportVars.TempSelectedItem). Any other
+            ' (name in item 3), or SELECTED (codes in AppGlobals.TempSelectedItem). Any other
             ' value leaves this header untouched and adds no item filter below, so every item is
             ' listed.
             If ReportFilters.Item(1) = "ALL" Then

@@ -11,9 +11,9 @@ Partial Public Class BatchRepModule
         Dim ReportProgressCount As Long
         Dim SqlStr_AccmAdjVchCode As String
         If RefreshReport.Checked = True And ReportReload = True Then
-            Throw_Temp_Variable.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
 
-            Throw_Temp_Variable.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -113,7 +113,7 @@ Partial Public Class BatchRepModule
                 sSQL = sSQL & " and Mastercode2 = " & gMaster.MasterName2Code(CStr(ReportFilters.Item(4)), 6, 0) & " "
 
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
-                sSQL = sSQL & " and Mastercode2 in ( " & Throw_Temp_Variable.TempSelectedItem & ") "
+                sSQL = sSQL & " and Mastercode2 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(2) = "CATEGORY" Then
                 sSQL = sSQL & " and mastercode2 in (select mastercode from mastercategory where  catecode = " & gMaster.MasterName2Code(CStr(ReportFilters.Item(4)), 121, 0) & ")"
 
@@ -135,7 +135,7 @@ Partial Public Class BatchRepModule
             Dim SortKey_Int As Integer = -1, Unit_Int As Integer = -1, BatchNo_Int As Integer = -1
 
             While Not MyRs.EOF
-                If Throw_Temp_Variable.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = CInt((ReportProgressCount / MyRs.RecordCount) * 100)
                 ReportProgressCount += 1
 
@@ -297,8 +297,8 @@ Partial Public Class BatchRepModule
             End While
             MyRs.Close()
         End If
-        Throw_Temp_Variable.tmpentercnt = True
-        Throw_Temp_Variable.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -12,8 +12,8 @@ Partial Public Class BatchRepModule
         ' ReportReload is set to True further down, so only the first call with the box checked
         ' rebuilds the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -86,7 +86,7 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(2) = "SELECTED" Then
             ' TempSelectedItem must hold at least one code, because an empty "in ( )" list is
             ' invalid SQL.
-            MR = MR & " and code in ( " & ReportGlobals.TempSelectedItem & ") "
+            MR = MR & " and code in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(2) = "CATEGORY" Then
             MR = MR & " and code in (select mastercode from mastercategory where catecode = " & MasterSrv.MasterName2Code(ReportFilters(4), 121, 0) & ")"
         End If
@@ -160,7 +160,7 @@ Partial Public Class BatchRepModule
                                 Cnt1 = Cnt1 + 1
                             End If
                         Else
-                            D(Cnt1) = Format(ReportGlobals.Comp_BooksFrom_Roman, "dd-MM-yyyy")
+                            D(Cnt1) = Format(AppGlobals.Comp_BooksFrom_Roman, "dd-MM-yyyy")
                             Cnt1 = Cnt1 + 1
                         End If
 
@@ -250,8 +250,8 @@ Partial Public Class BatchRepModule
 
         ' These are the same flags and progress-bar state as the early exit, set once the list is
         ' complete.
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

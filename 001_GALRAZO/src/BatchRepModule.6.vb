@@ -40,8 +40,8 @@ Partial Public Class BatchRepModule
         ' With auto refresh ticked and a load already done, the call only resets the report state
         ' and hides the progress bar.
         If RefreshReport.Checked And ReportReload Then
-            gGlobalVars.tmpentercnt = True
-            gGlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before returning.
             Application.DoEvents()
@@ -208,26 +208,26 @@ Partial Public Class BatchRepModule
                     ' is in the list by itself. The same exclusion, entry filter and date cutoff
                     ' appear in every subquery and in the outer WHERE. Change them together, or
                     ' the quantities stop matching the rows listed.
-                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s4.BinCode=b2.BinCode and s4.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     SQLQuery += " and s4.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as m1"
                 End If
                 ' amt sums v1 over the same rows and cutoff as m1 in this branch.
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
-                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s7.BinCode=b2.BinCode and s7.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))  "
                     SQLQuery += " and s7.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as amt"
                 End If
                 If ReportFilters(10) = "Y" Then
-                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null)  and s5.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null)  and s5.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s5.BinCode=b2.BinCode and s5.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s5.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as a1"
                 End If
                 If ReportFilters(11) = "Y" Then
-                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null)  and s6.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null)  and s6.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s6.BinCode=b2.BinCode and s6.batchno=b2.batchno " & _
                                 "and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s6.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as sq1"
@@ -259,25 +259,25 @@ Partial Public Class BatchRepModule
                 End If
             ElseIf ReportFilters(7) = "Y" And ReportFilters(17) = "N" Then
                 If ReportFilters(9) = "Y" Then
-                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s4.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(mainqty) from BatchDetails as s4 where s4." & pEntryNatureFilter & " and s4.mastercode2=b2.mastercode2 and (s4.SupplierName=b2.SupplierName or s4.SupplierName is null and b2.SupplierName is null) and s4.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s4.batchno=b2.batchno " & _
             " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s4.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as m1"
                 End If
                 If ReportFilters(9) = "Y" And ReportFilters(14) = "Y" Then
-                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s7.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(v1) from BatchDetails as s7 where s7." & pEntryNatureFilter & " and s7.mastercode2=b2.mastercode2  and (s7.SupplierName=b2.SupplierName or s7.SupplierName is null and b2.SupplierName is null) and s7.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s7.batchno=b2.batchno " & _
                           " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s7.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as amt"
                 End If
                 If ReportFilters(10) = "Y" Then
-                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null)  and s5.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s5.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(altqty) from BatchDetails as s5 where s5." & pEntryNatureFilter & " and s5.mastercode2=b2.mastercode2 and (s5.SupplierName=b2.SupplierName or s5.SupplierName is null and b2.SupplierName is null)  and s5.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s5.batchno=b2.batchno " & _
                                 " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s5.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += " ) as a1"
                 End If
                 If ReportFilters(11) = "Y" Then
-                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null)  and s6.mastercode1=" & gFramework.MasterName2Code(ReportFilters(8), 11, 0) & " and s6.batchno=b2.batchno " & _
+                    SQLQuery += ",(select sum(subqty) from BatchDetails as s6 where s6." & pEntryNatureFilter & " and s6.mastercode2=b2.mastercode2 and (s6.SupplierName=b2.SupplierName or s6.SupplierName is null and b2.SupplierName is null)  and s6.mastercode1=" & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0) & " and s6.batchno=b2.batchno " & _
                         " and  vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) "
                     SQLQuery += " and s6.dated <=" & ConvDateForSql(CDate(ReportFilters(0)), 0, False)
                     SQLQuery += ") as sq1"
@@ -350,7 +350,7 @@ Partial Public Class BatchRepModule
             If ReportFilters(7) = "Y" Then
                 ' This restricts rows to the MasterCode1 whose name is in ReportFilters(8). That
                 ' code is what appears under Location.
-                SQLQuery += " and MasterCode1= " & gFramework.MasterName2Code(ReportFilters(8), 11, 0)
+                SQLQuery += " and MasterCode1= " & AppGlobals.MasterName2Code(ReportFilters(8), 11, 0)
             End If
 
             ''''''''''''For Items Filtering '''''''''''
@@ -362,13 +362,13 @@ Partial Public Class BatchRepModule
                 ' (4,9,-1), and an empty string gives IN (-1).
                 SQLQuery += " and  mastercode2 in (select code from master1 where parentgrp in (" & ADOGetGroupList(ReportFilters(5)) & "-1))"
             ElseIf ReportFilters(4) = "ONE" Then
-                SQLQuery += " and mastercode2 = " & gFramework.MasterName2Code(ReportFilters(6), 6, 0) & " "
+                SQLQuery += " and mastercode2 = " & AppGlobals.MasterName2Code(ReportFilters(6), 6, 0) & " "
             ElseIf ReportFilters(4) = "SELECTED" Then
                 ' TempSelectedItem is spliced raw into IN ( ). It must be a non-empty,
                 ' comma-separated list of numeric codes.
-                SQLQuery += " and mastercode2 in ( " & gGlobalVars.TempSelectedItem & ") "
+                SQLQuery += " and mastercode2 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(4) = "CATEGORY" Then
-                SQLQuery += " and mastercode2 in (select mastercode from mastercategory where  catecode = " & gFramework.MasterName2Code(ReportFilters(6), 121, 0) & ")"
+                SQLQuery += " and mastercode2 in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterName2Code(ReportFilters(6), 121, 0) & ")"
             End If
 
             '''''''''''''''''For Accounts Filtering ''''''''''''''''
@@ -384,9 +384,9 @@ Partial Public Class BatchRepModule
             ElseIf ReportFilters(1) = "SELECTED" Then
                 ' TempSelectedAccount goes raw into IN ( ), so it has the same non-empty,
                 ' comma-separated form as the selected item list.
-                SQLQuery += " and  suppliername in (" & gGlobalVars.TempSelectedAccount & ") "
+                SQLQuery += " and  suppliername in (" & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(1) = "CATEGORY" Then
-                SQLQuery += " and  suppliername in (select mastercode from mastercategory where catecode=" & gFramework.MasterName2Code(ReportFilters(3), 101, 0) & ")"
+                SQLQuery += " and  suppliername in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterName2Code(ReportFilters(3), 101, 0) & ")"
             End If
 
 
@@ -1111,7 +1111,7 @@ Partial Public Class BatchRepModule
                 ' the MC flag, the batch number and flags 9 to 15, followed by a trailing ';'. A
                 ' reader that splits by position depends on this order. A ';' inside an item name
                 ' or batch number shifts every later field.
-                item.Tag = "BatchRefDtl;" & gGlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(0) & ";" & "Y" & ";" & AccMastrec!IName.Value & ";" & ReportFilters(7) & ";" & AccMastrec!BatchNo.Value & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";"
+                item.Tag = "BatchRefDtl;" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(0) & ";" & "Y" & ";" & AccMastrec!IName.Value & ";" & ReportFilters(7) & ";" & AccMastrec!BatchNo.Value & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & ReportFilters(14) & ";" & ReportFilters(15) & ";"
                 MastList.Items.Add(item)
                 AccMastrec.MoveNext()
             End While
@@ -1119,8 +1119,8 @@ Partial Public Class BatchRepModule
         End If
 
         ' Both paths end here, so the rebuild and the skipped refresh leave the same state.
-        gGlobalVars.tmpentercnt = True
-        gGlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -173,7 +173,7 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(0) = "GROUP" Then
             Str1 = Str1 & " and  mastercode2 in (select code from master1 where parentgrp in (" & ConvertArrayIntoString(ReportFilters(1)) & "-1))"
         ElseIf ReportFilters(0) = "ONE" Then
-            Str1 = Str1 & " and mastercode2 = " & masterDataService.MasterName2Code(ReportFilters(2), MasterType.Item, 0) & " "
+            Str1 = Str1 & " and mastercode2 = " & masterDataService.MasterName2Code(ReportFilters(2), eMasterType.Item, 0) & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
             Str1 = Str1 & " and mastercode2 in ( " & ReportVars.TempSelectedItem & ") "
         End If
@@ -183,7 +183,7 @@ Partial Public Class BatchRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             Str1 = Str1 & " and  mastercode1 in (select code from master1 where parentgrp in (" & ConvertMCArrayIntoString(ReportFilters(4)) & "-1))"
         ElseIf ReportFilters(3) = "ONE" Then
-            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(5), MasterType.Material_Center, 0) & " "
+            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(5), eMasterType.Material_Center, 0) & " "
         ElseIf ReportFilters(3) = "SELECTED" Then
             Str1 = Str1 & " and mastercode1 in ( " & ReportVars.TempSelectedMC & ") "
         End If
@@ -191,9 +191,9 @@ Partial Public Class BatchRepModule
         If ReportFilters(6) = "ALL" Then
             Str1 = Str1 + ""
         ElseIf ReportFilters(6) = "Under MC" Then
-            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(7), MasterType.Material_Center, 0) & " "
+            Str1 = Str1 & " and mastercode1 = " & masterDataService.MasterName2Code(ReportFilters(7), eMasterType.Material_Center, 0) & " "
         ElseIf ReportFilters(6) = "ONE" Then
-            Str1 = Str1 & " and bincode = " & masterDataService.MasterName2Code(ReportFilters(8), MasterType.Bin, 0) & " "
+            Str1 = Str1 & " and bincode = " & masterDataService.MasterName2Code(ReportFilters(8), eMasterType.Bin, 0) & " "
         End If
         Str1 = Str1 & "   group by mastercode2,mastercode1,bincode,BatchNo,vchtype) as v group by iname,mcname,bincode,unit,qty,amt,BatchNo, mastercode2,mastercode1 order by Iname,mcname,BatchNo "
         rsTmp = New ADODB.Recordset

@@ -20,7 +20,7 @@ Partial Public Class BatchRepModule
         ' abort state and leave the list as it is, until the caller sets ReportReload back to
         ' False.
         If RefreshReport.Checked And ReportReload = True Then
-            userbuttonpress.tmpentercnt = True : userbuttonpress.reportAbort = True  'reset CtrEscape press status temp
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True  'reset CtrEscape press status temp
             PrgressBar.Visible = False : Application.DoEvents()
             GoTo Came_Outside
         End If
@@ -154,7 +154,7 @@ Partial Public Class BatchRepModule
         Query = Query & " and dated >=" & CDateToStrQuote(CDate(ReportFilters.Item(0)), 0, False) & "  and dated <=" & CDateToStrQuote(CDate(ReportFilters.Item(1)), 0, False) & ""
 
         If ReportFilters.Item(2) = "Y" Then
-            Query = Query & " and  Mastercode2 = " & pMasterService.MasterName2Code(ReportFilters.Item(3), 6, 0) & ""
+            Query = Query & " and  Mastercode2 = " & AppGlobals.MasterName2Code(ReportFilters.Item(3), 6, 0) & ""
         End If
 
         ' Doubling single quotes keeps a batch number that contains an apostrophe from breaking
@@ -168,7 +168,7 @@ Partial Public Class BatchRepModule
 
         Rsr = New Recordset
 
-        Rsr = pExecuteQuery.RunSqlQueryReturn(Query, 1)
+        Rsr = AppGlobals.RunSqlQueryReturn(Query, 1)
         actpos = 1
         Dim tmpflg As Integer = 1
         Dim tmpcol As Integer = 1
@@ -176,7 +176,7 @@ Partial Public Class BatchRepModule
         Dim amt As Double
         While Not Rsr.EOF
 
-            If userbuttonpress.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo Came_Outside
             End If
             ' For example, record 50 of 200 sets the bar to 25.
@@ -232,7 +232,7 @@ Partial Public Class BatchRepModule
                 If (Rsr.Fields("VchType").Value = 0) Then
                     tmpstr1(2) = "Opn"
                 Else
-                    tmpstr1(2) = pMasterService.Vchtype2ShortName(Rsr.Fields("VchType").Value)
+                    tmpstr1(2) = AppGlobals.Vchtype2ShortName(Rsr.Fields("VchType").Value)
 
                 End If
 
@@ -462,7 +462,7 @@ Came_Outside:
         If Rsr IsNot Nothing AndAlso Rsr.State = ObjectStateEnum.adStateOpen Then
             Rsr.Close()
         End If
-        userbuttonpress.tmpentercnt = True : userbuttonpress.reportAbort = True  'reset CtrEscape press status temp
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True  'reset CtrEscape press status temp
         PrgressBar.Visible = False : Application.DoEvents()
 
 

@@ -8,8 +8,8 @@ Partial Public Class ChallanRepModule
 		' With the refresh box checked after a load has run, this call only raises the abort
 		' flags. The running loop checks reportAbort and stops, and nothing is rebuilt.
 		If RefreshReport.Checked = True And ReportReload = True Then
-			RptGlobals.tmpentercnt = True
-			RptGlobals.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			System.Windows.Forms.Application.DoEvents()
 		Else
@@ -183,7 +183,7 @@ Partial Public Class ChallanRepModule
 		ElseIf ReportFilters.Item(0) = "SELECTED" Then
 			' TempSelectedAccount is inserted as-is into an IN list, so it must hold at least one
 			' comma-separated party code.
-			Str1 = Str1 & " and partycode in (" & RptGlobals.TempSelectedAccount & ")"
+			Str1 = Str1 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 		End If
 		
 		' Rows with zero pending are dropped before grouping.
@@ -212,7 +212,7 @@ Partial Public Class ChallanRepModule
 		Do While RS.EOF = False
 			' On abort the jump skips updateTotalFooter. Rows already added stay in the list, and
 			' no footer totals are written.
-			If RptGlobals.reportAbort = True Then GoTo ReportEnd
+			If AppGlobals.reportAbort = True Then GoTo ReportEnd
 			' Percent done is the current row over RecordCount. For example, row 5 of 20 sets the
 			' bar to 25.
 			PrgressBar.Value = (RptProgressCnt / RS.RecordCount) * 100
@@ -382,8 +382,8 @@ Partial Public Class ChallanRepModule
 ReportEnd:
 	MastList.EndUpdate()
 	
-	RptGlobals.tmpentercnt = True
-	RptGlobals.reportAbort = True
+	AppGlobals.tmpentercnt = True
+	AppGlobals.reportAbort = True
 	PrgressBar.Visible = False
 	System.Windows.Forms.Application.DoEvents()
 	

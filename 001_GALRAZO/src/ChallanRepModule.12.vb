@@ -19,8 +19,8 @@ Partial Public Class ChallanRepModule
         ' abort flag and goes to the shared exit. A loop still filling rows stops at its next
         ' per-row check instead of reloading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            RptVars.tmpentercnt = True
-            RptVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo L2
@@ -197,7 +197,7 @@ Partial Public Class ChallanRepModule
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedAccount is inserted as written and must be a comma-separated list of
             ' account codes.
-            DeliveryRentIn = DeliveryRentIn & " and partycode in (" & RptVars.TempSelectedAccount & ")"
+            DeliveryRentIn = DeliveryRentIn & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
         End If
 
         If ReportFilters.Item(3) = "--All Series--" Then
@@ -231,7 +231,7 @@ Partial Public Class ChallanRepModule
 
         While vch_list.EOF <> True
             ' This per-row check lets a repeat call with the refresh box checked stop the fill.
-            If RptVars.reportAbort = True Then GoTo L2
+            If AppGlobals.reportAbort = True Then GoTo L2
             PrgressBar.Value = CInt((TempIdx / vch_list.RecordCount) * 100)
             TempIdx = TempIdx + 1
 
@@ -360,8 +360,8 @@ L2:
 
         ' Both flags are left True after every call. This leaves reportAbort True once the call
         ' ends.
-        RptVars.tmpentercnt = True
-        RptVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

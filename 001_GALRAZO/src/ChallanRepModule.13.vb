@@ -16,8 +16,8 @@ Partial Public Class ChallanRepModule
         ' When the refresh box is ticked and the report has already loaded, nothing is rebuilt.
         ' The code only resets the flags and jumps to the common exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            RepFlags.tmpentercnt = True
-            RepFlags.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo EndReport
@@ -305,7 +305,7 @@ Partial Public Class ChallanRepModule
 
             ' Abort is checked once per row. Rows already added stay in the list, and the final
             ' footer step is skipped.
-            If RepFlags.reportAbort Then GoTo EndReport
+            If AppGlobals.reportAbort Then GoTo EndReport
             PrgressBar.Value = (recCount / RsTmp.RecordCount) * 100
             recCount = recCount + 1
             Cnt = 0
@@ -524,8 +524,8 @@ Partial Public Class ChallanRepModule
 ' progress bar, even after the early return.
 EndReport:
         MastList.EndUpdate()
-        RepFlags.tmpentercnt = True
-        RepFlags.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -6,8 +6,8 @@ Partial Public Class ChallanRepModule
         Const CompanyDateTypeNew As String = CompanyDateTypeAD
         'Report Load Status Check
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo outofloop
@@ -173,7 +173,7 @@ Partial Public Class ChallanRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     TmpStr1 = TmpStr1 & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    TmpStr1 = TmpStr1 & " and partycode in (" & GlobalVars.TempSelectedAccount & ")"
+                    TmpStr1 = TmpStr1 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
 
                 If ReportFilters(3) = "--All Series--" Then
@@ -195,7 +195,7 @@ Partial Public Class ChallanRepModule
                     Lbl_Header2.Text = "Account Category : " & ReportFilters(2)
                 End If
                 Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-                If GlobalVars.Comp_CompanyDateType = CompanyDateTypeNew Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeNew Then
                     Lbl_Header5.Text = "From : " & funcDateNew(ReportFilters(4)) & " To : " & funcDateNew(ReportFilters(5))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -205,7 +205,7 @@ Partial Public Class ChallanRepModule
                 rsTrn1 = RsSqlQueryReturn.RunSqlQueryReturn(TmpStr1, 1)
                 ProgressCounter = 1
                 Do Until rsTrn1.EOF
-                    If GlobalVars.reportAbort Then GoTo outofloop
+                    If AppGlobals.reportAbort Then GoTo outofloop
                     PrgressBar.Value = (ProgressCounter / rsTrn1.RecordCount) * 100
                     ProgressCounter = ProgressCounter + 1
 
@@ -214,7 +214,7 @@ Partial Public Class ChallanRepModule
                     Next
                     If K <> rsTrn1.Fields("vchcode").Value Then
 
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeNew Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeNew Then
                             TmpStr(0) = funcDateNew(rsTrn1.Fields("dated").Value)
                         Else
                             TmpStr(0) = Format(rsTrn1.Fields("dated").Value, "dd-MM-yyyy")
@@ -767,7 +767,7 @@ Partial Public Class ChallanRepModule
             ElseIf ReportFilters(0) = "ONE" Then
                 TmpStr1 = TmpStr1 & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                TmpStr1 = TmpStr1 & " and partycode in (" & GlobalVars.TempSelectedAccount & ")"
+                TmpStr1 = TmpStr1 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             If ReportFilters(3) = "--All Series--" Then
@@ -790,7 +790,7 @@ Partial Public Class ChallanRepModule
                 Lbl_Header2.Text = "Account Category : " & ReportFilters(2)
             End If
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-            If GlobalVars.Comp_CompanyDateType = CompanyDateTypeNew Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeNew Then
                 Lbl_Header5.Text = "From : " & funcDateNew(ReportFilters(4)) & " To : " & funcDateNew(ReportFilters(5))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -800,7 +800,7 @@ Partial Public Class ChallanRepModule
             rsTrn1 = RsSqlQueryReturn.RunSqlQueryReturn(TmpStr1, 1)
             ProgressCounter = 1
             Do Until rsTrn1.EOF
-                If GlobalVars.reportAbort Then GoTo outofloop
+                If AppGlobals.reportAbort Then GoTo outofloop
                 PrgressBar.Value = (ProgressCounter / rsTrn1.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
 
@@ -809,7 +809,7 @@ Partial Public Class ChallanRepModule
                 Next
                 If K <> rsTrn1.Fields("vchcode").Value Then
 
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateTypeNew Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeNew Then
                         TmpStr(0) = funcDateNew(rsTrn1.Fields("dated").Value)
                     Else
                         TmpStr(0) = Format(rsTrn1.Fields("dated").Value, "dd-MM-yyyy")
@@ -978,8 +978,8 @@ outofloop:
         If rsTrn1 IsNot Nothing AndAlso rsTrn1.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTrn1.Close()
         If rsTrn IsNot Nothing AndAlso rsTrn.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTrn.Close()
         MastList.EndUpdate()
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -13,8 +13,8 @@ Partial Public Class ChallanRepModule
         Dim M As Integer
         Dim i3 As Object
         If RefreshReport.Checked = True And ReportReload = True Then
-            BuisnessLayer.tmpentercnt = True
-            BuisnessLayer.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -28,7 +28,7 @@ Partial Public Class ChallanRepModule
             MastList.Columns.Add("Vch No", 100, HorizontalAlignment.Center)
             MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
             If ReportFilters(7) = "Y" Then
-                If BuisnessLayer.Comp_GSTType <> "VAT" Then
+                If AppGlobals.Comp_GSTType <> "VAT" Then
                     MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
                 Else
                     MastList.Columns.Add("TIN No.", 100, HorizontalAlignment.Left)
@@ -65,7 +65,7 @@ Partial Public Class ChallanRepModule
                 Qrystr = Qrystr & " and vchcode in (select vchcode from tran1 where vchtype=4 and  v1 in (" & AccountGroupWiseAccountCode(ReportFilters(2), False) & "-1)"
                 Qrystr = Qrystr & ")"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                Qrystr = Qrystr & " and vchcode in (select vchcode from tran1 where vchtype=4 and  v1 in (" & BuisnessLayer.TempSelectedAccount & ")"
+                Qrystr = Qrystr & " and vchcode in (select vchcode from tran1 where vchtype=4 and  v1 in (" & AppGlobals.TempSelectedAccount & ")"
                 Qrystr = Qrystr & ")"
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 Qrystr = Qrystr & " and vchcode in (select vchcode from tran1 where vchtype=4 and  v1 in (select mastercode from mastercategory where catecode=" & MasterMod.MasterName2Code(ReportFilters(2), 101, 0) & " )"
@@ -91,7 +91,7 @@ Partial Public Class ChallanRepModule
                 Lbl_Header2.Text = "Account Category : " & ReportFilters(2)
             End If
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-            If BuisnessLayer.Comp_CompanyDateType = BSDate Then
+            If AppGlobals.Comp_CompanyDateType = BSDate Then
                 Lbl_Header5.Text = "From : " & GetBSdate(CDate(ReportFilters(4))) & " To : " & GetBSdate(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -100,7 +100,7 @@ Partial Public Class ChallanRepModule
             rs1 = ExecQuery.RunSqlQueryReturn(Qrystr, 1)
             tmpcnt = 1
             Do While rs1.EOF = False
-                If BuisnessLayer.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = (tmpcnt / rs1.RecordCount) * 100
@@ -108,7 +108,7 @@ Partial Public Class ChallanRepModule
                 For DefCnt = 0 To MastList.Columns.Count - 1
                     ArrPrint(DefCnt) = ""
                 Next
-                If BuisnessLayer.Comp_CompanyDateType = BSDate Then
+                If AppGlobals.Comp_CompanyDateType = BSDate Then
                     ArrPrint(0) = GetBSdate(CDate(rs1.Fields("dated").Value))
                 Else
                     ArrPrint(0) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -149,8 +149,8 @@ Partial Public Class ChallanRepModule
             rs1.Close()
         End If
         MastList.EndUpdate()
-        BuisnessLayer.tmpentercnt = True
-        BuisnessLayer.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

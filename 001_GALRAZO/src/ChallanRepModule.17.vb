@@ -16,8 +16,8 @@ Partial Public Class ChallanRepModule
 
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -250,7 +250,7 @@ Partial Public Class ChallanRepModule
             End If
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
 
-            If GlobalVar.Comp_CompanyDateType = Comp_CurrentAccDate Then
+            If AppGlobals.Comp_CompanyDateType = Comp_CurrentAccDate Then
                 Lbl_Header5.Text = "From : " & funcConvertSystemDate(ReportFilters(4)) & " To : " & funcConvertSystemDate(ReportFilters(5))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -301,7 +301,7 @@ Partial Public Class ChallanRepModule
                 tQString += "alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
 
             ElseIf ReportFilters(0) = "SELECTED" Then
-                tQString += " and partycode in (" & GlobalVar.TempSelectedAccount & ")"
+                tQString += " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 
             End If
 
@@ -318,7 +318,7 @@ Partial Public Class ChallanRepModule
             tmpRecCnt = 1
 
             While (Not rsChallan.EOF)
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     rsChallan.Close()
                     GoTo ReportExit
                 End If
@@ -599,7 +599,7 @@ Partial Public Class ChallanRepModule
                     Dim rssale As New Recordset
                     rssale = QueryExec.RunSqlQueryReturn(strgcode, 1)
                     While (Not rssale.EOF)
-                        If GlobalVar.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             rssale.Close()
                             rsChallan.Close()
                             GoTo ReportExit
@@ -784,8 +784,8 @@ Partial Public Class ChallanRepModule
 
 ReportExit:
         MastList.EndUpdate()
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -5,7 +5,7 @@ Partial Public Class ChallanRepModule
         Const ReportingDateType As String = CompanyDateTypeAD
         Dim loopcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True : AppVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
             GoTo SkipReport
         End If
         ReportReload = True
@@ -138,7 +138,7 @@ Partial Public Class ChallanRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     str = str & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    str = str & " and partycode in (" & AppVars.TempSelectedAccount & ")"
+                    str = str & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
                 If ReportFilters(3) = "--All Series--" Then
                     str = str & ""
@@ -162,7 +162,7 @@ Partial Public Class ChallanRepModule
 
                 Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
 
-                If AppVars.Comp_CompanyDateType = ReportingDateType Then
+                If AppGlobals.Comp_CompanyDateType = ReportingDateType Then
                     Lbl_Header5.Text = "From : " & FindReportingDate(CDate(ReportFilters(4))) & " To : " & FindReportingDate(CDate(ReportFilters(5)))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -173,7 +173,7 @@ Partial Public Class ChallanRepModule
 
                 loopcnt = 1
                 Do While TRecord.EOF = False
-                    If AppVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo SkipReport
                     End If
                     PrgressBar.Value = CInt((loopcnt / TRecord.RecordCount) * 100)
@@ -182,7 +182,7 @@ Partial Public Class ChallanRepModule
                         Items(i) = ""
                     Next
                     If PartyCode <> TRecord.Fields("partycode").Value Then
-                        If AppVars.Comp_CompanyDateType = ReportingDateType Then
+                        If AppGlobals.Comp_CompanyDateType = ReportingDateType Then
                             Items(0) = FindReportingDate(CDate(TRecord.Fields("dated").Value))
                         Else
                             Items(0) = Format(TRecord.Fields("dated").Value, "dd-MM-yyyy")
@@ -457,7 +457,7 @@ Partial Public Class ChallanRepModule
                         End If
                     Else
                         If rstRefCode <> TRecord.Fields("refcode").Value Then
-                            If AppVars.Comp_CompanyDateType = ReportingDateType Then
+                            If AppGlobals.Comp_CompanyDateType = ReportingDateType Then
                                 Items(0) = FindReportingDate(CDate(TRecord.Fields("dated").Value))
                             Else
                                 Items(0) = Format(TRecord.Fields("dated").Value, "dd-MM-yyyy")
@@ -870,7 +870,7 @@ Partial Public Class ChallanRepModule
             ElseIf ReportFilters(0) = "ONE" Then
                 str = str & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') )"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                str = str & " and partycode in (" & AppVars.TempSelectedAccount & ")"
+                str = str & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters(3) = "--All Series--" Then
                 str = str & ""
@@ -894,7 +894,7 @@ Partial Public Class ChallanRepModule
 
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
 
-            If AppVars.Comp_CompanyDateType = ReportingDateType Then
+            If AppGlobals.Comp_CompanyDateType = ReportingDateType Then
                 Lbl_Header5.Text = "From : " & FindReportingDate(CDate(ReportFilters(4))) & " To : " & FindReportingDate(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -905,7 +905,7 @@ Partial Public Class ChallanRepModule
 
             loopcnt = 1
             Do While TRecord.EOF = False
-                If AppVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = CInt((loopcnt / TRecord.RecordCount) * 100)
@@ -916,7 +916,7 @@ Partial Public Class ChallanRepModule
                 Next
 
                 If PartyCode <> TRecord.Fields("partycode").Value Then
-                    If AppVars.Comp_CompanyDateType = ReportingDateType Then
+                    If AppGlobals.Comp_CompanyDateType = ReportingDateType Then
                         Items(0) = FindReportingDate(CDate(TRecord.Fields("dated").Value))
                     Else
                         Items(0) = Format(TRecord.Fields("dated").Value, "dd-MM-yyyy")
@@ -1038,7 +1038,7 @@ Partial Public Class ChallanRepModule
                     End If
                 Else
                     If rstRefCode <> TRecord.Fields("refcode").Value Then
-                        If AppVars.Comp_CompanyDateType = ReportingDateType Then
+                        If AppGlobals.Comp_CompanyDateType = ReportingDateType Then
                             Items(0) = FindReportingDate(CDate(TRecord.Fields("dated").Value))
                         Else
                             Items(0) = Format(TRecord.Fields("dated").Value, "dd-MM-yyyy")
@@ -1205,8 +1205,8 @@ Partial Public Class ChallanRepModule
         End If
 
 SkipReport:
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

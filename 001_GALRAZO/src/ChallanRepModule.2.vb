@@ -47,7 +47,7 @@ Partial Public Class ChallanRepModule
             MastList.Columns.Clear()
             MastList.Refresh()
 
-            ReportOperation.FillHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.FillHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' Starting at -1 makes the first record count as a new voucher, provided no vchcode
             ' equals -1.
             k = -1
@@ -176,7 +176,7 @@ Partial Public Class ChallanRepModule
                     ' para1 to para5 are part of the grouping, so one item on one voucher gives a
                     ' separate row for each parameter combination.
                     tmpStr = tmpStr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode,para1,para2,para3,para4,para5) as v order by dated,vchcode,vchno,refcode"
-                    ReportOperation.FillHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+                    AppGlobals.FillHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                     If ReportFilters(0) = "ONE" Then
                         Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
                     ElseIf ReportFilters(0) = "ALL" Then
@@ -297,7 +297,7 @@ Partial Public Class ChallanRepModule
                             ' an empty string. Totals are rounded to 2 places whatever QtyDecimal
                             ' is. Example: slot "10" plus 2.5 gives 12.5.
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
                             Idx = Idx + 1
 
                             ' Adjusted quantity is shown and totalled as a magnitude, so -4 and 4
@@ -308,12 +308,12 @@ Partial Public Class ChallanRepModule
                                 If DrData.Fields("qty1").Value > 0 Then
                                     rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value, CurrentCompany.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                    Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
+                                    Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
                                     Idx = Idx + 1
                                 Else
                                     rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value * -1, CurrentCompany.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                    Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
+                                    Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
                                     Idx = Idx + 1
                                 End If
                             Else
@@ -328,24 +328,24 @@ Partial Public Class ChallanRepModule
                             If DrData.Fields("clqty").Value >= 0 Then
                                 rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
                                 Idx = Idx + 1
 
                                 rowdata(Idx) = DrData.Fields("unit").Value
                                 Idx = Idx + 1
                                 If ReportFilters(8) = "Y" Then
-                                    If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                    If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                     Idx = Idx + 1
                                 End If
                             Else
                                 rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value * -1, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
                                 Idx = Idx + 1
                                 rowdata(Idx) = DrData.Fields("unit").Value
                                 Idx = Idx + 1
                                 If ReportFilters(8) = "Y" Then
-                                    rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
+                                    rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
                                     Idx = Idx + 1
                                 End If
                             End If
@@ -353,9 +353,9 @@ Partial Public Class ChallanRepModule
                             If ReportFilters(8) = "Y" Then
                                 ' The Amount cell is rounded to the currency's decimal places,
                                 ' while its total is rounded to 2.
-                                rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
+                                rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
                                 Idx = Idx + 1
                             End If
 
@@ -438,18 +438,18 @@ Partial Public Class ChallanRepModule
                             rowdata(Idx) = ConvertToString(DrData.Fields("opqty").Value, CurrentCompany.QtyDecimal)
 
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
                             Idx = Idx + 1
                             If Not IsDBNull(DrData.Fields("qty1").Value) Then
                                 If DrData.Fields("qty1").Value > 0 Then
                                     rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value, CurrentCompany.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                    Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
+                                    Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
                                     Idx = Idx + 1
                                 Else
                                     rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value * -1, CurrentCompany.QtyDecimal)
                                     If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                    Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
+                                    Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
                                     Idx = Idx + 1
                                 End If
                             Else
@@ -460,33 +460,33 @@ Partial Public Class ChallanRepModule
                             If DrData.Fields("clqty").Value >= 0 Then
                                 rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
                                 Idx = Idx + 1
 
                                 rowdata(Idx) = DrData.Fields("unit").Value
 
                                 Idx = Idx + 1
                                 If ReportFilters(8) = "Y" Then
-                                    If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                    If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                     Idx = Idx + 1
                                 End If
                             Else
                                 rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value * -1, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
                                 Idx = Idx + 1
                                 rowdata(Idx) = DrData.Fields("unit").Value
                                 Idx = Idx + 1
                                 If ReportFilters(8) = "Y" Then
-                                    rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
+                                    rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
                                     Idx = Idx + 1
                                 End If
                             End If
 
                             If ReportFilters(8) = "Y" Then
-                                rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
+                                rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
                                 Idx = Idx + 1
                             End If
 
@@ -569,7 +569,7 @@ Partial Public Class ChallanRepModule
                 ' reference dated outside it.
                 tmpStr = tmpStr & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode) as v order by dated,vchcode,vchno,refcode"
 
-                ReportOperation.FillHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+                AppGlobals.FillHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
                 If ReportFilters(0) = "ONE" Then
                     Lbl_Header2.Text = "Account Name : " & ReportFilters(2)
                 ElseIf ReportFilters(0) = "ALL" Then
@@ -629,19 +629,19 @@ Partial Public Class ChallanRepModule
 
                         rowdata(Idx) = ConvertToString(DrData.Fields("opqty").Value, CurrentCompany.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                        Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
+                        Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
                         Idx = Idx + 1
 
                         If Not IsDBNull(DrData.Fields("qty1").Value) Then
                             If DrData.Fields("qty1").Value > 0 Then
                                 rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
                                 Idx = Idx + 1
                             Else
                                 rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value * -1, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
                                 Idx = Idx + 1
                             End If
                         Else
@@ -651,31 +651,31 @@ Partial Public Class ChallanRepModule
                         If DrData.Fields("clqty").Value >= 0 Then
                             rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value, CurrentCompany.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
                             Idx = Idx + 1
 
                             rowdata(Idx) = DrData.Fields("unit").Value
                             Idx = Idx + 1
                             If ReportFilters(8) = "Y" Then
-                                If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                 Idx = Idx + 1
                             End If
                         Else
                             rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value * -1, CurrentCompany.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
                             Idx = Idx + 1
                             rowdata(Idx) = DrData.Fields("unit").Value
                             Idx = Idx + 1
                             If ReportFilters(8) = "Y" Then
-                                rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
+                                rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
                                 Idx = Idx + 1
                             End If
                         End If
                         If ReportFilters(8) = "Y" Then
-                            rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
+                            rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
                             Idx = Idx + 1
                         End If
 
@@ -715,18 +715,18 @@ Partial Public Class ChallanRepModule
 
                         rowdata(Idx) = ConvertToString(DrData.Fields("opqty").Value, CurrentCompany.QtyDecimal)
                         If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                        Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
+                        Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("opqty").Value), 2)
                         Idx = Idx + 1
                         If Not IsDBNull(DrData.Fields("qty1").Value) Then
                             If DrData.Fields("qty1").Value > 0 Then
                                 rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value), 2)
                                 Idx = Idx + 1
                             Else
                                 rowdata(Idx) = ConvertToString(DrData.Fields("qty1").Value * -1, CurrentCompany.QtyDecimal)
                                 If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                                Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
+                                Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("qty1").Value * -1), 2)
                                 Idx = Idx + 1
                             End If
 
@@ -737,31 +737,31 @@ Partial Public Class ChallanRepModule
                         If DrData.Fields("clqty").Value >= 0 Then
                             rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value, CurrentCompany.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value), 2)
                             Idx = Idx + 1
 
                             rowdata(Idx) = DrData.Fields("unit").Value
                             Idx = Idx + 1
                             If ReportFilters(8) = "Y" Then
-                                If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
+                                If DrData.Fields("clqty").Value <> 0 Then rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value), 2)
                                 Idx = Idx + 1
                             End If
                         Else
                             rowdata(Idx) = ConvertToString(DrData.Fields("clqty").Value * -1, CurrentCompany.QtyDecimal)
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clqty").Value * -1), 2)
                             Idx = Idx + 1
                             rowdata(Idx) = DrData.Fields("unit").Value
                             Idx = Idx + 1
                             If ReportFilters(8) = "Y" Then
-                                rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
+                                rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value / (DrData.Fields("clqty").Value * -1), 2)
                                 Idx = Idx + 1
                             End If
                         End If
                         If ReportFilters(8) = "Y" Then
-                            rowdata(Idx) = GlobalModule.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
+                            rowdata(Idx) = Math.Round(DrData.Fields("clamt").Value, CurrCompany.CurrencyDecimalPlace)
                             If Len(Trim(Throw_Total_Footer(Idx))) = 0 Then Throw_Total_Footer(Idx) = 0
-                            Throw_Total_Footer(Idx) = GlobalModule.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
+                            Throw_Total_Footer(Idx) = Math.Round(CDbl(Throw_Total_Footer(Idx)) + CDbl(DrData.Fields("clamt").Value), 2)
                             Idx = Idx + 1
                         End If
                         lstitem = New ListViewItem(rowdata)

@@ -15,8 +15,8 @@ Partial Public Class ChallanRepModule
         ' next row.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            main_class.tmpentercnt = True
-            main_class.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
 
             ' DoEvents lets the form repaint and handle pending events before control returns.
@@ -87,7 +87,7 @@ Partial Public Class ChallanRepModule
                 End If
             End If
 
-            If main_class.Comp_CompanyDateType = will Then
+            If AppGlobals.Comp_CompanyDateType = will Then
                 ' The header dates follow the same company date style as the row dates in the
                 ' loop.
                 Lbl_Header2.Text = "From : " & Dayfmt(CDate(ReportFilters.Item(3))) & " To : " & Dayfmt(CDate(ReportFilters.Item(4)))
@@ -120,34 +120,34 @@ Partial Public Class ChallanRepModule
                 ' type-4 rows for the item, MC, bin and refcode. They are not filtered by vchcode,
                 ' so every order row carries the reference-wide total. The tl and p columns are
                 ' fixed at 0 so that both parts of the UNION ALL have the same columns.
-                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
                 ' The unit names come from the master rows that the item's v1, v4 and v8 fields
                 ' point to. They are read only for masters of type 6.
                 Str = Str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
 
             ElseIf ReportFilters.Item(6) = "Main" Then
-                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
 
             End If
 
-            Str = Str & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as amt,0 as tlamt"
+            Str = Str & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as amt,0 as tlamt"
 
             If ReportFilters.Item(5) = "Due" Then
                 ' The order part takes only voucher type 4. The adjustment part below takes
@@ -162,8 +162,8 @@ Partial Public Class ChallanRepModule
             End If
             ' The item, MC, bin and party filters are given as names and turned into codes here.
             ' The same MC and bin codes also restrict every subquery.
-            Str = Str & " and itemcode = " & Services.Master.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
-            Str = Str & " and partycode = " & Services.Master.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            Str = Str & " and itemcode = " & AppGlobals.Master.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
+            Str = Str & " and partycode = " & AppGlobals.Master.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             ' Single quotes in the reference number are doubled so the value stays inside the SQL
             ' string literal.
             Str = Str & " and refno = '" & Replace(ReportFilters.Item(1), "'", "''") & "' and refcode =" & FilterRefCode & "  and rectype = " & FilterRecType & ""
@@ -183,38 +183,38 @@ Partial Public Class ChallanRepModule
                 ' In the method-2 part, mqty1 is the negated sum of method-2 rows for this voucher
                 ' only. tlmqty1 repeats the reference-wide ordered total from the first part, and
                 ' pmqty1 sums both methods within the voucher.
-                Str = Str & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as mqty1,"
-                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlmqty1,"
-                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pmqty1,"
+                Str = Str & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as mqty1,"
+                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlmqty1,"
+                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pmqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
 
-                Str = Str & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as aqty1,"
-                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlaqty1,"
-                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as paqty1,"
+                Str = Str & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as aqty1,"
+                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlaqty1,"
+                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as paqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
 
-                Str = Str & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as sqty1,"
-                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlsqty1,"
-                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as psqty1,"
+                Str = Str & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as sqty1,"
+                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlsqty1,"
+                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as psqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
 
 
             ElseIf ReportFilters.Item(6) = "Main" Then
-                Str = Str & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as qty1,"
-                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlqty1,"
-                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pqty1,"
+                Str = Str & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as qty1,"
+                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlqty1,"
+                Str = Str & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Alternate" Then
-                Str = Str & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as qty1,"
-                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlqty1,"
-                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pqty1,"
+                Str = Str & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as qty1,"
+                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlqty1,"
+                Str = Str & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             ElseIf ReportFilters.Item(6) = "Sub" Then
-                Str = Str & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as qty1,"
-                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlqty1,"
-                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pqty1,"
+                Str = Str & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as qty1,"
+                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlqty1,"
+                Str = Str & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & ") as pqty1,"
                 Str = Str & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
 
             End If
@@ -222,8 +222,8 @@ Partial Public Class ChallanRepModule
             ' The amount follows the same pattern as the quantities. amt is this voucher's negated
             ' method-2 amount, and tlamt is the total ordered amount that the loop divides to get
             ' the rate.
-            Str = Str & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as amt,"
-            Str = Str & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlamt"
+            Str = Str & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=2) as amt,"
+            Str = Str & " (select sum(amount) from vchitemref as ip where ip.vchtype in(4)  and ip.rectype = " & FilterRecType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & FilterRefCode & "  and ip.method=1) as tlamt"
 
             If ReportFilters.Item(5) = "Due" Then
                 Str = Str & "  from vchitemref where method=2 and rectype = " & FilterRecType & " "
@@ -233,8 +233,8 @@ Partial Public Class ChallanRepModule
                 Str = Str & " and dated>=" & DateFormat.SavDate(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & DateFormat.SavDate(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
 
-            Str = Str & " and itemcode = " & Services.Master.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & Services.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & Services.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
-            Str = Str & " and partycode = " & Services.Master.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
+            Str = Str & " and itemcode = " & AppGlobals.Master.MasterName2Code(ReportFilters.Item(2), 6, 0) & " and mccode = " & AppGlobals.Master.MasterName2Code(ReportFilters.Item(10), 11, 0) & " and bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters.Item(11), 130, 0) & " "
+            Str = Str & " and partycode = " & AppGlobals.Master.MasterName2Code(ReportFilters.Item(0), 2, 0) & ""
             Str = Str & " and refno = '" & Replace(ReportFilters.Item(1), "'", "''") & "' and refcode =" & FilterRefCode & "  and rectype = " & FilterRecType & ""
 
             Str = Str & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
@@ -268,13 +268,13 @@ Partial Public Class ChallanRepModule
             TempPurchSubQty = 0
 
             Dim n_RecordSet As New ADODB.Recordset
-            n_RecordSet = Services.Query.RunSqlQueryReturn(Str, 1)
+            n_RecordSet = AppGlobals.Query.RunSqlQueryReturn(Str, 1)
             BackgrndReportCount = 1
 
             While n_RecordSet.EOF = False
                 ' An abort stops the loop at a row boundary. Rows already added stay in the list,
                 ' and the footer totals cover only those rows.
-                If main_class.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -331,13 +331,13 @@ Partial Public Class ChallanRepModule
                 If n_RecordSet.Fields("method").Value = 1 Then
                     RowData(RowIndex) = n_RecordSet.Fields("refno").Value
                     RowIndex = RowIndex + 1
-                    If main_class.Comp_CompanyDateType = will Then
+                    If AppGlobals.Comp_CompanyDateType = will Then
                         RowData(RowIndex) = Dayfmt(n_RecordSet.Fields("dated").Value)
                     Else
                         RowData(RowIndex) = Format(n_RecordSet.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     RowIndex = RowIndex + 1
-                    If main_class.Comp_CompanyDateType = will Then
+                    If AppGlobals.Comp_CompanyDateType = will Then
                         RowData(RowIndex) = Dayfmt(n_RecordSet.Fields("duedate").Value)
                     Else
                         RowData(RowIndex) = Format(n_RecordSet.Fields("duedate").Value, "dd-MM-yyyy")
@@ -345,7 +345,7 @@ Partial Public Class ChallanRepModule
                     RowIndex = RowIndex + 1
                     RowData(RowIndex) = Trim(n_RecordSet.Fields("vchno").Value)
                     RowIndex = RowIndex + 1
-                    RowData(RowIndex) = Services.Master.Vchtype2ShortName(n_RecordSet.Fields("vchtype").Value)
+                    RowData(RowIndex) = AppGlobals.Master.Vchtype2ShortName(n_RecordSet.Fields("vchtype").Value)
                     RowIndex = RowIndex + 1
                     RowData(RowIndex) = n_RecordSet.Fields("pname").Value
                     RowIndex = RowIndex + 1
@@ -445,13 +445,13 @@ Partial Public Class ChallanRepModule
                 Else
                     RowData(RowIndex) = n_RecordSet.Fields("refno").Value
                     RowIndex = RowIndex + 1
-                    If main_class.Comp_CompanyDateType = will Then
+                    If AppGlobals.Comp_CompanyDateType = will Then
                         RowData(RowIndex) = Dayfmt(n_RecordSet.Fields("dated").Value)
                     Else
                         RowData(RowIndex) = Format(n_RecordSet.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     RowIndex = RowIndex + 1
-                    If main_class.Comp_CompanyDateType = will Then
+                    If AppGlobals.Comp_CompanyDateType = will Then
                         RowData(RowIndex) = Dayfmt(n_RecordSet.Fields("duedate").Value)
                     Else
                         RowData(RowIndex) = Format(n_RecordSet.Fields("duedate").Value, "dd-MM-yyyy")
@@ -459,7 +459,7 @@ Partial Public Class ChallanRepModule
                     RowIndex = RowIndex + 1
                     RowData(RowIndex) = Trim(n_RecordSet.Fields("vchno").Value)
                     RowIndex = RowIndex + 1
-                    RowData(RowIndex) = Services.Master.Vchtype2ShortName(n_RecordSet.Fields("vchtype").Value)
+                    RowData(RowIndex) = AppGlobals.Master.Vchtype2ShortName(n_RecordSet.Fields("vchtype").Value)
                     RowIndex = RowIndex + 1
                     RowData(RowIndex) = n_RecordSet.Fields("pname").Value
                     RowIndex = RowIndex + 1
@@ -712,8 +712,8 @@ Partial Public Class ChallanRepModule
 
         ' Both branches end here. The flags and the hidden progress bar end up the same whether
         ' the report finished, was aborted, or the call only stopped a reload.
-        main_class.tmpentercnt = True
-        main_class.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

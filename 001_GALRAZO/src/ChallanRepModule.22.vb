@@ -36,8 +36,8 @@ Partial Public Class ChallanRepModule
         ' instead of rebuilding it. It raises the abort flag the row loop polls and skips straight
         ' to the final list setup.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo FinishReport
@@ -134,7 +134,7 @@ Partial Public Class ChallanRepModule
                 End If
             End If
             ' The header dates come from filters 3 and 4, formatted the same way as the row dates.
-            If GlobalVars.Comp_CompanyDateType = COMPDBFCE Then
+            If AppGlobals.Comp_CompanyDateType = COMPDBFCE Then
                 Lbl_Header2.Text = "From : " & EntryDateFormat(CDate(ReportFilters.Item(3))) & " To : " & EntryDateFormat(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -271,7 +271,7 @@ Partial Public Class ChallanRepModule
                 ' Every exit through FinishReport sets reportAbort to True. The caller has to set
                 ' it back to False before the next run, or this check stops the report at the
                 ' first row.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo FinishReport
                 End If
                 ' Percentage of rows handled. Example: with 4 rows the bar reads 25, 50, 75 and
@@ -328,14 +328,14 @@ Partial Public Class ChallanRepModule
                 If Mainrs.Fields("method").Value = 1 Then
                     itbl(flds) = Mainrs.Fields("refno").Value
                     flds = flds + 1
-                    If GlobalVars.Comp_CompanyDateType = COMPDBFCE Then
+                    If AppGlobals.Comp_CompanyDateType = COMPDBFCE Then
                         itbl(flds) = EntryDateFormat(CDate(Mainrs.Fields("dated").Value))
                     Else
                         itbl(flds) = Format(Mainrs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     flds = flds + 1
 
-                    If GlobalVars.Comp_CompanyDateType = COMPDBFCE Then
+                    If AppGlobals.Comp_CompanyDateType = COMPDBFCE Then
                         itbl(flds) = EntryDateFormat(CDate(Mainrs.Fields("duedate").Value))
                     Else
                         itbl(flds) = Format(Mainrs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -549,13 +549,13 @@ Partial Public Class ChallanRepModule
 
                     itbl(flds) = Mainrs.Fields("refno").Value
                     flds = flds + 1
-                    If GlobalVars.Comp_CompanyDateType = COMPDBFCE Then
+                    If AppGlobals.Comp_CompanyDateType = COMPDBFCE Then
                         itbl(flds) = EntryDateFormat(CDate(Mainrs.Fields("dated").Value))
                     Else
                         itbl(flds) = Format(Mainrs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     flds = flds + 1
-                    If GlobalVars.Comp_CompanyDateType = COMPDBFCE Then
+                    If AppGlobals.Comp_CompanyDateType = COMPDBFCE Then
                         itbl(flds) = EntryDateFormat(CDate(Mainrs.Fields("duedate").Value))
                     Else
                         itbl(flds) = Format(Mainrs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -867,8 +867,8 @@ FinishReport:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

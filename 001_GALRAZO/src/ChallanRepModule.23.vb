@@ -4,8 +4,8 @@ Partial Public Class ChallanRepModule
     Public Sub loadPurcReturnChallanParadet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim ReportCounter As Long
         If RefreshReport.Checked And ReportReload Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo A
@@ -196,7 +196,7 @@ Partial Public Class ChallanRepModule
                 str1 = str1 & " and ip.dated>=" & FormatDateTime(ReportFilters.Item(4), 0) & " and ip.dated<=" & FormatDateTime(ReportFilters.Item(5), 0) & ""
                 str1 = str1 & " ) as amt "
                 str1 = str1 & "  from vchitemref where method=2 and rectype in( " & EnumRecType.Purchase_Challan_Return & ") "
-                If AppVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                     str1 = str1 & " and dated>=" & FormatDateTime(ChangeDateFormatToAD(ReportFilters.Item(4)), 0) & " and dated<=" & FormatDateTime(ChangeDateFormatToAD(ReportFilters.Item(5)), 0) & ""
                 Else
                     str1 = str1 & " and dated>=" & FormatDateTime(ReportFilters.Item(4), 0) & " and dated<=" & FormatDateTime(ReportFilters.Item(5), 0) & ""
@@ -503,7 +503,7 @@ Partial Public Class ChallanRepModule
             Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters.Item(7)
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3) & ", Para1:" & aMasterService.MasterParameterCode2Name(ReportFilters.Item(10)) & ", Para2:" & aMasterService.MasterParameterCode2Name(ReportFilters.Item(11)) & ", Para3:" & aMasterService.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para4:" & aMasterService.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & aMasterService.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
-            If AppVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                 Lbl_Header5.Text = "From : " & ChangeDateFormat(ReportFilters.Item(4)) & " To : " & ChangeDateFormat(ReportFilters.Item(5))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -512,14 +512,14 @@ Partial Public Class ChallanRepModule
             trs = aExecuteQuery.RunSqlQueryReturn(str1)
             ReportCounter = 1
             While trs.EOF = False
-                If AppVars.reportAbort = True Then GoTo A
+                If AppGlobals.reportAbort = True Then GoTo A
                 PrgressBar.Value = (ReportCounter / trs.RecordCount) * 100
                 ReportCounter += 1
 
                 For I = 0 To MastList.Columns.Count - 1
                     PurcReturnChallanParadet(I) = ""
                 Next
-                If AppVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                     PurcReturnChallanParadet(0) = ChangeDateFormat(trs.Fields("dated").Value)
                 Else
                     PurcReturnChallanParadet(0) = Format(trs.Fields("dated").Value, "dd-MM-yyyy")
@@ -606,8 +606,8 @@ Partial Public Class ChallanRepModule
             mrs.MoveNext()
         End While
 A:
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

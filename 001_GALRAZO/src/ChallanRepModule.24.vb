@@ -9,8 +9,8 @@ Partial Public Class ChallanRepModule
         Const CompST As String = CompanyDateTypeAD
         Dim tmpRowno As Long
         If RefreshReport.Checked And ReportReload Then
-            ReportGridHandler.tmpentercnt = True
-            ReportGridHandler.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -115,7 +115,7 @@ Partial Public Class ChallanRepModule
             Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters(7)
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-            If ReportGridHandler.Comp_CompanyDateType = CompST Then
+            If AppGlobals.Comp_CompanyDateType = CompST Then
                 Lbl_Header5.Text = "From : " & GetDenFromSQLDate(ReportFilters(4)) & " To : " & GetDenFromSQLDate(ReportFilters(5))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -125,13 +125,13 @@ Partial Public Class ChallanRepModule
             RS = QueryExec.RunSqlQueryReturn(SqlQry, 1)
             tmpRowno = 1
             Do While RS.EOF = False
-                If ReportGridHandler.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt((tmpRowno / (RS.RecordCount)) * 100)
                 tmpRowno += 1
                 For loopvar = 0 To MastList.Columns.Count - 1
                     NewRow(loopvar) = ""
                 Next
-                If ReportGridHandler.Comp_CompanyDateType = CompST Then
+                If AppGlobals.Comp_CompanyDateType = CompST Then
                     NewRow(0) = GetDenFromSQLDate(RS("dated").Value)
                 Else
                     NewRow(0) = Format(RS("dated").Value, "dd-MM-yyyy")
@@ -205,8 +205,8 @@ Partial Public Class ChallanRepModule
                 RS.MoveNext()
             Loop
         End If
-        ReportGridHandler.tmpentercnt = True
-        ReportGridHandler.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

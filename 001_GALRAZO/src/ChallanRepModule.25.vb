@@ -10,8 +10,8 @@ Partial Public Class ChallanRepModule
         ' raises reportAbort, hides the bar and leaves the list as it is. ReportReload is ByRef,
         ' so setting it True below makes the next such call take this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form handle pending messages so the bar disappears before the
             ' method returns.
@@ -210,7 +210,7 @@ Partial Public Class ChallanRepModule
             Lbl_Header4.Text = "Unit : " & ReportFilters.Item(9) & ""
             ' The company date setting chooses between GetEnglishDate and dd-MM-yyyy, and the row
             ' dates below follow the same setting.
-            If GlobalVars.Comp_CompanyDateType = ENGLISH_DATE Then
+            If AppGlobals.Comp_CompanyDateType = ENGLISH_DATE Then
                 Lbl_Header5.Text = "From : " & GetEnglishDate(CDate(ReportFilters.Item(13))) & " To : " & GetEnglishDate(CDate(ReportFilters.Item(14)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(13)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(14)), "dd-MM-yyyy")
@@ -343,7 +343,7 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(7) = "SELECTED" Then
                 ' TempSelectedItem is a global comma-separated list of codes. It must hold at
                 ' least one code, because 'in ( )' is not valid SQL.
-                Gridstring = Gridstring & " and mastercode1 in ( " & GlobalVars.TempSelectedItem & ") "
+                Gridstring = Gridstring & " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters.Item(7) = "CATEGORY" Then
                 Gridstring = Gridstring & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
@@ -362,7 +362,7 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(1) = "SELECTED" Then
                 ' The same global TempSelectedAccount list serves the mastercode3 filter here and
                 ' the mastercode2 filter below, so it must also hold at least one code.
-                Gridstring = Gridstring & " and mastercode3 in (" & GlobalVars.TempSelectedAccount & ")"
+                Gridstring = Gridstring & " and mastercode3 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(1) = "CATEGORY" Then
                 Gridstring = Gridstring & " and mastercode3 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
@@ -378,7 +378,7 @@ Partial Public Class ChallanRepModule
                 Gridstring = Gridstring & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
             End If
             If ReportFilters.Item(4) = "SELECTED" Then
-                Gridstring = Gridstring & " and mastercode2 in (" & GlobalVars.TempSelectedAccount & ")"
+                Gridstring = Gridstring & " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(4) = "CATEGORY" Then
                 Gridstring = Gridstring & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
@@ -419,7 +419,7 @@ Partial Public Class ChallanRepModule
                     ' reportAbort is checked once per record. This method never sets it back to
                     ' False and leaves it True when it returns, so the caller has to clear it
                     ' before each run or the loop ends at the first record.
-                    If GlobalVars.reportAbort Then Exit Do
+                    If AppGlobals.reportAbort Then Exit Do
                     ' tmp_PCommon starts at 1 and is raised only after use, so with 4 records the
                     ' bar reads 25, 50, 75 and 100. Scaling by 100 assumes the bar's range is 0 to
                     ' 100.
@@ -464,7 +464,7 @@ Partial Public Class ChallanRepModule
                         ' A NULL date leaves the cell blank. m still advances, so every later cell
                         ' keeps its column; the same holds for each NULL check below.
                         If IsDBNull(GridRs.Fields("dated").Value) = False Then
-                            If GlobalVars.Comp_CompanyDateType = ENGLISH_DATE Then
+                            If AppGlobals.Comp_CompanyDateType = ENGLISH_DATE Then
                                 MastString1(m) = GetEnglishDate(CDate(GridRs.Fields("dated").Value))
                             Else
                                 MastString1(m) = Format(GridRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -913,7 +913,7 @@ Partial Public Class ChallanRepModule
                                     m = m + 1
                                 End If
                                 If IsDBNull(localRs3.Fields("dated").Value) = False Then
-                                    If GlobalVars.Comp_CompanyDateType = ENGLISH_DATE Then
+                                    If AppGlobals.Comp_CompanyDateType = ENGLISH_DATE Then
                                         MastString1(m) = GetEnglishDate(CDate(localRs3.Fields("dated").Value))
                                     Else
                                         MastString1(m) = Format(localRs3.Fields("dated").Value, "dd-MM-yyyy")
@@ -1490,8 +1490,8 @@ Partial Public Class ChallanRepModule
         ' Both branches end here. reportAbort and tmpentercnt are left True after a finished run
         ' as well as after a stop. DoEvents lets the form repaint the hidden bar before the method
         ' returns.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -6,7 +6,7 @@ Partial Public Class ChallanRepModule
         ' With the refresh box checked after a load has already run, this call only cancels: it
         ' raises the abort flag and hides the progress bar, and it does not rebuild the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ' Marks the report as loaded, so the next call with refresh checked takes the cancel
             ' branch above.
@@ -37,7 +37,7 @@ Partial Public Class ChallanRepModule
             MastList.Columns.Add("Narration", 100, HorizontalAlignment.Right)
 
             Lbl_Header2.Text = "Job Id : " & ReportFilters(8)
-            If GlobalVars.Comp_CompanyDateType = CmpType_AD Then
+            If AppGlobals.Comp_CompanyDateType = CmpType_AD Then
                 Lbl_Header3.Text = "From : " & ADDate(CDate(ReportFilters(6))) & " To : " & ADDate(CDate(ReportFilters(7)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -110,7 +110,7 @@ Partial Public Class ChallanRepModule
             While Not (rs.EOF)
                 ' The abort flag is checked once per note. The current note's adjustments still
                 ' finish before the loop exits.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = SrNo / rs.RecordCount * 100 : SrNo = SrNo + 1
 
                 ' The same array is reused for every row, so stale cells from the previous row
@@ -120,7 +120,7 @@ Partial Public Class ChallanRepModule
                 Next I
                 ' GSqty is the note's pending balance. It restarts for each note.
                 Pr_Slno = 0 : GSqty = 0
-                If GlobalVars.Comp_CompanyDateType = CmpType_AD Then
+                If AppGlobals.Comp_CompanyDateType = CmpType_AD Then
                     MastItem(Pr_Slno) = ADDate(rs.Fields("dated").Value) 'Date
                 Else
                     MastItem(Pr_Slno) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") 'Date
@@ -210,7 +210,7 @@ Partial Public Class ChallanRepModule
                         MastItem(I) = ""
                     Next I
                     Pr_Slno = 0
-                    If GlobalVars.Comp_CompanyDateType = CmpType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CmpType_AD Then
                         MastItem(Pr_Slno) = ADDate(rsChallanDet.Fields("dated").Value) 'Date
                     Else
                         MastItem(Pr_Slno) = Format(rsChallanDet.Fields("dated").Value, "dd-MM-yyyy") 'Date
@@ -288,6 +288,6 @@ Partial Public Class ChallanRepModule
         End If
         ' This runs on every exit and leaves reportAbort set. The next load must clear it first,
         ' or its loop stops before the first note.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
     End Sub
 End Class

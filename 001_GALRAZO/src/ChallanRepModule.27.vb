@@ -26,11 +26,11 @@ Partial Public Class ChallanRepModule
 
         ' A call made while RefreshReport is checked and a report is already loaded (ReportReload
         ' True) does not reload. It sets the abort flags and hides the bar instead. The record
-        ' loop checks GlobalVars.reportAbort before each record, so a load still running stops at
+        ' loop checks AppGlobals.reportAbort before each record, so a load still running stops at
         ' its next record and keeps the rows added so far.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets pending window messages run, so the bar disappears at once.
             Application.DoEvents()
@@ -184,7 +184,7 @@ Partial Public Class ChallanRepModule
             Lbl_Header4.Text = "Unit : " & ReportFilters(9) & ""
             ' AD-calendar companies get dates through ConvertDate_ForDisplay. Others get fixed
             ' day-month-year text with dashes. Record and adjustment dates follow the same rule.
-            If GlobalVars.Comp_CompanyDateType = CalenderType_AD Then
+            If AppGlobals.Comp_CompanyDateType = CalenderType_AD Then
                 Lbl_Header5.Text = "From : " & ConvertDate_ForDisplay(CDate(ReportFilters(13))) & " To : " & _
                                ConvertDate_ForDisplay(CDate(ReportFilters(14)))
             Else
@@ -290,7 +290,7 @@ Partial Public Class ChallanRepModule
             sStr = sStr & " and rectype in (801)"
             ' Item 7 picks how items are filtered, and items 8 and 9 give the group, category or
             ' name. "ALL" adds no condition, and "SELECTED" takes the list from
-            ' GlobalVars.TempSelectedItem.
+            ' AppGlobals.TempSelectedItem.
             If ReportFilters.Item(7) = "ALL" Then sStr = sStr & ""
             ' "-1" is appended as the last list element, so the helper's output must be empty or
             ' end with a comma. For example, "" gives in (-1) and "5,7," gives in (5,7,-1). The
@@ -300,19 +300,19 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(7) = "ONE" Then sStr = sStr & " and mastercode1 = " & _
                   MasterSrv.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
             If ReportFilters.Item(7) = "SELECTED" Then sStr = sStr & " and mastercode1 in ( " & _
-                  GlobalVars.TempSelectedItem & ") "
+                  AppGlobals.TempSelectedItem & ") "
             If ReportFilters.Item(7) = "CATEGORY" Then sStr = sStr & " and mastercode1 in(select mastercode from mastercategory where catecode in (" _
                       & MasterSrv.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
             ' Item 1 filters the source location (mastercode3). Item 4 filters the target location
             ' (mastercode2) in the same way. "SELECTED" in both cases reads
-            ' GlobalVars.TempSelectedAccount.
+            ' AppGlobals.TempSelectedAccount.
             If ReportFilters.Item(1) = "ALL" Then sStr = sStr & ""
             If ReportFilters.Item(1) = "GROUP" Then sStr = sStr & " and mastercode3 in (select code from master1 where mastertype=11 and parentgrp in (" & _
         ConvertSelectedAccountToUnits(ReportFilters.Item(2), False) & "-1))"
             If ReportFilters.Item(1) = "ONE" Then sStr = sStr & " and mastercode3 = " & _
               MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
             If ReportFilters.Item(1) = "SELECTED" Then sStr = sStr & " and mastercode3 in (" & _
-              GlobalVars.TempSelectedAccount & ")"
+              AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(1) = "CATEGORY" Then sStr = sStr & " and mastercode3 in(select mastercode from mastercategory where catecode in (" _
                       & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
 
@@ -322,7 +322,7 @@ Partial Public Class ChallanRepModule
             If ReportFilters.Item(4) = "ONE" Then sStr = sStr & " and mastercode2 = " & _
               MasterSrv.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
             If ReportFilters.Item(4) = "SELECTED" Then sStr = sStr & " and mastercode2 in (" & _
-              GlobalVars.TempSelectedAccount & ")"
+              AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(4) = "CATEGORY" Then sStr = sStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" _
                       & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
             If ReportFilters.Item(10) = "ALL" Then sStr = sStr & ""
@@ -360,7 +360,7 @@ Partial Public Class ChallanRepModule
             Dim PendingQty As Double
             While Not recSet.EOF
 
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -410,7 +410,7 @@ Partial Public Class ChallanRepModule
                 If MkeDataRow = True Then
 
 
-                    If GlobalVars.Comp_CompanyDateType = CalenderType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CalenderType_AD Then
                         listdata(i) = ConvertDate_ForDisplay(CDate(recSet.Fields("dated").Value))
                     Else
                         listdata(i) = Format(recSet.Fields("dated").Value, "dd-MM-yyyy")
@@ -780,7 +780,7 @@ Partial Public Class ChallanRepModule
                             listdata(i) = ""
                             i = i + 1
 
-                            If GlobalVars.Comp_CompanyDateType = CalenderType_AD Then
+                            If AppGlobals.Comp_CompanyDateType = CalenderType_AD Then
                                 listdata(i) = ConvertDate_ForDisplay(CDate(recSet2.Fields("dated").Value))
                             Else
                                 listdata(i) = Format(recSet2.Fields("dated").Value, "dd-MM-yyyy")
@@ -1346,8 +1346,8 @@ Partial Public Class ChallanRepModule
         ' This closing block runs both after a load and after the abort branch. Both flags end
         ' True and the bar is hidden. DoEvents processes pending window messages, so the list and
         ' the hidden bar repaint before returning.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -38,8 +38,8 @@ Partial Public Class ChallanRepModule
         ' report instead of rebuilding it. It sets the abort flag that the row loop checks and
         ' hides the progress bar.
         If RefreshReport.Checked And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -215,7 +215,7 @@ Partial Public Class ChallanRepModule
             End If
             Lbl_Header4.Text = "Unit : " & ReportFilters.Item(9) & ""
 
-            If AppState.Comp_CompanyDateType = CompDateType_FinancialDateType Then
+            If AppGlobals.Comp_CompanyDateType = CompDateType_FinancialDateType Then
                 Lbl_Header5.Text = "From : " & Format_Date_DateType(CDate(ReportFilters.Item(13))) & " To : " & Format_Date_DateType(CDate(ReportFilters.Item(14)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(13)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(14)), "dd-MM-yyyy")
@@ -321,7 +321,7 @@ Partial Public Class ChallanRepModule
 
             ' The item filter is on mastercode1, the same code the ItemName subquery resolves.
             If ReportFilters.Item(7) = "ONE" Then SqlStr = SqlStr & " and mastercode1 = " & MasterSrv.MasterName2Code(ReportFilters.Item(9), 6, 0) & ""
-            If ReportFilters.Item(7) = "SELECTED" Then SqlStr = SqlStr & " and mastercode1 in ( " & AppState.TempSelectedItem & ") "
+            If ReportFilters.Item(7) = "SELECTED" Then SqlStr = SqlStr & " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             If ReportFilters.Item(7) = "CATEGORY" Then SqlStr = SqlStr & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(8), 121, 0) & "))"
 
             If ReportFilters.Item(1) = "ALL" Then SqlStr = SqlStr & ""
@@ -331,7 +331,7 @@ Partial Public Class ChallanRepModule
                 SqlStr = SqlStr & " and mastercode3 in (select code from master1 where mastertype=11 and parentgrp in (" & GetLedgerGrpCdStr(ReportFilters.Item(2), False) & "-1))"
             End If
             If ReportFilters.Item(1) = "ONE" Then SqlStr = SqlStr & " and mastercode3 = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 11, 0) & ""
-            If ReportFilters.Item(1) = "SELECTED" Then SqlStr = SqlStr & " and mastercode3 in (" & AppState.TempSelectedAccount & ")"
+            If ReportFilters.Item(1) = "SELECTED" Then SqlStr = SqlStr & " and mastercode3 in (" & AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(1) = "CATEGORY" Then SqlStr = SqlStr & " and mastercode3 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
 
             If ReportFilters.Item(4) = "ALL" Then
@@ -344,7 +344,7 @@ Partial Public Class ChallanRepModule
                 SqlStr = SqlStr & " and mastercode2 = " & MasterSrv.MasterName2Code(ReportFilters.Item(6), 11, 0) & ""
             End If
             If ReportFilters.Item(4) = "SELECTED" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & AppState.TempSelectedAccount & ")"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(4) = "CATEGORY" Then
                 SqlStr = SqlStr & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(ReportFilters.Item(5), 101, 0) & "))"
@@ -382,7 +382,7 @@ Partial Public Class ChallanRepModule
             Do While Not RecordSet.EOF
                 ' This is checked once per row, so a stop request leaves the rows added so far in
                 ' the list. If reportAbort is already True on entry, no rows are added at all.
-                If AppState.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
 
                 ' rcnt starts at 1, so the first row already shows progress. For example, row 3 of
                 ' 150 gives 3 / 150 * 100 = 2, and the last row gives 100.
@@ -403,7 +403,7 @@ Partial Public Class ChallanRepModule
                 If recadd = True Then
                     ' This uses the same date rule as the From/To header, so row dates and the
                     ' header range are formatted alike.
-                    If AppState.Comp_CompanyDateType = CompDateType_FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CompDateType_FinancialDateType Then
                         LineValue(RECIndex) = Format_Date_DateType(CDate(RecordSet.Fields("dated").Value))
                     Else
                         LineValue(RECIndex) = Format(RecordSet.Fields("dated").Value, "dd-MM-yyyy")
@@ -670,8 +670,8 @@ Partial Public Class ChallanRepModule
         ' These lines run on both paths, whether the report was built or stopped. Either way the
         ' report is marked finished and the progress bar is hidden.
         MastList.EndUpdate()
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -16,8 +16,8 @@ Partial Public Class ChallanRepModule
         ' the flags and hides the bar. The row loop checks reportAbort on its next row.
         If RefreshReport.Checked = True And ReportReload = True Then
             ' With reportAbort True, the running row loop stops at its next row check.
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint at once, before control returns.
             Windows.Forms.Application.DoEvents()
@@ -238,7 +238,7 @@ Partial Public Class ChallanRepModule
                     ElseIf ReportFilters.Item(0) = "SELECTED" Then
                         ' TempSelectedAccount is placed inside in(...) unchanged, so it must
                         ' already hold a comma-separated list of party codes.
-                        Tsql1 = Tsql1 + " and partycode in (" & GlobalVar.TempSelectedAccount & ")"
+                        Tsql1 = Tsql1 + " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
                     End If
                     ' The text "--All Series--" must match exactly what the caller puts in
                     ' ReportFilters(3). Any other text is looked up as a series name.
@@ -271,7 +271,7 @@ Partial Public Class ChallanRepModule
                     Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3)
                     ' Dates follow the company's date type and otherwise use dd-MM-yyyy, the same
                     ' format the Date column uses.
-                    If GlobalVar.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         Lbl_Header5.Text = "From : " & AltDateString(CDate(ReportFilters.Item(4))) & " To : " & AltDateString(CDate(ReportFilters.Item(5)))
                     Else
                         Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -286,7 +286,7 @@ Partial Public Class ChallanRepModule
                         ' reportAbort is left True at the end of every call. It has to be False
                         ' again by the time this loop starts, or the loop stops before listing any
                         ' row.
-                        If GlobalVar.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             ' Exit While leaves the enclosing While over the parameterconfig rows,
                             ' not only this Do loop. An abort therefore also skips the remaining
                             ' configuration rows and the MoveNext on MainTableReci.
@@ -306,7 +306,7 @@ Partial Public Class ChallanRepModule
                         ' number and party. Later lines of the same voucher leave those three
                         ' cells blank and show only the item details and the figures.
                         If tmpctr <> MainTablemrn.Fields("vchcode").Value Then
-                            If GlobalVar.Comp_CompanyDateType = AltDateType Then
+                            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                                 ReportArray(0) = AltDateString(CDate(MainTablemrn.Fields("dated").Value))
                             Else
                                 ReportArray(0) = Format(MainTablemrn.Fields("dated").Value, "dd-MM-yyyy")
@@ -955,7 +955,7 @@ Partial Public Class ChallanRepModule
                 ElseIf ReportFilters.Item(0) = "ONE" Then
                     Tsql1 = Tsql1 + " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    Tsql1 = Tsql1 + " and partycode in (" & GlobalVar.TempSelectedAccount & ")"
+                    Tsql1 = Tsql1 + " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
                 If ReportFilters.Item(3) = "--All Series--" Then
                     Tsql1 = Tsql1 + ""
@@ -978,7 +978,7 @@ Partial Public Class ChallanRepModule
                     Lbl_Header2.Text = "Account Category : " & ReportFilters.Item(2)
                 End If
                 Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3)
-                If GlobalVar.Comp_CompanyDateType = AltDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     Lbl_Header5.Text = "From : " & AltDateString(CDate(ReportFilters.Item(4))) & " To : " & AltDateString(CDate(ReportFilters.Item(5)))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -990,7 +990,7 @@ Partial Public Class ChallanRepModule
                 Do While MainTablemrn.EOF = False
                     ' Here Exit Do leaves only the row loop. Nothing else remains to run before
                     ' the flags at the end are set.
-                    If GlobalVar.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     ' The bar reaches 100 on the last row. For example, with 80 rows the 20th row
@@ -1003,7 +1003,7 @@ Partial Public Class ChallanRepModule
                     ' Only the first line of each voucher carries the date, voucher number and
                     ' party. Later lines of the same vchcode leave them blank.
                     If tmpctr <> MainTablemrn.Fields("vchcode").Value Then
-                        If GlobalVar.Comp_CompanyDateType = AltDateType Then
+                        If AppGlobals.Comp_CompanyDateType = AltDateType Then
                             ReportArray(0) = AltDateString(CDate(MainTablemrn.Fields("dated").Value))
                         Else
                             ReportArray(0) = Format(MainTablemrn.Fields("dated").Value, "dd-MM-yyyy")
@@ -1262,8 +1262,8 @@ Partial Public Class ChallanRepModule
         MastList.EndUpdate()
         ' tmpentercnt and reportAbort are always left True and the bar hidden. A later load needs
         ' reportAbort False again before its row loop starts.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets the hidden bar and the updated list repaint before control returns to the
         ' caller.

@@ -6,8 +6,8 @@ Partial Public Class ChallanRepModule
         ' only the end-of-report state reset runs. Otherwise ReportReload is set, so a later call
         ' with refresh ticked takes this skip path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gReportState.tmpentercnt = True
-            gReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo EndReport
@@ -86,7 +86,7 @@ Partial Public Class ChallanRepModule
 
         MastList.BeginUpdate()
         While rsTmp.EOF = False
-            If gReportState.reportAbort = True Then GoTo EndReport
+            If AppGlobals.reportAbort = True Then GoTo EndReport
             ' reportIndex starts at 1, so with 4 rows the bar shows 25, 50, 75 and 100.
             PrgressBar.Value = (reportIndex / rsTmp.RecordCount) * 100
             reportIndex = reportIndex + 1
@@ -162,8 +162,8 @@ EndReport:
         If rsTmp IsNot Nothing AndAlso rsTmp.State <> ADODB.ObjectStateEnum.adStateClosed Then rsTmp.Close()
         If rsfTemp IsNot Nothing AndAlso rsfTemp.State <> ADODB.ObjectStateEnum.adStateClosed Then rsfTemp.Close()
         MastList.EndUpdate()
-        gReportState.tmpentercnt = True
-        gReportState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -18,8 +18,8 @@ Partial Public Class ChallanRepModule
 
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo funcExit
@@ -41,7 +41,7 @@ Partial Public Class ChallanRepModule
         MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
 
         If ReportFilters(7) = "Y" Then
-            If GlobalVars.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("TIN No.", 100, HorizontalAlignment.Left)
@@ -93,7 +93,7 @@ Partial Public Class ChallanRepModule
             Sql = Sql & ")"
         ElseIf ReportFilters(0) = "SELECTED" Then
             Sql = Sql & " and vchcode in (select vchcode from tran1 where vchtype=11 and  v1 in (" & _
-                GlobalVars.TempSelectedAccount & ")"
+                AppGlobals.TempSelectedAccount & ")"
             Sql = Sql & ")"
 
         ElseIf ReportFilters(0) = "CATEGORY" Then
@@ -127,7 +127,7 @@ Partial Public Class ChallanRepModule
         End If
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-        If GlobalVars.Comp_CompanyDateType = EnglishDate Then
+        If AppGlobals.Comp_CompanyDateType = EnglishDate Then
             Lbl_Header5.Text = "From : " & ConvertDateTime(CDate(ReportFilters(4))) & " To : " & ConvertDateTime(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -138,7 +138,7 @@ Partial Public Class ChallanRepModule
         rsLoadChallanRep = QueryExecutor.RunSqlQueryReturn(Sql, 1)
         TempRecordCnt = 1
         While rsLoadChallanRep.EOF = False
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
             PrgressBar.Value = CInt((TempRecordCnt / rsLoadChallanRep.RecordCount) * 100)
@@ -148,7 +148,7 @@ Partial Public Class ChallanRepModule
                 MasterData(gg) = ""
             Next
 
-            If GlobalVars.Comp_CompanyDateType = EnglishDate Then
+            If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                 MasterData(0) = ConvertDateTime(CDate(rsLoadChallanRep("dated").Value))
             Else
                 MasterData(0) = Format(rsLoadChallanRep("dated").Value, "dd-MM-yyyy")
@@ -217,8 +217,8 @@ Partial Public Class ChallanRepModule
 
 funcExit:
         MastList.EndUpdate()
-        GlobalVars.reportAbort = True
-        GlobalVars.tmpentercnt = True
+        AppGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -6,7 +6,7 @@ Partial Public Class ChallanRepModule
         Dim tmpCnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else : ReportReload = True
         LableHading.Text = "NRGP Summary (Issue)"
         MastList.Items.Clear()
@@ -46,7 +46,7 @@ Partial Public Class ChallanRepModule
             qsql = qsql & " and vchcode in (select vchcode from tran1 where vchtype = 4 "
             qsql = qsql & ")"
         ElseIf ReportFilters(0) = "GROUP" Then : qsql = qsql & " and vchcode in (select vchcode from tran1 where vchtype = 4 and  v1 in (" & guiReportGrpListStr(ReportFilters(2), False) & "-1)" : qsql = qsql & ")"
-        ElseIf ReportFilters(0) = "SELECTED" Then : qsql = qsql & " and vchcode in (select vchcode from tran1 where vchtype = 4 and  v1 in (" & GlobalVars.TempSelectedAccount & ")" : qsql = qsql & ")"
+        ElseIf ReportFilters(0) = "SELECTED" Then : qsql = qsql & " and vchcode in (select vchcode from tran1 where vchtype = 4 and  v1 in (" & AppGlobals.TempSelectedAccount & ")" : qsql = qsql & ")"
         ElseIf ReportFilters(0) = "CATEGORY" Then : qsql = qsql & " and vchcode in (select vchcode from tran1 where vchtype = 4 and  v1 in (select mastercode from mastercategory where catecode=" & mastg.MasterName2Code(ReportFilters(2), 101, 0) & " )" : qsql = qsql & ")"
         End If
         If ReportFilters(3) = "--All Series--" Then : qsql = qsql & ""
@@ -68,7 +68,7 @@ Partial Public Class ChallanRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then : Lbl_Header2.Text = "Account Name   : Selected"
         ElseIf ReportFilters(0) = "CATEGORY" Then : Lbl_Header2.Text = "Account Category : " & ReportFilters(2)
         End If : Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-        If GlobalVars.Comp_CompanyDateType = CmpFy Then : Lbl_Header5.Text = "From : " & FormatDateWRTComp(ReportFilters(4)) & " To : " & FormatDateWRTComp(ReportFilters(5))
+        If AppGlobals.Comp_CompanyDateType = CmpFy Then : Lbl_Header5.Text = "From : " & FormatDateWRTComp(ReportFilters(4)) & " To : " & FormatDateWRTComp(ReportFilters(5))
         Else : Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
         End If
         Dim bal As Double = 0
@@ -77,7 +77,7 @@ Partial Public Class ChallanRepModule
         Dim lst As ListViewItem
         tmpCnt = 1
         Do While Not RecsMast.EOF
-            If GlobalVars.reportAbort = True Then : Exit Do : End If
+            If AppGlobals.reportAbort = True Then : Exit Do : End If
             PrgressBar.Value = (tmpCnt / RecsMast.RecordCount) * 100 : tmpCnt = tmpCnt + 1
             For m As Object = 0 To MastList.Columns.Count - 1 : ReportFooter(m) = "" : Next
             k = 0
@@ -116,6 +116,6 @@ Partial Public Class ChallanRepModule
         RecsMast.Close()
         End If
 
-        GlobalVars.reportAbort = True : GlobalVars.tmpentercnt = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.reportAbort = True : AppGlobals.tmpentercnt = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 End Class

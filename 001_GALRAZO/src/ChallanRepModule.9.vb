@@ -12,8 +12,8 @@ Partial Public Class ChallanRepModule
         ' raises the abort flags and jumps to the shared tail. The running loop sees reportAbort
         ' on its next row and stops. Otherwise the load is marked as started.
         If RefreshReport.Checked = True And ReportReload = True Then
-            RptState.tmpentercnt = True
-            RptState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo 10
@@ -137,7 +137,7 @@ Partial Public Class ChallanRepModule
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedAccount is inserted as is, so it must already be a comma-separated list
             ' of party codes.
-            SqlQry = SqlQry & " and partycode in (" + RptState.TempSelectedAccount + ")"
+            SqlQry = SqlQry & " and partycode in (" + AppGlobals.TempSelectedAccount + ")"
         End If
         If (ReportFilters.Item(3) = "--All Series--") Then
             SqlQry = SqlQry + ""
@@ -166,7 +166,7 @@ Partial Public Class ChallanRepModule
         Lbl_Header4.Text = "Series Name : " & (ReportFilters.Item(3))
         Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
         Do While MRec.EOF = False
-            If RptState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo 10
             End If
             ' CntRec starts at 1, so row 5 of 20 shows 25 and the last row shows 100.
@@ -319,8 +319,8 @@ Partial Public Class ChallanRepModule
         Throw_Total_Footer = FooterCol(MastList, Throw_Total_Footer)
 10:     MastList.EndUpdate()
         If Not MRec Is Nothing AndAlso MRec.State = ObjectStateEnum.adStateOpen Then MRec.Close()
-        RptState.tmpentercnt = True
-        RptState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -13,8 +13,8 @@ Partial Public Class ChallanRepModule
         ' With Refresh checked, a call after a load has started only raises the abort flags and
         ' hides the progress bar. The row loop below checks reportAbort and stops.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -62,8 +62,8 @@ Partial Public Class ChallanRepModule
         ' The same guard is repeated here, so a direct call to this method also honours a running
         ' refresh.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -164,7 +164,7 @@ Partial Public Class ChallanRepModule
 
             Lbl_Header2.Text = "Series Name : " & ReportFilters(0)
 
-            If GlobalVars.Comp_CompanyDateType = gcdateformatUK Then
+            If AppGlobals.Comp_CompanyDateType = gcdateformatUK Then
                 Lbl_Header3.Text = "From : " & FormatDateUK(CDate(ReportFilters(1))) & " To : " & FormatDateUK(CDate(ReportFilters(2)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -229,7 +229,7 @@ Partial Public Class ChallanRepModule
             ElseIf ReportFilters(3) = "SELECTED" Then
                 ' TempSelectedMC must be a non-empty comma list; an empty one produces "in ()",
                 ' which is invalid SQL.
-                Query = Query & " where  v.mastercode2 in (" & GlobalVars.TempSelectedMC & ")"
+                Query = Query & " where  v.mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
             If ReportFilters(3) = "ALL" Then
@@ -240,7 +240,7 @@ Partial Public Class ChallanRepModule
                 ElseIf ReportFilters(6) = "ALL" Then
                     Query = Query & ""
                 ElseIf ReportFilters(6) = "SELECTED" Then
-                    Query = Query & " where v.target in (" & GlobalVars.TempSelectedItem & ") "
+                    Query = Query & " where v.target in (" & AppGlobals.TempSelectedItem & ") "
                 End If
             Else
                 If ReportFilters(6) = "ONE" Then
@@ -250,7 +250,7 @@ Partial Public Class ChallanRepModule
                 ElseIf ReportFilters(6) = "ALL" Then
                     Query = Query & ""
                 ElseIf ReportFilters(6) = "SELECTED" Then
-                    Query = Query & " and v.target in (" & GlobalVars.TempSelectedItem & ") "
+                    Query = Query & " and v.target in (" & AppGlobals.TempSelectedItem & ") "
                 End If
             End If
 
@@ -271,7 +271,7 @@ Partial Public Class ChallanRepModule
             While rsCompany.EOF = False
                 ' An abort stops before the current row is added, so the footer totals cover only
                 ' the rows already shown.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 Else
 
@@ -363,8 +363,8 @@ Partial Public Class ChallanRepModule
         ' This runs after both a full load and a refresh abort. reportAbort is never cleared in
         ' this method, so the row loop of a later run exits at its first row while the flag stays
         ' True.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
         Exit Sub
@@ -394,7 +394,7 @@ Partial Public Class ChallanRepModule
                 Case "GROUP"
                     Sql = Sql & " AND " & Side(0) & " IN (SELECT Code FROM Master1 WHERE ParentGrp IN (" & CreateGroupString(ReportFilters(Side(1) + 1)) & "-1))"
                 Case "SELECTED"
-                    Sql = Sql & " AND " & Side(0) & " IN (" & If(Side(1) = 3, GlobalVars.TempSelectedMC, GlobalVars.TempSelectedItem) & ")"
+                    Sql = Sql & " AND " & Side(0) & " IN (" & If(Side(1) = 3, AppGlobals.TempSelectedMC, AppGlobals.TempSelectedItem) & ")"
             End Select
         Next
         Sql = Sql & " ORDER BY t.Dated, t.VchCode, t.SrNo"
@@ -417,7 +417,7 @@ Partial Public Class ChallanRepModule
 
         Dim Rs As ADODB.Recordset = AccountingVoucherUDT.RunParamQuery(Sql, Values.ToArray())
         Dim Cells(7) As String
-        Do Until Rs.EOF Or GlobalVars.reportAbort
+        Do Until Rs.EOF Or AppGlobals.reportAbort
             Cells(0) = FormatCompanyDate(Rs.Fields("Dated").Value) : Cells(1) = Trim(Rs.Fields("VchNo").Value & "")
             Cells(2) = Rs.Fields("SourceMC").Value & "" : Cells(3) = Rs.Fields("TargetMC").Value & "" : Cells(4) = Rs.Fields("IName").Value & ""
             Cells(5) = FormatAmount(-Val("" & Rs.Fields("Qty").Value), 2) : Cells(6) = Rs.Fields("MUnit").Value & "" : Cells(7) = FormatAmount(Val("" & Rs.Fields("Amt").Value), 2)
@@ -426,8 +426,8 @@ Partial Public Class ChallanRepModule
             MastList.Items.Add(New ListViewItem(Cells) With {.Tag = Rs.Fields("VchCode").Value})
             Rs.MoveNext()
         Loop
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
     End Sub
 

@@ -99,8 +99,8 @@ Partial Public Class CompanyInfo
     ''' </summary>
     Public Function SetPrintFormatCode(ByRef mastercode As Long, ByRef srno As Long)
         On Error Resume Next
-        Database.glPrintCopyNoCode = srno
-        Database.glPrintMasterCode = mastercode
+        DatabaseHandles.glPrintCopyNoCode = srno
+        DatabaseHandles.glPrintMasterCode = mastercode
     End Function
 
     Public Function ActiveMasterSYSDatabase(ByRef CurrentDBPath As String) As Boolean
@@ -109,9 +109,9 @@ Partial Public Class CompanyInfo
 
         ' State 1 means open. ADO will not take a new ConnectionString while the connection is
         ' open, so it must be closed first.
-        If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
-        Database.CompanyConnection.ConnectionString = CurrentDBPath
-        Database.CompanyConnection.Open()
+        If DatabaseHandles.CompanyConnection.State = 1 Then DatabaseHandles.CompanyConnection.Close()
+        DatabaseHandles.CompanyConnection.ConnectionString = CurrentDBPath
+        DatabaseHandles.CompanyConnection.Open()
         ActiveMasterSYSDatabase = True
         Exit Function
 Err_Active:
@@ -123,12 +123,12 @@ Err_Active:
     ''' </summary>
     Public Function CurrentPrintCopyNumber(Optional ByRef CopyNumber As Integer = 0) As Integer
         CurrentPrintCopyNumber = CopyNumber
-        Database.glPrintCopyNoCode = CopyNumber
+        DatabaseHandles.glPrintCopyNoCode = CopyNumber
     End Function
 
     Public Function CurrentPageNumber(Optional ByRef PageNumber As Integer = 0) As Integer
         CurrentPageNumber = PageNumber
-        Database.giclassPageNo = PageNumber
+        DatabaseHandles.giclassPageNo = PageNumber
     End Function
 
     ''' <summary>
@@ -137,12 +137,12 @@ Err_Active:
     ''' </summary>
     Public Function CurrentPrintPageNumber(ByRef PageNumber As String) As Integer
         CurrentPrintPageNumber = PageNumber
-        Database.CurrentPage = PageNumber
+        DatabaseHandles.CurrentPage = PageNumber
     End Function
     Public Function PrintTotalPagestoPrint(ByRef PageNumber As String) As Integer
         PrintTotalPagestoPrint = PageNumber
         'Total No. Pages To Print
-        Database.TotalPages = PageNumber
+        DatabaseHandles.TotalPages = PageNumber
     End Function
 
     ''' <summary>
@@ -163,47 +163,47 @@ Err_Active:
         myRegKey = New Guid("00000514-0000-0010-8000-00AA006D2EA4")
         ' Each call replaces both connection objects with new ones, so the State checks below test
         ' the new objects.
-        Database.CompanyConnection = New ADODB.Connection
+        DatabaseHandles.CompanyConnection = New ADODB.Connection
         myRegKey = New Guid("00000514-0000-0010-8000-00AA006D2EA4")
-        Database.Connection2 = New ADODB.Connection
+        DatabaseHandles.Connection2 = New ADODB.Connection
 
-        If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
-        If Database.Connection2.State = 1 Then Database.Connection2.Close()
+        If DatabaseHandles.CompanyConnection.State = 1 Then DatabaseHandles.CompanyConnection.Close()
+        If DatabaseHandles.Connection2.State = 1 Then DatabaseHandles.Connection2.Close()
 
-        Database.ActiveModel = KPModel
+        DatabaseHandles.ActiveModel = KPModel
 
         ' If the key is missing, GetValue returns Nothing and CStr gives "", which takes the
         ' non-Acc_Model branches below. KPModel is stored above but does not choose the branch.
         myRegModel = CStr(Registry.GetValue("HKEY_CURRENT_USER\DollarERP\", "StringModel", vbNullString))
 
         Call FormatDatabaseOpenString(CurrentDBPath)
-        Database.CompanyConnection.ConnectionString = CurrentDBPath
-        Call FormatDatabaseOpenString(Database.CompanyConnection.ConnectionString)
+        DatabaseHandles.CompanyConnection.ConnectionString = CurrentDBPath
+        Call FormatDatabaseOpenString(DatabaseHandles.CompanyConnection.ConnectionString)
         ' ADO counts this timeout in seconds.
-        Database.CompanyConnection.ConnectionTimeout = 100000
-        Database.CompanyConnection.Open()
+        DatabaseHandles.CompanyConnection.ConnectionTimeout = 100000
+        DatabaseHandles.CompanyConnection.Open()
 
         Call FormatDatabaseOpenString(CurrentDBFYPath)
-        Database.Connection2.ConnectionString = CurrentDBFYPath
-        Call FormatDatabaseOpenString(Database.Connection2.ConnectionString)
-        Database.Connection2.ConnectionTimeout = 100000
-        Database.Connection2.Open()
+        DatabaseHandles.Connection2.ConnectionString = CurrentDBFYPath
+        Call FormatDatabaseOpenString(DatabaseHandles.Connection2.ConnectionString)
+        DatabaseHandles.Connection2.ConnectionTimeout = 100000
+        DatabaseHandles.Connection2.Open()
 
         ' Under Acc_Model, cnxx reuses the financial-year connection string through OleDb.
         If myRegModel = "Acc_Model" Then
             ConX = New OleDb.OleDbConnection
-            Database.cnxx = ConX
-            If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
-            Database.cnxx.ConnectionString = Database.Connection2.ConnectionString
-            Database.cnxx.Open()
+            DatabaseHandles.cnxx = ConX
+            If DatabaseHandles.cnxx.State = ConnectionState.Open Then DatabaseHandles.cnxx.Close()
+            DatabaseHandles.cnxx.ConnectionString = DatabaseHandles.Connection2.ConnectionString
+            DatabaseHandles.cnxx.Open()
         Else
             ' With an empty IDMSql, cnxx is neither replaced nor opened.
             If IDMSql <> "" Then
                 ConXA = New System.Data.SqlClient.SqlConnection
-                Database.cnxx = ConXA
-                If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
-                Database.cnxx.ConnectionString = IDMSql
-                Database.cnxx.Open()
+                DatabaseHandles.cnxx = ConXA
+                If DatabaseHandles.cnxx.State = ConnectionState.Open Then DatabaseHandles.cnxx.Close()
+                DatabaseHandles.cnxx.ConnectionString = IDMSql
+                DatabaseHandles.cnxx.Open()
             End If
         End If
 
@@ -211,18 +211,18 @@ Err_Active:
             ' The path must end in a 4-digit year followed by 4 more characters. For example,
             ' "...2023.mdb" gives "2023" and then "23"+1, which yields "2023-24". Non-numeric text
             ' raises and goes to ConnectErr.
-            Database.gstrFYEAR = Left(Right(CurrentDBFYPath, 8), 4) & "-" & CStr(Right(Left(Right(CurrentDBFYPath, 8), 4), 2) + 1)
+            DatabaseHandles.gstrFYEAR = Left(Right(CurrentDBFYPath, 8), 4) & "-" & CStr(Right(Left(Right(CurrentDBFYPath, 8), 4), 2) + 1)
         Else
             ' The path must end in the year itself. For example, "...2023" gives "2023-" plus
             ' Val("23")+1, which yields "2023-24".
-            Database.gstrFYEAR = Right(CurrentDBFYPath, 4) & "-" & Val(Right(CurrentDBFYPath, 2)) + 1
+            DatabaseHandles.gstrFYEAR = Right(CurrentDBFYPath, 4) & "-" & Val(Right(CurrentDBFYPath, 2)) + 1
         End If
 
-        Call FormatDatabaseOpenString(Database.gstrFYEAR)
-        Database.Recordset2.CursorLocation = CursorLocationEnum.adUseClient
-        Database.rsCompInfo.CursorLocation = CursorLocationEnum.adUseClient
-        Database.rsSysRptHeading.CursorLocation = CursorLocationEnum.adUseClient
-        Database.rsSysFYCompInfo.CursorLocation = CursorLocationEnum.adUseClient
+        Call FormatDatabaseOpenString(DatabaseHandles.gstrFYEAR)
+        DatabaseHandles.Recordset2.CursorLocation = CursorLocationEnum.adUseClient
+        DatabaseHandles.rsCompInfo.CursorLocation = CursorLocationEnum.adUseClient
+        DatabaseHandles.rsSysRptHeading.CursorLocation = CursorLocationEnum.adUseClient
+        DatabaseHandles.rsSysFYCompInfo.CursorLocation = CursorLocationEnum.adUseClient
         Call FormatDatabaseOpenString("Done")
         AppGlobals.LoadCompanySettings()
         ActiveDatase = True
@@ -236,8 +236,8 @@ ConnectErr:
     ''' Only records the two paths. It opens nothing and never sets its result, so it returns False.
     ''' </summary>
     Public Function Sql_ConnectionString(ByRef CurrentDBPath As String, ByRef CurrentDBFYPath As String, Optional ByRef KPModel As String = "Acc_Model") As Boolean
-        Database.gstrCurrentDBPath = CurrentDBPath
-        Database.gstrCurrentDBFYPath = CurrentDBFYPath
+        DatabaseHandles.gstrCurrentDBPath = CurrentDBPath
+        DatabaseHandles.gstrCurrentDBFYPath = CurrentDBFYPath
     End Function
 
     ''' <summary>
@@ -247,9 +247,9 @@ ConnectErr:
     ''' its default.
     ''' </summary>
     Public Function LoadCompanyInfo(ByVal Branch As String) As udtCompanyInfo
-        Dim rs As ADODB.Recordset = Database.rsCompInfo
+        Dim rs As ADODB.Recordset = DatabaseHandles.rsCompInfo
         If rs.State = 1 Then rs.Close()
-        rs.Open("SELECT * FROM CompanyInfo", Database.CompanyConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
+        rs.Open("SELECT * FROM CompanyInfo", DatabaseHandles.CompanyConnection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             With LoadCompanyInfo
                 .Name = rs.Fields("Name").Value & ""
@@ -312,11 +312,11 @@ ConnectErr:
 
         ' The connections are closed in this order. The first failure jumps to Err_Active, which
         ' leaves the later ones untouched and returns False.
-        If Database.CompanyConnection.State = 1 Then Database.CompanyConnection.Close()
-        If Database.Connection2.State = 1 Then Database.Connection2.Close()
-        If Database.cnSysSqlFYMasterV21.State = 1 Then Database.cnSysSqlFYMasterV21.Close()
-        If Database.cnSysSql_GenSysMasterV21.State = 1 Then Database.cnSysSql_GenSysMasterV21.Close()
-        If Database.cnxx.State = ConnectionState.Open Then Database.cnxx.Close()
+        If DatabaseHandles.CompanyConnection.State = 1 Then DatabaseHandles.CompanyConnection.Close()
+        If DatabaseHandles.Connection2.State = 1 Then DatabaseHandles.Connection2.Close()
+        If DatabaseHandles.cnSysSqlFYMasterV21.State = 1 Then DatabaseHandles.cnSysSqlFYMasterV21.Close()
+        If DatabaseHandles.cnSysSql_GenSysMasterV21.State = 1 Then DatabaseHandles.cnSysSql_GenSysMasterV21.Close()
+        If DatabaseHandles.cnxx.State = ConnectionState.Open Then DatabaseHandles.cnxx.Close()
 
         DeActiveDatase = True
         Exit Function
@@ -328,7 +328,7 @@ Err_Active:
         On Error GoTo Err_Active
         DeActiveTempDatase = False
 
-        If Database.cnSysSql_GenSysMasterV21.State = 1 Then Database.cnSysSql_GenSysMasterV21.Close()
+        If DatabaseHandles.cnSysSql_GenSysMasterV21.State = 1 Then DatabaseHandles.cnSysSql_GenSysMasterV21.Close()
 
         DeActiveTempDatase = True
         Exit Function
@@ -340,7 +340,7 @@ Err_Active:
         On Error GoTo Err_Active
         DeActiveTemLicence = False
 
-        If Database.cnSysGenLic_SqlMasterV21.State = 1 Then Database.cnSysGenLic_SqlMasterV21.Close()
+        If DatabaseHandles.cnSysGenLic_SqlMasterV21.State = 1 Then DatabaseHandles.cnSysGenLic_SqlMasterV21.Close()
 
         DeActiveTemLicence = True
         Exit Function

@@ -71,25 +71,25 @@ Partial Public Class CreateCompDB
             objAdoxCatalogCompany.ActiveConnection.Close()
             objAdoxCatalogCompany = Nothing
 
-            If Database.Connection2 IsNot Nothing AndAlso Database.Connection2.State = ADODB.ObjectStateEnum.adStateOpen Then
-                Database.Connection2.Close()
+            If DatabaseHandles.Connection2 IsNot Nothing AndAlso DatabaseHandles.Connection2.State = ADODB.ObjectStateEnum.adStateOpen Then
+                DatabaseHandles.Connection2.Close()
             End If
-            Database.Connection2 = New ADODB.Connection
+            DatabaseHandles.Connection2 = New ADODB.Connection
             ' ADODB only accepts a new ConnectionString on a closed connection.
-            If Database.CompanyConnection.State = ADODB.ObjectStateEnum.adStateOpen Then
-                Database.CompanyConnection.Close()
+            If DatabaseHandles.CompanyConnection.State = ADODB.ObjectStateEnum.adStateOpen Then
+                DatabaseHandles.CompanyConnection.Close()
             End If
-            With Database.CompanyConnection
+            With DatabaseHandles.CompanyConnection
                 .ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;" & _
                                "Data source = " & RegKey & "\" & _companyFolderName & "\db.dds"
                 .Open()
             End With
-            Database.AdoDBPath = RegKey & "\" & _companyFolderName & "\db" & Mid(StartFYear, Len(StartFYear) - 3) & ".dds"
+            DatabaseHandles.AdoDBPath = RegKey & "\" & _companyFolderName & "\db" & Mid(StartFYear, Len(StartFYear) - 3) & ".dds"
 
-            If Database.Connection2.State = ADODB.ObjectStateEnum.adStateOpen Then
-                Database.Connection2.Close()
+            If DatabaseHandles.Connection2.State = ADODB.ObjectStateEnum.adStateOpen Then
+                DatabaseHandles.Connection2.Close()
             End If
-            With Database.Connection2
+            With DatabaseHandles.Connection2
                 .ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;" & _
                 "Data source = " & RegKey & "\" & _companyFolderName & "\db" & Mid(StartFYear, Len(StartFYear) - 3) & ".dds"
                 .Open()
@@ -110,11 +110,11 @@ Partial Public Class CreateCompDB
         ' 0 runs the query on the company db.dds and 1 on the fiscal-year file. Any other value
         ' runs nothing.
         If DbType = 0 Then
-            Database.CompanyConnection.Execute(query)
+            DatabaseHandles.CompanyConnection.Execute(query)
         End If
 
         If DbType = 1 Then
-            Database.Connection2.Execute(query)
+            DatabaseHandles.Connection2.Execute(query)
         End If
     End Sub
 
@@ -122,13 +122,13 @@ Partial Public Class CreateCompDB
 
         ' Jet needs a date literal inside # delimiters. The Sql variant passes the same date as a
         ' quoted string.
-        Database.CompanyConnection.Execute("INSERT INTO  Nepalidate ([NepaliDate],[RomanDate],[NepaliDay],[NepaliMonth],[NepaliYear],[NepaliDaysInMonth]) VALUES ('2071-09-17',#01-Jan-2015#,17,9,2071,30)")
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO  Nepalidate ([NepaliDate],[RomanDate],[NepaliDay],[NepaliMonth],[NepaliYear],[NepaliDaysInMonth]) VALUES ('2071-09-17',#01-Jan-2015#,17,9,2071,30)")
 
     End Sub
 
     Public Sub NepalidateSql()
 
-        Database.CompanyConnection.Execute("INSERT INTO  Nepalidate ([NepaliDate],[RomanDate],[NepaliDay],[NepaliMonth],[NepaliYear],[NepaliDaysInMonth]) VALUES ('2071-09-17','01-Jan-2015',17,9,2071,30)")
+        DatabaseHandles.CompanyConnection.Execute("INSERT INTO  Nepalidate ([NepaliDate],[RomanDate],[NepaliDay],[NepaliMonth],[NepaliYear],[NepaliDaysInMonth]) VALUES ('2071-09-17','01-Jan-2015',17,9,2071,30)")
 
     End Sub
 

@@ -19,7 +19,7 @@ Partial Public Class CreateCompDB
         strSqlQuery = ""
         ' ActiveModel is set before any statement runs. A statement placed above this line would
         ' run while ActiveModel still held its earlier value.
-        Database.ActiveModel = Model
+        DatabaseHandles.ActiveModel = Model
 
         ' FYBegin, BooksFrom and BackupDate have no default and are NULL until written. CurrChar
         ' holds one character and CurrSymbol five. A bit True is stored as -1 on the file model
@@ -177,10 +177,10 @@ Partial Public Class CreateCompDB
             ExecuteOnConnection(strSqlQuery, 1)
         End If
 
-        ' This statement runs through AppContext.QueryExecutor2 rather than ExecuteOnConnection,
+        ' This statement runs through AppGlobals.QueryExecutor2 rather than ExecuteOnConnection,
         ' so whatever ExecuteOnConnection does around a statement does not apply here.
         ' TB_CustomColumns declares no defaults, so omitted columns are NULL.
-        AppContext.QueryExecutor2.RunSqlQueryExecute("  Create Table TB_CustomColumns ([RepID] Varchar(40),[FormatName] Varchar(40),[C1] Varchar(40),[C2] Varchar(40),[C3] Varchar(40),[C4] Varchar(40),[C5] Varchar(40),[D1] Float,[D2] Float,[D3] Float,[D4] Float,[D5] Float,[D6] Float,[D7] Float,[D8] Float,[D9] Float,[D10] Float  )", 1, 0, "", False, False)
+        AppGlobals.QueryExecutor2.RunSqlQueryExecute("  Create Table TB_CustomColumns ([RepID] Varchar(40),[FormatName] Varchar(40),[C1] Varchar(40),[C2] Varchar(40),[C3] Varchar(40),[C4] Varchar(40),[C5] Varchar(40),[D1] Float,[D2] Float,[D3] Float,[D4] Float,[D5] Float,[D6] Float,[D7] Float,[D8] Float,[D9] Float,[D10] Float  )", 1, 0, "", False, False)
 
         If Model = Nothing Or Model = "Acc_Model" Then
             strSqlQuery = "CREATE TABLE MasterSecondLang (Mastercode float DEFAULT 0,MasterType float DEFAULT 0"
@@ -1169,11 +1169,11 @@ Partial Public Class CreateCompDB
         If Model = Nothing Or Model = "Acc_Model" Then
             ' On this branch AddInfo1 is MEMO with no default, so an omitted value is NULL. The
             ' other branch declares NVARCHAR(MAX) DEFAULT '', so an omitted value is ''.
-            AppContext.QueryExecutor2.RunSqlQueryExecute("CREATE TABLE Master3 ([code] float,[Name] varchar(50),[MasterType] float,[GrpName] varchar(50),[AddInfo] varchar(255),[AddInfo1] MEMO,[D1] float,[D2] float,[D3] Float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
+            AppGlobals.QueryExecutor2.RunSqlQueryExecute("CREATE TABLE Master3 ([code] float,[Name] varchar(50),[MasterType] float,[GrpName] varchar(50),[AddInfo] varchar(255),[AddInfo1] MEMO,[D1] float,[D2] float,[D3] Float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
         Else
             ' Master3 columns other than AddInfo1 have no defaults on either branch, so omitted
             ' values are NULL.
-            AppContext.QueryExecutor2.RunSqlQueryExecute("Create Table Master3([code] float,[Name] Varchar(50),[MasterType] float,[GrpName] Varchar(50),[AddInfo] Varchar(255),[AddInfo1] NVARCHAR(MAX) DEFAULT '',[D1] float,[D2] float,[D3] float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
+            AppGlobals.QueryExecutor2.RunSqlQueryExecute("Create Table Master3([code] float,[Name] Varchar(50),[MasterType] float,[GrpName] Varchar(50),[AddInfo] Varchar(255),[AddInfo1] NVARCHAR(MAX) DEFAULT '',[D1] float,[D2] float,[D3] float,[Type] float,[L1] varchar(250),[L2] varchar(250),[L3] varchar(250),[MU] varchar(50),[AU] varchar(50),[SU] varchar(50))", 1, 0, "", False, False)
         End If
 
         ' UserName is float here, a code, unlike the varchar UserName of UserLog and Tran1.
@@ -1503,17 +1503,17 @@ Partial Public Class CreateCompDB
         ' Connection2.Execute directly instead of ExecuteOnConnection. If Execute raises an error,
         ' nothing here catches it. CreateSchema then stops, and every table after this point is
         ' never created, including Tran2, the GST summaries and the TB ledgers.
-        Database.Connection2.Execute("CREATE TABLE SchemeDetails([SrNo] float , MasterCode Float , GrdMasterCode Float ,[SchCondition] float ,[GrdValue] float,GrdToQty float,GrdResult varchar(20) DEFAULT '',GrdItemOther float,GrdDisEffect float,Status Bit DEFAULT 0,[StartDate] DateTime,[EndDate] DateTime,[StartTime] varchar(20) DEFAULT '',[EndTime] varchar(20) DEFAULT '',[T1] varchar(20) DEFAULT '',[T2] varchar(20) DEFAULT '',[T3] varchar(20) DEFAULT '',[T4] varchar(20) DEFAULT '',[T5] varchar(20) DEFAULT '',v1 float,v2 float,v3 float,v4 float,v5 float,v6 float,v7 float)")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE SchemeDetails([SrNo] float , MasterCode Float , GrdMasterCode Float ,[SchCondition] float ,[GrdValue] float,GrdToQty float,GrdResult varchar(20) DEFAULT '',GrdItemOther float,GrdDisEffect float,Status Bit DEFAULT 0,[StartDate] DateTime,[EndDate] DateTime,[StartTime] varchar(20) DEFAULT '',[EndTime] varchar(20) DEFAULT '',[T1] varchar(20) DEFAULT '',[T2] varchar(20) DEFAULT '',[T3] varchar(20) DEFAULT '',[T4] varchar(20) DEFAULT '',[T5] varchar(20) DEFAULT '',v1 float,v2 float,v3 float,v4 float,v5 float,v6 float,v7 float)")
 
-        Database.Connection2.Execute("CREATE TABLE VchQCItems([SrNo] float , ItemCode Float ,[MCCode] float ,[Vchcode] float,V1 float,V2 float,V3 float,V4 float,V5 float,V6 float,[V7] float,[V8] float,[V9] float ,[V10] float,[V11] float,[V12] float,[V13] float,[V14] float,[V15] float,[V16] float,[V17] float,[V18] float,[V19] float,[V20] float,[V21] float,[V22] float,[Narration1] varchar(100),[Narration2] varchar(100),[DesShort1] varchar(100),[DesShort2] varchar(100),[DesReject1] varchar(100),[DesReject2] varchar(100),[DesRework1] varchar(100),[DesRework2] varchar(100),[DesAccMat1] varchar(100),[DesAccMat2] varchar(100))")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE VchQCItems([SrNo] float , ItemCode Float ,[MCCode] float ,[Vchcode] float,V1 float,V2 float,V3 float,V4 float,V5 float,V6 float,[V7] float,[V8] float,[V9] float ,[V10] float,[V11] float,[V12] float,[V13] float,[V14] float,[V15] float,[V16] float,[V17] float,[V18] float,[V19] float,[V20] float,[V21] float,[V22] float,[Narration1] varchar(100),[Narration2] varchar(100),[DesShort1] varchar(100),[DesShort2] varchar(100),[DesReject1] varchar(100),[DesReject2] varchar(100),[DesRework1] varchar(100),[DesRework2] varchar(100),[DesAccMat1] varchar(100),[DesAccMat2] varchar(100))")
 
         ' Para1–Para5 are 100 wide with no default, so omitted values are NULL. Para6–Para12 are
         ' 50 wide and default to ''.
-        Database.Connection2.Execute("CREATE TABLE VchQCItems_Parameter([ItemSrno] float,[SrNo] float , ItemCode Float ,[MCCode] float ,[Vchcode] float,V1 float,V2 float,V3 float,V4 float,V5 float,V6 float,[V7] float,[V8] float,[V9] float ,[V10] float,[V11] float,[V12] float,[V13] float,[V14] float,[V15] float,[V16] float,[V17] float,[V18] float,[V19] float,[Para1] varchar(100),[Para2] varchar(100),[Para3] varchar(100),[Para4] varchar(100),[Para5] varchar(100),[Para6] varchar(50) DEFAULT '',[Para7] varchar(50) DEFAULT '',[Para8] varchar(50) DEFAULT '',[Para9] varchar(50) DEFAULT '',[Para10] varchar(50) DEFAULT '',[Para11] varchar(50) DEFAULT '',[Para12] varchar(50) DEFAULT '',[BCN] varchar(100))")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE VchQCItems_Parameter([ItemSrno] float,[SrNo] float , ItemCode Float ,[MCCode] float ,[Vchcode] float,V1 float,V2 float,V3 float,V4 float,V5 float,V6 float,[V7] float,[V8] float,[V9] float ,[V10] float,[V11] float,[V12] float,[V13] float,[V14] float,[V15] float,[V16] float,[V17] float,[V18] float,[V19] float,[Para1] varchar(100),[Para2] varchar(100),[Para3] varchar(100),[Para4] varchar(100),[Para5] varchar(100),[Para6] varchar(50) DEFAULT '',[Para7] varchar(50) DEFAULT '',[Para8] varchar(50) DEFAULT '',[Para9] varchar(50) DEFAULT '',[Para10] varchar(50) DEFAULT '',[Para11] varchar(50) DEFAULT '',[Para12] varchar(50) DEFAULT '',[BCN] varchar(100))")
 
-        Database.Connection2.Execute("CREATE TABLE ShortcutKeys ([DefaultKey] float,[NodeKey] varchar(150) DEFAULT '',[NodeType] varchar(150) DEFAULT '',[Menuinfo] varchar(150) DEFAULT '',[CharKey] varchar(5) DEFAULT '' ,[KeyCombination] varchar(30) DEFAULT '',[Altkey] Bit DEFAULT 0,[Ctrlkey] Bit DEFAULT 0,[Shiftkey] Bit DEFAULT 0 ,[Basis] varchar(80) DEFAULT '')")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE ShortcutKeys ([DefaultKey] float,[NodeKey] varchar(150) DEFAULT '',[NodeType] varchar(150) DEFAULT '',[Menuinfo] varchar(150) DEFAULT '',[CharKey] varchar(5) DEFAULT '' ,[KeyCombination] varchar(30) DEFAULT '',[Altkey] Bit DEFAULT 0,[Ctrlkey] Bit DEFAULT 0,[Shiftkey] Bit DEFAULT 0 ,[Basis] varchar(80) DEFAULT '')")
 
-        Database.Connection2.Execute("CREATE TABLE FavourtMenu ([NodeKey] varchar(150) DEFAULT '',[NodeType] varchar(150) DEFAULT '',[Menuinfo] varchar(150) DEFAULT '',[MenuCaption] varchar(150) DEFAULT ''  )")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE FavourtMenu ([NodeKey] varchar(150) DEFAULT '',[NodeType] varchar(150) DEFAULT '',[Menuinfo] varchar(150) DEFAULT '',[MenuCaption] varchar(150) DEFAULT ''  )")
 
         strSqlQuery = "CREATE TABLE Tran2 ([SeriesCode] float DEFAULT 0,[Dated] DateTime,[StkUpdateDated] DateTime,[ClrVch] Bit DEFAULT 0, [ClrDated] DateTime,[VchType] float DEFAULT 0,[vchcode] float DEFAULT 0,[TranType] float DEFAULT 0,[SrNo] float DEFAULT 0,[VchNo] varchar(20) DEFAULT '',[Mastercode1] float DEFAULT 0,[Mastercode2] float DEFAULT 0,Narration1 varchar(80) DEFAULT '' "
         ' Tran2 has 13 fixed columns, V1–V170, T1–T50 and the 9 columns appended below, for
@@ -1635,9 +1635,9 @@ Partial Public Class CreateCompDB
         strSqlQuery = "CREATE TABLE VchSchemeInfo ([SrNo] float ,[vchcode] float ,[ItemCode] Float,[SchemeApplied] Float,[MainQty] Float,[AltQty] Float,[SubQty] Float,[MainUnit] Float,[AltUnit] Float,[SubUnit] Float ,[ListPrice] Float , [V1] Float , [V2] Float , [V3] Float , [V4] Float , [V5] Float , [V6] Float , [V7] Float, [V8] Float , [V9] Float, [V10] Float)"
         ExecuteOnConnection(strSqlQuery, 1)
 
-        Database.Connection2.Execute("CREATE TABLE VchMachineDetails ([Vchcode] float ,[Dated] DateTime, [VchNo] varchar(20) DEFAULT '', [SrNo] float , MachineCode Float , OperatorCode Float , ReasonCode Float , ReasonYN Float,[StartDate] DateTime,[EndDate] DateTime,[StartTime] varchar(20) DEFAULT '',[EndTime] varchar(20) DEFAULT '',[IdleTime] varchar(20) DEFAULT '',[DownTime] varchar(20) DEFAULT '',[Remarks] varchar(100))")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE VchMachineDetails ([Vchcode] float ,[Dated] DateTime, [VchNo] varchar(20) DEFAULT '', [SrNo] float , MachineCode Float , OperatorCode Float , ReasonCode Float , ReasonYN Float,[StartDate] DateTime,[EndDate] DateTime,[StartTime] varchar(20) DEFAULT '',[EndTime] varchar(20) DEFAULT '',[IdleTime] varchar(20) DEFAULT '',[DownTime] varchar(20) DEFAULT '',[Remarks] varchar(100))")
 
-        Database.Connection2.Execute("CREATE TABLE CameraDetails ( [CameraName] varchar(100) DEFAULT '', [CameraSize] varchar(100) DEFAULT '')")
+        DatabaseHandles.Connection2.Execute("CREATE TABLE CameraDetails ( [CameraName] varchar(100) DEFAULT '', [CameraSize] varchar(100) DEFAULT '')")
 
         ' All statements in this Try share one handler. The first one that throws skips every
         ' statement after it in the block, and the error is dropped. For example, a failed

@@ -12,8 +12,8 @@ Partial Public Class InvRepModule
         Dim Acnt_Module As String = DatabaseHandles.ActiveModel
         Dim RptRecCount As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            ObjGlobal.tmpentercnt = True
-            ObjGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -140,7 +140,7 @@ Partial Public Class InvRepModule
         MastList.BeginUpdate()
         If Rs.RecordCount > 0 Then
             Do While Rs.EOF = False
-                If ObjGlobal.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo s2
                 End If
 
@@ -233,7 +233,7 @@ Partial Public Class InvRepModule
                 If Rs.Fields.Item("mastertype").Value = 5 Then
                     objItem1.Tag = "ClosingStockAlphabeticalBalancesOnly" & ";" & "GROUP" & ";" & Rs.Fields.Item("name").Value & ";" & "" & ";" & ReportFilters.Item(2) & ";" & ReportFilters.Item(3) & ";" & " " & ";" & ReportFilters.Item(4) & ";" & ReportFilters.Item(6) & ";" & "Y" & ";" & ReportFilters.Item(5) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";" & ReportFilters.Item(9) & ";"
                 Else
-                    objItem1.Tag = "StockLedgerItemWise" & ";" & Rs.Fields.Item("name").Value & ";" & ReportFilters.Item(2) & ";" & "" & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & ObjGlobal.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(4) & ";" & ReportFilters.Item(5) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";"
+                    objItem1.Tag = "StockLedgerItemWise" & ";" & Rs.Fields.Item("name").Value & ";" & ReportFilters.Item(2) & ";" & "" & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(4) & ";" & ReportFilters.Item(5) & ";" & ReportFilters.Item(7) & ";" & ReportFilters.Item(8) & ";"
 
                 End If
 
@@ -245,9 +245,9 @@ Partial Public Class InvRepModule
         End If
 s2:     MastList.EndUpdate()
 
-        ObjGlobal.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
-        ObjGlobal.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         Application.DoEvents()
 
     End Sub

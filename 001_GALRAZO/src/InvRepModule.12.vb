@@ -14,8 +14,8 @@ Partial Public Class InvRepModule
         ' the abort flag and hides the progress bar. The running loop sees reportAbort at its next
         ' location and stops.
         If RefreshReport.Checked And ReportReload Then
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -72,7 +72,7 @@ Partial Public Class InvRepModule
         End If
 
         ' The header date follows the company's date setting.
-        If SessionInfo.Comp_CompanyDateType = RomanDateType Then
+        If AppGlobals.Comp_CompanyDateType = RomanDateType Then
             Lbl_Header5.Text = "Report as on : " & ToRomanDate(CDate(ReportFilters(6)))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -125,7 +125,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(3) = "SELECTED" Then
             ' TempSelectedMC is inserted as it stands. It must be a non-empty comma-separated list
             ' of codes, or the IN clause is not valid SQL.
-            btch_srch = btch_srch & " and Code in ( " & SessionInfo.TempSelectedMC & ") "
+            btch_srch = btch_srch & " and Code in ( " & AppGlobals.TempSelectedMC & ") "
 
         End If
         ' Rows appear in location name order, and the progress bar advances in that order.
@@ -144,7 +144,7 @@ Partial Public Class InvRepModule
 
 
                 ' Abort is checked once per location. Rows already added stay in the list.
-                If SessionInfo.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' This is the percentage done; for example, the 3rd of 12 locations gives 25.
@@ -225,7 +225,7 @@ Partial Public Class InvRepModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         ' TempSelectedItem must likewise be a non-empty comma-separated list of
                         ' codes.
-                        sql = sql & " and code in (" & (SessionInfo.TempSelectedItem) & ") "
+                        sql = sql & " and code in (" & (AppGlobals.TempSelectedItem) & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
@@ -276,7 +276,7 @@ Partial Public Class InvRepModule
                     ElseIf ReportFilters(0) = "GROUP" Then
                         sql = sql & " and (parentgrp in (" & ItemGrpCode(ReportFilters(1)) & "-1)) "
                     ElseIf ReportFilters(0) = "SELECTED" Then
-                        sql = sql & " and code in (" & (SessionInfo.TempSelectedItem) & ") "
+                        sql = sql & " and code in (" & (AppGlobals.TempSelectedItem) & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
@@ -321,7 +321,7 @@ Partial Public Class InvRepModule
                     ElseIf ReportFilters(0) = "GROUP" Then
                         sql = sql & " and (parentgrp in (" & ItemGrpCode(ReportFilters(1)) & "-1)) "
                     ElseIf ReportFilters(0) = "SELECTED" Then
-                        sql = sql & " and code in (" & (SessionInfo.TempSelectedItem) & ") "
+                        sql = sql & " and code in (" & (AppGlobals.TempSelectedItem) & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         sql = sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
@@ -495,22 +495,22 @@ Partial Public Class InvRepModule
                             ' parameter over serial number.
                             If ReportFilters(0) = "ONE" Then
                                 If config.SerialNoWiseDetails = True Then
-                                    litem.Tag = "StockLedgerItemWise;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                                 If config.ParameterDetails = True Then
 
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
 
 
                                 If config.EnableBatch = True Then
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                                 If config.MRPWiseDetails = True Then
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                                 If config.SerialNoWiseDetails = False And config.ParameterDetails = False And config.EnableBatch = False And config.MRPWiseDetails = False Then
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                             Else
                                 ' For every item filter other than ONE, the drill-down opens the
@@ -586,24 +586,24 @@ Partial Public Class InvRepModule
                         Else
                             If ReportFilters(0) = "ONE" Then
                                 If config.SerialNoWiseDetails = True Then
-                                    litem.Tag = "StockLedgerItemWise;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                                 If config.ParameterDetails = True Then
 
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
 
 
                                 If config.EnableBatch = True Then
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                                 If config.MRPWiseDetails = True Then
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                                 End If
 
 
                                 If config.SerialNoWiseDetails = False And config.ParameterDetails = False And config.EnableBatch = False And config.MRPWiseDetails = False Then
-                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & SessionInfo.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
+                                    litem.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                                 End If
                             Else
                                 litem.Tag = "ClosingStockAlphabeticalBalancesOnly" & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rs1.Fields("Name").Value & ";" & ReportFilters(6) & ";" & ReportFilters(8) & ";" & "Y" & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(14) & ";" & ReportFilters(13) & ";"
@@ -621,8 +621,8 @@ Partial Public Class InvRepModule
         rs1.Close()
         ' The method ends in the same state as the early exit, whether the loop finished, was
         ' aborted or found no locations.
-        SessionInfo.tmpentercnt = True
-        SessionInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

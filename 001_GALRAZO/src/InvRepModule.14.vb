@@ -31,8 +31,8 @@ Partial Public Class InvRepModule
         ' another build. Instead it raises reportAbort, which the item loop checks before each
         ' record, and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            SessionVars.tmpentercnt = True
-            SessionVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the call returns.
             Application.DoEvents()
@@ -130,7 +130,7 @@ Partial Public Class InvRepModule
 
             ' Nepali-date companies pass the report date through AD_date; all others show it as
             ' dd-MM-yyyy.
-            If SessionVars.Comp_CompanyDateType = NEPALI_DATE Then
+            If AppGlobals.Comp_CompanyDateType = NEPALI_DATE Then
                 Lbl_Header3.Text = "Report Date As On : " & AD_date(ReportFilters.Item(6))
             Else
                 Lbl_Header3.Text = "Report Date As On : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -190,7 +190,7 @@ Partial Public Class InvRepModule
                 ' The -1 closes the group list, so the IN clause always holds at least one value.
                 Itemtyps = "  and m1.Parentgrp in ( " & pFindGroups(ReportFilters.Item(1)) & "-1 )"
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                Itemtyps = "  and m1.code in (" & SessionVars.TempSelectedItem & ")"
+                Itemtyps = "  and m1.code in (" & AppGlobals.TempSelectedItem & ")"
             End If
 
             If ReportFilters.Item(3) = "ALL" Then
@@ -202,7 +202,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters.Item(3) = "GROUP" Then
                 typcalc = " in ( select code from master1 where parentgrp in (  " & pFindGroupsmc(ReportFilters.Item(4)) & " ))"
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
-                typcalc = " in (" & SessionVars.TempSelectedMC & ")"
+                typcalc = " in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
             SqlStr2 = " select   code , iname , iname2, parentgrp , v25, BalQty1 ,BalQtyAlt1,BalQtySub1,Balamt1 ,mainunit ,altunit,subunit,parentgrp1"
@@ -247,7 +247,7 @@ Partial Public Class InvRepModule
                     ' Checked once per item, so a stop takes effect only between items. Jumping
                     ' out skips pGetFootervalues, but the rows and footer sums added so far
                     ' remain.
-                    If SessionVars.reportAbort = True Then GoTo ReportAbortJump
+                    If AppGlobals.reportAbort = True Then GoTo ReportAbortJump
                     ' TempStateBkProgress starts at 1, so with 4 items the bar reads 25, 50, 75
                     ' and then 100.
                     PrgressBar.Value = (TempStateBkProgress / RcGetReportdata.RecordCount) * 100
@@ -285,7 +285,7 @@ Partial Public Class InvRepModule
                             tempsql1 = "Select Code from master1 where mastertype=11 "
                             If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and code = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
                             If ReportFilters.Item(3) = "GROUP" Then tempsql1 = tempsql1 & " and parentgrp in (" & pFindGroups(ReportFilters.Item(4)) & "-1) "
-                            If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and code in ( " & SessionVars.TempSelectedMC & ") "
+                            If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and code in ( " & AppGlobals.TempSelectedMC & ") "
                             Rs1 = AppGlobals.QueryExec.RunSqlQueryReturn(tempsql1, 1)
                             If Rs1.RecordCount > 0 Then
                                 Do While Not Rs1.EOF
@@ -391,7 +391,7 @@ Partial Public Class InvRepModule
                             Itm = New ListViewItem(Report)
                             ' Item rows carry a semicolon-separated drill-down spec with fixed
                             ' field positions, so keep the number and order of its fields.
-                            Itm.Tag = "StockLedgerItemWise;" & RcGetReportdata.Fields.Item("iname").Value & ";" & "ALL" & ";;;" & SessionVars.Comp_BooksFrom_Roman.Date & ";" & ReportFilters.Item(6) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & ReportFilters.Item(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N"
+                            Itm.Tag = "StockLedgerItemWise;" & RcGetReportdata.Fields.Item("iname").Value & ";" & "ALL" & ";;;" & AppGlobals.Comp_BooksFrom_Roman.Date & ";" & ReportFilters.Item(6) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & ReportFilters.Item(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N"
                             MastList.Items.Add(Itm)
                         End If
                     Else
@@ -468,7 +468,7 @@ Partial Public Class InvRepModule
                         End If
 
                         Itm = New ListViewItem(Report)
-                        Itm.Tag = "StockLedgerItemWise;" & RcGetReportdata.Fields.Item("iname").Value & ";" & "ALL" & ";;;" & SessionVars.Comp_BooksFrom_Roman.Date & ";" & ReportFilters.Item(6) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N"
+                        Itm.Tag = "StockLedgerItemWise;" & RcGetReportdata.Fields.Item("iname").Value & ";" & "ALL" & ";;;" & AppGlobals.Comp_BooksFrom_Roman.Date & ";" & ReportFilters.Item(6) & ";" & "Name" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N"
                         MastList.Items.Add(Itm)
                     End If
 
@@ -484,7 +484,7 @@ Partial Public Class InvRepModule
                     If ReportFilters.Item(3) = "ONE" Then tempsql1 = tempsql1 & " and Mastercode2 = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters.Item(5)), 11, 0) & " "
                     If ReportFilters.Item(3) = "ALL" Then tempsql1 = tempsql1 & " "
                     If ReportFilters.Item(3) = "GROUP" Then tempsql1 = tempsql1 & " and Mastercode2 in (select code from master1 where parentgrp in (" & pFindGroups(ReportFilters.Item(4)) & "-1) )"
-                    If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and Mastercode2 in ( " & SessionVars.TempSelectedMC & ") "
+                    If ReportFilters.Item(3) = "SELECTED" Then tempsql1 = tempsql1 & " and Mastercode2 in ( " & AppGlobals.TempSelectedMC & ") "
                     ' Sorted newest first, by date and then voucher code. The allocation below
                     ' therefore draws on the latest receipts first, and older vouchers are the
                     ' ones left out once the balance is covered.
@@ -567,7 +567,7 @@ Partial Public Class InvRepModule
                                     ' cursubqty restart for every voucher, so they never gate a
                                     ' row.
                                     If curmainqty <= MainQty Then
-                                        If SessionVars.Comp_CompanyDateType = NEPALI_DATE Then
+                                        If AppGlobals.Comp_CompanyDateType = NEPALI_DATE Then
                                             Report(multiunit) = AD_date(billvaluess.Fields("dated").Value)
                                         Else
                                             Report(multiunit) = Format(billvaluess.Fields("dated").Value, "dd-MM-yyyy")
@@ -641,7 +641,7 @@ Partial Public Class InvRepModule
 
                                         End If
 
-                                        If SessionVars.Comp_CompanyDateType = NEPALI_DATE Then
+                                        If AppGlobals.Comp_CompanyDateType = NEPALI_DATE Then
                                             ' Days from the voucher date to the report date,
                                             ' counted by DateDiff with "D". A voucher ten days
                                             ' older than the report date shows 10.
@@ -804,7 +804,7 @@ Partial Public Class InvRepModule
                                     ' to the report date. DateDiff returns it as a negative
                                     ' number, and the sign is flipped. Example: books starting 100
                                     ' days before the report date give 100.
-                                    Report(multiunit) = DateDiff("D", AD_date(ReportFilters.Item(6)), SessionVars.Comp_BooksFrom_Roman.Date) * -1
+                                    Report(multiunit) = DateDiff("D", AD_date(ReportFilters.Item(6)), AppGlobals.Comp_BooksFrom_Roman.Date) * -1
                                     multiunit = multiunit + 1
                                     Itm = New ListViewItem(Report)
                                     Itm.Tag = RcGetReportdata.Fields("code").Value & ";" & "0" & ";" & "0" & ";"
@@ -865,7 +865,7 @@ Partial Public Class InvRepModule
                                 rate3 = grmamtqty / qtysub
                                 multiunit = 0
                                 If curmainqty <= MainQty Then
-                                    If SessionVars.Comp_CompanyDateType = NEPALI_DATE Then
+                                    If AppGlobals.Comp_CompanyDateType = NEPALI_DATE Then
                                         Report(multiunit) = AD_date(billvaluess.Fields("dated").Value)
                                     Else
                                         Report(multiunit) = Format(billvaluess.Fields("dated").Value, "dd-MM-yyyy")
@@ -932,7 +932,7 @@ Partial Public Class InvRepModule
 
                                     End If
 
-                                    If SessionVars.Comp_CompanyDateType = NEPALI_DATE Then
+                                    If AppGlobals.Comp_CompanyDateType = NEPALI_DATE Then
                                         Report(multiunit) = DateDiff("D", billvaluess.Fields("dated").Value, ReportFilters.Item(6))
                                     Else
                                         Report(multiunit) = DateDiff("D", billvaluess.Fields("dated").Value, ReportFilters.Item(6))
@@ -1066,7 +1066,7 @@ Partial Public Class InvRepModule
 
                                 End If
 
-                                Report(multiunit) = DateDiff("D", ReportFilters.Item(6), SessionVars.Comp_BooksFrom_Roman) * -1
+                                Report(multiunit) = DateDiff("D", ReportFilters.Item(6), AppGlobals.Comp_BooksFrom_Roman) * -1
                                 multiunit = multiunit + 1
                                 Itm = New ListViewItem(Report)
                                 Itm.Tag = RcGetReportdata.Fields("code").Value & ";" & "0" & ";" & "0" & ";"
@@ -1093,8 +1093,8 @@ Reportend:
             ' Normal completion and abort both end here and leave reportAbort True. The item loop
             ' stops on that flag, so it has to be False again before the next build, or that build
             ' stops at its first item.
-            SessionVars.tmpentercnt = True
-            SessionVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -9,7 +9,7 @@ Partial Public Class InvRepModule
     ''' column names spliced into the select for party and item name; 4 = "Y" for prices and amount;
     ''' 5 narrations; 6 optional fields and transport; 7 serial, 8 batch, 9 parameter and 10 MRP
     ''' details; 11 the MC column; 12 approval marking; 13 the transfer filter; 14 the unit mode.
-    ''' RptSettings.reportAbort must be False on entry. This method only ever sets it True, and the
+    ''' AppGlobals.reportAbort must be False on entry. This method only ever sets it True, and the
     ''' row loop stops at the first row when it is set.
     ''' </summary>
     Public Sub loadInventoryDayBook(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
@@ -31,8 +31,8 @@ Partial Public Class InvRepModule
         ' the flags are set and the progress bar hidden. ReportReload is ByRef, so the caller has
         ' to set it back to False to force a rebuild while Refresh is ticked.
         If RefreshReport.Checked = True And ReportReload = True Then
-            RptSettings.tmpentercnt = True
-            RptSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             ' DoEvents lets the hidden progress bar repaint before leaving.
             PrgressBar.Visible = False
             Application.DoEvents()
@@ -55,11 +55,11 @@ Partial Public Class InvRepModule
         ' "ALL" adds no branch filter, and neither does a group value other than "ONE" or "GROUP".
         ' The same CmpCondition is appended to the tran1 narration query, so it must stay a bare
         ' "and ..." clause on seriescode.
-        If RptSettings.ReportBranchName <> "ALL" Then
-            If RptSettings.ReportBranchGroup = "ONE" Then
-                CmpCondition = CmpCondition & " and seriescode in (" & GetFormatedString(RptSettings.ReportBranchName, False) & " ) "
-            ElseIf RptSettings.ReportBranchGroup = "GROUP" Then
-                CmpCondition = CmpCondition & " and seriescode in (" & GetFormatedString(RptSettings.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                CmpCondition = CmpCondition & " and seriescode in (" & GetFormatedString(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                CmpCondition = CmpCondition & " and seriescode in (" & GetFormatedString(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -369,7 +369,7 @@ Partial Public Class InvRepModule
         Erase_Header_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' Header dates use the BS calendar when the company date type is CompBsDate, otherwise
         ' dd-MM-yyyy. Row dates follow the same rule.
-        If RptSettings.Comp_CompanyDateType = CompBsDate Then
+        If AppGlobals.Comp_CompanyDateType = CompBsDate Then
             Lbl_Header4.Text = "From : " & getDateinStrBS(CDate(ReportFilters(0))) & " To : " & getDateinStrBS(CDate(ReportFilters(1)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -445,7 +445,7 @@ Partial Public Class InvRepModule
         SumOfAmount = 0
         ' RecordCount is the divisor for the progress bar. When it is 0, the loop body never runs.
         While rs.EOF = False
-            If RptSettings.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo M1
             Else
                 ' Percent of rows read so far: row 50 of 200 gives 25, and the last row gives 100.
@@ -480,7 +480,7 @@ Partial Public Class InvRepModule
                     End If
                     tmpFieldcnt = tmpFieldcnt + 1
                 End If
-                If RptSettings.Comp_CompanyDateType = CompBsDate Then
+                If AppGlobals.Comp_CompanyDateType = CompBsDate Then
                     subitemarr(tmpFieldcnt) = getDateinStrBS(CDate(rs.Fields("dated").Value))
                     tmpFieldcnt = tmpFieldcnt + 1
                 Else
@@ -1136,7 +1136,7 @@ Partial Public Class InvRepModule
                 rs0 = ExecQuery.RunSqlQueryReturn(tmpQueryA1, 1)
                 If rs0.RecordCount > 0 Then
                     Do While rs0.EOF = False
-                        If RptSettings.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             GoTo M1
                         End If
 
@@ -1696,8 +1696,8 @@ M1:
 
         ' Both flags are left True on every exit, so the caller must reset reportAbort before the
         ' next load.
-        RptSettings.tmpentercnt = True
-        RptSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -6,8 +6,8 @@ Partial Public Class InvRepModule
         ' raises the abort flags that the loops poll and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            objReportState.tmpentercnt = True
-            objReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
 
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
@@ -28,13 +28,13 @@ Partial Public Class InvRepModule
             SecondFilterNew = ""
             ' SecondFilterNew limits series codes by branch. "ALL", or a group type other than
             ' ONE or GROUP, adds no limit.
-            If objReportState.ReportBranchName <> "ALL" Then
-                If objReportState.ReportBranchGroup = "ONE" Then
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
                     ' The second argument is False for a single branch and True for a branch
                     ' group.
-                    SecondFilterNew = SecondFilterNew & " and seriescode in (" & SeriesNameListForQuery(objReportState.ReportBranchName, False) & " ) "
-                ElseIf objReportState.ReportBranchGroup = "GROUP" Then
-                    SecondFilterNew = SecondFilterNew & " and seriescode in (" & SeriesNameListForQuery(objReportState.ReportBranchName, True) & " ) "
+                    SecondFilterNew = SecondFilterNew & " and seriescode in (" & SeriesNameListForQuery(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    SecondFilterNew = SecondFilterNew & " and seriescode in (" & SeriesNameListForQuery(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
             Dim ssql, ssql2 As String
@@ -85,7 +85,7 @@ Partial Public Class InvRepModule
             Do While rsTemp.EOF = False
                 ' The abort flag is checked in every loop. A stop keeps the rows added so far
                 ' and jumps to eps1, which also skips the footer totals.
-                If objReportState.reportAbort Then GoTo eps1
+                If AppGlobals.reportAbort Then GoTo eps1
                 I = 0
                 desc = ""
                 desc2 = ""
@@ -166,7 +166,7 @@ Partial Public Class InvRepModule
 
             Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
             ' Header dates follow the company date type; otherwise they use dd-MM-yyyy.
-            If objReportState.Comp_CompanyDateType = tCompanyDateType Then
+            If AppGlobals.Comp_CompanyDateType = tCompanyDateType Then
                 Lbl_Header3.Text = "From : " & DateToString2(ReportFilters(4)) & " To : " & DateToString2(ReportFilters(5))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -205,9 +205,9 @@ Partial Public Class InvRepModule
                 x = "   "
                 Y = "   "
             ElseIf ReportFilters(1) = "SELECTED" Then
-                x = " and mastercode2 in (" & objReportState.TempSelectedMC & ") "
-                Y = " and mccode in (" & objReportState.TempSelectedMC & ") "
-                Z = " and mastercode1 in (" & objReportState.TempSelectedMC & ") "
+                x = " and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
+                Y = " and mccode in (" & AppGlobals.TempSelectedMC & ") "
+                Z = " and mastercode1 in (" & AppGlobals.TempSelectedMC & ") "
             End If
             ' With ReportFilters(17) = "Y", vchtype 5 is not in the exclusion list. With the
             ' job-work transfer setting off, vchtype 39 is added to it.
@@ -329,7 +329,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(1) = "GROUP" Then
                 secondfiltervch = " and  code in (" & MaterialCenterGroupCodes(ReportFilters(2)) & " )"
             ElseIf ReportFilters(1) = "SELECTED" Then
-                secondfiltervch = " and  code in (" & objReportState.TempSelectedMC & " )"
+                secondfiltervch = " and  code in (" & AppGlobals.TempSelectedMC & " )"
             End If
 
             ' The opening value shown comes from the costing routines, not from the
@@ -471,7 +471,7 @@ Partial Public Class InvRepModule
 
             While rsTemp.EOF = False
 
-                If objReportState.reportAbort Then GoTo eps1
+                If AppGlobals.reportAbort Then GoTo eps1
 
                 ' ReportRowCount starts at 1, so the bar reaches 100 on the last row. Example:
                 ' row 3 of 8 gives CInt(37.5) = 38.
@@ -654,7 +654,7 @@ Partial Public Class InvRepModule
                 '======================================================================
 
                 a = 0
-                If objReportState.Comp_CompanyDateType = tCompanyDateType Then
+                If AppGlobals.Comp_CompanyDateType = tCompanyDateType Then
                     v(a) = DateToString2(rsTemp.Fields("dated").Value)
                 Else
                     v(a) = Format(rsTemp.Fields("dated").Value, "dd-MM-yyyy")
@@ -1091,7 +1091,7 @@ Partial Public Class InvRepModule
                     Dim rs3 As New ADODB.Recordset
                     rs3 = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
                     Do While rs3.EOF = False
-                        If objReportState.reportAbort Then GoTo eps1
+                        If AppGlobals.reportAbort Then GoTo eps1
 
                         a = 0
                         v(a) = "" : a = a + 1
@@ -1150,7 +1150,7 @@ Partial Public Class InvRepModule
                     Dim rsPara As New ADODB.Recordset
                     Dim numofpara
 
-                    Dim itemgrp As ItemGroup
+                    Dim itemgrp As udtMasterItemGrp
                     itemgrp = objItemGroupService.LoadItemGrpMaster(objMasterService.MasterCode2ParGrpCode(n))
                     ' ParameterConfigType 0 reads the config row stored under itemgrpcode -1.
                     ' Any other value reads the config of the item's parent group. Each config
@@ -1488,8 +1488,8 @@ eps1:
 
         ' Both flags are left True on every exit, including a finished build. reportAbort must
         ' be cleared before the next build, or the first check jumps straight to eps1.
-        objReportState.tmpentercnt = True
-        objReportState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()

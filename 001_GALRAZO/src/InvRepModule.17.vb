@@ -20,8 +20,8 @@ Partial Public Class InvRepModule
         ' report already on screen.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
 
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
@@ -81,7 +81,7 @@ Partial Public Class InvRepModule
 
             Lbl_Header4.Text = "Bin Name : " & ReportFilters.Item(2)
 
-            If AppVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                 Lbl_Header3.Text = "From : " & ToCompanyDate(ReportFilters.Item(0)) & " To : " & ToCompanyDate(ReportFilters.Item(1))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -121,7 +121,7 @@ Partial Public Class InvRepModule
 
                 ' TempSelectedItem must hold a non-empty, comma-separated list of item codes, or
                 ' the IN clause has nothing in it.
-                sqlstmt = sqlstmt & " and t2.mastercode in ( " & AppVars.TempSelectedItem & ") "
+                sqlstmt = sqlstmt & " and t2.mastercode in ( " & AppGlobals.TempSelectedItem & ") "
 
             ElseIf ReportFilters.Item(3) = "CATEGORY" Then
 
@@ -191,7 +191,7 @@ Partial Public Class InvRepModule
 
             ElseIf ReportFilters.Item(3) = "SELECTED" Then
 
-                sqlstmt = sqlstmt & " and mastercode in ( " & AppVars.TempSelectedItem & ") "
+                sqlstmt = sqlstmt & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
 
             ElseIf ReportFilters.Item(3) = "CATEGORY" Then
 
@@ -223,7 +223,7 @@ Partial Public Class InvRepModule
 
                 ' reportAbort must be cleared before this method is called. The loop stops as soon
                 ' as it is set, and nothing here resets it.
-                If AppVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
 
                 ' MasterCounter starts at 1, so with 50 rows the first row shows 2% and the last
                 ' shows 100%.
@@ -274,7 +274,7 @@ Partial Public Class InvRepModule
                     End If
 
 
-                    If AppVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                         tmpStrArr(0) = ToCompanyDate(tmprs.Fields("dated").Value)
                     Else
                         tmpStrArr(0) = Trim(Format(tmprs.Fields("dated").Value, "dd-MM-yyyy"))
@@ -405,8 +405,8 @@ Partial Public Class InvRepModule
         End If
 
         ' This runs on both paths, so the flags are left set after a finished or stopped report.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()

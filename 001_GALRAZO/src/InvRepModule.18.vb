@@ -34,9 +34,9 @@ Partial Public Class InvRepModule
         ' was finished / completed or not. 
         If RefreshReport.Checked = True And ReportReload = True Then
             ' Sets the Global Variable To Stop the Report Generation Process.
-            gComp.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' The row loop reads this flag before each record and jumps to ReportEnd.
-            gComp.reportAbort = True
+            AppGlobals.reportAbort = True
 
             ' Making Progress Bar Invisible..
             PrgressBar.Visible = False
@@ -115,7 +115,7 @@ Partial Public Class InvRepModule
             Lbl_Header3.Text = "Item Name : " & ReportFilters(2)
             Lbl_Header4.Text = "Report as on  : " & ReportFilters(1)
             'Date
-            If gComp.Comp_CompanyDateType = CompantDateType_English Then
+            If AppGlobals.Comp_CompanyDateType = CompantDateType_English Then
                 Lbl_Header5.Text = "Report as on : " & DateToStringFormat(CDate(ReportFilters(1)))
             Else
                 Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -144,15 +144,15 @@ Partial Public Class InvRepModule
             ' The date bound is inclusive and has no lower limit, so every row from the opening up
             ' to the chosen date is read.
             strname = strname & " and  dated <=" & DateToString(CDate(ReportFilters(1)), 0, False) & ""
-            strname = strname & " and mastercode = " & gfunc.MasterName2Code(ReportFilters(2), 6, 0) & " "
+            strname = strname & " and mastercode = " & AppGlobals.MasterName2Code(ReportFilters(2), 6, 0) & " "
             '--------------------------------------------
 
             If ReportFilters(3) = "ALL" Then
                 strname = strname & ""
             ElseIf ReportFilters(3) = "Under MC" Then
-                strname = strname & " and mastercode1 = " & gfunc.MasterName2Code(ReportFilters(4), 11, 0) & " "
+                strname = strname & " and mastercode1 = " & AppGlobals.MasterName2Code(ReportFilters(4), 11, 0) & " "
             ElseIf ReportFilters(3) = "ONE" Then               'Selected Bin
-                strname = strname & " and mastercode2 = " & gfunc.MasterName2Code(ReportFilters(5), 130, 0) & " "
+                strname = strname & " and mastercode2 = " & AppGlobals.MasterName2Code(ReportFilters(5), 130, 0) & " "
             End If
 
             ' The running balance depends on this sort order. Reordering by anything other than
@@ -176,7 +176,7 @@ Partial Public Class InvRepModule
 
             While rs.EOF = False
                 ' Check Variable Which check whether the Cancel Button is Clicked or not.
-                If gComp.reportAbort = True Then GoTo ReportEnd
+                If AppGlobals.reportAbort = True Then GoTo ReportEnd
 
                 'Increase the count of Progress Bar
                 PrgressBar.Value = counter / rs.RecordCount * 100
@@ -233,7 +233,7 @@ Partial Public Class InvRepModule
                     BalanceValue = AmtIn + rs.Fields("v6").Value
                     AmtIn = BalanceValue
                 End If
-                If gComp.Comp_CompanyDateType = CompantDateType_English Then
+                If AppGlobals.Comp_CompanyDateType = CompantDateType_English Then
                     drArray(0) = DateToStringFormat(rs.Fields("dated").Value)
                 Else
                     drArray(0) = Trim(Format(rs.Fields("dated").Value, "dd-MM-yyyy"))
@@ -242,7 +242,7 @@ Partial Public Class InvRepModule
                 If rs.Fields("VchType").Value = 0 Then 'For Opening Balance
                     drArray(2) = "Opn"
                 Else
-                    drArray(2) = gfunc.Vchtype2ShortName(rs.Fields("VchType").Value)
+                    drArray(2) = AppGlobals.Vchtype2ShortName(rs.Fields("VchType").Value)
                 End If
                 drArray(3) = rs.Fields("Bname").Value & ""
                 ii = 4
@@ -381,8 +381,8 @@ ReportEnd:
         If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         ' Since this step is completed, 
         ' Puts the Value of Global Variables tmpentercnt & reportAbort to True [Stopped] 
-        gComp.tmpentercnt = True
-        gComp.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         ' Making Progress Bar Invisible..
         PrgressBar.Visible = False

@@ -12,8 +12,8 @@ Partial Public Class InvRepModule
     Public Sub loadBillSundryLedger(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim reccnt As Long
         If CType(RefreshReport, System.Windows.Forms.CheckBox).Checked And ReportReload Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -25,11 +25,11 @@ Partial Public Class InvRepModule
             Call rfilldetails(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim branch As String
             branch = ""
-            If GlobalVar.ReportBranchName <> "ALL" Then
-                If GlobalVar.ReportBranchGroup = "ONE" Then
-                    branch = branch & " and seriescode in (" & fn_singlequotes(GlobalVar.ReportBranchName, False) & " ) "
-                ElseIf GlobalVar.ReportBranchGroup = "GROUP" Then
-                    branch = branch & " and seriescode in (" & fn_singlequotes(GlobalVar.ReportBranchName, True) & " ) "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    branch = branch & " and seriescode in (" & fn_singlequotes(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    branch = branch & " and seriescode in (" & fn_singlequotes(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
 
@@ -61,7 +61,7 @@ Partial Public Class InvRepModule
             MastList.GridLines = True
             MastList.FullRowSelect = True
             Lbl_Header2.Text = "Bill Sundry : " & ReportFilters(0)
-            If GlobalVar.Comp_CompanyDateType = CompanyDateType_AccountingDate Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_AccountingDate Then
                 Lbl_Header3.Text = "Date From : " & funcGetCompanyStartDateFY(ReportFilters(1)) & " To : " & funcGetCompanyStartDateFY(ReportFilters(2))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -85,11 +85,11 @@ Partial Public Class InvRepModule
             Else
                 Strsql = Strsql & " and vchtype = " & cmd_ledg_nam(ReportFilters(5)) & ""
             End If
-            Strsql = Strsql & " and mastercode1 = " & _MasterService.MasterName2Code(ReportFilters(0), 9, 0) & "  ) as v where v.vchcode in (select vchcode  from tran1 where v40 <> 0)"
+            Strsql = Strsql & " and mastercode1 = " & AppGlobals.MasterName2Code(ReportFilters(0), 9, 0) & "  ) as v where v.vchcode in (select vchcode  from tran1 where v40 <> 0)"
 
             Strsql = Strsql & " order by dated,vchcode"
             rs = New Recordset
-            rs = _ExecuteQuery.RunSqlQueryReturn(Strsql, 1)
+            rs = AppGlobals.RunSqlQueryReturn(Strsql, 1)
 
             reccnt = 1
             Dim tmp_amt As Double
@@ -104,7 +104,7 @@ Partial Public Class InvRepModule
                 tmp_item(6) = ""
                 tmp_item(7) = ""
                 tmp_item(8) = ""
-                If GlobalVar.reportAbort Then
+                If AppGlobals.reportAbort Then
                     rs.Close()
                     GoTo ReportEnd
                 End If
@@ -124,7 +124,7 @@ Partial Public Class InvRepModule
                 If ReportFilters(4) = "N" And tmp_amt = 0 Then
                     'zero amount, so avoid this rec
                 Else
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateType_AccountingDate Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AccountingDate Then
                         tmp_item(0) = funcGetCompanyStartDateFY(rs.Fields("dated").Value)
                     Else
                         tmp_item(0) = Format(rs.Fields("Dated").Value, "dd-MM-yyyy")
@@ -170,7 +170,7 @@ Partial Public Class InvRepModule
         End If
 ReportEnd:
         MastList.EndUpdate()
-        GlobalVar.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -49,8 +49,8 @@ Partial Public Class InvRepModule
         ' With refresh checked and the report already loaded, nothing is rebuilt. The method only
         ' resets the flags and jumps to the common exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gReportVars.tmpentercnt = True
-            gReportVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo tmpskipReport
@@ -153,13 +153,13 @@ Partial Public Class InvRepModule
         End If
         ' A branch restriction is added to both series filter strings. The second argument to
         ' ValueFetchBranchList is True only when a branch group is chosen.
-        If gReportVars.ReportBranchName <> "ALL" Then
-            If gReportVars.ReportBranchGroup = "ONE" Then
-                tmpSrchSeriesCode = tmpSrchSeriesCode & " and t2.seriescode in (" & ValueFetchBranchList(gReportVars.ReportBranchName, False) & " ) "
-                tmpSrhSeriesCode = tmpSrhSeriesCode & " and seriescode in (" & ValueFetchBranchList(gReportVars.ReportBranchName, False) & " ) "
-            ElseIf gReportVars.ReportBranchGroup = "GROUP" Then
-                tmpSrhSeriesCode = tmpSrhSeriesCode & " and seriescode in (" & ValueFetchBranchList(gReportVars.ReportBranchName, True) & " ) "
-                tmpSrchSeriesCode = tmpSrchSeriesCode & " and t2.seriescode in (" & ValueFetchBranchList(gReportVars.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                tmpSrchSeriesCode = tmpSrchSeriesCode & " and t2.seriescode in (" & ValueFetchBranchList(AppGlobals.ReportBranchName, False) & " ) "
+                tmpSrhSeriesCode = tmpSrhSeriesCode & " and seriescode in (" & ValueFetchBranchList(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                tmpSrhSeriesCode = tmpSrhSeriesCode & " and seriescode in (" & ValueFetchBranchList(AppGlobals.ReportBranchName, True) & " ) "
+                tmpSrchSeriesCode = tmpSrchSeriesCode & " and t2.seriescode in (" & ValueFetchBranchList(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
         LableHading.Text = Registername & " Register"
@@ -193,7 +193,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is inserted into the IN list as it stands, so it must be a
             ' comma-separated list of item codes.
-            tmpSQLstring = tmpSQLstring & " and mastercode1 in (" & gReportVars.TempSelectedItem & ")"
+            tmpSQLstring = tmpSQLstring & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters(3) = "ONE" Then
                 tmpSQLstring = tmpSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
@@ -808,7 +808,7 @@ Partial Public Class InvRepModule
                 newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
         ElseIf ReportFilters(0) = "SELECTED" Then
-            newSQLstring = newSQLstring & " and mastercode1 in (" & gReportVars.TempSelectedItem & ")"
+            newSQLstring = newSQLstring & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters(3) = "ONE" Then
                 newSQLstring = newSQLstring & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & gMasterService.MasterName2Code(ReportFilters(4), StockJvAcTypeFilter, 0) & "))"
             End If
@@ -867,7 +867,7 @@ Partial Public Class InvRepModule
         Lbl_Header4.Text = "Series Name : " & ReportFilters(5)
 
         ' AD companies use ConvertFormatDate. Others use a fixed dd-MM-yyyy format.
-        If gReportVars.Comp_CompanyDateType = DateTypeAD Then
+        If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
             Lbl_Header5.Text = "From : " & ConvertFormatDate(CDate(ReportFilters(6))) & " To : " & ConvertFormatDate(CDate(ReportFilters(7)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -881,7 +881,7 @@ Partial Public Class InvRepModule
         While Not rs.EOF
             ' Set from outside to stop a long run. Because the exit path leaves it True, it must
             ' be cleared before the next run, or the loop stops at the first row.
-            If gReportVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo tmpskipReport
             End If
             ' Percentage of main rows read so far. For example, row 50 of 200 gives 50 / 200 * 100
@@ -900,7 +900,7 @@ Partial Public Class InvRepModule
                 For SubScriptCntt As Integer = 0 To MastList.Columns.Count - 1
                     itmMast(SubScriptCntt) = ""
                 Next
-                If gReportVars.Comp_CompanyDateType = DateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                     itmMast(0) = ConvertFormatDate(CDate(rs.Fields("dated").Value))
                 Else
                     itmMast(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1683,8 +1683,8 @@ Partial Public Class InvRepModule
 ' hides the progress bar.
 tmpskipReport:
         MastList.EndUpdate()
-        gReportVars.tmpentercnt = True
-        gReportVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

@@ -6,8 +6,8 @@ Partial Public Class InvRepModule
     Public Sub loadItemDayBook(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim clvSrNo As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo L10
@@ -27,11 +27,11 @@ Partial Public Class InvRepModule
         FillBlank1(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         qrybrgcondition1 = ""
 
-        If GlobalVars.ReportBranchName <> "ALL" Then
-            If GlobalVars.ReportBranchGroup = "ONE" Then
-                qrybrgcondition1 = qrybrgcondition1 & " and seriescode in (" & QuotedStr(GlobalVars.ReportBranchName, False) & " ) "
-            ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then
-                qrybrgcondition1 = qrybrgcondition1 & " and seriescode in (" & QuotedStr(GlobalVars.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                qrybrgcondition1 = qrybrgcondition1 & " and seriescode in (" & QuotedStr(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                qrybrgcondition1 = qrybrgcondition1 & " and seriescode in (" & QuotedStr(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -136,7 +136,7 @@ Partial Public Class InvRepModule
         cn1 = QueryExec.RunSqlQueryReturn(tmpqryname, 1)
         clvSrNo = 1
         While Not cn1.EOF
-            If GlobalVars.reportAbort Then GoTo L10
+            If AppGlobals.reportAbort Then GoTo L10
             PrgressBar.Value = (clvSrNo / cn1.RecordCount) * 100
             clvSrNo = clvSrNo + 1
             StrArr(0) = ""
@@ -403,7 +403,7 @@ Partial Public Class InvRepModule
             End If
 
             resetcount = 4
-            If GlobalVars.Comp_CompanyDateType = EngCalType Then
+            If AppGlobals.Comp_CompanyDateType = EngCalType Then
                 StrArr(0) = ConvertstringtoDate(cn1.Fields("dated").Value)
             Else
                 StrArr(0) = Trim(Format(cn1.Fields("dated").Value, "dd-MM-yyyy"))
@@ -649,7 +649,7 @@ Partial Public Class InvRepModule
 
         ListviewColumnSet(MastList)
         Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
-        If GlobalVars.Comp_CompanyDateType = EngCalType Then
+        If AppGlobals.Comp_CompanyDateType = EngCalType Then
             Lbl_Header3.Text = "From : " & ConvertstringtoDate(CDate(ReportFilters(1))) & " To : " & ConvertstringtoDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -684,8 +684,8 @@ Partial Public Class InvRepModule
         MastList.EndUpdate()
         Throw_Total_Footer = GrandTotal(MastList, Throw_Total_Footer)
 
-L10:    GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+L10:    AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -5,8 +5,8 @@ Partial Public Class InvRepModule
     Sub loadItemMCLedger(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label _
                         , ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            gCurrentSession.tmpentercnt = True
-            gCurrentSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo leave1
@@ -22,12 +22,12 @@ Partial Public Class InvRepModule
         MastList.FullRowSelect = True
         ClearMultiLine(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim StrCompanyCode As String = ""
-        If gCurrentSession.ReportBranchName <> "ALL" Then
-            If gCurrentSession.ReportBranchGroup = "ONE" Then
-                StrCompanyCode = StrCompanyCode & " and seriescode in (" & FormatName(gCurrentSession.ReportBranchName, False) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                StrCompanyCode = StrCompanyCode & " and seriescode in (" & FormatName(AppGlobals.ReportBranchName, False) & " ) "
             Else
-                If gCurrentSession.ReportBranchGroup = "GROUP" Then
-                    StrCompanyCode = StrCompanyCode & " and seriescode in (" & FormatName(gCurrentSession.ReportBranchName, True) & " ) "
+                If AppGlobals.ReportBranchGroup = "GROUP" Then
+                    StrCompanyCode = StrCompanyCode & " and seriescode in (" & FormatName(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
         End If
@@ -72,7 +72,7 @@ Partial Public Class InvRepModule
                     opnsql = opnsql & " and mastercode2 in (" & FormatName(ReportFilters(4)) & "- 1 ) "
                 Else
                     If ReportFilters(3) = "SELECTED" Then
-                        opnsql = opnsql & " and mastercode2 in (" & gCurrentSession.TempSelectedMC & ") "
+                        opnsql = opnsql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     End If
                 End If
             End If
@@ -115,7 +115,7 @@ Partial Public Class InvRepModule
         Call lvsetheader(MastList)
         MastList.BeginUpdate()
         While opnrs.EOF = False
-            If gCurrentSession.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo leave1
             End If
             PrgressBar.Value = (ProgressCounter / opnrs.RecordCount) * 100
@@ -156,7 +156,7 @@ Partial Public Class InvRepModule
                             sql = sql & " and mastercode2 in (" & FormatName(ReportFilters(4)) & "- 1 ) "
                         Else
                             If ReportFilters(3) = "SELECTED" Then
-                                sql = sql & " and mastercode2 in (" & gCurrentSession.TempSelectedMC & ") "
+                                sql = sql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                             End If
                         End If
                     End If
@@ -192,7 +192,7 @@ Partial Public Class InvRepModule
                             sql = sql & " and mastercode2 in (" & FormatName(ReportFilters(4)) & "- 1 ) "
                         Else
                             If ReportFilters(3) = "SELECTED" Then
-                                sql = sql & " and mastercode2 in (" & gCurrentSession.TempSelectedMC & ") "
+                                sql = sql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                             End If
                         End If
                     End If
@@ -227,7 +227,7 @@ Partial Public Class InvRepModule
                             sql = sql & " and mccode in (" & FormatName(ReportFilters(4)) & "- 1 ) "
                         Else
                             If ReportFilters(3) = "SELECTED" Then
-                                sql = sql & " and mccode in (" & gCurrentSession.TempSelectedMC & ") "
+                                sql = sql & " and mccode in (" & AppGlobals.TempSelectedMC & ") "
                             End If
                         End If
                     End If
@@ -323,7 +323,7 @@ Partial Public Class InvRepModule
                 End If
 
                 Dim j As Integer = 4
-                If gCurrentSession.Comp_CompanyDateType = benglishdate Then
+                If AppGlobals.Comp_CompanyDateType = benglishdate Then
                     Dlyvchcode1(0) = FormatDate(CDate(RS.Fields("dated").Value))
                 Else
                     Dlyvchcode1(0) = Trim(Format(RS.Fields("dated").Value, "dd-MM-yyyy"))
@@ -528,7 +528,7 @@ Partial Public Class InvRepModule
 
         Lbl_Header2.Text = "Item Name : " & ReportFilters(0) & ""
 
-        If gCurrentSession.Comp_CompanyDateType = benglishdate Then
+        If AppGlobals.Comp_CompanyDateType = benglishdate Then
             Lbl_Header3.Text = "From : " & FormatDate(CDate(ReportFilters(1))) & " To : " & FormatDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -569,8 +569,8 @@ leave1:
         MastList.EndUpdate()
 
 
-        gCurrentSession.tmpentercnt = True
-        gCurrentSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

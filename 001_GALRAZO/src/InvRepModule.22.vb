@@ -2,8 +2,8 @@ Partial Public Class InvRepModule
 
     Sub loadInvRegStdStockDeliveryNoteRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            LGF.ReportVars.tmpentercnt = True
-            LGF.ReportVars.reportAbort = True
+            StockValuationReport.ReportVars.tmpentercnt = True
+            StockValuationReport.ReportVars.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo L12
@@ -60,15 +60,15 @@ Partial Public Class InvRepModule
         MastList.Columns.Clear()
         MastList.Refresh()
 
-        LGF.BlankReportSpace(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        StockValuationReport.BlankReportSpace(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Dim Str As String = ""
 
-        If LGF.ReportVars.ReportBranchName <> "ALL" Then
-            If LGF.ReportVars.ReportBranchGroup = "ONE" Then
-                Str = Str & " and seriescode in (" & LGF.BranchName2SeriesCodes(LGF.ReportVars.ReportBranchName, False) & " ) "
-            ElseIf LGF.ReportVars.ReportBranchGroup = "GROUP" Then
-                Str = Str & " and seriescode in (" & LGF.BranchName2SeriesCodes(LGF.ReportVars.ReportBranchName, True) & " ) "
+        If StockValuationReport.ReportVars.ReportBranchName <> "ALL" Then
+            If StockValuationReport.ReportVars.ReportBranchGroup = "ONE" Then
+                Str = Str & " and seriescode in (" & StockValuationReport.BranchName2SeriesCodes(StockValuationReport.ReportVars.ReportBranchName, False) & " ) "
+            ElseIf StockValuationReport.ReportVars.ReportBranchGroup = "GROUP" Then
+                Str = Str & " and seriescode in (" & StockValuationReport.BranchName2SeriesCodes(StockValuationReport.ReportVars.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -77,10 +77,10 @@ Partial Public Class InvRepModule
         Dim ShowingMainUnit As Boolean = False
         If ReportFilters.Item(19) = "All" Then
             ShowingMainUnit = True
-            If Core.Settings.AltUnit = True Then
+            If AppGlobals.Settings.AltUnit = True Then
                 ShowingAltUnit = True
             End If
-            If Core.Settings.SubUnit = True Then
+            If AppGlobals.Settings.SubUnit = True Then
                 ShowingSubUnit = True
             End If
         ElseIf ReportFilters.Item(19) = "Main" Then
@@ -171,35 +171,35 @@ Partial Public Class InvRepModule
                     Opf_Vch19Name = "Op19"
                     Opf_Vch20Name = "Op20"
                 Else
-                    LGF.udtOptionalWindowControl = Core.VoucherConfig.LoadVoucherSeriesConfig(Core.MasterSvc.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
-                    If LGF.udtOptionalWindowControl.OptFld = 1 Then
+                    StockValuationReport.udtOptionalWindowControl = AppGlobals.VoucherConfig.LoadVoucherSeriesConfig(AppGlobals.MasterSvc.MasterSeriesName2Code(ReportFilters.Item(5), 9), "OptionalWindow", 0)
+                    If StockValuationReport.udtOptionalWindowControl.OptFld = 1 Then
                         Opf_Vch1 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 2 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 2 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 3 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 3 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 4 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 4 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
                         Opf_Vch4 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 5 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 5 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
                         Opf_Vch4 = True
                         Opf_Vch5 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 6 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 6 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
                         Opf_Vch4 = True
                         Opf_Vch5 = True
                         Opf_Vch6 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 7 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 7 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -207,7 +207,7 @@ Partial Public Class InvRepModule
                         Opf_Vch5 = True
                         Opf_Vch6 = True
                         Opf_Vch7 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 8 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 8 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -216,7 +216,7 @@ Partial Public Class InvRepModule
                         Opf_Vch6 = True
                         Opf_Vch7 = True
                         Opf_Vch8 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 9 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 9 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -226,7 +226,7 @@ Partial Public Class InvRepModule
                         Opf_Vch7 = True
                         Opf_Vch8 = True
                         Opf_Vch9 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 10 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 10 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -237,7 +237,7 @@ Partial Public Class InvRepModule
                         Opf_Vch8 = True
                         Opf_Vch9 = True
                         Opf_Vch10 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 11 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 11 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -249,7 +249,7 @@ Partial Public Class InvRepModule
                         Opf_Vch9 = True
                         Opf_Vch10 = True
                         Opf_Vch11 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 12 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 12 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -262,7 +262,7 @@ Partial Public Class InvRepModule
                         Opf_Vch10 = True
                         Opf_Vch11 = True
                         Opf_Vch12 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 13 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 13 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -276,7 +276,7 @@ Partial Public Class InvRepModule
                         Opf_Vch11 = True
                         Opf_Vch12 = True
                         Opf_Vch13 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 14 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 14 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -291,7 +291,7 @@ Partial Public Class InvRepModule
                         Opf_Vch12 = True
                         Opf_Vch13 = True
                         Opf_Vch14 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 15 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 15 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -307,7 +307,7 @@ Partial Public Class InvRepModule
                         Opf_Vch13 = True
                         Opf_Vch14 = True
                         Opf_Vch15 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 16 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 16 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -324,7 +324,7 @@ Partial Public Class InvRepModule
                         Opf_Vch14 = True
                         Opf_Vch15 = True
                         Opf_Vch16 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 17 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 17 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -342,7 +342,7 @@ Partial Public Class InvRepModule
                         Opf_Vch15 = True
                         Opf_Vch16 = True
                         Opf_Vch17 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 18 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 18 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -361,7 +361,7 @@ Partial Public Class InvRepModule
                         Opf_Vch16 = True
                         Opf_Vch17 = True
                         Opf_Vch18 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 19 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 19 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -381,7 +381,7 @@ Partial Public Class InvRepModule
                         Opf_Vch17 = True
                         Opf_Vch18 = True
                         Opf_Vch19 = True
-                    ElseIf LGF.udtOptionalWindowControl.OptFld = 20 Then
+                    ElseIf StockValuationReport.udtOptionalWindowControl.OptFld = 20 Then
                         Opf_Vch1 = True
                         Opf_Vch2 = True
                         Opf_Vch3 = True
@@ -404,64 +404,64 @@ Partial Public Class InvRepModule
                         Opf_Vch20 = True
                     End If
                     If Opf_Vch1 = True Then
-                        Opf_Vch1Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(0).Caption
+                        Opf_Vch1Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(0).Caption
                     End If
                     If Opf_Vch2 = True Then
-                        Opf_Vch2Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(1).Caption
+                        Opf_Vch2Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(1).Caption
                     End If
                     If Opf_Vch3 = True Then
-                        Opf_Vch3Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(2).Caption
+                        Opf_Vch3Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(2).Caption
                     End If
                     If Opf_Vch4 = True Then
-                        Opf_Vch4Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(3).Caption
+                        Opf_Vch4Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(3).Caption
                     End If
                     If Opf_Vch5 = True Then
-                        Opf_Vch5Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(4).Caption
+                        Opf_Vch5Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(4).Caption
                     End If
                     If Opf_Vch6 = True Then
-                        Opf_Vch6Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(5).Caption
+                        Opf_Vch6Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(5).Caption
                     End If
                     If Opf_Vch7 = True Then
-                        Opf_Vch7Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(6).Caption
+                        Opf_Vch7Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(6).Caption
                     End If
                     If Opf_Vch8 = True Then
-                        Opf_Vch8Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(7).Caption
+                        Opf_Vch8Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(7).Caption
                     End If
                     If Opf_Vch9 = True Then
-                        Opf_Vch9Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(8).Caption
+                        Opf_Vch9Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(8).Caption
                     End If
                     If Opf_Vch10 = True Then
-                        Opf_Vch10Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(9).Caption
+                        Opf_Vch10Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(9).Caption
                     End If
                     If Opf_Vch11 = True Then
-                        Opf_Vch11Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(10).Caption
+                        Opf_Vch11Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(10).Caption
                     End If
                     If Opf_Vch12 = True Then
-                        Opf_Vch12Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(11).Caption
+                        Opf_Vch12Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(11).Caption
                     End If
                     If Opf_Vch13 = True Then
-                        Opf_Vch13Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(12).Caption
+                        Opf_Vch13Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(12).Caption
                     End If
                     If Opf_Vch14 = True Then
-                        Opf_Vch14Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(13).Caption
+                        Opf_Vch14Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(13).Caption
                     End If
                     If Opf_Vch15 = True Then
-                        Opf_Vch15Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(14).Caption
+                        Opf_Vch15Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(14).Caption
                     End If
                     If Opf_Vch16 = True Then
-                        Opf_Vch16Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(15).Caption
+                        Opf_Vch16Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(15).Caption
                     End If
                     If Opf_Vch17 = True Then
-                        Opf_Vch17Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(16).Caption
+                        Opf_Vch17Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(16).Caption
                     End If
                     If Opf_Vch18 = True Then
-                        Opf_Vch18Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(17).Caption
+                        Opf_Vch18Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(17).Caption
                     End If
                     If Opf_Vch19 = True Then
-                        Opf_Vch19Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(18).Caption
+                        Opf_Vch19Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(18).Caption
                     End If
                     If Opf_Vch20 = True Then
-                        Opf_Vch20Name = LGF.udtOptionalWindowControl.udtMasterOptionalFld(19).Caption
+                        Opf_Vch20Name = StockValuationReport.udtOptionalWindowControl.udtMasterOptionalFld(19).Caption
                     End If
                 End If
                 If Opf_Vch1 = True Then
@@ -525,11 +525,11 @@ Partial Public Class InvRepModule
                     MastList.Columns.Add(Opf_Vch20Name, 100, HorizontalAlignment.Left)
                 End If
             End If
-        LGF.ReportListviewHeight(MastList)
+        StockValuationReport.ReportListviewHeight(MastList)
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        LGF.SetColumnToList("InvRegStdStockDeliveryNoteRegister", MastList)
+        StockValuationReport.SetColumnToList("InvRegStdStockDeliveryNoteRegister", MastList)
         Dim itmArr(30) As String
         Dim lvitm As ListViewItem
         Dim Orderbystring As String
@@ -629,59 +629,59 @@ Partial Public Class InvRepModule
         End If
 
         Dim JobWorkOutJobTransfQty As String
-        If Core.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+        If AppGlobals.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
             JobWorkOutJobTransfQty = "vchtype not in(12,13,26,27,30,31,32,36)"
         Else
             JobWorkOutJobTransfQty = "vchtype not in(12,13,26,27,30,31,32,39,36)"
         End If
-        cmd_text = cmd_text & " from tran2 where " & JobWorkOutJobTransfQty & " " & Str & "and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and trantype in (1,1001)   and vchtype=" & DenTranType.DeliveryNote & "  "
+        cmd_text = cmd_text & " from tran2 where " & JobWorkOutJobTransfQty & " " & Str & "and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and trantype in (1,1001)   and vchtype=" & ECVochTypes.DeliveryNote & "  "
 
         If ReportFilters.Item(18) <> "Y" Then
             cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 where v40 <> 0)"
         End If
 
         If ReportFilters.Item(3) = "ONE" Then
-                cmd_text = cmd_text & " and  mastercode1 in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(5), MasterType.Item, 0) & ")"
+                cmd_text = cmd_text & " and  mastercode1 in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(5), eMasterType.Item, 0) & ")"
         ElseIf ReportFilters.Item(3) = "ALL" Then
             cmd_text = cmd_text & "  "
         ElseIf ReportFilters.Item(3) = "GROUP" Then
-            cmd_text = cmd_text & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(4), MasterType.ItemGroup, 0) & ") and m.mastertype=6)"
+            cmd_text = cmd_text & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(4), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
-            cmd_text = cmd_text & " and mastercode1 in (" & LGF.ReportVars.TempSelectedItem & ")"
+            cmd_text = cmd_text & " and mastercode1 in (" & StockValuationReport.ReportVars.TempSelectedItem & ")"
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
-            cmd_text = cmd_text & " and mastercode1 in (select mastercode from mastercategory where catecode=" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(5), MasterType.ItemCategory, 0) & " )"
+            cmd_text = cmd_text & " and mastercode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(5), eMasterType.ItemCategory, 0) & " )"
         End If
 
             If ReportFilters.Item(6) = "ALL" Then
                 cmd_text = cmd_text & ""
                 If ReportFilters.Item(0) = "ONE" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & Core.MasterSvc.MasterName2Code(ReportFilters.Item(2), MasterType.Account, 0) & " and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(2), eMasterType.Account, 0) & " and vchtype=" & ECVochTypes.DeliveryNote & ") "
 
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(1), MasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(1), eMasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & ECVochTypes.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & LGF.ReportVars.TempSelectedAccount & ") and vchtype=" & DenTranType.DeliveryNote & ")"
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & StockValuationReport.ReportVars.TempSelectedAccount & ") and vchtype=" & ECVochTypes.DeliveryNote & ")"
                 End If
             Else
                 cmd_text = cmd_text & " and vchcode in(select vchcode from tran1 as t where t.matissrectype=" & MatRecieptIssueType & ""
 
                 If ReportFilters.Item(0) = "ONE" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & Core.MasterSvc.MasterName2Code(ReportFilters.Item(2), MasterType.Account, 0) & " and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1= " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(2), eMasterType.Account, 0) & " and vchtype=" & ECVochTypes.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
-                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & Core.MasterSvc.MasterName2Code(ReportFilters.Item(1), MasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & DenTranType.DeliveryNote & ") "
+                    cmd_text = cmd_text & " and vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 as m where m.parentgrp in (" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters.Item(1), eMasterType.AccountGroup, 0) & ") and m.mastertype=2) and vchtype=" & ECVochTypes.DeliveryNote & ") "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & LGF.ReportVars.TempSelectedAccount & ") and vchtype=" & DenTranType.DeliveryNote & ")"
+                    cmd_text = cmd_text & " and  vchcode in (select vchcode from tran1 as t where t.v1 in ( " & StockValuationReport.ReportVars.TempSelectedAccount & ") and vchtype=" & ECVochTypes.DeliveryNote & ")"
                 End If
                 cmd_text = cmd_text & ")  "
             End If
             If ReportFilters.Item(7) = "--All Series--" Then
                 cmd_text = cmd_text & ""
             Else
-                cmd_text = cmd_text & " and seriescode = " & Core.MasterSvc.MasterSeriesName2Code(ReportFilters.Item(7), DenTranType.DeliveryNote) & "  "
+                cmd_text = cmd_text & " and seriescode = " & AppGlobals.MasterSvc.MasterSeriesName2Code(ReportFilters.Item(7), ECVochTypes.DeliveryNote) & "  "
             End If
-            cmd_text = cmd_text & " and dated >= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & "  and dated <= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & "  "
+            cmd_text = cmd_text & " and dated >= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & "  and dated <= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & "  "
         cmd_text = cmd_text & "  order by dated,vchno,vchcode,srno"
-        LGF.BlankReportSpace(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        StockValuationReport.BlankReportSpace(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         If ReportFilters.Item(3) = "ONE" Then
             Lbl_Header2.Text = "Item Name : " & ReportFilters.Item(5)
         ElseIf ReportFilters.Item(3) = "ALL" Then
@@ -705,29 +705,29 @@ Partial Public Class InvRepModule
             Lbl_Header3.Text = "Account Category : " & ReportFilters.Item(2)
         End If
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(7)
-        If LGF.ReportVars.Comp_CompanyDateType = LGF.gLangFIN Then
-            Lbl_Header5.Text = "From : " & LGF.ToDater(ReportFilters.Item(8)) & " To : " & LGF.ToDater(ReportFilters.Item(9))
+        If StockValuationReport.ReportVars.Comp_CompanyDateType = StockValuationReport.gLangFIN Then
+            Lbl_Header5.Text = "From : " & StockValuationReport.ToDater(ReportFilters.Item(8)) & " To : " & StockValuationReport.ToDater(ReportFilters.Item(9))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
         End If
 
         Dim Last_vchcode As Long = -1
         Dim Rs As New ADODB.Recordset
-        Rs = Core.QueryRunner.RunSqlQueryReturn(cmd_text, 1)
-        LGF.Bar_StatusNo = 1
+        Rs = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_text, 1)
+        StockValuationReport.Bar_StatusNo = 1
         MastList.BeginUpdate()
         Do While Rs.EOF = False
-            If LGF.ReportVars.reportAbort = True Then GoTo L12
-            PrgressBar.Value = CInt((LGF.Bar_StatusNo / Rs.RecordCount) * 100)
-            LGF.Bar_StatusNo = LGF.Bar_StatusNo + 1
+            If StockValuationReport.ReportVars.reportAbort = True Then GoTo L12
+            PrgressBar.Value = CInt((StockValuationReport.Bar_StatusNo / Rs.RecordCount) * 100)
+            StockValuationReport.Bar_StatusNo = StockValuationReport.Bar_StatusNo + 1
 
             For Ctr = 0 To MastList.Columns.Count - 1
                 itmArr(Ctr) = ""
             Next
             If Last_vchcode <> Rs.Fields.Item("vchcode").Value Then
                 '*** Date display 
-                If LGF.ReportVars.Comp_CompanyDateType = LGF.gLangFIN Then
-                    strTransactionDate = LGF.ToDater(Rs.Fields.Item("dated").Value)
+                If StockValuationReport.ReportVars.Comp_CompanyDateType = StockValuationReport.gLangFIN Then
+                    strTransactionDate = StockValuationReport.ToDater(Rs.Fields.Item("dated").Value)
                 Else
                     strTransactionDate = Format(Rs.Fields.Item("dated").Value, "dd-MM-yyyy")
                 End If
@@ -746,215 +746,215 @@ Partial Public Class InvRepModule
                 End If
                 If ShowingMainUnit = True Then
                     If Rs.Fields.Item("v145").Value >= 0 Then
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v145").Value, 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v145").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
                         Ctr = Ctr + 1
                         itmArr(Ctr) = Rs.Fields.Item("unit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
-                            itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
                             Ctr = Ctr + 1
                         End If
                     Else
-                        itmArr(Ctr) = GnFun.Rounding((Rs.Fields.Item("v145").Value * -1), 2)
+                        itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v145").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
                         Ctr = Ctr + 1
                         itmArr(Ctr) = Rs.Fields.Item("unit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
-                            itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
                             Ctr = Ctr + 1
                         End If
                     End If
                 End If
                 If ShowingAltUnit = True Then
                     If Rs.Fields.Item("v146").Value >= 0 Then
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v146").Value, 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v146").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value), 2)
                         Ctr = Ctr + 1
                         itmArr(Ctr) = Rs.Fields.Item("aunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
-                            itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v146").Value, 2)
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v146").Value, 2)
                             Ctr = Ctr + 1
                         End If
                     Else
-                        itmArr(Ctr) = GnFun.Rounding((Rs.Fields.Item("v146").Value * -1), 2)
+                        itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v146").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value * -1), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v146").Value * -1), 2)
                         Ctr = Ctr + 1
                         itmArr(Ctr) = Rs.Fields.Item("aunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
-                            itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v146").Value * -1), 2)
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v146").Value * -1), 2)
                             Ctr = Ctr + 1
                         End If
                     End If
                 End If
                 If ShowingSubUnit = True Then
                     If Rs.Fields.Item("v147").Value >= 0 Then
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v147").Value, 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v147").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value), 2)
                         Ctr = Ctr + 1
                         itmArr(Ctr) = Rs.Fields.Item("sunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
-                            itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v147").Value, 2)
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v147").Value, 2)
                             Ctr = Ctr + 1
                         End If
                     Else
-                        itmArr(Ctr) = GnFun.Rounding((Rs.Fields.Item("v147").Value * -1), 2)
+                        itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v147").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value * -1), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v147").Value * -1), 2)
                         Ctr = Ctr + 1
                         itmArr(Ctr) = Rs.Fields.Item("sunit").Value
                         Ctr = Ctr + 1
                         If ReportFilters.Item(12) = "Y" Then
-                            itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v147").Value * -1), 2)
+                            itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v147").Value * -1), 2)
                             Ctr = Ctr + 1
                         End If
                     End If
                 End If
-                itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value, 2)
+                itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
                 If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                     Throw_Total_Footer(Ctr) = 0
                 End If
-                Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
                 Ctr = Ctr + 1
 
                 If Opf_Vch1 = True Then
                     If IsDBNull(Rs.Fields.Item("opf1").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch2 = True Then
                     If IsDBNull(Rs.Fields.Item("opf2").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch3 = True Then
                     If IsDBNull(Rs.Fields.Item("opf3").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch4 = True Then
                     If IsDBNull(Rs.Fields.Item("opf4").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch5 = True Then
                     If IsDBNull(Rs.Fields.Item("opf5").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch6 = True Then
                     If IsDBNull(Rs.Fields.Item("opf6").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch7 = True Then
                     If IsDBNull(Rs.Fields.Item("opf7").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch8 = True Then
                     If IsDBNull(Rs.Fields.Item("opf8").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch9 = True Then
                     If IsDBNull(Rs.Fields.Item("opf9").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch10 = True Then
                     If IsDBNull(Rs.Fields.Item("opf10").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch11 = True Then
                     If IsDBNull(Rs.Fields.Item("opf11").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch12 = True Then
                     If IsDBNull(Rs.Fields.Item("opf12").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch13 = True Then
                     If IsDBNull(Rs.Fields.Item("opf13").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch14 = True Then
                     If IsDBNull(Rs.Fields.Item("opf14").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch15 = True Then
                     If IsDBNull(Rs.Fields.Item("opf15").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch16 = True Then
                     If IsDBNull(Rs.Fields.Item("opf16").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch17 = True Then
                     If IsDBNull(Rs.Fields.Item("opf17").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch18 = True Then
                     If IsDBNull(Rs.Fields.Item("opf18").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch19 = True Then
                     If IsDBNull(Rs.Fields.Item("opf19").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch20 = True Then
                     If IsDBNull(Rs.Fields.Item("opf20").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
@@ -970,161 +970,161 @@ Partial Public Class InvRepModule
                     Ctr += 1
                 End If
                 If Rs.Fields.Item("v145").Value >= 0 Then
-                    itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v145").Value, 2)
+                    itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v145").Value, 2)
                     If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                         Throw_Total_Footer(Ctr) = 0
                     End If
-                    Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
+                    Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value), 2)
                     Ctr = Ctr + 1
                     itmArr(Ctr) = Rs.Fields.Item("unit").Value
                     Ctr = Ctr + 1
                     If ReportFilters.Item(12) = "Y" Then
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / Rs.Fields.Item("v145").Value, 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value, 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
                         Ctr = Ctr + 1
                     End If
                 Else
-                    itmArr(Ctr) = GnFun.Rounding((Rs.Fields.Item("v145").Value * -1), 2)
+                    itmArr(Ctr) = NumberToWords.Rounding((Rs.Fields.Item("v145").Value * -1), 2)
                     If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                         Throw_Total_Footer(Ctr) = 0
                     End If
-                    Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
+                    Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v145").Value * -1), 2)
                     Ctr = Ctr + 1
                     itmArr(Ctr) = Rs.Fields.Item("unit").Value
                     Ctr = Ctr + 1
                     If ReportFilters.Item(12) = "Y" Then
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value / (Rs.Fields.Item("v145").Value * -1), 2)
                         Ctr = Ctr + 1
-                        itmArr(Ctr) = GnFun.Rounding(Rs.Fields.Item("v151").Value, 2)
+                        itmArr(Ctr) = NumberToWords.Rounding(Rs.Fields.Item("v151").Value, 2)
                         If Len(Trim(Throw_Total_Footer(Ctr))) = 0 Then
                             Throw_Total_Footer(Ctr) = 0
                         End If
-                        Throw_Total_Footer(Ctr) = GnFun.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
+                        Throw_Total_Footer(Ctr) = NumberToWords.Rounding(CDbl(Throw_Total_Footer(Ctr)) + CDbl(Rs.Fields.Item("v151").Value), 2)
                         Ctr = Ctr + 1
                     End If
                 End If
                 If Opf_Vch1 = True Then
                     If IsDBNull(Rs.Fields.Item("opf1").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf1").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch2 = True Then
                     If IsDBNull(Rs.Fields.Item("opf2").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf2").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch3 = True Then
                     If IsDBNull(Rs.Fields.Item("opf3").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf3").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch4 = True Then
                     If IsDBNull(Rs.Fields.Item("opf4").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf4").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch5 = True Then
                     If IsDBNull(Rs.Fields.Item("opf5").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf5").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch6 = True Then
                     If IsDBNull(Rs.Fields.Item("opf6").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf6").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch7 = True Then
                     If IsDBNull(Rs.Fields.Item("opf7").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf7").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch8 = True Then
                     If IsDBNull(Rs.Fields.Item("opf8").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf8").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch9 = True Then
                     If IsDBNull(Rs.Fields.Item("opf9").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf9").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch10 = True Then
                     If IsDBNull(Rs.Fields.Item("opf10").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf10").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch11 = True Then
                     If IsDBNull(Rs.Fields.Item("opf11").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf11").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch12 = True Then
                     If IsDBNull(Rs.Fields.Item("opf12").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf12").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch13 = True Then
                     If IsDBNull(Rs.Fields.Item("opf13").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf13").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch14 = True Then
                     If IsDBNull(Rs.Fields.Item("opf14").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf14").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch15 = True Then
                     If IsDBNull(Rs.Fields.Item("opf15").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf15").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch16 = True Then
                     If IsDBNull(Rs.Fields.Item("opf16").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf16").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch17 = True Then
                     If IsDBNull(Rs.Fields.Item("opf17").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf17").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch18 = True Then
                     If IsDBNull(Rs.Fields.Item("opf18").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf18").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch19 = True Then
                     If IsDBNull(Rs.Fields.Item("opf19").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf19").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
                 If Opf_Vch20 = True Then
                     If IsDBNull(Rs.Fields.Item("opf20").Value) = False Then
-                        itmArr(Ctr) = Core.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
+                        itmArr(Ctr) = AppGlobals.MasterSvc.MasterOptFldCode2Name(Rs.Fields.Item("opf20").Value)
                     End If
                     Ctr = Ctr + 1
                 End If
@@ -1132,19 +1132,19 @@ Partial Public Class InvRepModule
 
             If ReportFilters.Item(18) = "Y" Then
                 If Rs.Fields.Item("vchaproval").Value = 0 Then
-                    Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                    Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                     lvitm = New ListViewItem(itmArr)
                     lvitm.Tag = Rs.Fields.Item("Vchcode").Value & ";" & Rs.Fields.Item("seriescode").Value & ";"
                     lvitm.ForeColor = Color.Maroon
                     MastList.Items.Add(lvitm)
                 Else
-                    Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                    Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                     lvitm = New ListViewItem(itmArr)
                     lvitm.Tag = Rs.Fields.Item("Vchcode").Value & ";" & Rs.Fields.Item("seriescode").Value & ";"
                     MastList.Items.Add(lvitm)
                 End If
             Else
-                Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                 lvitm = New ListViewItem(itmArr)
                 lvitm.Tag = Rs.Fields.Item("Vchcode").Value & ";" & Rs.Fields.Item("seriescode").Value & ";"
                 MastList.Items.Add(lvitm)
@@ -1152,10 +1152,10 @@ Partial Public Class InvRepModule
 
             If ReportFilters.Item(13) = "Y" Then
                 Dim cmd_Srno_text As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))" &
-                    " and itemcode=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & DenTranType.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & DateFun.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
+                    " and itemcode=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
                 Dim Rssrno As New ADODB.Recordset
-                Rssrno = Core.QueryRunner.RunSqlQueryReturn(cmd_Srno_text, 1)
-                LGF.Bar_StatusNo = 1
+                Rssrno = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_Srno_text, 1)
+                StockValuationReport.Bar_StatusNo = 1
                 If Rssrno.RecordCount > 0 Then
                     itmArr(0) = ""
                     itmArr(1) = ""
@@ -1192,7 +1192,7 @@ Partial Public Class InvRepModule
                         Ctr = Ctr + 1
                     End If
 
-                    Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                    Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                     lvitm = New ListViewItem(itmArr)
                     lvitm.ForeColor = Color.Green
                     MastList.Items.Add(lvitm)
@@ -1208,16 +1208,16 @@ Partial Public Class InvRepModule
                         itmArr(2) = ""
                         If Rssrno.Fields.Item("mainqty").Value >= 0 Then
                             If ReportFilters.Item(12) = "Y" Then
-                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & GnFun.Rounding(Rssrno.Fields.Item("mainqty").Value, 2) & " " & Space(5) & " " & GnFun.Rounding(Rssrno.Fields.Item("v3").Value, 2)
+                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rssrno.Fields.Item("mainqty").Value, 2) & " " & Space(5) & " " & NumberToWords.Rounding(Rssrno.Fields.Item("v3").Value, 2)
                             Else
-                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & GnFun.Rounding(Rssrno.Fields.Item("mainqty").Value, 2)
+                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rssrno.Fields.Item("mainqty").Value, 2)
                             End If
 
                         Else
                             If ReportFilters.Item(12) = "Y" Then
-                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & GnFun.Rounding(Rssrno.Fields.Item("mainqty").Value * -1, 2) & " " & Space(5) & " " & GnFun.Rounding(Rssrno.Fields.Item("v3").Value * -1, 2)
+                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rssrno.Fields.Item("mainqty").Value * -1, 2) & " " & Space(5) & " " & NumberToWords.Rounding(Rssrno.Fields.Item("v3").Value * -1, 2)
                             Else
-                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & GnFun.Rounding(Rssrno.Fields.Item("mainqty").Value * -1, 2)
+                                itmArr(3) = Rssrno.Fields.Item("serialno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rssrno.Fields.Item("mainqty").Value * -1, 2)
                             End If
                         End If
 
@@ -1253,7 +1253,7 @@ Partial Public Class InvRepModule
                             Ctr = Ctr + 1
                         End If
 
-                        Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                        Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                         lvitm = New ListViewItem(itmArr)
                         lvitm.ForeColor = Color.Chocolate
                         MastList.Items.Add(lvitm)
@@ -1263,10 +1263,10 @@ Partial Public Class InvRepModule
             End If
             If ReportFilters.Item(15) = "Y" Then
                 Dim cmd_batch_text As String = "select batchno,vchtype,mainqty,v3 from batchdetails where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))" &
-                    "  and mastercode2=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & DenTranType.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & DateFun.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
+                    "  and mastercode2=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
                 Dim Rsbatch As New ADODB.Recordset
-                Rsbatch = Core.QueryRunner.RunSqlQueryReturn(cmd_batch_text, 1)
-                LGF.Bar_StatusNo = 1
+                Rsbatch = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_batch_text, 1)
+                StockValuationReport.Bar_StatusNo = 1
                 If Rsbatch.RecordCount > 0 Then
                     itmArr(0) = ""
                     itmArr(1) = ""
@@ -1300,7 +1300,7 @@ Partial Public Class InvRepModule
                         Ctr = Ctr + 1
                     End If
 
-                    Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                    Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                     lvitm = New ListViewItem(itmArr)
                     lvitm.ForeColor = Color.Green
                     MastList.Items.Add(lvitm)
@@ -1312,16 +1312,16 @@ Partial Public Class InvRepModule
                         itmArr(1) = ""
                         If Rsbatch.Fields.Item("mainqty").Value >= 0 Then
                             If ReportFilters.Item(12) = "Y" Then
-                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & GnFun.Rounding(Rsbatch.Fields.Item("mainqty").Value, 2) & " " & Space(5) & " " & GnFun.Rounding(Rsbatch.Fields.Item("v3").Value, 2)
+                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsbatch.Fields.Item("mainqty").Value, 2) & " " & Space(5) & " " & NumberToWords.Rounding(Rsbatch.Fields.Item("v3").Value, 2)
                             Else
-                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & GnFun.Rounding(Rsbatch.Fields.Item("mainqty").Value, 2)
+                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsbatch.Fields.Item("mainqty").Value, 2)
                             End If
 
                         Else
                             If ReportFilters.Item(12) = "Y" Then
-                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & GnFun.Rounding(Rsbatch.Fields.Item("mainqty").Value * -1, 2) & " " & Space(5) & " " & GnFun.Rounding(Rsbatch.Fields.Item("v3").Value * -1, 2)
+                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsbatch.Fields.Item("mainqty").Value * -1, 2) & " " & Space(5) & " " & NumberToWords.Rounding(Rsbatch.Fields.Item("v3").Value * -1, 2)
                             Else
-                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & GnFun.Rounding(Rsbatch.Fields.Item("mainqty").Value * -1, 2)
+                                itmArr(2) = Rsbatch.Fields.Item("batchno").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsbatch.Fields.Item("mainqty").Value * -1, 2)
                             End If
                         End If
                         Ctr = 3
@@ -1353,7 +1353,7 @@ Partial Public Class InvRepModule
                             Ctr = Ctr + 1
                         End If
 
-                        Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                        Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                         lvitm = New ListViewItem(itmArr)
                         lvitm.ForeColor = Color.Chocolate
                         MastList.Items.Add(lvitm)
@@ -1366,14 +1366,14 @@ Partial Public Class InvRepModule
 
                 Dim parametertype As Object
                 Dim CmdItmParameter As String
-                If Core.MasterCfg.LoadItemGrpMaster(Core.MasterSvc.MasterCode2ParGrpCode(Rs.Fields.Item("mastercode1").Value)).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
+                If AppGlobals.MasterCfg.LoadItemGrpMaster(AppGlobals.MasterSvc.MasterCode2ParGrpCode(Rs.Fields.Item("mastercode1").Value)).ParameterConfigType = MasterConfig.EnumGrpCategory.DefaultConfig Then
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12  from parameterconfig where itemgrpcode in(-1)"
                 Else
                     CmdItmParameter = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12" &
                 " from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & Rs.Fields.Item("mastercode1").Value & ")"
                 End If
                 Dim RsItmParameter As New ADODB.Recordset
-                RsItmParameter = Core.QueryRunner.RunSqlQueryReturn(CmdItmParameter, 1)
+                RsItmParameter = AppGlobals.QueryRunner.RunSqlQueryReturn(CmdItmParameter, 1)
                 Do While RsItmParameter.EOF = False
                     itmArr(0) = ""
                     itmArr(1) = ""
@@ -1398,9 +1398,9 @@ Partial Public Class InvRepModule
                     Dim cmd_Parameter_text As String = "Select para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12, mainqty,"
                     cmd_Parameter_text = cmd_Parameter_text & " (select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & Rs.Fields.Item("mastercode1").Value & ")) as munit "
                     cmd_Parameter_text = cmd_Parameter_text & " from itemparameterdetails where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and itemcode=" & Rs.Fields.Item("mastercode1").Value & ""
-                    cmd_Parameter_text = cmd_Parameter_text & " and itemsrno=" & Rs.Fields.Item("srno").Value & " and vchcode=" & Rs.Fields.Item("Vchcode").Value & " and vchtype=" & DenTranType.DeliveryNote & " and dated >= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & "  and dated <= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & " "
+                    cmd_Parameter_text = cmd_Parameter_text & " and itemsrno=" & Rs.Fields.Item("srno").Value & " and vchcode=" & Rs.Fields.Item("Vchcode").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and dated >= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & "  and dated <= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & " "
                     Dim Rsparameter As New ADODB.Recordset
-                    Rsparameter = Core.QueryRunner.RunSqlQueryReturn(cmd_Parameter_text, 1)
+                    Rsparameter = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_Parameter_text, 1)
                     If Rsparameter.RecordCount > 0 Then
                         itmArr(0) = ""
                         itmArr(1) = ""
@@ -1433,7 +1433,7 @@ Partial Public Class InvRepModule
                             Ctr = Ctr + 1
                         End If
 
-                        Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                        Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                         lvitm = New ListViewItem(itmArr)
                         lvitm.ForeColor = Color.Green
                         MastList.Items.Add(lvitm)
@@ -1445,55 +1445,55 @@ Partial Public Class InvRepModule
                             itmArr(2) = ""
                             If Rsparameter.Fields.Item("mainqty").Value >= 0 Then
                                 If parametertype = 1 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 2 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 3 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 4 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 5 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 6 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 7 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 8 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 9 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 10 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 11 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 12 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 End If
                             Else
                                 If parametertype = 1 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 2 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 3 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 4 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 5 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & GnFun.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , Qty : " & NumberToWords.Rounding(Rsparameter.Fields.Item("mainqty").Value * -1, 2) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 6 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 7 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 8 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 9 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 10 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 11 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 ElseIf parametertype = 12 Then
-                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & Core.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & LGF.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, Core.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
+                                    itmArr(2) = "P1(" & RsItmParameter.Fields.Item("p1").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para1").Value) & " , P2(" & RsItmParameter.Fields.Item("p2").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para2").Value) & " , P3(" & RsItmParameter.Fields.Item("p3").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para3").Value) & " , P4(" & RsItmParameter.Fields.Item("p4").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para4").Value) & " , P5(" & RsItmParameter.Fields.Item("p5").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para5").Value) & " , P6(" & RsItmParameter.Fields.Item("p6").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para6").Value) & " , P7(" & RsItmParameter.Fields.Item("p7").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para7").Value) & " , P8(" & RsItmParameter.Fields.Item("p8").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para8").Value) & " , P9(" & RsItmParameter.Fields.Item("p9").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para9").Value) & " , P10(" & RsItmParameter.Fields.Item("p10").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para10").Value) & " , P11(" & RsItmParameter.Fields.Item("p11").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para11").Value) & " , P12(" & RsItmParameter.Fields.Item("p12").Value & ")" & " : " & AppGlobals.MasterSvc.MasterParameterCode2Name(Rsparameter.Fields.Item("para12").Value) & " , Qty : " & StockValuationReport.Format_Decimal(Rsparameter.Fields.Item("mainqty").Value, AppGlobals.Settings.QtyDecimal) & "(" & Rsparameter.Fields.Item("munit").Value & ")"
                                 End If
                             End If
 
@@ -1525,7 +1525,7 @@ Partial Public Class InvRepModule
                                 Ctr = Ctr + 1
                             End If
 
-                            Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                            Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                             lvitm = New ListViewItem(itmArr)
                             lvitm.ForeColor = Color.Chocolate
                             MastList.Items.Add(lvitm)
@@ -1538,10 +1538,10 @@ Partial Public Class InvRepModule
 
             If ReportFilters.Item(16) = "Y" Then
                 Dim cmd_mrp_text As String = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where " & JobWorkOutJobTransfQty & " and vchcode not in (select vchcode from tran1 where adjrectype in (25,8) and  vchtype in (9,2)  or SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491))" &
-                    " and itemcode=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & DenTranType.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & DateFun.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & DateFun.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
+                    " and itemcode=" & Rs.Fields.Item("mastercode1").Value & " and vchtype=" & ECVochTypes.DeliveryNote & " and vchcode=" & Rs.Fields.Item("vchcode").Value & " and dated>= " & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(8)), 0, False) & " and dated<=" & SqlFormatter.FromDateQuote(CDate(ReportFilters.Item(9)), 0, False) & ""
                 Dim Rsmrp As New ADODB.Recordset
-                Rsmrp = Core.QueryRunner.RunSqlQueryReturn(cmd_mrp_text, 1)
-                LGF.Bar_StatusNo = 1
+                Rsmrp = AppGlobals.QueryRunner.RunSqlQueryReturn(cmd_mrp_text, 1)
+                StockValuationReport.Bar_StatusNo = 1
                 If Rsmrp.RecordCount > 0 Then
                     itmArr(0) = ""
                     itmArr(1) = ""
@@ -1575,7 +1575,7 @@ Partial Public Class InvRepModule
                         Ctr = Ctr + 1
                     End If
 
-                    Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                    Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                     lvitm = New ListViewItem(itmArr)
                     lvitm.ForeColor = Color.Green
                     MastList.Items.Add(lvitm)
@@ -1586,16 +1586,16 @@ Partial Public Class InvRepModule
                         itmArr(1) = ""
                         If Rsmrp.Fields.Item("mainqty").Value >= 0 Then
                             If ReportFilters.Item(12) = "Y" Then
-                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & GnFun.Rounding(Rsmrp.Fields.Item("mainqty").Value, 2) & " " & Space(5) & " " & GnFun.Rounding(Rsmrp.Fields.Item("v3").Value, 2)
+                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsmrp.Fields.Item("mainqty").Value, 2) & " " & Space(5) & " " & NumberToWords.Rounding(Rsmrp.Fields.Item("v3").Value, 2)
                             Else
-                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & GnFun.Rounding(Rsmrp.Fields.Item("mainqty").Value, 2)
+                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsmrp.Fields.Item("mainqty").Value, 2)
                             End If
 
                         Else
                             If ReportFilters.Item(12) = "Y" Then
-                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & GnFun.Rounding(Rsmrp.Fields.Item("mainqty").Value * -1, 2) & " " & Space(5) & " " & GnFun.Rounding(Rsmrp.Fields.Item("v3").Value * -1, 2)
+                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsmrp.Fields.Item("mainqty").Value * -1, 2) & " " & Space(5) & " " & NumberToWords.Rounding(Rsmrp.Fields.Item("v3").Value * -1, 2)
                             Else
-                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & GnFun.Rounding(Rsmrp.Fields.Item("mainqty").Value * -1, 2)
+                                itmArr(2) = "MRP:" & Rsmrp.Fields.Item("mrp").Value & " " & Space(5) & " " & NumberToWords.Rounding(Rsmrp.Fields.Item("mainqty").Value * -1, 2)
                             End If
                         End If
                         Ctr = 3
@@ -1627,7 +1627,7 @@ Partial Public Class InvRepModule
                             Ctr = Ctr + 1
                         End If
 
-                        Call LGF.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
+                        Call StockValuationReport.PrintListview(MastList, itmArr, Rs.Fields.Item("Vchcode").Value, 1, 1, 1, 0)
                         lvitm = New ListViewItem(itmArr)
                         lvitm.ForeColor = Color.Chocolate
                         MastList.Items.Add(lvitm)
@@ -1639,12 +1639,12 @@ Partial Public Class InvRepModule
             Rs.MoveNext()
         Loop
 
-        Throw_Total_Footer = LGF.WindowListviewDataLoadProcessFooter(MastList, Throw_Total_Footer)
+        Throw_Total_Footer = StockValuationReport.WindowListviewDataLoadProcessFooter(MastList, Throw_Total_Footer)
 
 L12:
         MastList.EndUpdate()
-        LGF.ReportVars.tmpentercnt = True
-        LGF.ReportVars.reportAbort = True
+        StockValuationReport.ReportVars.tmpentercnt = True
+        StockValuationReport.ReportVars.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -28,8 +28,8 @@ Partial Public Class InvRepModule
         ' only ever set True in this method, so the caller has to clear it to allow another real
         ' load.
         If RefreshReport.Checked And ReportReload = True Then
-            BOAL.tmpentercnt = True
-            BOAL.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the early return.
             System.Windows.Forms.Application.DoEvents()
@@ -58,17 +58,17 @@ Partial Public Class InvRepModule
         qry = qry + " from tran2 where trantype in (1,1001)  and vchtype=9 "
 
         ' ONE and CATEGORY take the name from index 2, and GROUP takes it from index 1. SELECTED
-        ' pastes BOAL.TempSelectedItem straight into an IN list, so it must already be a
+        ' pastes AppGlobals.TempSelectedItem straight into an IN list, so it must already be a
         ' comma-separated list of item codes. ALL, or any other value, adds no item clause. In
         ' every scope, index 3 equal to "ONE" also limits the result to vouchers whose tran1.v3 is
         ' the sales type named at index 4.
         If ReportFilters.Item(0) = "ONE" Then
 
 
-            qry = qry + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Item, 0) & ")"
+            qry = qry + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Item, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -76,35 +76,35 @@ Partial Public Class InvRepModule
             qry = qry & " "
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "GROUP" Then
 
             ' Only master1 rows with mastertype 6 whose parentgrp is among the group codes count
             ' as items of the group.
-            qry = qry + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), ListOfMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
+            qry = qry + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
 
-            qry = qry + " and mastercode1 in (" & BOAL.TempSelectedItem & ")"
+            qry = qry + " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
 
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
 
             ' The category code is compared with "=", so the name lookup must yield a single code.
-            qry = qry + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Category, 0) & ")"
+            qry = qry + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Category, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                qry = qry + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         End If
@@ -130,7 +130,7 @@ Partial Public Class InvRepModule
 
 
         RS = New Recordset
-        RS = QryExecuteObj.RunSqlQueryReturn(qry, 1)
+        RS = AppGlobals.RunSqlQueryReturn(qry, 1)
 
         ' ReDim takes an upper bound, so 3 rows give four slots. Records(0) to Records(2) get
         ' names and Records(3) stays Nothing.
@@ -732,10 +732,10 @@ Partial Public Class InvRepModule
         If ReportFilters.Item(0) = "ONE" Then
 
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Item, 0) & ")"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Item, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "ALL" Then
@@ -743,32 +743,32 @@ Partial Public Class InvRepModule
             TmpqueryString = TmpqueryString & " "
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "GROUP" Then
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), ListOfMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & MasterServiceObj.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0) & ") and m.mastertype=6)"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (" & BOAL.TempSelectedItem & ")"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
 
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
 
-            TmpqueryString = TmpqueryString + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), ListOfMasterType.Category, 0) & ")"
+            TmpqueryString = TmpqueryString + " and mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters.Item(2), eMasterType.Category, 0) & ")"
 
             If ReportFilters.Item(3) = "ONE" Then
-                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), ListOfMasterType.Sale_Type, 0) & "))"
+                TmpqueryString = TmpqueryString + " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & MasterServiceObj.MasterName2Code(ReportFilters.Item(4), eMasterType.Sale_Type, 0) & "))"
             End If
 
         End If
@@ -818,7 +818,7 @@ Partial Public Class InvRepModule
 
         ' The date style follows the company setting; the other style is day-month-year with
         ' two-digit day and month. The Date column makes the same choice.
-        If BOAL.Comp_CompanyDateType = DateTypeShortShow Then
+        If AppGlobals.Comp_CompanyDateType = DateTypeShortShow Then
             Lbl_Header5.Text = "From : " & FormatDateAsShortDate(ReportFilters.Item(6)) + " To : " & FormatDateAsShortDate(ReportFilters.Item(7))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy") + " To : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy")
@@ -832,7 +832,7 @@ Partial Public Class InvRepModule
         'Fill The Data
         Dim RS1 As Recordset
         RS1 = New Recordset
-        RS1 = QryExecuteObj.RunSqlQueryReturn(TmpqueryString, 1)
+        RS1 = AppGlobals.RunSqlQueryReturn(TmpqueryString, 1)
 
         ' RecordCounter starts at 1 so the last row reaches 100. Row k of N shows CInt(k / N *
         ' 100), so row 1 of 3 shows 33.
@@ -847,7 +847,7 @@ Partial Public Class InvRepModule
             ' reportAbort is checked once per detail row. This method sets it True at ExitProc and
             ' never sets it False, so the caller must clear it before each load; otherwise the
             ' loop jumps out on the first row and the list gets no rows.
-            If BOAL.reportAbort Then GoTo ExitProc
+            If AppGlobals.reportAbort Then GoTo ExitProc
 
             PrgressBar.Value = CInt((RecordCounter / RS1.RecordCount) * 100)   ''' 'Shows the Progress Counter
             RecordCounter = RecordCounter + 1
@@ -861,7 +861,7 @@ Partial Public Class InvRepModule
                 For GreaterCnt = 0 To MastList.Columns.Count - 1
                     TmpArr(GreaterCnt) = ""
                 Next
-                If BOAL.Comp_CompanyDateType = DateTypeShortShow Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeShortShow Then
                     TmpArr(0) = FormatDateAsShortDate(RS1.Fields("dated").Value)
                 Else
                     TmpArr(0) = (Format(RS1.Fields("dated").Value, "dd-MM-yyyy"))
@@ -1193,7 +1193,7 @@ Partial Public Class InvRepModule
                 Dim qry2 As String = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & RS1.Fields("mastercode1").Value & " and vchtype=" & VoucherType.Sales & " and vchcode=" & RS1.Fields("vchcode").Value & ""
                 Dim RS2 As Recordset
                 RS2 = New Recordset
-                RS2 = QryExecuteObj.RunSqlQueryReturn(qry2, 1)
+                RS2 = AppGlobals.RunSqlQueryReturn(qry2, 1)
 
 
                 ' The green heading row is added only when the serial query returns at least one
@@ -1347,7 +1347,7 @@ Partial Public Class InvRepModule
 
                 Dim RS2 As Recordset
                 RS2 = New Recordset
-                RS2 = QryExecuteObj.RunSqlQueryReturn(qry2, 1)
+                RS2 = AppGlobals.RunSqlQueryReturn(qry2, 1)
 
 
                 If RS2.RecordCount > 0 Then
@@ -1501,7 +1501,7 @@ Partial Public Class InvRepModule
                     qry3 = "select numberofparameter,p1,p2,p3,p4,p5,p6,p7,p8,p9,p10,p11,p12 from parameterconfig where itemgrpcode in(select parentgrp from master1 as m where m.code=" & RS1.Fields("mastercode1").Value & ")"
                 End If
                 RS3 = New Recordset
-                RS3 = QryExecuteObj.RunSqlQueryReturn(qry3, 1)
+                RS3 = AppGlobals.RunSqlQueryReturn(qry3, 1)
 
 
                 ' Each config row supplies the P1 to P12 labels for one full pass over the detail
@@ -1531,7 +1531,7 @@ Partial Public Class InvRepModule
 
                     Dim RS5 As Recordset
                     RS5 = New Recordset
-                    RS5 = QryExecuteObj.RunSqlQueryReturn(qry5, 1)
+                    RS5 = AppGlobals.RunSqlQueryReturn(qry5, 1)
 
                     ' The green heading is added only when detail rows exist, and the chocolate
                     ' rows follow it.
@@ -1740,7 +1740,7 @@ Partial Public Class InvRepModule
 
                 Dim RS2 As Recordset
                 RS2 = New Recordset
-                RS2 = QryExecuteObj.RunSqlQueryReturn(qry2, 1)
+                RS2 = AppGlobals.RunSqlQueryReturn(qry2, 1)
 
 
                 If RS2.RecordCount > 0 Then
@@ -1894,8 +1894,8 @@ Partial Public Class InvRepModule
 ' True.
 ExitProc:
         MastList.EndUpdate()
-        BOAL.tmpentercnt = True
-        BOAL.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets the list and the hidden progress bar repaint before the method returns.
         System.Windows.Forms.Application.DoEvents()

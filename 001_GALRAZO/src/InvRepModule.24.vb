@@ -88,15 +88,15 @@ Partial Public Class InvRepModule
                 SQLQuery = SQLQuery & " and seriescode = " & ClsMainDb.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
             End If
             ' Both ends of the range are inclusive. The date literal format is whatever
-            ' FInstr.FormatDate produces.
-            SQLQuery = SQLQuery & " and dated >= " & FInstr.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FInstr.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+            ' SqlFormatter.FormatDate produces.
+            SQLQuery = SQLQuery & " and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
 
             ' Wrapped in a derived table so the outer order by can sort on the pname alias.
             SQLQuery = SQLQuery & " group by mastercode1,srno ) as v order by srno,pname"
 
 
             rsReport = New ADODB.Recordset
-            rsReport = RsCommon.RunSqlQueryReturn(SQLQuery, 1)
+            rsReport = AppGlobals.RunSqlQueryReturn(SQLQuery, 1)
 
             ' ReDim with the record count gives RecordCount + 1 slots; for example, 5 rows give
             ' indexes 0 to 5, and the last stays Nothing. An ADO recordset that cannot report its
@@ -543,7 +543,7 @@ Partial Public Class InvRepModule
             Else
                 SQLQuery = SQLQuery & " and seriescode = " & ClsMainDb.MasterSeriesName2Code(ReportFilters(5), 3) & "  "
             End If
-            SQLQuery = SQLQuery & "  and dated >= " & FInstr.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FInstr.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+            SQLQuery = SQLQuery & "  and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
 
             ' Sorting by date, then voucher number, then voucher code keeps the lines of one
             ' voucher together and in date order.
@@ -580,7 +580,7 @@ Partial Public Class InvRepModule
             End If
 
             rsReport = New ADODB.Recordset
-            rsReport = RsCommon.RunSqlQueryReturn(SQLQuery, 1)
+            rsReport = AppGlobals.RunSqlQueryReturn(SQLQuery, 1)
 
             ' Progress is recCnt / RecordCount * 100 for the row about to be built; for example,
             ' the 3rd of 12 rows gives 25. Counting starts at 1, so the first row already shows a
@@ -803,7 +803,7 @@ Partial Public Class InvRepModule
                     ' Voucher type 3 is the same value the main query filters on.
                     strSQLQuery = "select serialno,vchtype,mainqty,v3 from itemserialnumer where itemcode=" & rsReport.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsReport.Fields("vchcode").Value & " "
                     rsChild = New ADODB.Recordset
-                    rsChild = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
+                    rsChild = AppGlobals.RunSqlQueryReturn(strSQLQuery, 1)
 
                     ' The heading row is added only when at least one serial exists, so items
                     ' without serials get no empty heading.
@@ -895,9 +895,9 @@ Partial Public Class InvRepModule
                     ' Batch rows match on mastercode2, voucher, itemsrno equal to this row's srno,
                     ' and the report dates. Each voucher line therefore shows only its own
                     ' batches.
-                    strSQLQuery = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsReport.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsReport.Fields("vchcode").Value & " and itemsrno =  " & rsReport.Fields("srno").Value & "  and dated >= " & FInstr.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FInstr.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+                    strSQLQuery = "select batchno,vchtype,mainqty,v3 from batchdetails where mastercode2=" & rsReport.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsReport.Fields("vchcode").Value & " and itemsrno =  " & rsReport.Fields("srno").Value & "  and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
                     rsChild = New ADODB.Recordset
-                    rsChild = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
+                    rsChild = AppGlobals.RunSqlQueryReturn(strSQLQuery, 1)
 
                     ' As with serials, the heading appears only when at least one batch row
                     ' exists.
@@ -986,7 +986,7 @@ Partial Public Class InvRepModule
                     Dim rstmp As ADODB.Recordset, n As Object
 
                     rstmp = New ADODB.Recordset
-                    rstmp = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
+                    rstmp = AppGlobals.RunSqlQueryReturn(strSQLQuery, 1)
 
                     ' Adds one heading and one set of rows per configuration row returned. A group
                     ' with no configuration row adds no parameter rows.
@@ -1010,12 +1010,12 @@ Partial Public Class InvRepModule
                         strSQLQuery = "Select para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12, mainqty,(select name from master1 as ms where ms.code in(select v1 from master1 as m where m.code=" & rsReport.Fields("mastercode1").Value & ")) as munit from itemparameterdetails where itemcode=" & rsReport.Fields("mastercode1").Value & ""
 
                         strSQLQuery = strSQLQuery & " and vchcode=" & rsReport.Fields("Vchcode").Value & " and vchtype=" & 3 & " "
-                        strSQLQuery = strSQLQuery & "   and dated >= " & FInstr.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FInstr.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+                        strSQLQuery = strSQLQuery & "   and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
                         Dim rstmp2 As ADODB.Recordset
 
 
                         rstmp2 = New ADODB.Recordset
-                        rstmp2 = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
+                        rstmp2 = AppGlobals.RunSqlQueryReturn(strSQLQuery, 1)
 
                         ' The heading is added only when this voucher has parameter rows for the
                         ' item within the report dates.
@@ -1147,10 +1147,10 @@ Partial Public Class InvRepModule
 
                     ' MRP rows match on item, voucher and the report dates, but not on srno.
                     strSQLQuery = "select mrp,vchtype,mainqty,v3 from itemmrpwisedetails where itemcode=" & rsReport.Fields("mastercode1").Value & " and vchtype=" & 3 & " and vchcode=" & rsReport.Fields("vchcode").Value & " "
-                    strSQLQuery = strSQLQuery & "   and dated >= " & FInstr.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & FInstr.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
+                    strSQLQuery = strSQLQuery & "   and dated >= " & SqlFormatter.FormatDate(CDate(ReportFilters(6)), 0, False) & "  and dated <= " & SqlFormatter.FormatDate(CDate(ReportFilters(7)), 0, False) & "  "
 
                     rsChild = New ADODB.Recordset
-                    rsChild = RsCommon.RunSqlQueryReturn(strSQLQuery, 1)
+                    rsChild = AppGlobals.RunSqlQueryReturn(strSQLQuery, 1)
 
                     ' The heading appears only when at least one MRP row exists.
                     If rsChild.RecordCount > 0 Then

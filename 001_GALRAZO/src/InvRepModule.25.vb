@@ -57,7 +57,7 @@ Partial Public Class InvRepModule
             SQuery = SQuery & " and dated >= " & FormatDBDateTime(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDBDateTime(CDate(ReportFilters(5)), 0, False) & "  "
             SQuery = SQuery & "  order by dated,vchcode"
             Dim RSTemp As New Recordset
-            RSTemp = ClsExecute.RunSqlQueryReturn(SQuery, 1) : TmpRecCnt = 1
+            RSTemp = AppGlobals.RunSqlQueryReturn(SQuery, 1) : TmpRecCnt = 1
             Do While RSTemp.EOF = False
                 If ReportState.reportAbort = True Then Exit Do
                 PrgressBar.Value = (TmpRecCnt / RSTemp.RecordCount) * 100 : TmpRecCnt = TmpRecCnt + 1
@@ -154,7 +154,7 @@ Partial Public Class InvRepModule
             SQuery = SQuery & " and dated >= " & FormatDBDateTime(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FormatDBDateTime(CDate(ReportFilters(5)), 0, False) & "  "
             SQuery = SQuery & "  order by dated,vchcode"
             Dim RSTemp As New Recordset
-            RSTemp = ClsExecute.RunSqlQueryReturn(SQuery, 1) : TmpRecCnt = 1
+            RSTemp = AppGlobals.RunSqlQueryReturn(SQuery, 1) : TmpRecCnt = 1
             Do While RSTemp.EOF = False
                 If ReportState.reportAbort = True Then Exit Do
                 PrgressBar.Value = (TmpRecCnt / RSTemp.RecordCount) * 100 : TmpRecCnt = TmpRecCnt + 1

@@ -25,8 +25,8 @@ Partial Public Class InvRepModule
         ' and only the end-of-report state is restored. ReportReload is set True on every full
         ' build, so it stays True for later calls.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo AfterReportShow
@@ -63,7 +63,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedItem is inserted into the IN list as it stands. It must already hold a
             ' non-empty, comma-separated list of item codes.
-            WhereStr = WhereStr & " and mastercode1 in (" & GlobalVars.TempSelectedItem & ")"
+            WhereStr = WhereStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters.Item(3) = "ONE" Then
                 WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
@@ -662,7 +662,7 @@ Partial Public Class InvRepModule
                 WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            WhereStr = WhereStr & " and mastercode1 in (" & GlobalVars.TempSelectedItem & ")"
+            WhereStr = WhereStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
             If ReportFilters.Item(3) = "ONE" Then
                 WhereStr = WhereStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & BtnStatus.MasterName2Code(ReportFilters.Item(4), 14, 0) & "))"
             End If
@@ -710,7 +710,7 @@ Partial Public Class InvRepModule
         End If
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(5)
         ' The period header uses the same date style choice as the Date column at 695.
-        If GlobalVars.Comp_CompanyDateType = EngDateFormat Then
+        If AppGlobals.Comp_CompanyDateType = EngDateFormat Then
             Lbl_Header5.Text = "From : " & EnglishDate(ReportFilters.Item(6)) & " To : " & EnglishDate(ReportFilters.Item(7))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy")
@@ -726,7 +726,7 @@ Partial Public Class InvRepModule
         Do While Not ParaRec.EOF
             ' Checked before each row. An abort leaves the rows added so far and skips the footer
             ' totals at 1425.
-            If GlobalVars.reportAbort = True Then GoTo AfterReportShow
+            If AppGlobals.reportAbort = True Then GoTo AfterReportShow
             PrgressBar.Value = CInt(PrgCnt / ParaRec.RecordCount * 100)
             PrgCnt = PrgCnt + 1
 
@@ -740,7 +740,7 @@ Partial Public Class InvRepModule
             ' LastVchcode only moves when filter 18 is "Y". Otherwise it stays at the sentinel and
             ' every line repeats these cells.
             If LastVchcode <> ParaRec.Fields("vchcode").Value Then
-                If GlobalVars.Comp_CompanyDateType = EngDateFormat Then
+                If AppGlobals.Comp_CompanyDateType = EngDateFormat Then
                     g(0) = EnglishDate(ParaRec.Fields("dated").Value)
                 Else
                     g(0) = Format(ParaRec.Fields("dated").Value, "dd-MM-yyyy")
@@ -1416,7 +1416,7 @@ Partial Public Class InvRepModule
                 MyBillRecptRecSet = New ADODB.Recordset
                 MyBillRecptRecSet = ExecQuery.RunSqlQueryReturn(BillSqlStr, 1)
                 Do While Not MyBillRecptRecSet.EOF
-                    If GlobalVars.reportAbort = True Then GoTo AfterReportShow
+                    If AppGlobals.reportAbort = True Then GoTo AfterReportShow
                     ColNum = 0
 
 
@@ -1528,8 +1528,8 @@ Partial Public Class InvRepModule
 ' 686 stops on the first row while it is True, so the caller must clear it before the next build.
 AfterReportShow:
         MastList.EndUpdate()
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

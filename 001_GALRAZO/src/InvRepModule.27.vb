@@ -3,8 +3,8 @@ Partial Public Class InvRepModule
     Public Sub loadInvRegStdPurchaseReturnRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim SeriesOptFldConfig As ConfigurationInfo.udtVoucherSeriesConfig
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalInfo.tmpentercnt = True
-            GlobalInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -27,7 +27,7 @@ Partial Public Class InvRepModule
                 LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
                 If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                LStr = LStr & " and mastercode1 in (" & GlobalInfo.TempSelectedItem & ")"
+                LStr = LStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
                 If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -470,7 +470,7 @@ Partial Public Class InvRepModule
                 LStr = LStr & " and mastercode1 in (select code from master1 as m where m.parentgrp in(" & objMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ") and m.mastertype=6)"
                 If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                LStr = LStr & " and mastercode1 in (" & GlobalInfo.TempSelectedItem & ")"
+                LStr = LStr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
                 If ReportFilters(3) = "ONE" Then LStr = LStr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & objMasterService.MasterName2Code(ReportFilters(4), 14, 0) & "))"
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 LStr = LStr & " and mastercode1 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -503,7 +503,7 @@ Partial Public Class InvRepModule
             End If
 
             Lbl_Header4.Text = "Series Name : " & ReportFilters(5)
-            If GlobalInfo.Comp_CompanyDateType = thisDateType Then
+            If AppGlobals.Comp_CompanyDateType = thisDateType Then
                 Lbl_Header5.Text = "From : " & EntryDateDisplay(ReportFilters(6)) & " To : " & EntryDateDisplay(ReportFilters(7))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -515,14 +515,14 @@ Partial Public Class InvRepModule
             ProgressCounter = 1
             MastList.BeginUpdate()
             While rsDet.EOF = False
-                If GlobalInfo.reportAbort Then GoTo ReportEnd
+                If AppGlobals.reportAbort Then GoTo ReportEnd
                 PrgressBar.Value = (ProgressCounter / rsDet.RecordCount) * 100
 
                 ProgressCounter = ProgressCounter + 1
                 For i As Integer = 0 To MastList.Columns.Count - 1
                     arr(i) = ""
                 Next i
-                If GlobalInfo.Comp_CompanyDateType = thisDateType Then
+                If AppGlobals.Comp_CompanyDateType = thisDateType Then
                     arr(0) = EntryDateDisplay(rsDet.Fields("dated").Value)
                 Else
                     arr(0) = Format(rsDet.Fields("dated").Value, "dd-MM-yyyy")
@@ -1066,8 +1066,8 @@ Partial Public Class InvRepModule
         End If
 ReportEnd:
         MastList.EndUpdate()
-        GlobalInfo.tmpentercnt = True
-        GlobalInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -44,8 +44,8 @@ Partial Public Class InvRepModule
         ''Add Code on 28-08-2009
         '' Cancel the report and reload Report with new setting 
         If RefreshReport.Checked = True And ReportReload = True Then
-            gGlobalVar.tmpentercnt = True
-            gGlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo Rtn
@@ -104,7 +104,7 @@ Partial Public Class InvRepModule
         SetGridImageListOrder("ClosingStockAlphabeticalBalancesOnly", MastList)
         Row = New String(14) {}
 
-        If gGlobalVar.Comp_CompanyDateType = Comp_As_Financial Then
+        If AppGlobals.Comp_CompanyDateType = Comp_As_Financial Then
             Lbl_Header3.Text = "Report as on : " & GetDateInAccountDisplayFormat(ReportFilters(6))
         Else
             Lbl_Header3.Text = "Report as on : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -145,8 +145,8 @@ Partial Public Class InvRepModule
                 Lbl_Header4.Text = "Location Group Name : " & ReportFilters(4)
             End If
         ElseIf ReportFilters(3) = "SELECTED" Then
-            Constraint = " in (" & gGlobalVar.TempSelectedMC & ")"
-            StockGroup = " and  code in (" & gGlobalVar.TempSelectedMC & " )"
+            Constraint = " in (" & AppGlobals.TempSelectedMC & ")"
+            StockGroup = " and  code in (" & AppGlobals.TempSelectedMC & " )"
             If gProcessor.EnableMultiGodown = False Then
                 Lbl_Header4.Text = "Location Range : " & ReportFilters(3)
             End If
@@ -164,7 +164,7 @@ Partial Public Class InvRepModule
             ItemConstraint = "  and m1.Parentgrp in ( " & GetCommaSeperatedCodeString(ReportFilters(1)) & "-1 )"
             Lbl_Header2.Text = "Item Group Name : " & ReportFilters(1)
         ElseIf ReportFilters(0) = "SELECTED" Then
-            ItemConstraint = "  and m1.code in (" & gGlobalVar.TempSelectedItem & ")"
+            ItemConstraint = "  and m1.code in (" & AppGlobals.TempSelectedItem & ")"
             Lbl_Header2.Text = "Item Range : " & ReportFilters(0)
         Else
             Lbl_Header2.Text = "Item Range : " & ReportFilters(0)
@@ -212,7 +212,7 @@ Partial Public Class InvRepModule
 
         If StockRecordset.RecordCount > 0 Then
             While Not StockRecordset.EOF
-                If gGlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo Rtn
                 End If
                 PrgressBar.Value = ((LastRow / StockRecordset.RecordCount) * 100)
@@ -349,30 +349,30 @@ Partial Public Class InvRepModule
                 '---------------------------------------------------
                 If gProcessor.SerialNoWiseDetails = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
-                                 & ";" & ReportFilters(5) & ";" & gGlobalVar.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
+                                 & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
 
                 If gProcessor.ParameterDetails = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
-                                 & ";" & ReportFilters(5) & ";" & gGlobalVar.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
+                                 & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
 
                 If gProcessor.EnableBatch = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
-                                 & ";" & ReportFilters(5) & ";" & gGlobalVar.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
+                                 & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
 
                 If gProcessor.MRPWiseDetails = True Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
-                                 & ";" & ReportFilters(5) & ";" & gGlobalVar.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
+                                 & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";" & "N" & ";"
                 End If
                 If gProcessor.SerialNoWiseDetails = False And gProcessor.ParameterDetails = False And gProcessor.EnableBatch = False And gProcessor.MRPWiseDetails = False Then
                     Li.Tag = "StockLedgerItemWise;" & StockRecordset.Fields("iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) _
-                                 & ";" & ReportFilters(5) & ";" & gGlobalVar.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
+                                 & ";" & ReportFilters(5) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & _
                                     ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";" & "N" & ";" & ReportFilters(15) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";"
                 End If
                 MastList.Items.Add(Li)
@@ -384,8 +384,8 @@ Partial Public Class InvRepModule
 Rtn:    MastList.EndUpdate()
 
         ''Reset Report Cancel Handlers
-        gGlobalVar.tmpentercnt = True
-        gGlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

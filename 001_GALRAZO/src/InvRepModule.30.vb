@@ -20,8 +20,8 @@ Partial Public Class InvRepModule
         ' not rebuild the list. It only runs the same reset steps as the end of a normal run: the
         ' flags are set, the progress bar is hidden and pending UI messages are processed.
         If (RefreshReport.Checked And ReportReload) = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -47,11 +47,11 @@ Partial Public Class InvRepModule
         ' The branch filter applies only to the outer voucher query. "ONE" and "GROUP" differ only
         ' in the flag passed when the series codes are collected. Any other ReportBranchGroup
         ' value adds no filter.
-        If Not AppState.ReportBranchName = "ALL" Then
-            If AppState.ReportBranchGroup = "ONE" Then
-                BCCondition += " and seriescode in (" & GetBranchSeriesCodes(AppState.ReportBranchName, False) & " ) "
-            ElseIf AppState.ReportBranchGroup = "GROUP" Then
-                BCCondition += " and seriescode in (" & GetBranchSeriesCodes(AppState.ReportBranchName, True) & " ) "
+        If Not AppGlobals.ReportBranchName = "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                BCCondition += " and seriescode in (" & GetBranchSeriesCodes(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                BCCondition += " and seriescode in (" & GetBranchSeriesCodes(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -474,7 +474,7 @@ Partial Public Class InvRepModule
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
         ' Uses the company date format when its type matches SystemDateFormat. Otherwise it uses a
         ' fixed day-month-year format. The item rows below follow the same rule.
-        If AppState.Comp_CompanyDateType = SystemDateFormat Then
+        If AppGlobals.Comp_CompanyDateType = SystemDateFormat Then
             Lbl_Header5.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & FormatCompanyDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -498,10 +498,10 @@ Partial Public Class InvRepModule
         qs = QueryExecutor.RunSqlQueryReturn(strSQLQuery, 1)
         ProgressCounter = 1
         Do While Not qs.EOF
-            ' The loop stops at the first voucher whenever AppState.reportAbort is already True.
+            ' The loop stops at the first voucher whenever AppGlobals.reportAbort is already True.
             ' Every exit path, including a normal finish, sets it back to True at L14. The caller
             ' must therefore clear it before each run, or the report comes out empty.
-            If AppState.reportAbort Then GoTo L14
+            If AppGlobals.reportAbort Then GoTo L14
             ' The percentage of vouchers done. Example: the 10th of 40 vouchers gives 25. It
             ' depends on qs.RecordCount giving the real row count.
             PrgressBar.Value = (ProgressCounter / qs.RecordCount) * 100
@@ -834,7 +834,7 @@ Partial Public Class InvRepModule
                 ' blank. This depends on qitem being ordered by dated, vchno and vchcode, so that
                 ' a voucher's rows arrive together.
                 If LastCode <> qitem.Fields("vchcode").Value Then
-                    If AppState.Comp_CompanyDateType = SystemDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = SystemDateFormat Then
                         t(0) = FormatCompanyDate(CDate(qitem.Fields("dated").Value))
                     Else
                         t(0) = VB.Format(qitem.Fields("dated").Value, "dd-MM-yyyy")
@@ -1732,8 +1732,8 @@ Partial Public Class InvRepModule
         End If
 ' Both the abort jump and the normal end arrive here. reportAbort is left True, so a later run
 ' stops at once unless its caller resets the flag first.
-L14:    AppState.tmpentercnt = True
-        AppState.reportAbort = True
+L14:    AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -66,8 +66,8 @@ Partial Public Class InvRepModule
         ' rebuild. It only raises reportAbort, which the row loop checks at the start of each
         ' record, and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppSetting.tmpentercnt = True
-            AppSetting.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the method returns.
             System.Windows.Forms.Application.DoEvents()
@@ -88,13 +88,13 @@ Partial Public Class InvRepModule
             ' A branch filter is added only for a specific branch name. "ONE" passes False and
             ' "GROUP" passes True to GetRepItemWiseFor. Any other ReportBranchGroup value adds no
             ' filter.
-            If AppSetting.ReportBranchName <> "ALL" Then
-                If AppSetting.ReportBranchGroup = "ONE" Then
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
                     ' GetRepItemWiseFor's result is placed inside an IN list, so it must be a
                     ' comma-separated list of series codes.
-                    tmpadd1 = tmpadd1 & " and seriescode in (" & GetRepItemWiseFor(AppSetting.ReportBranchName, False) & " ) "
-                ElseIf AppSetting.ReportBranchGroup = "GROUP" Then
-                    tmpadd1 = tmpadd1 & " and seriescode in (" & GetRepItemWiseFor(AppSetting.ReportBranchName, True) & " ) "
+                    tmpadd1 = tmpadd1 & " and seriescode in (" & GetRepItemWiseFor(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    tmpadd1 = tmpadd1 & " and seriescode in (" & GetRepItemWiseFor(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
             ' Date, Vch No, Item Name and Unit are always columns 0 to 3. Every index computed in
@@ -513,7 +513,7 @@ Partial Public Class InvRepModule
             Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
             ' Under DateType_AD the range goes through EngToDate. Otherwise both dates are shown
             ' as dd-MM-yyyy. Each row's date follows the same rule.
-            If AppSetting.Comp_CompanyDateType = DateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                 Lbl_Header5.Text = "From : " & EngToDate(ReportFilters(1)) & " To : " & EngToDate(ReportFilters(2))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -624,7 +624,7 @@ Partial Public Class InvRepModule
             While Not rsList.EOF
                 ' Jumping to EndProc skips Store_Last, so the totals gathered so far are not
                 ' stored back into the footer array.
-                If AppSetting.reportAbort = True Then GoTo EndProc
+                If AppGlobals.reportAbort = True Then GoTo EndProc
                 ' Progress is the row position over RecordCount times 100. For example, with 50
                 ' records the first row shows 2. For an empty result the loop never runs, so there
                 ' is no division.
@@ -666,7 +666,7 @@ Partial Public Class InvRepModule
                 ' voucher number are printed only on the first line of each voucher. Its start
                 ' value of -999999999 makes the first row always count as a new voucher.
                 If tmpdate <> rsList.Fields("vchcode").Value Then
-                    If AppSetting.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         List_Arry(tmpcnt) = EngToDate(rsList.Fields("dated").Value)
                     Else
                         List_Arry(tmpcnt) = Format(rsList.Fields("dated").Value, "dd-MM-yyyy")
@@ -1674,8 +1674,8 @@ Partial Public Class InvRepModule
 EndProc:
         ' The abort path and the normal finish both end here, leaving both AppSetting flags True
         ' and the progress bar hidden.
-        AppSetting.tmpentercnt = True
-        AppSetting.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets the hidden progress bar and the list repaint before control returns.
         System.Windows.Forms.Application.DoEvents()

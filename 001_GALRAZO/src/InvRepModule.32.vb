@@ -9,8 +9,8 @@ Partial Public Class InvRepModule
         Const M_Date As String = CompanyDateTypeAD
         Dim RptProgressCount As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            objInvRep.tmpentercnt = True
-            objInvRep.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -81,7 +81,7 @@ Partial Public Class InvRepModule
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
-        If objInvRep.Comp_CompanyDateType = M_Date & "" Then
+        If AppGlobals.Comp_CompanyDateType = M_Date & "" Then
             Lbl_Header5.Text = "From : " & ASDate(ReportFilters(1)) & " To : " & ASDate(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -91,7 +91,7 @@ Partial Public Class InvRepModule
         rsTran2 = objExecuteQuery.RunSqlQueryReturn(SqlQry, 1)
         RptProgressCount = 1
         Do While Not rsTran2.EOF
-            If objInvRep.reportAbort Then
+            If AppGlobals.reportAbort Then
                 Exit Do
             End If
             PrgressBar.Value = RptProgressCount / rsTran2.RecordCount * 100
@@ -214,7 +214,7 @@ Partial Public Class InvRepModule
 
                 ArgPos = 0
                 If dblVchCode <> rsTran1.Fields("vchcode").Value Then
-                    If objInvRep.Comp_CompanyDateType = M_Date & "" Then
+                    If AppGlobals.Comp_CompanyDateType = M_Date & "" Then
                         arrStr(0) = ASDate(rsTran1.Fields("dated").Value)
 
 
@@ -902,8 +902,8 @@ Partial Public Class InvRepModule
         Loop
 
 
-        objInvRep.tmpentercnt = True
-        objInvRep.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -30,8 +30,8 @@ Partial Public Class InvRepModule
         Dim stockblockstatusstr As String
 
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo ExitReport
@@ -47,13 +47,13 @@ Partial Public Class InvRepModule
         MastList.Items.Clear()
         MastList.Columns.Clear()
         MastList.Refresh()
-        temp_module.ReportMatterClear(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        StockValuationReport.ReportMatterClear(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
 
         Dim datecol(12), tmpmonth(12)
         Dim i1 As Integer
         Dim FromDate As Date
-        FromDate = (GlobalVar.Comp_BooksFrom)
+        FromDate = (AppGlobals.Comp_BooksFrom)
         For i1 = 0 To 11
             datecol(i1) = Mid(MonthName(Month(DateAdd(DateInterval.Month, i1, FromDate))), 1, 3)
             tmpmonth(i1) = Month(DateAdd(DateInterval.Month, i1, FromDate))
@@ -87,7 +87,7 @@ Partial Public Class InvRepModule
         ReDim resultArray(100)
         lvi = New ListViewItem
 
-        temp_module.ReportMatterClear(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+        StockValuationReport.ReportMatterClear(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         MastList.BeginUpdate()
 
         Dim dss As ADODB.Recordset
@@ -165,7 +165,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
             End If
@@ -177,7 +177,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
             End If
 
 
@@ -207,7 +207,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
             End If
@@ -219,7 +219,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
             End If
 
             SQLQuery = SQLQuery + " group by month(dated) ,mastercode1 ,v7 "
@@ -246,7 +246,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
             End If
@@ -258,7 +258,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
             End If
 
             SQLQuery = SQLQuery + " group by month(dated) ,mastercode1 ,v10 "
@@ -289,7 +289,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                    SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
                 End If
@@ -301,7 +301,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                    SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
                 End If
 
                 SQLQuery = SQLQuery + " group by month(dated) ,mastercode1 "
@@ -335,7 +335,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
             End If
@@ -347,7 +347,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
             End If
 
 
@@ -376,7 +376,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                    SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
                 End If
@@ -388,7 +388,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                    SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
                 End If
 
                 SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v4 "
@@ -415,7 +415,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
             End If
@@ -427,7 +427,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
             End If
 
             SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v7 "
@@ -459,7 +459,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                    SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
                 End If
@@ -471,7 +471,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                    SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
                 End If
 
                 SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v4 "
@@ -498,7 +498,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
             End If
@@ -510,7 +510,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(3) = "ALL" Then
                 SQLQuery = SQLQuery + ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
             End If
 
             SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v10 "
@@ -539,7 +539,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SQLQuery = SQLQuery + " and mastercode1 in (" + GlobalVar.TempSelectedItem + ") "
+                    SQLQuery = SQLQuery + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SQLQuery = SQLQuery + " and mastercode1 in (select mastercode from mastercategory where  catecode = " + CStr(MasterCode2Name.MasterName2Code(ReportFilters(2), 121, 0)) + ")"
                 End If
@@ -551,7 +551,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "ALL" Then
                     SQLQuery = SQLQuery + ""
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    SQLQuery = SQLQuery + "  and mastercode2 in (" + GlobalVar.TempSelectedMC + ") "
+                    SQLQuery = SQLQuery + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + ") "
                 End If
 
                 SQLQuery = SQLQuery + " group by  month(dated) ,mastercode1 ,v4 "
@@ -575,7 +575,7 @@ Partial Public Class InvRepModule
 
 
                 'for cancel the report during running
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     GoTo ExitReport
                 End If
@@ -1023,8 +1023,8 @@ ExitReport:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -13,7 +13,7 @@ Partial Public Class InvRepModule
         ' anything. It raises the abort flags, hides the progress bar and jumps to 1, leaving the
         ' current rows in place.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo 1
@@ -48,7 +48,7 @@ Partial Public Class InvRepModule
         MastList.Columns.Add("Unassemble (Out)", 100, HorizontalAlignment.Right)
         MastList.Columns.Add("Closing", 100, HorizontalAlignment.Right)
 
-        Tool_ReportModule.SetListViewStyle(MastList)
+        StockValuationReport.SetListViewStyle(MastList)
 
         MastList.View = View.Details
         MastList.GridLines = True
@@ -57,7 +57,7 @@ Partial Public Class InvRepModule
         Dim MasterDetails(25) As String
         ' Saved column settings are applied after the columns are created, so they can override
         ' the widths set above.
-        Tool_ReportModule.getColumnSettings("TransactionSummary", MastList)
+        StockValuationReport.getColumnSettings("TransactionSummary", MastList)
         Dim Lst As ListViewItem
         Dim JobWorkInQty As String
         ' The two lists differ only in whether vchtype 39 is excluded. The string is used only by
@@ -76,14 +76,14 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             Lbl_Header2.Text = "All Items"
         ElseIf ReportFilters(0) = "SELECTED" Then
-            Lbl_Header2.Text = "Item Selected : " & GlobalVar.TempSelectedItem
+            Lbl_Header2.Text = "Item Selected : " & AppGlobals.TempSelectedItem
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header2.Text = "Item Category : " & ReportFilters(2)
         End If
 
         ' Financial-type companies use the shared date formatter. All others use dd-MM-yyyy.
         ' ReportFilters(5) and (6) must convert with CDate.
-        If GlobalVar.Comp_CompanyDateType = CompanyDateTypeFinancial Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeFinancial Then
             Lbl_Header4.Text = "From : " & funcDateasperFormat(CDate(ReportFilters(5))) & " To : " & funcDateasperFormat(CDate(ReportFilters(6)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -164,7 +164,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is pasted straight into IN (...). It must be a comma-separated list
             ' of item codes, and an empty value makes the query fail.
-            sqlstring += " and code in (" & GlobalVar.TempSelectedItem & ") "
+            sqlstring += " and code in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' The category name is resolved with master type 121. The item is listed only if a
             ' mastercategory row links it to that category.
@@ -201,7 +201,7 @@ Partial Public Class InvRepModule
         Do While Not Rssqlstring.EOF
             ' If an abort is requested mid-load, the loop jumps to 1. That skips
             ' funcUpdateListByTotal, so a partial list gets no totals row.
-            If GlobalVar.reportAbort = True Then GoTo 1
+            If AppGlobals.reportAbort = True Then GoTo 1
             ' The percentage is computed before RowCnt is incremented, so with 50 rows it goes 2,
             ' 4, … 100. It depends on the recordset reporting a RecordCount.
             PrgressBar.Value = (RowCnt / Rssqlstring.RecordCount) * 100
@@ -369,7 +369,7 @@ Partial Public Class InvRepModule
         MastList.EndUpdate()
         ' These flags are raised on every exit, whether the load completed, was aborted, or took
         ' the early refresh path.
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

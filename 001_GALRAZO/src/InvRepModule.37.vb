@@ -15,7 +15,7 @@ Partial Public Class InvRepModule
         ' When the refresh box is ticked and the report has already loaded once, nothing is
         ' rebuilt and only the exit flags are set.
         If RefreshReport.Checked = True And ReportReload = True Then
-            RptVar.tmpentercnt = True : RptVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : GoTo exitnow
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : GoTo exitnow
         Else
             ReportReload = True
         End If
@@ -26,11 +26,11 @@ Partial Public Class InvRepModule
         ResetLables(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Dim BranchFilter As String = ""
-        If RptVar.ReportBranchName <> "ALL" Then
-            If RptVar.ReportBranchGroup = "ONE" Then
-                BranchFilter = BranchFilter + " and seriescode in (" + UnCheckSingleQuote(RptVar.ReportBranchName, False) + " ) "
-            ElseIf RptVar.ReportBranchGroup = "GROUP" Then
-                BranchFilter = BranchFilter + " and seriescode in (" + UnCheckSingleQuote(RptVar.ReportBranchName, True) + " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                BranchFilter = BranchFilter + " and seriescode in (" + UnCheckSingleQuote(AppGlobals.ReportBranchName, False) + " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                BranchFilter = BranchFilter + " and seriescode in (" + UnCheckSingleQuote(AppGlobals.ReportBranchName, True) + " ) "
             End If
         End If
         MastList.Columns.Add("Item Name", 330, HorizontalAlignment.Left)
@@ -43,7 +43,7 @@ Partial Public Class InvRepModule
 
         FillColmnHidden(MastList)
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
-        If RptVar.Comp_CompanyDateType = DisplayType_AsOnDateWise Then
+        If AppGlobals.Comp_CompanyDateType = DisplayType_AsOnDateWise Then
             Lbl_Header2.Text = "From : " + PrintDate(ReportFilters(0)) + " To : " + PrintDate(ReportFilters(1))
         Else
             Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(0)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -55,7 +55,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(5) = "ALL" Then
             Lbl_Header5.Text = "All MCs"
         ElseIf ReportFilters(5) = "SELECTED" Then
-            Lbl_Header5.Text = "MC Selected : " + RptVar.TempSelectedMC
+            Lbl_Header5.Text = "MC Selected : " + AppGlobals.TempSelectedMC
         End If
         If ReportFilters(2) = "ONE" Then
             Lbl_Header4.Text = "Item Name : " & ReportFilters(4)
@@ -64,7 +64,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(2) = "ALL" Then
             Lbl_Header4.Text = "All Items"
         ElseIf ReportFilters(2) = "SELECTED" Then
-            Lbl_Header4.Text = "Item Selected : " + RptVar.TempSelectedItem
+            Lbl_Header4.Text = "Item Selected : " + AppGlobals.TempSelectedItem
         ElseIf ReportFilters(2) = "CATEGORY" Then
             Lbl_Header4.Text = "Item Category : " & ReportFilters(4)
         End If
@@ -89,7 +89,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(5) = "ALL" Then
             sqlstr = sqlstr + ""
         ElseIf ReportFilters(5) = "SELECTED" Then
-            sqlstr = sqlstr + "  and mastercode2 in (" + RptVar.TempSelectedMC + " ) "
+            sqlstr = sqlstr + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + " ) "
         End If
         sqlstr = sqlstr + " ) as qty"
 
@@ -103,7 +103,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(5) = "ALL" Then
             sqlstr = sqlstr + ""
         ElseIf ReportFilters(5) = "SELECTED" Then
-            sqlstr = sqlstr + "  and mastercode2 in (" + RptVar.TempSelectedMC + " ) "
+            sqlstr = sqlstr + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + " ) "
         End If
         sqlstr = sqlstr + " ) as amt1"
 
@@ -115,19 +115,19 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(2) = "ALL" Then
             sqlstr = sqlstr + ""
         ElseIf ReportFilters(2) = "SELECTED" Then
-            sqlstr = sqlstr + " and m.code in (" + RptVar.TempSelectedItem + ") "
+            sqlstr = sqlstr + " and m.code in (" + AppGlobals.TempSelectedItem + ") "
         ElseIf ReportFilters(2) = "CATEGORY" Then
             sqlstr = sqlstr + " and m.code in (select mastercode from mastercategory where  catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(4), 121, 0)) + ")"
         End If
         Dim rst As ADODB.Recordset = New ADODB.Recordset
         ' The item list is read once. RecordCount drives the progress bar, and an empty result
         ' skips the loop, so there is no division by zero.
-        rst = RsnewExt.RunSqlQueryReturn(sqlstr, 1) : Dim ItVchSql As String, ItrstSet As ADODB.Recordset
+        rst = AppGlobals.RunSqlQueryReturn(sqlstr, 1) : Dim ItVchSql As String, ItrstSet As ADODB.Recordset
         tmpLoopCnt = 1
         Do Until rst.EOF
             ' An abort leaves the rows added so far in the list, and the footer totals are never
             ' computed.
-            If RptVar.reportAbort = True Then GoTo exitnow
+            If AppGlobals.reportAbort = True Then GoTo exitnow
             ' For example, row 50 of 200 gives 25.
             PrgressBar.Value = (tmpLoopCnt / rst.RecordCount) * 100 : tmpLoopCnt += 1
             ' Only whether a row exists matters. Any tran2 row for the item with a date within the
@@ -137,7 +137,7 @@ Partial Public Class InvRepModule
             ItVchSql = ItVchSql + " and dated>=" & ConvDateValForSQL(CDate(ReportFilters(0)), 0, False) & " and dated<=" & ConvDateValForSQL(CDate(ReportFilters(1)), 0, False) & ""
             ItVchSql = ItVchSql + BranchFilter
             ItrstSet = New ADODB.Recordset
-            ItrstSet = RsnewExt.RunSqlQueryReturn(ItVchSql, 1)
+            ItrstSet = AppGlobals.RunSqlQueryReturn(ItVchSql, 1)
             Dim amt1 As Double = 0, qty1 As Double = 0, si As Integer = 0, chkflg As Boolean = False
             ' Items with movement are skipped, so only unmoved items reach the list.
             If ItrstSet.RecordCount > 0 Then
@@ -193,7 +193,7 @@ exitnow:
         MastList.EndUpdate()
         ' Every exit path passes here, so the abort and entry flags and the hidden progress bar
         ' are always left in the same state.
-        RptVar.tmpentercnt = True : RptVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Exit Sub
 
     End Sub

@@ -11,8 +11,8 @@ Partial Public Class InvRepModule
         ' raises the abort flags and hides the progress bar. The other branch sets ReportReload,
         ' so the next call made with Refresh ticked takes this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False : Application.DoEvents()
         Else
             ReportReload = True
@@ -24,11 +24,11 @@ Partial Public Class InvRepModule
             Dim CommanStr As String = ""
             ' The branch filter restricts seriescode. ONE passes False and GROUP passes True to
             ' the helper, and ALL or any other group value adds nothing.
-            If ReportGlobals.ReportBranchName <> "ALL" Then
-                If ReportGlobals.ReportBranchGroup = "ONE" Then
-                    CommanStr = CommanStr + " and seriescode in (" & ConnectionString_ForSelectedBranch_READONLY(ReportGlobals.ReportBranchName, False) & " ) "
-                ElseIf ReportGlobals.ReportBranchGroup = "GROUP" Then
-                    CommanStr = CommanStr + " and seriescode in (" & ConnectionString_ForSelectedBranch_READONLY(ReportGlobals.ReportBranchName, True) & " ) "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    CommanStr = CommanStr + " and seriescode in (" & ConnectionString_ForSelectedBranch_READONLY(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    CommanStr = CommanStr + " and seriescode in (" & ConnectionString_ForSelectedBranch_READONLY(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
 
@@ -49,7 +49,7 @@ Partial Public Class InvRepModule
             MastList.FullRowSelect = True
             ' With Nepali dating, the header range and the row dates are both converted from AD to
             ' BS. Otherwise they use dd-MM-yyyy.
-            If ReportGlobals.Comp_CompanyDateType = NEPALI Then
+            If AppGlobals.Comp_CompanyDateType = NEPALI Then
                 Lbl_Header2.Text = "From : " & Convert_AD_2_BS(CDate(ReportFilters.Item(0))) & " To : " & Convert_AD_2_BS(CDate(ReportFilters.Item(1)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -61,7 +61,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters.Item(5) = "ALL" Then
                 Lbl_Header5.Text = "All Parties"
             ElseIf ReportFilters.Item(5) = "SELECTED" Then
-                Lbl_Header5.Text = "Party Selected : " & ReportGlobals.TempSelectedItem
+                Lbl_Header5.Text = "Party Selected : " & AppGlobals.TempSelectedItem
             ElseIf ReportFilters.Item(5) = "CATEGORY" Then
                 Lbl_Header5.Text = "Party Category : " & ReportFilters.Item(7)
             End If
@@ -72,7 +72,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters.Item(2) = "ALL" Then
                 Lbl_Header4.Text = "All Items"
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
-                Lbl_Header4.Text = "Item Selected : " & ReportGlobals.TempSelectedItem
+                Lbl_Header4.Text = "Item Selected : " & AppGlobals.TempSelectedItem
             ElseIf ReportFilters.Item(2) = "CATEGORY" Then
                 Lbl_Header4.Text = "Item Category : " & ReportFilters.Item(4)
             End If
@@ -108,7 +108,7 @@ Partial Public Class InvRepModule
             tmp3qry = tmp3qry & "  and m1.dated>=" & FromDateForDB(CDate(ReportFilters.Item(0)), 0, False) & " and m1.dated<=" & FromDateForDB(CDate(ReportFilters.Item(1)), 0, False)
 
             If ReportFilters.Item(5) = "ONE" Then
-                tmp3qry = tmp3qry & "     and  m1.vchcode in (select vchcode from tran1 as t where t.v1=" & MyMasterService.MasterName2Code(CStr(ReportFilters.Item(7)), 2, 0) & ") "
+                tmp3qry = tmp3qry & "     and  m1.vchcode in (select vchcode from tran1 as t where t.v1=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(7)), 2, 0) & ") "
             ElseIf ReportFilters.Item(5) = "GROUP" Then
                 tmp3qry = tmp3qry & "  and m1.vchcode in (select vchcode from tran1 as t where t.v1 in (select code from master1 where mastertype=2 and parentgrp in (" & ConvertStringToModuleLevelAdv(CStr(ReportFilters.Item(6)), False) & "-1))) "
             ElseIf ReportFilters.Item(5) = "ALL" Then
@@ -116,7 +116,7 @@ Partial Public Class InvRepModule
                 ' unrestricted by party.
                 tmp3qry = tmp3qry & ""
             ElseIf ReportFilters.Item(5) = "SELECTED" Then
-                tmp3qry = tmp3qry & "  and m1.vchcode in (select vchcode from tran1 as t where t.v1 in (" & ReportGlobals.TempSelectedMC & " )) "
+                tmp3qry = tmp3qry & "  and m1.vchcode in (select vchcode from tran1 as t where t.v1 in (" & AppGlobals.TempSelectedMC & " )) "
             End If
 
             If ReportFilters.Item(2) = "ONE" Then
@@ -128,16 +128,16 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters.Item(2) = "ALL" Then
                 tmp3qry = tmp3qry & ""
             ElseIf ReportFilters.Item(2) = "SELECTED" Then
-                tmp3qry = tmp3qry & " and m1.mastercode1 in (" & ReportGlobals.TempSelectedItem & ") "
+                tmp3qry = tmp3qry & " and m1.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(2) = "CATEGORY" Then
-                tmp3qry = tmp3qry & " and m1.mastercode1 in (select mastercode from mastercategory where  catecode = " & MyMasterService.MasterName2Code(CStr(ReportFilters.Item(4)), 121, 0) & ")"
+                tmp3qry = tmp3qry & " and m1.mastercode1 in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(4)), 121, 0) & ")"
             End If
             ' Grouping by voucher, series, date, type, the five discount fields, party and item
             ' means one row per distinct item and discount scheme within a voucher. Qty and amount
             ' are summed across that group, and price is the qty-weighted average.
             tmp3qry = tmp3qry & " group by vchno,vchcode,seriescode,dated,vchtype,v22,v23,v24,v25,v26,v80,mastercode1"
             Dim RES As ADODB.Recordset = New ADODB.Recordset
-            RES = MyGeneralQueries.RunSqlQueryReturn(tmp3qry, 1)
+            RES = AppGlobals.RunSqlQueryReturn(tmp3qry, 1)
             Dim totaldiscamt As Double = 0
             Dim finaldiscAmt As Double = 0
             ' BeginUpdate holds repainting until EndUpdate after the loop, so rows are not redrawn
@@ -161,7 +161,7 @@ Partial Public Class InvRepModule
                 ' with the same vchcode show just the item, and rows of one voucher merge only
                 ' when they arrive one after another.
                 If IvcodePrior <> RES!vchcode.Value Then
-                    If ReportGlobals.Comp_CompanyDateType = NEPALI Then
+                    If AppGlobals.Comp_CompanyDateType = NEPALI Then
                         TempStr(0) = Convert_AD_2_BS(CDate(RES!dated.Value))
                     Else
                         TempStr(0) = Format(RES!dated.Value, "dd-MM-yyyy")
@@ -345,8 +345,8 @@ Partial Public Class InvRepModule
         MastList.EndUpdate()
         ' These flags and the hidden progress bar are set on both paths, whether or not the list
         ' was rebuilt.
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 

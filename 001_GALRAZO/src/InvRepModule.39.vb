@@ -215,7 +215,7 @@ Partial Public Class InvRepModule
                 Dim B6 As Double = 0
 
                 If IsDBNull(rsstk.Fields("amt").Value) = False Then
-                    AmountValue = CDbl(modFunctions.CurrencyFormat(rsstk.Fields("amt").Value, CurrencyDecimalPlace))
+                    AmountValue = CDbl(NumberToWords.CurrencyFormat(rsstk.Fields("amt").Value, CurrencyDecimalPlace))
                 Else
                     AmountValue = 0
 

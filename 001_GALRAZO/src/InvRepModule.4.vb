@@ -275,23 +275,23 @@ Partial Public Class InvRepModule
                 ' Sale and purchase figures come from tran2: vchtype 9 rows feed the sale columns
                 ' and vchtype 2 rows the purchase columns. The iif turns an empty SUM into 0, so
                 ' the row loop never reads DBNull for an item with no such voucher.
-                ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and      " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & " )  as saleAmt"
-                ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as PurcAmt"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and      " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & " )  as saleAmt"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as PurcAmt"
             End If
             If Mcsel = True Then
                 ' Sale quantity sums are negated, so the sale column shows the opposite sign of
                 ' the stored v145, while purchase sums keep the stored sign. The alternate (v146)
                 ' and sub (v147) subqueries follow the same rule.
-                ReadQuery = ReadQuery & ",(Select iif(sum(v145) is not null,sum(v145) * -1,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ")  as Msaleqty"
-                ReadQuery = ReadQuery & ",(Select iif(sum(v145) is not null,sum(v145) ,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ")  as MPurcqty"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v145) is not null,sum(v145) * -1,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ")  as Msaleqty"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v145) is not null,sum(v145) ,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ")  as MPurcqty"
             End If
             If Altsel = True Then
-                ReadQuery = ReadQuery & ",(Select iif(sum(v146) is not null,sum(v146) * -1,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and   " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as Asaleqty"
-                ReadQuery = ReadQuery & ",(Select iif(sum(v146) is not null,sum(v146) ,0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and   " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as APurcqty"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v146) is not null,sum(v146) * -1,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and   " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as Asaleqty"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v146) is not null,sum(v146) ,0)  from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and   " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as APurcqty"
             End If
             If Subsel = True Then
-                ReadQuery = ReadQuery & ",(Select iif(sum(v147) is not null,sum(v147) * -1,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as Ssaleqty"
-                ReadQuery = ReadQuery & ",(Select iif(sum(v147) is not null,sum(v147) ,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and        " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as SPurcqty"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v147) is not null,sum(v147) * -1,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as Ssaleqty"
+                ReadQuery = ReadQuery & ",(Select iif(sum(v147) is not null,sum(v147) ,0) from tran2 where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and dated Between " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and        " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & MCTB1 & ") as SPurcqty"
             End If
         End If
         If t2 = True Then
@@ -329,7 +329,7 @@ Partial Public Class InvRepModule
         ' or before the to-date. It then reads the balance columns from the ledger rows of that
         ' date.
         ReadQuery = ReadQuery & " from (( select m1.code,m1.name as iname,tb1.mastercode2,m1.parentgrp,max(tb1.date) as lastdate,m1.v1,m1.v4,m1.v8,m1.v25 ,m1.v40 from (Master1 as m1 left"
-        ReadQuery = ReadQuery & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <=  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & "  and tb1.mastercode2  " & MastSubQuery & ItemSubQuery
+        ReadQuery = ReadQuery & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <=  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & "  and tb1.mastercode2  " & MastSubQuery & ItemSubQuery
         ReadQuery = ReadQuery & " group by Code,Name,ParentGrp,m1.v1,m1.v4,m1.v8,m1.v25,m1.v40,tb1.mastercode2) as  RPT left join TB_StockLedger as tb2 on tb2.MasterCode1 = RPT.Code and tb2.Date = RPT.lastdate and tb2.mastercode2 = rpt.mastercode2) "
         ReadQuery = ReadQuery & "  where  tb2.mastercode2  " & MastSubQuery & " "
         ReadQuery = ReadQuery & " group by  RPT.Code,RPT.iname,RPT.ParentGrp,rpt.v1,rpt.v4,rpt.v8,rpt.v25,rpt.v40  "
@@ -351,7 +351,7 @@ Partial Public Class InvRepModule
         ' The movement branch sums the ledger in and out columns for rows dated within the period,
         ' both end dates included.
         ReadQuery = ReadQuery & " from  master1 as m1 left join tb_Stockledger as stk on m1.code = stk.mastercode1 "
-        ReadQuery = ReadQuery & " where m1.b18 = -1 and m1.mastertype = 6  and stk.date between  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & " and " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(7)), 0, False) & " and stk.mastercode2  " & MastSubQuery & ItemSubQuery
+        ReadQuery = ReadQuery & " where m1.b18 = -1 and m1.mastertype = 6  and stk.date between  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & " and " & SqlFormatter.ToSqlDate(CDate(ReportFilters(7)), 0, False) & " and stk.mastercode2  " & MastSubQuery & ItemSubQuery
         ReadQuery = ReadQuery & "  group by  m1.Code,m1.name,m1.ParentGrp,m1.v1,m1.v4,m1.v8,m1.v25,m1.v40"
         ReadQuery = ReadQuery & " union all"
         ReadQuery = ReadQuery & "  select RPT.code,RPT.iname,RPT.parentgrp,rpt.v25,rpt.v40"
@@ -374,7 +374,7 @@ Partial Public Class InvRepModule
         ' closing reads the day 20 row, and the day 20 quantities also land in the movement
         ' branch.
         ReadQuery = ReadQuery & " from (( select m1.code,m1.name as iname,tb1.mastercode2,m1.parentgrp,max(tb1.date) as lastdate,m1.v1,m1.v4,m1.v8,m1.v25 ,m1.v40 from (Master1 as m1 left"
-        ReadQuery = ReadQuery & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <  " & SqlDateHelper.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and tb1.mastercode2  " & MastSubQuery & ItemSubQuery
+        ReadQuery = ReadQuery & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <  " & SqlFormatter.ToSqlDate(CDate(ReportFilters(6)), 0, False) & "  and tb1.mastercode2  " & MastSubQuery & ItemSubQuery
         ReadQuery = ReadQuery & " group by Code,Name,ParentGrp,m1.v1,m1.v4,m1.v8,m1.v25,m1.v40,tb1.mastercode2) as  RPT left join TB_StockLedger as tb2 on tb2.MasterCode1 = RPT.Code and tb2.Date = RPT.lastdate and tb2.mastercode2 = rpt.mastercode2) "
         ReadQuery = ReadQuery & " where  tb2.mastercode2  " & MastSubQuery & " "
         ' Grouping also by lastdate can give more than one opening row per item; the outer group
@@ -548,7 +548,7 @@ Partial Public Class InvRepModule
                 End If
                 If ReportFilters(18) = "Y" Then
                     ' The tax rate is shown with the currency decimal places.
-                    GrpCaption(Colindex) = NumberHelper.RoundToString(RsCompany.Fields("tax_rate").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("tax_rate").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
                 If Mcsel = True Then
@@ -577,7 +577,7 @@ Partial Public Class InvRepModule
                         ' Example: value 1200 with main 100 and alternate 10 gives prices of 12
                         ' and 120. With a zero quantity, the Double division yields Infinity or
                         ' NaN instead of throwing.
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((OpeningItemWise / RsCompany.Fields("opqty").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((OpeningItemWise / RsCompany.Fields("opqty").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -587,7 +587,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("opqtyalt").Value), AppGlobals.ItemSetup.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((OpeningItemWise / RsCompany.Fields("opqtyalt").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((OpeningItemWise / RsCompany.Fields("opqtyalt").Value), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -602,9 +602,9 @@ Partial Public Class InvRepModule
                     End If
                 End If
                 If t2 = True Then
-                    GrpCaption(Colindex) = NumberHelper.RoundToString(OpeningItemWise, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWise, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberHelper.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWise, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWise, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
 
@@ -616,7 +616,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + MPurcQty, AppGlobals.ItemSetup.QtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberHelper.RoundToString(AmountPurcJ / MPurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / MPurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
@@ -627,7 +627,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + APurcQty, AppGlobals.ItemSetup.AltQtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberHelper.RoundToString(AmountPurcJ / APurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / APurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
@@ -637,14 +637,14 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + SPurcQty, AppGlobals.ItemSetup.SubUnitDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberHelper.RoundToString(AmountPurcJ / SPurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ / SPurcQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString(AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = NumberHelper.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -658,7 +658,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.ItemSetup.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqty_1").Value - MPurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -668,7 +668,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.ItemSetup.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtyalt_1").Value - APurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -678,16 +678,16 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.ItemSetup.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("inamt_1").Value - AmountPurcJ) / (RsCompany.Fields("inqtysub_1").Value - SPurcQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
                     ' The inward value leaves out the purchase amount the same way; with t1 off it
                     ' is the full ledger in-amount.
-                    GrpCaption(Colindex) = NumberHelper.RoundToString(RsCompany.Fields("inamt_1").Value - AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("inamt_1").Value - AmountPurcJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberHelper.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inamt_1").Value - AmountPurcJ), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("inamt_1").Value - AmountPurcJ), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
                 If t1 = True Then
@@ -697,7 +697,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + MSaleQty, AppGlobals.ItemSetup.QtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberHelper.RoundToString(AmountSalJ / MSaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / MSaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
@@ -707,7 +707,7 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + ASaleQty, AppGlobals.ItemSetup.AltQtyDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberHelper.RoundToString(AmountSalJ / ASaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / ASaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
@@ -717,14 +717,14 @@ Partial Public Class InvRepModule
                         Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + SSaleQty, AppGlobals.ItemSetup.SubUnitDecimal)
                         Colindex = Colindex + 1
                         If t2 = True Then
-                            GrpCaption(Colindex) = NumberHelper.RoundToString(AmountSalJ / SSaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                            GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ / SSaleQty, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                             Colindex = Colindex + 1
                         End If
                     End If
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString(AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                        Throw_Total_Footer(Colindex) = NumberHelper.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -736,7 +736,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.ItemSetup.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqty_1").Value - MSaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -746,7 +746,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.ItemSetup.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtyalt_1").Value - ASaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -756,14 +756,14 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.ItemSetup.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString((RsCompany.Fields("outamt_1").Value - AmountSalJ) / (RsCompany.Fields("outqtysub_1").Value - SSaleQty), AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
-                    GrpCaption(Colindex) = NumberHelper.RoundToString(RsCompany.Fields("outamt_1").Value - AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(RsCompany.Fields("outamt_1").Value - AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberHelper.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outamt_1").Value) - AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("outamt_1").Value) - AmountSalJ, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
                 If Mcsel = True Then
@@ -772,7 +772,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQty_2").Value), AppGlobals.ItemSetup.QtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQty_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQty_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -782,7 +782,7 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQtyAlt_2").Value), AppGlobals.ItemSetup.AltQtyDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtyAlt_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtyAlt_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
@@ -792,14 +792,14 @@ Partial Public Class InvRepModule
                     Throw_Total_Footer(Colindex) = FormatDecimal(CDbl(Throw_Total_Footer(Colindex)) + CDbl(RsCompany.Fields("BalQtySub_2").Value), AppGlobals.ItemSetup.SubUnitDecimal)
                     Colindex = Colindex + 1
                     If t2 = True Then
-                        GrpCaption(Colindex) = NumberHelper.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtySub_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                        GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost / RsCompany.Fields("BalQtySub_2").Value, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                         Colindex = Colindex + 1
                     End If
                 End If
                 If t2 = True Then
-                    GrpCaption(Colindex) = NumberHelper.RoundToString(OpeningItemWiseCost, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    GrpCaption(Colindex) = NumberToWords.RoundToString(OpeningItemWiseCost, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(Colindex))) = 0 Then Throw_Total_Footer(Colindex) = 0
-                    Throw_Total_Footer(Colindex) = NumberHelper.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWiseCost, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
+                    Throw_Total_Footer(Colindex) = NumberToWords.RoundToString(CDbl(Throw_Total_Footer(Colindex)) + OpeningItemWiseCost, AppGlobals.CurrencySetup.CurrencyDecimalPlace)
                     Colindex = Colindex + 1
                 End If
 

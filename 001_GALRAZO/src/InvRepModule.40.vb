@@ -6,8 +6,8 @@ Partial Public Class InvRepModule
     Public Sub loadMCRegister(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim RowCounter As Long
         If (RefreshReport.Checked = True And ReportReload = True) = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -52,14 +52,14 @@ Partial Public Class InvRepModule
             adors = QueryExec.RunSqlQueryReturn(QRY, 1)
             Call LoadFooterHedderText(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header4.Text = "Material Center : " & ReportFilters(0)
-            If AppVars.Comp_CompanyDateType = GNYMD Then
+            If AppGlobals.Comp_CompanyDateType = GNYMD Then
                 Lbl_Header5.Text = "From : " & Compdate(CDate(ReportFilters(1))) & " To : " & Compdate(CDate(ReportFilters(2)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
             End If
             RowCounter = 1
             Do While Not adors.EOF
-                If AppVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = (RowCounter / adors.RecordCount) * 100
@@ -78,7 +78,7 @@ Partial Public Class InvRepModule
                 Tags(11) = ""
                 Tags(12) = ""
                 If code <> adors.Fields("vchcode").Value Then
-                    If AppVars.Comp_CompanyDateType = GNYMD Then
+                    If AppGlobals.Comp_CompanyDateType = GNYMD Then
                         Tags(0) = Compdate(CDate(adors.Fields("dated").Value))
                     Else
                         Tags(0) = Format(adors.Fields("dated").Value, "dd-MM-yyyy")
@@ -127,9 +127,9 @@ Partial Public Class InvRepModule
             Loop
             adors.Close()
         End If
-        AppVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
-        AppVars.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         Application.DoEvents()
     End Sub
 End Class

@@ -9,8 +9,8 @@ Partial Public Class InvRepModule
 
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -92,7 +92,7 @@ Partial Public Class InvRepModule
             MastList.FullRowSelect = True
             AutoSizeColumn("OpeningStockAlphabeticalColumnar", MastList)
 
-            If GlobalVars.Comp_CompanyDateType = AC Then
+            If AppGlobals.Comp_CompanyDateType = AC Then
                 Lbl_Header2.Text = "Report As on : " & presentationAD(CDate(ReportFilters(3)))
             Else
 
@@ -142,7 +142,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     SqlQuery = SqlQuery & " and Mastercode1 = " & (Master1.MasterName2Code(ReportFilters(2), 6, 0)) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & GlobalVars.TempSelectedItem & ") "
+                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SqlQuery = SqlQuery & " and Mastercode1 in (select mastercode from mastercategory where catecode = " & (Master1.MasterName2Code(ReportFilters(2), 121, 0)) & ")"
                 End If
@@ -162,7 +162,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     SqlQuery = SqlQuery & " and Mastercode1 = " & (Master1.MasterName2Code(ReportFilters(2), 6, 0)) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & GlobalVars.TempSelectedItem & ") "
+                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SqlQuery = SqlQuery & " and Mastercode1 in (select mastercode from mastercategory where catecode = " & (Master1.MasterName2Code(ReportFilters(2), 121, 0)) & ")"
                 End If
@@ -183,7 +183,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     SqlQuery = SqlQuery & " and Mastercode1 = " & (Master1.MasterName2Code(ReportFilters(2), 6, 0)) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & GlobalVars.TempSelectedItem & ") "
+                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SqlQuery = SqlQuery & " and Mastercode1 in (select mastercode from mastercategory where catecode = " & (Master1.MasterName2Code(ReportFilters(2), 121, 0)) & ")"
                 End If
@@ -203,7 +203,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     SqlQuery = SqlQuery & " and Mastercode1 = " & (Master1.MasterName2Code(ReportFilters(2), 6, 0)) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & GlobalVars.TempSelectedItem & ") "
+                    SqlQuery = SqlQuery & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SqlQuery = SqlQuery & " and Mastercode1 in (select mastercode from mastercategory where catecode = " & (Master1.MasterName2Code(ReportFilters(2), 121, 0)) & ")"
                 End If
@@ -223,7 +223,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ONE" Then
                     SqlQuery = SqlQuery & " and griditemcode = " & (Master1.MasterName2Code(ReportFilters(2), 6, 0)) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    SqlQuery = SqlQuery & " and griditemcode in ( " & GlobalVars.TempSelectedItem & ") "
+                    SqlQuery = SqlQuery & " and griditemcode in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SqlQuery = SqlQuery & " and griditemcode in (select mastercode from mastercategory where catecode = " & (Master1.MasterName2Code(ReportFilters(2), 121, 0)) & ")"
                 End If
@@ -244,7 +244,7 @@ Partial Public Class InvRepModule
             If rsData.RecordCount > 0 Then
 
                 Do While rsData.EOF = False
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         rsData.Close()
                         GoTo AbortReportNow
 
@@ -504,8 +504,8 @@ Partial Public Class InvRepModule
         End If
 
 AbortReportNow:
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

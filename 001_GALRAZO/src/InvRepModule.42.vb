@@ -27,8 +27,8 @@ Partial Public Class InvRepModule
         ' raises reportAbort, which the row loop checks before every row, hides the progress bar,
         ' and jumps to the shared cleanup at the end label.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Call System.Windows.Forms.Application.DoEvents()
             GoTo APISStockStatusHSNCodeNew
@@ -203,24 +203,24 @@ Partial Public Class InvRepModule
                     sSql = sSql & " and v145<0 group by mastercode1) as SaleAmt1 "
 
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    ' GlobalVars.TempSelectedMC is spliced as-is into IN lists here and below. It
+                    ' AppGlobals.TempSelectedMC is spliced as-is into IN lists here and below. It
                     ' must hold a non-empty comma-separated list of codes, or the SQL has an empty
                     ' "in ()".
-                    sSql = sSql & " (select m.v2 from master1 as m where m.code= master1.code and  v36 in (" & GlobalVars.TempSelectedMC & ")) as openingStock1 ,"
-                    sSql = sSql & " (select m.v3 from master1 as m where m.code= master1.code and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt1 ,"
-                    sSql = sSql & " (select sum(v145) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select m.v2 from master1 as m where m.code= master1.code and  v36 in (" & AppGlobals.TempSelectedMC & ")) as openingStock1 ,"
+                    sSql = sSql & " (select m.v3 from master1 as m where m.code= master1.code and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt1 ,"
+                    sSql = sSql & " (select sum(v145) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145>0 group by mastercode1) as PurcQty1, "
-                    sSql = sSql & " (select sum(v151) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(v151) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145>0 group by mastercode1) as PurcAmt1 , "
-                    sSql = sSql & " (select sum(v145 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(v145 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145<0 group by mastercode1) as SaleQty1, "
-                    sSql = sSql & " (select sum(v151 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(v151 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145<0 group by mastercode1) as SaleAmt1 "
@@ -265,9 +265,9 @@ Partial Public Class InvRepModule
                     ' group list: "" gives "in (-1)".
                     sSql = sSql & "  and parentgrp in (" & MultipleItemGroupFiltering(ReportFilters(1)) & "-1)"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    ' GlobalVars.TempSelectedItem follows the same rule: a non-empty
+                    ' AppGlobals.TempSelectedItem follows the same rule: a non-empty
                     ' comma-separated list of codes.
-                    sSql = sSql & "  and code in (" & GlobalVars.TempSelectedItem & ")"
+                    sSql = sSql & "  and code in (" & AppGlobals.TempSelectedItem & ")"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     ' The category name is turned into a code by MastService.MasterName2Code and
                     ' matched through mastercategory.
@@ -343,25 +343,25 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "SELECTED" Then
 
                     sSql = sSql & " ,(select v2 from master1 where mastertype=6  and code = tran2.mastercode1"
-                    sSql = sSql & " and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingStock1"
+                    sSql = sSql & " and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingStock1"
                     sSql = sSql & " ,(select v3 from master1 where mastertype=6  and code = tran2.mastercode1"
-                    sSql = sSql & " and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt1"
+                    sSql = sSql & " and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt1"
                     sSql = sSql & " ,(select sum(v145) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145>0 and t.mastercode1=tran2.mastercode1"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as PurcQty1"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as PurcQty1"
                     sSql = sSql & " , (select sum(v151) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145>0 and t.mastercode1=tran2.mastercode1 "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as PurcAmt1"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as PurcAmt1"
                     sSql = sSql & " , (select sum(v145 * -1 ) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145<0 and t.mastercode1=tran2.mastercode1"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as SaleQty1"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as SaleQty1"
                     sSql = sSql & " , (select sum(v151 * -1 ) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145<0 and t.mastercode1=tran2.mastercode1"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as SaleAmt1 "
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as SaleAmt1 "
                 ElseIf ReportFilters(3) = "GROUP" Then
                     Dim sRetStr As String = MultipleGroupFiltering(ReportFilters(4))
                     sSql = sSql & " ,(select v2 from master1 where mastertype=6  and code = tran2.mastercode1"
@@ -396,7 +396,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "GROUP" Then
                     sSql = sSql & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & MultipleGroupFiltering(ReportFilters(4)) & "-1))"
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
                 End If
 
                 ' Unlike the master1-driven query, ALL needs an explicit condition here. Without
@@ -408,7 +408,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and b18=-1)"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and b18=-1 and code in (" & GlobalVars.TempSelectedItem & "))"
+                    sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and b18=-1 and code in (" & AppGlobals.TempSelectedItem & "))"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sSql = sSql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
@@ -470,21 +470,21 @@ Partial Public Class InvRepModule
                     sSql = sSql & "  and v145<0 group by mastercode1) as SaleAmt1 "
 
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    sSql = sSql & " (select m.v2 from master1 as m where m.code= master1.code and  v36 in (" & GlobalVars.TempSelectedMC & ")) as openingStock1 ,"
-                    sSql = sSql & " (select m.v3 from master1 as m where m.code= master1.code and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt1 ,"
-                    sSql = sSql & " (select sum(v145) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select m.v2 from master1 as m where m.code= master1.code and  v36 in (" & AppGlobals.TempSelectedMC & ")) as openingStock1 ,"
+                    sSql = sSql & " (select m.v3 from master1 as m where m.code= master1.code and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt1 ,"
+                    sSql = sSql & " (select sum(v145) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145>0 group by mastercode1) as PurcQty1, "
-                    sSql = sSql & " (select sum(v151) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(v151) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145>0 group by mastercode1) as PurcAmt1 , "
-                    sSql = sSql & " (select sum(v145 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(v145 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & "  and v145<0 group by mastercode1) as SaleQty1, "
-                    sSql = sSql & " (select sum(v151 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(v151 * -1) from tran2 where " & sJobCon & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2))  and  mastercode1=master1.code and trantype=1 and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145<0 group by mastercode1) as SaleAmt1 "
@@ -521,7 +521,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "GROUP" Then
                     sSql = sSql & "  and parentgrp in (" & MultipleItemGroupFiltering(ReportFilters(1)) & "-1)"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sSql = sSql & " and code in ( " & GlobalVars.TempSelectedItem & ") "
+                    sSql = sSql & " and code in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
@@ -585,21 +585,21 @@ Partial Public Class InvRepModule
                     sSql = sSql & "  and v145<0 group by griditemcode) as SaleAmt1 "
 
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    sSql = sSql & " (select m.v2 from master1 as m where m.code= master1.code and  v36 in (" & GlobalVars.TempSelectedMC & ")) as openingStock1 ,"
-                    sSql = sSql & " (select m.v3 from master1 as m where m.code= master1.code and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt1 ,"
-                    sSql = sSql & " (select sum(mainqty) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select m.v2 from master1 as m where m.code= master1.code and  v36 in (" & AppGlobals.TempSelectedMC & ")) as openingStock1 ,"
+                    sSql = sSql & " (select m.v3 from master1 as m where m.code= master1.code and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt1 ,"
+                    sSql = sSql & " (select sum(mainqty) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145>0 group by griditemcode) as PurcQty1, "
-                    sSql = sSql & " (select sum(GrdTag_GrdAmount) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(GrdTag_GrdAmount) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145>0 group by griditemcode) as PurcAmt1 , "
-                    sSql = sSql & " (select sum(mainqty * -1) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(mainqty * -1) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & "  and v145<0 group by griditemcode) as SaleQty1, "
-                    sSql = sSql & " (select sum(GrdTag_GrdAmount * -1) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                    sSql = sSql & " (select sum(GrdTag_GrdAmount * -1) from masterbundle where " & sJobCon & " and  griditemcode=master1.code and mccode in (" & AppGlobals.TempSelectedMC & ") "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
                     sSql = sSql & " and v145<0 group by griditemcode) as SaleAmt1 "
@@ -634,7 +634,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "GROUP" Then
                     sSql = sSql & "  and parentgrp in (" & MultipleItemGroupFiltering(ReportFilters(1)) & "-1)"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sSql = sSql & " and code in ( " & GlobalVars.TempSelectedItem & ") "
+                    sSql = sSql & " and code in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sSql = sSql & "  and code in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
@@ -706,25 +706,25 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "SELECTED" Then
 
                     sSql = sSql & " ,(select v2 from master1 where mastertype=6  and code = tran2.mastercode1"
-                    sSql = sSql & " and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingStock1"
+                    sSql = sSql & " and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingStock1"
                     sSql = sSql & " ,(select v3 from master1 where mastertype=6  and code = tran2.mastercode1"
-                    sSql = sSql & " and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt1"
+                    sSql = sSql & " and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt1"
                     sSql = sSql & " ,(select sum(v145) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145>0 and t.mastercode1=tran2.mastercode1"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as PurcQty1"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as PurcQty1"
                     sSql = sSql & " , (select sum(v151) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145>0 and t.mastercode1=tran2.mastercode1 "
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as PurcAmt1"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as PurcAmt1"
                     sSql = sSql & " , (select sum(v145 * -1 ) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145<0 and t.mastercode1=tran2.mastercode1"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as SaleQty1"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as SaleQty1"
                     sSql = sSql & " , (select sum(v151 * -1 ) from tran2 as t where t." & sJobCon & " and t.type<>4 and t.trantype=1 and t.v145<0 and t.mastercode1=tran2.mastercode1"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as SaleAmt1 "
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as SaleAmt1 "
                 ElseIf ReportFilters(3) = "GROUP" Then
                     Dim sRetStr As String = MultipleGroupFiltering(ReportFilters(4))
                     sSql = sSql & " ,(select v2 from master1 where mastertype=6  and code = tran2.mastercode1"
@@ -757,7 +757,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "GROUP" Then
                     sSql = sSql & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & MultipleGroupFiltering(ReportFilters(4)) & "-1))"
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    sSql = sSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")"
+                    sSql = sSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
                 End If
 
                 If ReportFilters(0) = "ONE" Then
@@ -767,7 +767,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and v45<>4 and b18=-1)"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and v45<>4 and b18=-1 and code in (" & GlobalVars.TempSelectedItem & "))"
+                    sSql = sSql & " and mastercode1 in (select code from master1 where mastertype=6 and v45<>4 and b18=-1 and code in (" & AppGlobals.TempSelectedItem & "))"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sSql = sSql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
@@ -835,25 +835,25 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "SELECTED" Then
 
                     sSql = sSql & " ,(select v2 from master1 where mastertype=6  and code = masterbundle.griditemcode"
-                    sSql = sSql & " and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingStock1"
+                    sSql = sSql & " and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingStock1"
                     sSql = sSql & " ,(select v3 from master1 where mastertype=6  and code = masterbundle.griditemcode"
-                    sSql = sSql & " and v36 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt1"
+                    sSql = sSql & " and v36 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt1"
                     sSql = sSql & " ,(select sum(mainqty) from masterbundle as t where t." & sJobCon & " and t.v145>0 and t.griditemcode=masterbundle.griditemcode"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mccode in (" & GlobalVars.TempSelectedMC & ")) as PurcQty1"
+                    sSql = sSql & " and mccode in (" & AppGlobals.TempSelectedMC & ")) as PurcQty1"
                     sSql = sSql & " , (select sum(GrdTag_GrdAmount) from masterbundle as t where t." & sJobCon & " and t.v145>0 and t.griditemcode=masterbundle.griditemcode"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mccode in (" & GlobalVars.TempSelectedMC & ")) as PurcAmt1"
+                    sSql = sSql & " and mccode in (" & AppGlobals.TempSelectedMC & ")) as PurcAmt1"
                     sSql = sSql & " , (select sum(mainqty * -1 ) from masterbundle as t where t." & sJobCon & " and t.v145<0 and t.griditemcode=masterbundle.griditemcode"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mccode in (" & GlobalVars.TempSelectedMC & ")) as SaleQty1"
+                    sSql = sSql & " and mccode in (" & AppGlobals.TempSelectedMC & ")) as SaleQty1"
                     sSql = sSql & " , (select sum(GrdTag_GrdAmount * -1 ) from masterbundle as t where t." & sJobCon & " and t.v145<0 and t.griditemcode=masterbundle.griditemcode"
                     sSql = sSql & " and  dated >= " & funDateConvert(CDate(ReportFilters(6)), 0, False)
                     sSql = sSql & "  and dated <= " & funDateConvert(CDate(ReportFilters(7)), 0, False)
-                    sSql = sSql & " and mccode in (" & GlobalVars.TempSelectedMC & ")) as SaleAmt1 "
+                    sSql = sSql & " and mccode in (" & AppGlobals.TempSelectedMC & ")) as SaleAmt1 "
                 ElseIf ReportFilters(3) = "GROUP" Then
                     Dim sRetStr As String = MultipleGroupFiltering(ReportFilters(4))
                     sSql = sSql & " ,(select v2 from master1 where mastertype=6  and code = masterbundle.griditemcode"
@@ -889,7 +889,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(3) = "GROUP" Then
                     sSql = sSql & " and mccode in (select code from master1 where mastertype=11 and parentgrp in (" & MultipleGroupFiltering(ReportFilters(4)) & "-1))"
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    sSql = sSql & " and mccode in (" & GlobalVars.TempSelectedMC & ")"
+                    sSql = sSql & " and mccode in (" & AppGlobals.TempSelectedMC & ")"
                 End If
 
                 If ReportFilters(0) = "ONE" Then
@@ -899,7 +899,7 @@ Partial Public Class InvRepModule
                 ElseIf ReportFilters(0) = "ALL" Then
                     sSql = sSql & " and griditemcode in (select code from master1 where mastertype=6 and v45<>4 and b18=-1)"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sSql = sSql & " and griditemcode in (select code from master1 where mastertype=6 and v45<>4 and b18=-1 and code in (" & GlobalVars.TempSelectedItem & "))"
+                    sSql = sSql & " and griditemcode in (select code from master1 where mastertype=6 and v45<>4 and b18=-1 and code in (" & AppGlobals.TempSelectedItem & "))"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sSql = sSql & " and griditemcode in (select mastercode from mastercategory where catecode = " & MastService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                 End If
@@ -929,7 +929,7 @@ Partial Public Class InvRepModule
         ' ReportFilters(6) and (7) pass through CDate, which parses by the current culture.
         ' Companies whose date type is MonthEndDateType get MonthEndDate_Text; all others get
         ' dd-MM-yyyy.
-        If GlobalVars.Comp_CompanyDateType = MonthEndDateType Then
+        If AppGlobals.Comp_CompanyDateType = MonthEndDateType Then
             Lbl_Header2.Text = "From : " & MonthEndDate_Text(CDate(ReportFilters(6))) & " To : " & MonthEndDate_Text(CDate(ReportFilters(7)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -966,11 +966,11 @@ Partial Public Class InvRepModule
         ' totals empty.
         Do While rsMonthcls.EOF <> True
 
-            ' The loop stops at the first row whenever GlobalVars.reportAbort is True. This method
+            ' The loop stops at the first row whenever AppGlobals.reportAbort is True. This method
             ' only ever sets that flag to True, in the early exit and at the end label, and never
             ' back to False. A caller must clear it before a fresh load; otherwise the query still
             ' runs but the list gets no rows.
-            If GlobalVars.reportAbort Then
+            If AppGlobals.reportAbort Then
                 Exit Do
             End If
 
@@ -1270,8 +1270,8 @@ Partial Public Class InvRepModule
 ' Both the finished loop and the early exit land here. reportAbort and tmpentercnt are left True,
 ' and DoEvents lets the form repaint the hidden progress bar before returning.
 APISStockStatusHSNCodeNew:
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Call System.Windows.Forms.Application.DoEvents()
 

@@ -39,8 +39,8 @@ Partial Public Class InvRepModule
         ' This is the cancel path. It sets the same abort flags and hides the progress bar just as
         ' a finished run does, then returns without touching the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gReportState.tmpentercnt = True
-            gReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -112,7 +112,7 @@ Partial Public Class InvRepModule
                 While tmpval1.EOF = False
                     ' The abort flag is checked once per row, so a cancel takes effect before the
                     ' next row is added.
-                    If gReportState.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit While
                     End If
                     PrgressBar.Value = CInt((gReportRowIndex / tmpval1.RecordCount) * 100)
@@ -230,8 +230,8 @@ Partial Public Class InvRepModule
             ' These lines run after every build, whether it completed or was aborted, and leave
             ' the same state as the cancel path. DoEvents lets the hidden progress bar repaint
             ' before returning.
-            gReportState.tmpentercnt = True
-            gReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 

@@ -39,8 +39,8 @@ Partial Public Class InvRepModule
         ' ReportReload is set to True just below on the first build, so later refreshing calls
         ' take this path.
         If RefreshReport.Checked And ReportReload = True Then
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -245,7 +245,7 @@ Partial Public Class InvRepModule
 
         ' Under the till-date company setting, the period is shown through DateText. Otherwise it
         ' is shown as dd-MM-yyyy.
-        If SessionInfo.Comp_CompanyDateType = gcDateTypeTillDate Then
+        If AppGlobals.Comp_CompanyDateType = gcDateTypeTillDate Then
             Lbl_Header2.Text = "From : " + DateText(ReportFilters(6)) + " To : " + DateText(ReportFilters(7))
         Else
             Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(6)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -293,7 +293,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             strMCCode = " in (  " + GetMCGroupCodes(ReportFilters(4)) + " )"
         ElseIf ReportFilters(3) = "SELECTED" Then
-            strMCCode = " in (" & SessionInfo.TempSelectedMC & ")"
+            strMCCode = " in (" & AppGlobals.TempSelectedMC & ")"
         End If
 
         Dim strMCGroup As String = ""
@@ -319,9 +319,9 @@ Partial Public Class InvRepModule
             strMaincode = " and  Parentgrp in (" + GetMCGroupCodes(ReportFilters(4)) & " -1) "
             strMCGroup = " and mastercode2 in ( select code from master1 where parentgrp in (" + GetMCGroupCodes(ReportFilters(4)) + " -1)) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            strMCCode = " in (" & SessionInfo.TempSelectedMC & ") "
-            strMaincode = " and  code in (" & SessionInfo.TempSelectedMC & " ) "
-            strMCGroup = " and  mastercode2 in (" & SessionInfo.TempSelectedMC & " ) "
+            strMCCode = " in (" & AppGlobals.TempSelectedMC & ") "
+            strMaincode = " and  code in (" & AppGlobals.TempSelectedMC & " ) "
+            strMCGroup = " and  mastercode2 in (" & AppGlobals.TempSelectedMC & " ) "
         End If
 
         Dim strItemCode As String = " "
@@ -333,7 +333,7 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(0) = "GROUP" Then
             strItemCode = "  and m1.parentgrp in (  " & GetItemGroupCodes(ReportFilters(1)) & " -1 ) "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            strItemCode = "  and m1.code in (" + SessionInfo.TempSelectedItem + ")"
+            strItemCode = "  and m1.code in (" + AppGlobals.TempSelectedItem + ")"
         End If
 
         Dim Qrystr As String
@@ -354,14 +354,14 @@ Partial Public Class InvRepModule
                 ' range as the quantities. A missing sum becomes 0 through iif.
                 Qrystr = Qrystr & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 " & _
                                   "where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                  "and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                  "  and      " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & " )" & _
+                                  "and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                  "  and      " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & " )" & _
                                   "  as saleAmt"
 
                 Qrystr = Qrystr & ",(Select iif(sum(v151) is not null,sum(v151),0)  from tran2 " & _
                                     "where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                   " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                   "  and  " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & ") as PurcAmt"
+                                   " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                   "  and  " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & ") as PurcAmt"
 
             End If
 
@@ -371,14 +371,14 @@ Partial Public Class InvRepModule
                 ' quantity sums are multiplied by -1, while purchase sums are used as stored.
                 Qrystr = Qrystr & ",(Select iif(sum(v145) is not null,sum(v145) * -1,0) from tran2 " & _
                                     "where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                    " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                    "  and  " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & ")" & _
+                                    " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                    "  and  " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & ")" & _
                                     "  as Msaleqty"
 
                 Qrystr = Qrystr & ",(Select iif(sum(v145) is not null,sum(v145) ,0) from tran2 " & _
                                     "where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                   " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                   "  and  " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & ")" & _
+                                   " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                   "  and  " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & ")" & _
                                    "  as MPurcqty"
 
             End If
@@ -386,26 +386,26 @@ Partial Public Class InvRepModule
             If ShowAltUnit = True Then
                 Qrystr = Qrystr & ",(Select iif(sum(v146) is not null,sum(v146) * -1,0) from tran2 " & _
                                    "where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                   " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                   "  and   " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & ") as Asaleqty" 'Alt Saleqty
+                                   " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                   "  and   " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & ") as Asaleqty" 'Alt Saleqty
 
                 Qrystr = Qrystr & ",(Select iif(sum(v146) is not null,sum(v146) ,0)  from tran2 " & _
                                    "where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                   " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                   "  and   " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & ") as APurcqty" 'Alt Purcqty
+                                   " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                   "  and   " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & ") as APurcqty" 'Alt Purcqty
 
             End If
 
             If ShowSubUnit = True Then
                 Qrystr = Qrystr & ",(Select iif(sum(v147) is not null,sum(v147) * -1,0) from tran2 " & _
                                    "where trantype = 1 and v65 <> 0 and vchtype = 9 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                   " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                   "  and  " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & ") as Ssaleqty" 'Sub SaleQty
+                                   " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                   "  and  " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & ") as Ssaleqty" 'Sub SaleQty
 
                 Qrystr = Qrystr & ",(Select iif(sum(v147) is not null,sum(v147) ,0) from tran2 " & _
                                    "where trantype = 1 and v65 <> 0 and vchtype = 2 and mastercode1 = vvk.code and mastercode2 = vvk.mastercode2 " & _
-                                   " and dated Between " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & _
-                                   "  and        " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & strMCGroup & ") as SPurcqty" 'Sub PurcQty
+                                   " and dated Between " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & _
+                                   "  and        " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & strMCGroup & ") as SPurcqty" 'Sub PurcQty
             End If
 
         End If
@@ -458,7 +458,7 @@ Partial Public Class InvRepModule
         ' date on or before the end date, and reads its running balance columns instead of adding
         ' up movements. When several ledger rows share that latest date they all join, and their
         ' balances are summed.
-        Qrystr = Qrystr & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <=  " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & "  and tb1.mastercode2  " & strMCCode & strItemCode
+        Qrystr = Qrystr & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <=  " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & "  and tb1.mastercode2  " & strMCCode & strItemCode
 
 
         Qrystr = Qrystr & " group by Code,Name,ParentGrp,m1.v1,m1.v4,m1.v8,m1.v25,m1.v40,tb1.mastercode2) as  RPT left join TB_StockLedger as tb2 on tb2.MasterCode1 = RPT.Code and tb2.Date = RPT.lastdate and tb2.mastercode2 = rpt.mastercode2) "
@@ -494,7 +494,7 @@ Partial Public Class InvRepModule
 
         ' Period movements are summed from every ledger row dated from the start date through the
         ' end date, both included, per item and location.
-        Qrystr = Qrystr & " where m1.b18 = -1 and m1.mastertype = 6  and stk.date between  " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & " and " & [Date](ReportFilters(7), Database.DateFunction.DateVariable, False) & " and stk.mastercode2  " & strMCCode & strItemCode
+        Qrystr = Qrystr & " where m1.b18 = -1 and m1.mastertype = 6  and stk.date between  " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & " and " & [Date](ReportFilters(7), DatabaseHandles.DateFunction.DateVariable, False) & " and stk.mastercode2  " & strMCCode & strItemCode
         Qrystr = Qrystr & "  group by  m1.Code,m1.name,m1.ParentGrp,m1.v1,m1.v4,m1.v8,m1.v25,m1.v40,stk.mastercode2"
 
         Qrystr = Qrystr & " union all"
@@ -525,7 +525,7 @@ Partial Public Class InvRepModule
         ' a movement dated on the start date counts as a period movement, not as opening. An item
         ' with no ledger row before the start date gets no row from this branch, and its opening
         ' sums come only from the zeros of the other branches.
-        Qrystr = Qrystr & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <  " & [Date](ReportFilters(6), Database.DateFunction.DateVariable, False) & "  and tb1.mastercode2  " & strMCCode & strItemCode
+        Qrystr = Qrystr & " join TB_StockLedger as tb1 on tb1.MasterCode1 = m1.Code) where m1.b18 = -1 and m1.MasterType = 6 and tb1.Date   <  " & [Date](ReportFilters(6), DatabaseHandles.DateFunction.DateVariable, False) & "  and tb1.mastercode2  " & strMCCode & strItemCode
 
         Qrystr = Qrystr & " group by Code,Name,ParentGrp,m1.v1,m1.v4,m1.v8,m1.v25,m1.v40,tb1.mastercode2) as  RPT left join TB_StockLedger as tb2 on tb2.MasterCode1 = RPT.Code and tb2.Date = RPT.lastdate and tb2.mastercode2 = rpt.mastercode2) "
 
@@ -623,7 +623,7 @@ Partial Public Class InvRepModule
                 ' reportAbort is checked once per row. When it is set, filling stops and control
                 ' jumps to the cleanup, leaving the rows added so far in the list without footer
                 ' totals.
-                If SessionInfo.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo ReportEnd
                 End If
 
@@ -1185,8 +1185,8 @@ Partial Public Class InvRepModule
 ReportEnd:
         MastList.EndUpdate()
 
-        SessionInfo.tmpentercnt = True
-        SessionInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -18,8 +18,8 @@ Partial Public Class InvRepModule
         ' raises reportAbort, which the row loop reads once per record, and hides the progress
         ' bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -95,7 +95,7 @@ Partial Public Class InvRepModule
             End If
             ' A company on the alternate calendar gets its date text from FormatCompanyDate.
             ' Otherwise the date shows as dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = AltCalendarType Then
+            If AppGlobals.Comp_CompanyDateType = AltCalendarType Then
                 Lbl_Header5.Text = "Report as on : " & FormatCompanyDate(CDate(ReportFilters(0)))
             Else
                 Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy")
@@ -203,7 +203,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters(1) = "SELECTED" Then
                 ' TempSelectedItem is inserted as it stands, so it must hold a comma-separated
                 ' list of codes before this runs.
-                sql = sql & " and mastercode in ( " & GlobalVars.TempSelectedItem & ") "
+                sql = sql & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(1) = "CATEGORY" Then
                 sql = sql & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterLookup.MasterName2Code(ReportFilters(3), 121, 0) & ")"
             End If
@@ -230,7 +230,7 @@ Partial Public Class InvRepModule
             While (RS1.EOF = False)
                 ' The stop flag is read once per RS1 row. A detail query already running for the
                 ' current row completes before the next check.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' Progress is the current row number over RS1.RecordCount as a percentage, so it
                 ' relies on RecordCount giving the real row count. Example: row 10 of 40 sets 25.
                 PrgressBar.Value = ReportRowCounter / RS1.RecordCount * 100
@@ -990,8 +990,8 @@ Partial Public Class InvRepModule
         ' This cleanup runs after a stop request and after a finished load, so reportAbort is left
         ' True in both cases. The caller must set it back to False before the next load, or the
         ' row loop exits on its first row.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -21,8 +21,8 @@ Partial Public Class InvRepModule
         ' It only raises the abort flags and hides the progress bar, then ends through the common
         ' closing steps below.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         Else
@@ -100,7 +100,7 @@ Partial Public Class InvRepModule
 
             ' Companies whose date type is BSDate get the date converted through as_old. Others
             ' get day-month-year separated by dashes.
-            If GlobalVars.Comp_CompanyDateType = BSDate Then
+            If AppGlobals.Comp_CompanyDateType = BSDate Then
                 Lbl_Header5.Text = "Report as on : " & as_old(CDate(ReportFilters.Item(0)))
             Else
                 Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy")
@@ -269,7 +269,7 @@ Partial Public Class InvRepModule
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
                 ' TempSelectedItem is pasted into the IN list as it stands, so it must hold a
                 ' non-empty, comma-separated list of item codes.
-                mQry = mQry & " and mastercode in ( " & GlobalVars.TempSelectedItem & ") "
+                mQry = mQry & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
                 mQry = mQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
             End If
@@ -300,7 +300,7 @@ Partial Public Class InvRepModule
                 ' Nothing in this method sets reportAbort to False, and every exit sets it to
                 ' True. The caller must clear it before a load; otherwise the loop ends before the
                 ' first row.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' The counter starts at 1, so with 4 rows the bar reads 25, 50, 75 and 100. The
                 ' Double result is narrowed to Integer implicitly under Option Strict Off.
                 PrgressBar.Value = llgStkReportItemI / rsCust.RecordCount * 100
@@ -446,7 +446,7 @@ Partial Public Class InvRepModule
                             ElseIf ReportFilters.Item(1) = "ONE" Then
                                 mItemQry = mItemQry & " and mastercode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
                             ElseIf ReportFilters.Item(1) = "SELECTED" Then
-                                mItemQry = mItemQry & " and mastercode in ( " & GlobalVars.TempSelectedItem & ") "
+                                mItemQry = mItemQry & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
                             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
                                 mItemQry = mItemQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
                             End If
@@ -632,7 +632,7 @@ Partial Public Class InvRepModule
                         ElseIf ReportFilters.Item(1) = "ONE" Then
                             mItemQry = mItemQry & " and mastercode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 6, 0) & " "
                         ElseIf ReportFilters.Item(1) = "SELECTED" Then
-                            mItemQry = mItemQry & " and mastercode in ( " & GlobalVars.TempSelectedItem & ") "
+                            mItemQry = mItemQry & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
                         ElseIf ReportFilters.Item(1) = "CATEGORY" Then
                             mItemQry = mItemQry & " and mastercode in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters.Item(3), 121, 0) & ")"
                         End If
@@ -715,8 +715,8 @@ Partial Public Class InvRepModule
         End If
         ' The stop path and a finished load both end with the same flags set and the bar hidden.
         ' DoEvents lets the form repaint before control returns.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class InvRepModule
             ' Once a load has set ReportReload, a call with Refresh checked rebuilds nothing. It
             ' only resets the flags, hides the progress bar and returns.
             If RefreshReport.Checked = True And ReportReload = True Then
-                GlobalVars.tmpentercnt = True
-                GlobalVars.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 System.Windows.Forms.Application.DoEvents()
                 Exit Sub
@@ -49,7 +49,7 @@ Partial Public Class InvRepModule
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(4)
             End If
 
-            If GlobalVars.Comp_CompanyDateType = CompanyDateType_BS Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_BS Then
                 Lbl_Header5.Text = "Report as on : " & AD2BS(ReportFilters(5))
             Else
                 Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -109,7 +109,7 @@ Partial Public Class InvRepModule
             Dim Rscd As New ADODB.Recordset
             bkEnterCntCurrRecord = 1
             Dim OpnBalArr(0 To 4) As String
-            Rscd = RecalcBal.RunSqlQueryReturn(TmpFilter, 1)
+            Rscd = AppGlobals.RunSqlQueryReturn(TmpFilter, 1)
             MastList.BeginUpdate()
 
             ' On an empty result no rows or totals row are added, but the flags below are still
@@ -139,11 +139,11 @@ Partial Public Class InvRepModule
                     If Rscd.Fields("mastertype").Value = 5 Then
                         ' Groups and items take their balance from different routines, and both
                         ' return "qty;amount". The amount part is read only when prices are shown.
-                        OpnBalArr = Split(ClosingStockLastYear(Rscd.Fields("code").Value, ReportFilters(5), ReportFilters(2), ReportFilters(3), ReportFilters(4), GlobalVars.TempSelectedMC, ReportFilters(7), False, ""), ";")
+                        OpnBalArr = Split(ClosingStockLastYear(Rscd.Fields("code").Value, ReportFilters(5), ReportFilters(2), ReportFilters(3), ReportFilters(4), AppGlobals.TempSelectedMC, ReportFilters(7), False, ""), ";")
                         OpnBal = OpnBalArr(0)
                         If ReportFilters(7) = "Y" Then OpnAmount = OpnBalArr(1)
                     Else
-                        OpnBalArr = Split(ClosingStockItemOnDateBatchWise(Rscd.Fields("code").Value, ReportFilters(5), ReportFilters(2), ReportFilters(3), ReportFilters(4), GlobalVars.TempSelectedMC, ReportFilters(7), False, ""), ";")
+                        OpnBalArr = Split(ClosingStockItemOnDateBatchWise(Rscd.Fields("code").Value, ReportFilters(5), ReportFilters(2), ReportFilters(3), ReportFilters(4), AppGlobals.TempSelectedMC, ReportFilters(7), False, ""), ";")
                         OpnBal = OpnBalArr(0)
                         If ReportFilters(7) = "Y" Then OpnAmount = OpnBalArr(1)
                     End If
@@ -199,7 +199,7 @@ Partial Public Class InvRepModule
                     Else
                         TtlLi.Tag = "StockLedgerItemWise" & _
                            ";" & Rscd.Fields("name").Value & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & ReportFilters(4) & _
-                           ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & _
+                           ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & _
                            ";" & ReportFilters(9) & ";"
                     End If
                     MastList.Items.Add(TtlLi)
@@ -212,8 +212,8 @@ Partial Public Class InvRepModule
 
             MastList.EndUpdate()
 
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 

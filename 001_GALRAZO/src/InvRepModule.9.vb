@@ -7,7 +7,7 @@ Partial Public Class InvRepModule
     ''' Builds the location-wise columnar stock report into MastList. Columns are, in order: item,
     ''' unit, one quantity column per location (followed by an "Amt." column when ReportFilters(7)
     ''' is "Y"), "Total Stock", and "Total Amount" when values are on. Nothing here sets
-    ''' GlobalVar.reportAbort to False, so the caller must clear it first, or the loop stops at the
+    ''' AppGlobals.reportAbort to False, so the caller must clear it first, or the loop stops at the
     ''' first record.
     ''' </summary>
     Public Sub loadStockStatusColumnar(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, _
@@ -18,8 +18,8 @@ Partial Public Class InvRepModule
         Dim dateCondition As String
 
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo Aba
@@ -56,7 +56,7 @@ Partial Public Class InvRepModule
         ' Location columns follow this order (name, then code). Rows are later placed by comparing
         ' the header text with the row's location name, so the header must stay the bare name.
         Qrylocation = " select  code,name as mc from master1 where mastertype = 11 order by name,code"
-        RsItem = BR.RunSqlQueryReturn(Qrylocation, 1)
+        RsItem = AppGlobals.RunSqlQueryReturn(Qrylocation, 1)
         If RsItem.RecordCount > 0 Then
             For ictr As Integer = 0 To RsItem.RecordCount - 1
                 If ReportFilters(7) = "Y" Then
@@ -81,7 +81,7 @@ Partial Public Class InvRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        If GlobalVar.Comp_CompanyDateType = ShortCode Then
+        If AppGlobals.Comp_CompanyDateType = ShortCode Then
             Lbl_Header5.Text = "Report as on : " & AsOnDatePickers(ReportFilters(3))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -127,9 +127,9 @@ Partial Public Class InvRepModule
         ElseIf ReportFilters(0) = "ONE" Then
             dateCondition = dateCondition & " and Mastercode1 = " & MS.MasterName2Code(ReportFilters(2), 6, 0) & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            ' GlobalVar.TempSelectedItem must hold a non-empty, comma-separated list of codes, or
+            ' AppGlobals.TempSelectedItem must hold a non-empty, comma-separated list of codes, or
             ' the IN clause is empty.
-            dateCondition = dateCondition & " and Mastercode1 in ( " & GlobalVar.TempSelectedItem & ") "
+            dateCondition = dateCondition & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             dateCondition = dateCondition & " and Mastercode1 in (select mastercode from mastercategory where catecode = " & MS.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -203,7 +203,7 @@ Partial Public Class InvRepModule
         ' other. This ordering is what provides that.
         Sqlitem = Sqlitem & " ) as  vvk order by  itemname,mcname"
 
-        RsItem = ER.RunSqlQueryReturn(Sqlitem, 1)
+        RsItem = AppGlobals.RunSqlQueryReturn(Sqlitem, 1)
 
 
         Dim litmcnt As Integer = 0
@@ -218,7 +218,7 @@ Partial Public Class InvRepModule
         ' empty.
         If RsItem.RecordCount > 0 Then
             Do While Not RsItem.EOF
-                If GlobalVar.reportAbort Then GoTo Aba
+                If AppGlobals.reportAbort Then GoTo Aba
                 PrgressBar.Value = CInt(tmpCount / RsItem.RecordCount * 100)
                 tmpCount = tmpCount + 1
 
@@ -606,8 +606,8 @@ Endprocess:
 ' so the next run starts from the same state.
 Aba:
         MastList.EndUpdate()
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -8,8 +8,8 @@ Partial Public Class JobWorkRepModule
     Public Sub loadJobChargesChallansSaleSStatement(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim REC_NOS As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -67,7 +67,7 @@ Partial Public Class JobWorkRepModule
             End If
             If ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount must already hold a comma-separated list of party codes.
-                Strsql2 = Strsql2 & " and PartyCode in (" & GlobalVars.TempSelectedAccount & ")"
+                Strsql2 = Strsql2 & " and PartyCode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(0) = "CATEGORY" Then
                 Strsql2 = Strsql2 & " and PartyCode in(select mastercode from mastercategory where catecode in (" & ObjMaster.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
@@ -87,7 +87,7 @@ Partial Public Class JobWorkRepModule
 
                 ' The flag is read once per row, so setting it elsewhere stops the load at the
                 ' next row. The caller must clear it before calling, or no rows are added.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' REC_NOS starts at 1, so with 4 rows the bar shows 25, 50, 75 and 100, and never
@@ -161,13 +161,13 @@ Partial Public Class JobWorkRepModule
 
         ' The abort flag is set again after loading, so any later check sees the report as
         ' finished.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -180,8 +180,8 @@ Partial Public Class JobWorkRepModule
     Public Sub loadJobChargesChallansPurchaseStatement(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim REC_NOS As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -234,7 +234,7 @@ Partial Public Class JobWorkRepModule
                 Strsql2 = Strsql2 & " and PartyCode = " & ObjMaster.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
             End If
             If ReportFilters.Item(0) = "SELECTED" Then
-                Strsql2 = Strsql2 & " and PartyCode in (" & GlobalVars.TempSelectedAccount & ")"
+                Strsql2 = Strsql2 & " and PartyCode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters.Item(0) = "CATEGORY" Then
                 Strsql2 = Strsql2 & " and PartyCode in(select mastercode from mastercategory where catecode in (" & ObjMaster.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
@@ -252,7 +252,7 @@ Partial Public Class JobWorkRepModule
 
                 ' The flag is read once per row, so setting it elsewhere stops the load at the
                 ' next row. The caller must clear it before calling, or no rows are added.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' REC_NOS starts at 1, so with 4 rows the bar shows 25, 50, 75 and 100.
@@ -321,13 +321,13 @@ Partial Public Class JobWorkRepModule
         ' Runs on both branches, so the list is always released from update mode.
         MastList.EndUpdate()
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

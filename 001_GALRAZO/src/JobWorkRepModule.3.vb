@@ -241,7 +241,7 @@ Partial Public Class JobWorkRepModule
                 Str = Str & " and mastercode1 = " & gMasterService.MasterName2Code(CStr(ReportFilters(5)), 6, 0) & ""
             End If
             If ReportFilters(3) = "SELECTED" Then
-                ' SELECTED splices gAppState.TempSelectedItem in as it stands. It must be a
+                ' SELECTED splices AppGlobals.TempSelectedItem in as it stands. It must be a
                 ' non-empty, comma-separated list of codes, because "in ( )" does not parse.
                 Str = Str & " and mastercode1 in ( " & MainModule.gAppState.TempSelectedItem & ") "
             End If

@@ -17,8 +17,8 @@ Partial Public Class JobWorkRepModule
         Dim sPartyName As String
         Dim RcdReader As ADODB.Recordset
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -160,7 +160,7 @@ Partial Public Class JobWorkRepModule
                 MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
             End If
 
-            If objGlobal.Comp_CompanyDateType = CompFinDate Then
+            If AppGlobals.Comp_CompanyDateType = CompFinDate Then
                 Lbl_Header2.Text = "From : " & Convert2FinDate(CDate(ReportFilters(6))) & " To : " & Convert2FinDate(CDate(ReportFilters(7)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -510,7 +510,7 @@ Partial Public Class JobWorkRepModule
             RcdReader = objExecuteQuery.RunSqlQueryReturn(Qstr, 1)
             SrNo = 1
             While Not RcdReader.EOF
-                If objGlobal.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 PrgressBar.Value = CInt((SrNo / RcdReader.RecordCount) * 100)
                 SrNo = SrNo + 1
                 ArrItem(0) = ""
@@ -619,7 +619,7 @@ Partial Public Class JobWorkRepModule
                     If lkey <> RcdReader.Fields("itemcode").Value Then
                         ArrItem(lLen) = RcdReader.Fields("jobid").Value
                         lLen += 1
-                        If objGlobal.Comp_CompanyDateType = CompFinDate Then
+                        If AppGlobals.Comp_CompanyDateType = CompFinDate Then
                             ArrItem(lLen) = Convert2FinDate(CDate(RcdReader.Fields("dated").Value))
                         Else
                             ArrItem(lLen) = Format(RcdReader.Fields("dated").Value, "dd-MM-yyyy")
@@ -907,7 +907,7 @@ Partial Public Class JobWorkRepModule
                         If lPartyKey <> RcdReader.Fields("partycode").Value Then
                             ArrItem(lLen) = RcdReader.Fields("jobid").Value
                             lLen += 1
-                            If objGlobal.Comp_CompanyDateType = CompFinDate Then
+                            If AppGlobals.Comp_CompanyDateType = CompFinDate Then
                                 ArrItem(lLen) = Convert2FinDate(CDate(RcdReader.Fields("dated").Value))
                             Else
                                 ArrItem(lLen) = Format(RcdReader.Fields("dated").Value, "dd-MM-yyyy")
@@ -1014,7 +1014,7 @@ Partial Public Class JobWorkRepModule
                         Else
                             ArrItem(lLen) = RcdReader.Fields("jobid").Value
                             lLen += 1
-                            If objGlobal.Comp_CompanyDateType = CompFinDate Then
+                            If AppGlobals.Comp_CompanyDateType = CompFinDate Then
                                 ArrItem(lLen) = Convert2FinDate(CDate(RcdReader.Fields("dated").Value))
                             Else
                                 ArrItem(lLen) = Format(RcdReader.Fields("dated").Value, "dd-MM-yyyy")
@@ -1159,8 +1159,8 @@ Partial Public Class JobWorkRepModule
             End While
             RcdReader.Close()
         End If
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -15,8 +15,8 @@ Partial Public Class JobWorkRepModule
 
         'No Abort loop and reload Report if Report is called Again
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -129,7 +129,7 @@ Partial Public Class JobWorkRepModule
             If ReportFilters.Item(3) = "ONE" Then Lbl_Header3.Text = "Item Name : " & ReportFilters.Item(5)
             If ReportFilters.Item(3) = "CATEGORY" Then Lbl_Header3.Text = "Category Name : " & ReportFilters.Item(5)
             Lbl_Header4.Text = "Unit : " & ReportFilters.Item(9) & ""
-            If ReportGlobals.Comp_CompanyDateType = compFinicialYear Then
+            If AppGlobals.Comp_CompanyDateType = compFinicialYear Then
                 Lbl_Header5.Text = "From : " & GetDateForDateTimePicker(ReportFilters.Item(6)) & " To : " & GetDateForDateTimePicker(ReportFilters.Item(7))
             Else
                 Lbl_Header5.Text = "From : " & (Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")) & " To : " & (Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy"))
@@ -174,7 +174,7 @@ Partial Public Class JobWorkRepModule
             If ReportFilters.Item(3) = "ONE" Then tmpSql = tmpSql & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters.Item(5), 6, 0) & ""
             ' TempSelectedItem is pasted into the IN list as is and must hold a non-empty
             ' comma-separated list of codes. The same holds for TempSelectedAccount below.
-            If ReportFilters.Item(3) = "SELECTED" Then tmpSql = tmpSql & " and mastercode1 in ( " & ReportGlobals.TempSelectedItem & ") "
+            If ReportFilters.Item(3) = "SELECTED" Then tmpSql = tmpSql & " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             If ReportFilters.Item(3) = "CATEGORY" Then
                 tmpSql = tmpSql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters.Item(5), 121, 0) & "))"
             End If
@@ -185,7 +185,7 @@ Partial Public Class JobWorkRepModule
             ' has no such limit.
             If ReportFilters.Item(0) = "GROUP" Then tmpSql = tmpSql & " and mastercode2 in (select code from master1 where mastertype=2 and parentgrp in (" & FuncGetAcGroupsUnder(ReportFilters.Item(1), False) & "-1))"
             If ReportFilters.Item(0) = "ONE" Then tmpSql = tmpSql & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters.Item(2), 2, 0) & ""
-            If ReportFilters.Item(0) = "SELECTED" Then tmpSql = tmpSql & " and mastercode2 in (" & ReportGlobals.TempSelectedAccount & ")"
+            If ReportFilters.Item(0) = "SELECTED" Then tmpSql = tmpSql & " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             If ReportFilters.Item(0) = "CATEGORY" Then
                 tmpSql = tmpSql & " and mastercode2 in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & "))"
             End If
@@ -209,7 +209,7 @@ Partial Public Class JobWorkRepModule
             Do While RsMastGitems.EOF = False
                 ' Checked once per receipt, so a stop takes effect between receipts, never partway
                 ' through a receipt's adjustment rows.
-                If ReportGlobals.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' ReportRowCounter starts at 1 and is bumped after use, so with 4 rows the bar
@@ -254,7 +254,7 @@ Partial Public Class JobWorkRepModule
                 End If
                 If Mprice = True Then
                     If IsDBNull(RsMastGitems.Fields("dated").Value) = False Then
-                        If ReportGlobals.Comp_CompanyDateType = compFinicialYear Then
+                        If AppGlobals.Comp_CompanyDateType = compFinicialYear Then
                             tmpArray(tmpMCnt) = GetDateForDateTimePicker(RsMastGitems.Fields("dated").Value)
                         Else
                             tmpArray(tmpMCnt) = Format(RsMastGitems.Fields("dated").Value, "dd-MM-yyyy")
@@ -523,7 +523,7 @@ Partial Public Class JobWorkRepModule
                                 tmpMCnt = tmpMCnt + 1
                             End If
                             If IsDBNull(tmpRs.Fields("dated").Value) = False Then
-                                If ReportGlobals.Comp_CompanyDateType = compFinicialYear Then
+                                If AppGlobals.Comp_CompanyDateType = compFinicialYear Then
                                     tmpArray(tmpMCnt) = GetDateForDateTimePicker(tmpRs.Fields("dated").Value)
                                 Else
                                     tmpArray(tmpMCnt) = Format(tmpRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -587,8 +587,8 @@ Partial Public Class JobWorkRepModule
         MastList.EndUpdate()
         ' reportAbort is set True here on every path, and this method never sets it back to False.
         ' The caller must reset it before the next build, or the row loop exits on its first pass.
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
         Exit Sub

@@ -3,8 +3,8 @@ Partial Public Class JobWorkRepModule
     Public Sub loadJobWorkInStatement(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcnt As Long
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            CurrentSession.tmpentercnt = True
-            CurrentSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -83,7 +83,7 @@ Partial Public Class JobWorkRepModule
                 Lbl_Header3.Text = "Category Name : " & ReportFilters(5)
             End If
             Lbl_Header4.Text = "Unit : " & ReportFilters(9) & ""
-            If CurrentSession.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "From : " & setDateFormat(CDate(ReportFilters(6))) & " To : " & setDateFormat(CDate(ReportFilters(7)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -126,7 +126,7 @@ Partial Public Class JobWorkRepModule
                 MasterJWStr &= " and mastercode1 = " & SageMaster.MasterName2Code(ReportFilters(5), 6, 0) & ""
             End If
             If ReportFilters(3) = "SELECTED" Then
-                MasterJWStr &= " and mastercode1 in ( " & CurrentSession.TempSelectedItem & ") "
+                MasterJWStr &= " and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(3) = "CATEGORY" Then
                 MasterJWStr &= " and mastercode1 in(select mastercode from mastercategory where catecode in (" & SageMaster.MasterName2Code(ReportFilters(5), 121, 0) & "))"
@@ -143,7 +143,7 @@ Partial Public Class JobWorkRepModule
                 MasterJWStr &= " and mastercode2 = " & SageMaster.MasterName2Code(ReportFilters(2), 2, 0) & ""
             End If
             If ReportFilters(0) = "SELECTED" Then
-                MasterJWStr &= " and mastercode2 in (" & CurrentSession.TempSelectedAccount & ")"
+                MasterJWStr &= " and mastercode2 in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             If ReportFilters(0) = "CATEGORY" Then
                 MasterJWStr &= " and mastercode2 in(select mastercode from mastercategory where catecode in (" & SageMaster.MasterName2Code(ReportFilters(2), 101, 0) & "))"
@@ -167,7 +167,7 @@ Partial Public Class JobWorkRepModule
             Dim cntrec As Integer = 0
             Dim reccnt As Boolean = False
             Do While MasterJW.EOF = False
-                If CurrentSession.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 PrgressBar.Value = (CInt(tmpcnt) / CInt(MasterJW.RecordCount)) * 100 : tmpcnt = tmpcnt + 1
                 Dim qty As Double
                 For j As Integer = 0 To 39
@@ -185,7 +185,7 @@ Partial Public Class JobWorkRepModule
                     reccnt = True
                 End If
                 If reccnt = True Then
-                    If CurrentSession.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         array(tmpdsplvarq) = setDateFormat(CDate(MasterJW("dated").Value))
                     Else
                         array(tmpdsplvarq) = Format(MasterJW("dated").Value, "dd-MM-yyyy")
@@ -309,7 +309,7 @@ Partial Public Class JobWorkRepModule
                             If InventorySettings.EnableProcessManagement = True Then
                                 array(tmpdsplvarq) = "" : tmpdsplvarq = tmpdsplvarq + 1
                             End If
-                            If CurrentSession.Comp_CompanyDateType = AltDateType Then
+                            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                                 array(tmpdsplvarq) = setDateFormat(CDate(AdjRs("dated").Value))
                             Else
                                 array(tmpdsplvarq) = Format(AdjRs("dated").Value, "dd-MM-yyyy")
@@ -377,8 +377,8 @@ Partial Public Class JobWorkRepModule
             Loop
         End If
         MastList.EndUpdate()
-        CurrentSession.tmpentercnt = True
-        CurrentSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -16,8 +16,8 @@ Partial Public Class MixReport
         ' raises the abort flags that the row loop checks, then falls through to the common
         ' cleanup at the end.
         If RefreshReport.Checked And ReportReload Then
-            EntryPoint.tmpentercnt = True
-            EntryPoint.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form process pending messages before the method returns.
             Application.DoEvents()
@@ -108,7 +108,7 @@ Partial Public Class MixReport
                 Lbl_Header3.Text = "Bundle Name : " & ReportFilters.Item(13)
             End If
             ' The header dates follow the same date-type rule used for each row's date cell below.
-            If EntryPoint.Comp_CompanyDateType = DateTypeNone Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeNone Then
                 Lbl_Header4.Text = "Date From : " & ProperDateFormat(CDate(ReportFilters.Item(7))) & " To : " & ProperDateFormat(CDate(ReportFilters.Item(8)))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy")
@@ -161,7 +161,7 @@ Partial Public Class MixReport
                 ' TempSelectedMC is inserted as-is inside IN (...). It must be a comma-separated
                 ' list of codes, because an empty value produces an empty IN list, which SQL
                 ' rejects.
-                SQuery += " and mccode in (" & EntryPoint.TempSelectedMC & ")"
+                SQuery += " and mccode in (" & AppGlobals.TempSelectedMC & ")"
             End If
             ' Bin conditions apply only when bins are enabled. "Under MC" adds another mccode
             ' condition, ANDed with the MC scope above.
@@ -208,7 +208,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters.Item(1) = "ONE" Then
                 SQuery += " and mccode in (" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & ")"
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
-                SQuery += " and mccode in (" & EntryPoint.TempSelectedMC & ")"
+                SQuery += " and mccode in (" & AppGlobals.TempSelectedMC & ")"
             End If
             If CompanyConfig.EnableBin Then
                 If ReportFilters.Item(4) = "ALL" Then
@@ -238,7 +238,7 @@ Partial Public Class MixReport
                 Application.DoEvents()
                 ' Checked before each row. Rows already added stay in the list when the loop
                 ' exits.
-                If EntryPoint.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit While
                 End If
 
@@ -272,7 +272,7 @@ Partial Public Class MixReport
                 TotalMainQty = TotalMainQty + MainQty
                 TotalAltQty = TotalAltQty + AltQty
                 TotalSubQty = TotalSubQty + SubQty
-                If EntryPoint.Comp_CompanyDateType = DateTypeNone Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeNone Then
                     cmd1(rowindex) = ProperDateFormat(rsListing.Fields("dated").Value)
                 Else
                     cmd1(rowindex) = Format(rsListing.Fields("dated").Value, "dd-MM-yyyy")
@@ -617,7 +617,7 @@ Partial Public Class MixReport
                             ElseIf ReportFilters.Item(1) = "ONE" Then
                                 q1 += " and mastercode1 = " & MasterServ.MasterName2Code(CStr(ReportFilters.Item(3)), 11, 0) & " "
                             ElseIf ReportFilters.Item(1) = "SELECTED" Then
-                                q1 += " and mastercode1 in ( " & EntryPoint.TempSelectedMC & ") "
+                                q1 += " and mastercode1 in ( " & AppGlobals.TempSelectedMC & ") "
                             End If
                             Dim rs1 As New ADODB.Recordset
                             rs1 = RsGroup.RunSqlQueryReturn(q1, 1)
@@ -685,8 +685,8 @@ Partial Public Class MixReport
         End If
 
         ' Runs after both branches and leaves reportAbort True when the method ends.
-        EntryPoint.tmpentercnt = True
-        EntryPoint.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -8,8 +8,8 @@ Partial Public Class MasterListModule
         ' ReportReload is set True on every load, so while RefreshReport stays checked the next
         ' call takes this branch. The caller must reset ReportReload to False to force a new load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before control returns.
             Application.DoEvents()
@@ -107,8 +107,8 @@ Partial Public Class MasterListModule
         Application.DoEvents()
 
         ' Both flags end True whichever branch ran.
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
 
@@ -118,8 +118,8 @@ Partial Public Class MasterListModule
     ''' </summary>
     Sub LoadMCGroupMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -205,8 +205,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
 
@@ -216,8 +216,8 @@ Partial Public Class MasterListModule
     ''' </summary>
     Sub LoadParameterlist(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -293,8 +293,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
 
@@ -305,8 +305,8 @@ Partial Public Class MasterListModule
     ''' </summary>
     Sub LoadCostCenterGrpMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -398,8 +398,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
 
@@ -408,8 +408,8 @@ Partial Public Class MasterListModule
     ''' </summary>
     Sub LoadUnitMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -484,8 +484,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
     ''' <summary>
@@ -493,8 +493,8 @@ Partial Public Class MasterListModule
     ''' </summary>
     Sub LoadBillSundryMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -565,8 +565,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
     ''' <summary>
@@ -574,8 +574,8 @@ Partial Public Class MasterListModule
     ''' </summary>
     Sub LoadSaleTypeMaster(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -652,8 +652,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
 
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
     End Sub
 End Class

@@ -10,8 +10,8 @@ Partial Public Class MasterListModule
         ' Only the progress bar and the report form flags are reset, and the footer totals are
         ' recomputed over the existing rows.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objReportForm.tmpentercnt = True
-            objReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -131,16 +131,16 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         Application.DoEvents()
         ' Both flags end up True whether the list was reloaded or skipped.
-        objReportForm.tmpentercnt = True
-        objReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
 
 
     Sub LoadProcessCategory(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            objReportForm.tmpentercnt = True
-            objReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -221,15 +221,15 @@ Partial Public Class MasterListModule
 
         PrgressBar.Visible = False
         Application.DoEvents()
-        objReportForm.tmpentercnt = True
-        objReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
 
     Sub LoadProcessBOM(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            objReportForm.tmpentercnt = True
-            objReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -345,8 +345,8 @@ Partial Public Class MasterListModule
 
         PrgressBar.Visible = False
         Application.DoEvents()
-        objReportForm.tmpentercnt = True
-        objReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
 
 

@@ -8,8 +8,8 @@ Partial Public Class MasterListModule
         ' A reload that is already running, with Refresh ticked, is not started again. Only the
         ' abort flags are raised and the progress bar is hidden. The list is not cleared.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportForm.tmpentercnt = True
-            ReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -388,7 +388,7 @@ Partial Public Class MasterListModule
         System.Windows.Forms.Application.DoEvents()
         ' Both flags are raised on every exit path, after a finished load as well as after an
         ' abort.
-        ReportForm.tmpentercnt = True
-        ReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
 End Class

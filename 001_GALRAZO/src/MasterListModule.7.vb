@@ -50,7 +50,7 @@ Partial Public Class MasterListModule
 
             ' The subquery looks up the parent group's name from master1 by the parentgrp code. It
             ' yields NULL when no matching code exists, which the loop turns into an empty cell.
-            MRecordSet = GlobalData.QueryExecutor.RunSqlQueryReturn(" select code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.parentgrp) as parentgrp from master1 " & _
+            MRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(" select code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.parentgrp) as parentgrp from master1 " & _
                                                 "where mastertype=" & 210 & " " & GetOtherDetailCondition(210, "") & " order by name ", 1)
             ' The row counter starts at 1 so the last record shows 100%. For example, with 3
             ' records the bar reads 33, 67 and 100 (CInt rounds 66.67 to 67).
@@ -133,7 +133,7 @@ Partial Public Class MasterListModule
             Call GetReportFilters("WorkMastGrpList", MastList)
 
             Dim MRecordSet As New ADODB.Recordset
-            MRecordSet = GlobalData.QueryExecutor.RunSqlQueryReturn(" select code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.parentgrp) as parentgrp from master1 " & _
+            MRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(" select code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.parentgrp) as parentgrp from master1 " & _
                                                  "where mastertype=" & 209 & " " & GetOtherDetailCondition(209, "") & " order by name ", 1)
             tmp_i = 1
             MastList.BeginUpdate()
@@ -215,7 +215,7 @@ Partial Public Class MasterListModule
             Dim MRecordSet As New ADODB.Recordset
             ' The location name comes from the master1 record whose code is stored in the v1
             ' column. A missing match gives NULL and an empty cell.
-            MRecordSet = GlobalData.QueryExecutor.RunSqlQueryReturn(" select code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.v1) as location from master1 " & _
+            MRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(" select code,Mastertype,name,alias,(select m1.name from master1 as m1 where m1.code = master1.v1) as location from master1 " & _
                                                  "where mastertype=" & 211 & " " & GetOtherDetailCondition(211, "") & " order by name ", 1)
             tmp_i = 1
             MastList.BeginUpdate()
@@ -296,7 +296,7 @@ Partial Public Class MasterListModule
 
             ' Only structure codes are read here. The visible details come from disstructure per
             ' structure in the inner query.
-            MRecordSet = GlobalData.QueryExecutor.RunSqlQueryReturn("select code,Mastertype,name from master1 where mastertype=" & 30 & " " & GetOtherDetailCondition(30, "") & " order by name", 1)
+            MRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn("select code,Mastertype,name from master1 where mastertype=" & 30 & " " & GetOtherDetailCondition(30, "") & " order by name", 1)
             tmp_i = 1
             MastList.BeginUpdate()
             Do Until MRecordSet.EOF = True
@@ -309,7 +309,7 @@ Partial Public Class MasterListModule
                 Dim MRecordSet01 As New ADODB.Recordset
                 ' One query runs per structure, and its lines appear in srno order. A structure
                 ' with no lines in disstructure adds no rows to the grid.
-                MRecordSet01 = GlobalData.QueryExecutor.RunSqlQueryReturn("select mastercode ,discaption,naturedisc,valuecalon,accpost,(select name from master1 where code= disstructure.accheadpost) as accname,(select name from master1 where code= disstructure.mastercode) as disname,affectcostgoods from disstructure where mastercode=" & MRecordSet.Fields("code").Value & " order by srno", 1)
+                MRecordSet01 = AppGlobals.QueryExecutor.RunSqlQueryReturn("select mastercode ,discaption,naturedisc,valuecalon,accpost,(select name from master1 where code= disstructure.accheadpost) as accname,(select name from master1 where code= disstructure.mastercode) as disname,affectcostgoods from disstructure where mastercode=" & MRecordSet.Fields("code").Value & " order by srno", 1)
 
                 Do Until MRecordSet01.EOF = True
 
@@ -426,7 +426,7 @@ Partial Public Class MasterListModule
             Call GetReportFilters("MarkupStructureList", MastList)
             Dim MRecordSet As New ADODB.Recordset
 
-            MRecordSet = GlobalData.QueryExecutor.RunSqlQueryReturn("select code,Mastertype,name from master1 where mastertype=" & 31 & " " & GetOtherDetailCondition(31, "") & " order by name", 1)
+            MRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn("select code,Mastertype,name from master1 where mastertype=" & 31 & " " & GetOtherDetailCondition(31, "") & " order by name", 1)
             tmp_i = 1
             MastList.BeginUpdate()
             Do Until MRecordSet.EOF = True
@@ -436,7 +436,7 @@ Partial Public Class MasterListModule
                 Dim MRecordSet01 As New ADODB.Recordset
                 ' Same per-structure query as the discount list. Lines appear in srno order, and
                 ' structures with no lines add no rows.
-                MRecordSet01 = GlobalData.QueryExecutor.RunSqlQueryReturn("select mastercode ,discaption,naturedisc,valuecalon,accpost,(select name from master1 where code= disstructure.accheadpost) as accname,(select name from master1 where code= disstructure.mastercode) as disname,affectcostgoods from disstructure where mastercode=" & MRecordSet.Fields("code").Value & " order by srno", 1)
+                MRecordSet01 = AppGlobals.QueryExecutor.RunSqlQueryReturn("select mastercode ,discaption,naturedisc,valuecalon,accpost,(select name from master1 where code= disstructure.accheadpost) as accname,(select name from master1 where code= disstructure.mastercode) as disname,affectcostgoods from disstructure where mastercode=" & MRecordSet.Fields("code").Value & " order by srno", 1)
                 Do Until MRecordSet01.EOF = True
                     subitem(0) = ""
                     subitem(1) = ""

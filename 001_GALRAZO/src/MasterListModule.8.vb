@@ -49,7 +49,7 @@ Partial Public Class MasterListModule
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.State, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.State, "")
 
             ' Called once the grid already has its columns.
             CreateFilterStr("StateList", MastList)
@@ -58,7 +58,7 @@ Partial Public Class MasterListModule
             ' The saved filter text goes between the mastertype test and ORDER BY, so it must be a
             ' clause that can follow "mastertype=n". With no filter the query still reads "...
             ' mastertype=n order by name".
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,Mastertype,name,v2  from master1 where mastertype=" & CInt(MasterType.State) & " " & GetAdditionalFilters(MasterType.State, "") & "order by name ", 1)
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,Mastertype,name,v2  from master1 where mastertype=" & CInt(eMasterType.State) & " " & GetAdditionalFilters(eMasterType.State, "") & "order by name ", 1)
             ProgressCounter = 1
             ' Redraw is suspended while rows are added. The EndUpdate after the If releases it.
             MastList.BeginUpdate()
@@ -147,7 +147,7 @@ Partial Public Class MasterListModule
 
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.City, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.City, "")
 
             CreateFilterStr("CityList", MastList)
 
@@ -155,7 +155,7 @@ Partial Public Class MasterListModule
             Dim rsEmp As New ADODB.Recordset
             ' Same query shape as the state list, without the v2 column. The saved filter text
             ' again sits between the mastertype test and ORDER BY.
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,name,Mastertype  from master1 where mastertype=" & CInt(MasterType.City) & " " & GetAdditionalFilters(MasterType.City, "") & " order by name ", 1)
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,name,Mastertype  from master1 where mastertype=" & CInt(eMasterType.City) & " " & GetAdditionalFilters(eMasterType.City, "") & " order by name ", 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While rsEmp.EOF = False
@@ -227,14 +227,14 @@ Partial Public Class MasterListModule
 
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.Country, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.Country, "")
 
             CreateFilterStr("CountryList", MastList)
 
 
             Dim rsEmp As New ADODB.Recordset
-            ' Only MasterType.Country rows are read. The fields and row key match the city list.
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,name,mastertype  from master1 where mastertype=" & CInt(MasterType.Country) & " " & GetAdditionalFilters(MasterType.Country, "") & "order by name ", 1)
+            ' Only eMasterType.Country rows are read. The fields and row key match the city list.
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,name,mastertype  from master1 where mastertype=" & CInt(eMasterType.Country) & " " & GetAdditionalFilters(eMasterType.Country, "") & "order by name ", 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While rsEmp.EOF = False
@@ -307,14 +307,14 @@ Partial Public Class MasterListModule
 
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.Transport, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.Transport, "")
 
             CreateFilterStr("TransportList", MastList)
 
             Dim rsEmp As New ADODB.Recordset
             ' t10 is read here alongside code, mastertype and name; the other loaders do not
             ' select it.
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,mastertype,name ,t10  from master1 where mastertype=" & CInt(MasterType.Transport) & " " & GetAdditionalFilters(MasterType.Transport, "") & " order by name ", 1)
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,mastertype,name ,t10  from master1 where mastertype=" & CInt(eMasterType.Transport) & " " & GetAdditionalFilters(eMasterType.Transport, "") & " order by name ", 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While rsEmp.EOF = False
@@ -389,13 +389,13 @@ Partial Public Class MasterListModule
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.Bin, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.Bin, "")
             CreateFilterStr("BinList", MastList)
 
             Dim rsEmp As New ADODB.Recordset
             ' mcname is the name of the master whose code equals this bin's v1. The sub-select
             ' gives NULL when no master matches.
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,mastertype,name,alias,b1,(select m1.name from master1 as m1 where m1.code=master1.v1) as mcname,v2  from master1 where mastertype=" & CInt(MasterType.Bin) & " " & GetAdditionalFilters(MasterType.Bin, "") & " order by name ", 1)
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,mastertype,name,alias,b1,(select m1.name from master1 as m1 where m1.code=master1.v1) as mcname,v2  from master1 where mastertype=" & CInt(eMasterType.Bin) & " " & GetAdditionalFilters(eMasterType.Bin, "") & " order by name ", 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While rsEmp.EOF = False
@@ -481,13 +481,13 @@ Partial Public Class MasterListModule
 
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.StandardNarration, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.StandardNarration, "")
 
             CreateFilterStr("StdNarrList", MastList)
 
 
             Dim rsEmp As New ADODB.Recordset
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,mastertype,name,t1,t2,t3  from master1 where mastertype=" & CInt(MasterType.StandardNarration) & " " & GetAdditionalFilters(MasterType.StandardNarration, "") & " order by name ", 1)
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  code,mastertype,name,t1,t2,t3  from master1 where mastertype=" & CInt(eMasterType.StandardNarration) & " " & GetAdditionalFilters(eMasterType.StandardNarration, "") & " order by name ", 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While rsEmp.EOF = False
@@ -566,12 +566,12 @@ Partial Public Class MasterListModule
 
 
             Dim lvitem As ListViewItem
-            Dim Condstr As String = GetAdditionalFilters(MasterType.MasterTestCertificate, "")
+            Dim Condstr As String = GetAdditionalFilters(eMasterType.MasterTestCertificate, "")
 
             CreateFilterStr("TestCertificateList", MastList)
 
             Dim rsEmp As New ADODB.Recordset
-            rsEmp = CGblConnection.RunSqlQueryReturn(" select  Code,mastertype,Name,alias,printname,v1  from master1 where mastertype = " & CInt(MasterType.MasterTestCertificate) & " " & GetAdditionalFilters(MasterType.MasterTestCertificate, "") & " order by name ", 1)
+            rsEmp = CGblConnection.RunSqlQueryReturn(" select  Code,mastertype,Name,alias,printname,v1  from master1 where mastertype = " & CInt(eMasterType.MasterTestCertificate) & " " & GetAdditionalFilters(eMasterType.MasterTestCertificate, "") & " order by name ", 1)
             ProgressCounter = 1
             MastList.BeginUpdate()
             Do While rsEmp.EOF = False

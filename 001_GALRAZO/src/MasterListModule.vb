@@ -14,8 +14,8 @@ Partial Public Class MasterListModule
         ' When the refresh box is ticked and the list is already loaded, the rebuild is skipped.
         ' Only the form flags are set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ActiveReportForm.tmpentercnt = True
-            ActiveReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -64,11 +64,11 @@ Partial Public Class MasterListModule
             End If
             ' Every condition must be appended before the GROUP BY added below, or the SQL text
             ' breaks.
-            If ActiveReportForm.ReportBranchName <> "ALL" Then
-                If ActiveReportForm.ReportBranchGroup = "ONE" Then
-                    Thro_sql = Thro_sql & " and MultiBranch in ( " & MasterSvc.MasterName2Code(ActiveReportForm.ReportBranchName, 24, 0) & ") "
-                ElseIf ActiveReportForm.ReportBranchGroup = "GROUP" Then
-                    Thro_sql = Thro_sql & " and MultiBranch in (select m1.code from master1 as m1 where parentgrp in (" & MasterSvc.MasterName2Code(ActiveReportForm.ReportBranchName, 23, 0) & "))   "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    Thro_sql = Thro_sql & " and MultiBranch in ( " & MasterSvc.MasterName2Code(AppGlobals.ReportBranchName, 24, 0) & ") "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    Thro_sql = Thro_sql & " and MultiBranch in (select m1.code from master1 as m1 where parentgrp in (" & MasterSvc.MasterName2Code(AppGlobals.ReportBranchName, 23, 0) & "))   "
                 End If
             End If
             If ReportFilters(4) = "Y" Then
@@ -157,8 +157,8 @@ Partial Public Class MasterListModule
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
         ' These flags are set on every exit, whether or not the list was rebuilt.
-        ActiveReportForm.tmpentercnt = True
-        ActiveReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
     ''' <summary>
     ''' Fills MastList with items, an optional tax rate column, opening stock and unit. The opening
@@ -170,8 +170,8 @@ Partial Public Class MasterListModule
                        ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                        ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ActiveReportForm.tmpentercnt = True
-            ActiveReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -294,8 +294,8 @@ Partial Public Class MasterListModule
         Throw_Total_Footer = ListFooterCalculation(MastList, Throw_Total_Footer)
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
-        ActiveReportForm.tmpentercnt = True
-        ActiveReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
     ''' <summary>
     ''' Fills MastList with account groups, showing whether each is primary and, if not, the group
@@ -307,8 +307,8 @@ Partial Public Class MasterListModule
                                ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String,
                                ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            ActiveReportForm.tmpentercnt = True
-            ActiveReportForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -369,8 +369,8 @@ Partial Public Class MasterListModule
         Throw_Total_Footer = ListFooterCalculation(MastList, Throw_Total_Footer)
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
-        ActiveReportForm.tmpentercnt = True
-        ActiveReportForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
     End Sub
 
 #Region "List helpers"

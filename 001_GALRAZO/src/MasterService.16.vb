@@ -44,7 +44,7 @@ ErrHand:
         Dim SqlStr As String, cn As New ADODB.Recordset
         cn.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
-15:     SqlStr = "select serialno,(select sum(mainqty) from itemserialnumer as i where i.serialno=itemserialnumer.serialno) as m  from itemserialnumer where itemcode=" & ItemMasterCode & " and serialno='" & Replace(SerialNo, "'", "''") & "' and dated<=" & DateFormatter.FormatDateLiteral(RepDate, 0, False)
+15:     SqlStr = "select serialno,(select sum(mainqty) from itemserialnumer as i where i.serialno=itemserialnumer.serialno) as m  from itemserialnumer where itemcode=" & ItemMasterCode & " and serialno='" & Replace(SerialNo, "'", "''") & "' and dated<=" & SqlFormatter.FormatDateLiteral(RepDate, 0, False)
         If Len(RefCodeList) > 0 Then SqlStr = SqlStr & " and SerialNo not in (" & RefCodeList & ")"
         SqlStr = SqlStr & " and  mainqty>0"
 

@@ -104,7 +104,7 @@ Partial Public Class MasterService
                         ' Monthly numbering counts the voucher's month, but only within the year
                         ' beginning at BooksFromDate, so the same month of another year is not
                         ' counted.
-                        strSQL = strSQL & "  and month(dated) =  " & getMonthDate(Vchdate) & " and Dated >= " & DateFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & DateFormatter.FormatDate(tmpFinEndDate, 0, False) & ""
+                        strSQL = strSQL & "  and month(dated) =  " & getMonthDate(Vchdate) & " and Dated >= " & SqlFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & SqlFormatter.FormatDate(tmpFinEndDate, 0, False) & ""
                     Else
                         'Begin Task No. 13081801
                         strSQL = "   SELECT  CASE WHEN count([autovchno])= 0 THEN (select v9 from master1 where code=" & Master_Code & ")" & _
@@ -118,7 +118,7 @@ Partial Public Class MasterService
                         strSQL = strSQL & " ,CASE WHEN count(autovchno)=0 THEN 1 "
                         strSQL = strSQL + "else  max(autovchno)+1      End as LastAutoVchNo "
                         strSQL = strSQL + " FROM tran1 where seriescode = " & Master_Code & "" 'Task No. 13081801 and task no. 13090301
-                        strSQL = strSQL + "  and month(dated) = " & getMonthDate(Vchdate) & " and Dated >= " & DateFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & DateFormatter.FormatDate(tmpFinEndDate, 0, False) & "" 'Task No. 13081801 and task no. 13090301
+                        strSQL = strSQL + "  and month(dated) = " & getMonthDate(Vchdate) & " and Dated >= " & SqlFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & SqlFormatter.FormatDate(tmpFinEndDate, 0, False) & "" 'Task No. 13081801 and task no. 13090301
                     End If
                 ElseIf rstTmp.Fields("v6").Value = 2 Then
                     If DatabaseHandles.ActiveModel = "Acc_Model" Then
@@ -133,7 +133,7 @@ Partial Public Class MasterService
                         strSQL = strSQL & " ,(select v7 from master1 where code = " & Master_Code & "  ) as EmbYear "
                         strSQL = strSQL & " from tran1 where seriescode = " & Master_Code & ""
                         ' Yearly numbering counts every voucher of the series in that year.
-                        strSQL = strSQL & " and Dated >= " & DateFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & DateFormatter.FormatDate(tmpFinEndDate, 0, False) & ""  'Task No. 13081801 and task no. 13090301
+                        strSQL = strSQL & " and Dated >= " & SqlFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & SqlFormatter.FormatDate(tmpFinEndDate, 0, False) & ""  'Task No. 13081801 and task no. 13090301
                     Else
                         'Begin  Task No. 13081801 and task no. 13090301
                         strSQL = " SELECT  CASE WHEN count([autovchno])= 0 THEN (select v9 from master1 where code=" & Master_Code & "  )" & _
@@ -148,7 +148,7 @@ Partial Public Class MasterService
                         strSQL = strSQL + "else  max(autovchno)+1      End as LastAutoVchNo "
                         'and task No 14021801
                         strSQL = strSQL + " FROM tran1 where seriescode = " & Master_Code & ""
-                        strSQL = strSQL + " and Dated >= " & DateFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & DateFormatter.FormatDate(tmpFinEndDate, 0, False) & ""  'Task No. 13081801 and task no. 13090301
+                        strSQL = strSQL + " and Dated >= " & SqlFormatter.FormatDate(BooksFromDate, 0, False) & " and Dated <= " & SqlFormatter.FormatDate(tmpFinEndDate, 0, False) & ""  'Task No. 13081801 and task no. 13090301
                     End If
                 End If
             End If

@@ -195,7 +195,7 @@ err_Renamed:
                       "from (" & _
                       "select sum(v12)  as AccBal  from master1 where code in (" & tmpGrpCodes & ") " & _
                       "union all " & _
-                      "Select sum(v3) as AccBal from tran2 where [Mastercode1]  in (" & tmpGrpCodes & ") and  [dated] <= " & DateFormatter.FormatDateLiteral(RepDate, 0, False) & " ) as v"
+                      "Select sum(v3) as AccBal from tran2 where [Mastercode1]  in (" & tmpGrpCodes & ") and  [dated] <= " & SqlFormatter.FormatDateLiteral(RepDate, 0, False) & " ) as v"
         Else
             tmpSQL = " select sum(AccBal) as AccBalance  " & _
                    "from (" & _
@@ -222,7 +222,7 @@ err_Renamed:
                     "from  " & _
                     "(select  sum(Opbal)  as AccCurrBal from multicurrency where code in ( " & GetChildGroupCodes(MasterCode) & ") and currency = " & CurrencyCode & " " & _
                     " union all  " & _
-                    " Select sum(v1) as AccCurrBal from tran2 where [Mastercode1]  in ( " & GetChildGroupCodes(MasterCode) & " ) and  [dated] <= " & DateFormatter.FormatDateLiteral(RepDate, 0, False) & " ) as v"
+                    " Select sum(v1) as AccCurrBal from tran2 where [Mastercode1]  in ( " & GetChildGroupCodes(MasterCode) & " ) and  [dated] <= " & SqlFormatter.FormatDateLiteral(RepDate, 0, False) & " ) as v"
         Else
             tmpSQL = " select sum(AccCurrBal) as AccCurrBalance  " & _
                    "from  " & _
@@ -421,7 +421,7 @@ err_Renamed:
         Else
             rstStock.Open("select sum(v1) as tmpTotal,sum(v2) as altQty,sum(v3) as subQty from masterbinitem where mastercode=  " & ItemMasterCode & " and (vchcode<>" & TempVchcode & " or vchcode=0) and vchtype in (" _
                           & eVchType.Purchase & " , " & eVchType.StockTransferInward & " ," & eVchType.Receipt & " ," & eVchType.DeliveryChallan & " , " & eVchType.DebitNote & " ," & eVchType.CreditNote & " ," & eVchType.PurchaseReturn & " ," & eVchType.Sales & _
-                          "  ," & eVchType.Payment & " ,0  ) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and mastercode2 = " & BinCode & " and dated<=" & DateFormatter.FormatDateLiteral(RepDate, 0, False) & "" _
+                          "  ," & eVchType.Payment & " ,0  ) and vchcode not in (select vchcode from tran1 where seriescode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and mastercode2 = " & BinCode & " and dated<=" & SqlFormatter.FormatDateLiteral(RepDate, 0, False) & "" _
                 , DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         End If
 

@@ -89,25 +89,25 @@ Partial Public Class MixReport
             ' With a named series, only vchseries is filtered. The type code serves just to turn
             ' the series name into its master code.
             If ReportFilters(0) = "Payment" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 19) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 19) & ""
             ElseIf ReportFilters(0) = "Receipt" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 14) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 14) & ""
             ElseIf ReportFilters(0) = "Contra" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 15) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 15) & ""
             ElseIf ReportFilters(0) = "Journal" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 16) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 16) & ""
             ElseIf ReportFilters(0) = "Credit Note" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 18) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 18) & ""
             ElseIf ReportFilters(0) = "Debit Note" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 17) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 17) & ""
             ElseIf ReportFilters(0) = "Sales" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 9) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 9) & ""
             ElseIf ReportFilters(0) = "Purchase" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 2) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 2) & ""
             ElseIf ReportFilters(0) = "Purchase Return" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 10) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 10) & ""
             ElseIf ReportFilters(0) = "Sale Return" Then
-                querystring = querystring & " and vchseries = " & CommonFun.MasterSeriesName2Code(ReportFilters(1), 3) & ""
+                querystring = querystring & " and vchseries = " & AppGlobals.MasterSeriesName2Code(ReportFilters(1), 3) & ""
             End If
 
         End If
@@ -147,7 +147,7 @@ Partial Public Class MixReport
                     rowdata(3) = "All"
                     rowdata(4) = "All"
                 Else
-                    rowdata(3) = CommonFun.Vchtype2ShortName(rsMastList.Fields("vchtype").Value)
+                    rowdata(3) = AppGlobals.Vchtype2ShortName(rsMastList.Fields("vchtype").Value)
                     ' A NULL series, meaning no matching master, is shown as "All Series".
                     If IsDBNull(rsMastList.Fields("series").Value) = False Then
                         rowdata(4) = rsMastList.Fields("series").Value

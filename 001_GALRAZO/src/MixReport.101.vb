@@ -17,8 +17,8 @@ Partial Public Class MixReport
         ' When refresh is ticked and a report is already loaded, this call works as a cancel: it
         ' raises the abort flag that the row loop checks, and builds nothing.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Rsmaster.tmpentercnt = True
-            Rsmaster.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -51,7 +51,7 @@ Partial Public Class MixReport
 
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(0)
 
-            If Rsmaster.Comp_CompanyDateType = system_DateType Then
+            If AppGlobals.Comp_CompanyDateType = system_DateType Then
                 Lbl_Header2.Text = "Date From : " & getSystemDateFormat(CDate(ReportFilters.Item(3))) & " To : " & getSystemDateFormat(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -89,7 +89,7 @@ Partial Public Class MixReport
 
             LastFoundr = 1
             While rsreport.EOF = False
-                If Rsmaster.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' LastFoundr starts at 1, so the bar ends at 100 on the last row. With 4 records
                 ' it shows 25, 50, 75, 100.
                 PrgressBar.Value = ((LastFoundr / rsreport.RecordCount) * 100)
@@ -101,7 +101,7 @@ Partial Public Class MixReport
                 BodyStr(4) = ""
                 BodyStr(5) = ""
 
-                If Rsmaster.Comp_CompanyDateType = system_DateType Then
+                If AppGlobals.Comp_CompanyDateType = system_DateType Then
                     BodyStr(0) = getSystemDateFormat(CDate(rsreport("dated").Value))
                 Else
                     BodyStr(0) = Format(rsreport("dated").Value, "dd-MM-yyyy")
@@ -174,8 +174,8 @@ Partial Public Class MixReport
             rsreport.Close()
         End If
         ' This cleanup runs the same way after a finished, cancelled or aborted run.
-        Rsmaster.tmpentercnt = True
-        Rsmaster.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -8,8 +8,8 @@ Partial Public Class MixReport
         ' When Refresh is checked and the report has already loaded, the list is left as it is and
         ' only the end-of-load flags are reset.
         If RefreshReport.Checked And ReportReload = True Then
-            AppGlobal.tmpentercnt = True
-            AppGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -42,7 +42,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header2.Text = "Account Category : " & ReportFilters(2)
         End If
-        If AppGlobal.Comp_CompanyDateType = CompanyDateTypeMonth Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeMonth Then
             ' This report reads its as-on date from index 3, while the group report uses index 2.
             Lbl_Header3.Text = "Report Date As On : " & ChangeRepDateToMonth(ReportFilters(3))
         Else
@@ -72,7 +72,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters(0) = "ALL" Then
             sqlstr = sqlstr & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sqlstr = sqlstr & " and code in (" & AppGlobal.TempSelectedAccount & ") "
+            sqlstr = sqlstr & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sqlstr = sqlstr & " and code in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ") "
         End If
@@ -86,7 +86,7 @@ Partial Public Class MixReport
 
             ' When stopped here, the rows already added stay in the list and the footer totals
             ' cover only those rows.
-            If AppGlobal.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
             ' The counter starts at 1, so the last row gives 100. For example, with 4 records the
@@ -160,8 +160,8 @@ Partial Public Class MixReport
 
         ' These are the same flags as on the early exit, so both paths leave the screen in one
         ' state with the progress bar hidden.
-        AppGlobal.tmpentercnt = True
-        AppGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -171,8 +171,8 @@ Partial Public Class MixReport
         Dim tmpholdername As Long
 
         If RefreshReport.Checked And ReportReload = True Then
-            AppGlobal.tmpentercnt = True
-            AppGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -201,7 +201,7 @@ Partial Public Class MixReport
             Lbl_Header2.Text = "Account Name : All Groups"
         End If
 
-        If AppGlobal.Comp_CompanyDateType = CompanyDateTypeMonth Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeMonth Then
             Lbl_Header3.Text = "Report Date As On : " & ChangeRepDateToMonth(ReportFilters(2))
         Else
             Lbl_Header3.Text = "Report Date As On : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -229,7 +229,7 @@ Partial Public Class MixReport
         tmpholdername = 1
         While Not mastrs.EOF
 
-            If AppGlobal.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
             PrgressBar.Value = (tmpholdername / mastrs.RecordCount) * 100
@@ -311,8 +311,8 @@ Partial Public Class MixReport
 
         End While
 
-        AppGlobal.tmpentercnt = True
-        AppGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -33,8 +33,8 @@ Partial Public Class MixReport
         If RefreshReport.Checked And ReportReload = True Then
             ' Same end state as a finished load: abort raised, progress bar hidden. DoEvents lets
             ' the hidden bar repaint before returning.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True 'THIS IS FLAG FOR ABORT REPROT
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True 'THIS IS FLAG FOR ABORT REPROT
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -135,7 +135,7 @@ Partial Public Class MixReport
 
         ' The date format in the header follows the company date type. Otherwise it falls back to
         ' day-month-year.
-        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
             Lbl_Header3.Text = ("Date From : " & as_g(CDate(ReportFilters(2))) & " To : " & as_g(CDate(ReportFilters(3))))
         Else
             Lbl_Header3.Text = ("Date From : " & Format(CDate(ReportFilters(2)), ("dd-MM-yyyy")) & " To : " & Format(CDate(ReportFilters(3)), ("dd-MM-yyyy")))
@@ -178,7 +178,7 @@ Partial Public Class MixReport
 
             ' Checked once per group before its query runs. Rows and footer totals added before an
             ' abort stay in the list.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
 
@@ -744,8 +744,8 @@ Partial Public Class MixReport
         ' Reached both after the last group and after an abort. This method never clears
         ' reportAbort, so it must be set False elsewhere before the next load. Otherwise the loop
         ' stops before the first group.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True 'THIS IS FLAG FOR ABORT REPROT
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True 'THIS IS FLAG FOR ABORT REPROT
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

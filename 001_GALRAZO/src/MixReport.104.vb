@@ -11,8 +11,8 @@ Partial Public Class MixReport
         ' method sets ReportReload back to False, so while the box stays checked every later call
         ' takes this path until the caller resets it.
         If RefreshReport.Checked = True And ReportReload = True Then
-            xrep.tmpentercnt = True
-            xrep.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' This lets pending window messages, such as the repaint of the hidden bar, run before
             ' returning.
@@ -95,7 +95,7 @@ Partial Public Class MixReport
             End If
             ' Items 3 and 4 must be valid date text under the current culture. CDate on them fails
             ' otherwise, and the queries below convert them the same way.
-            If xrep.Comp_CompanyDateType = xbl_english Then
+            If AppGlobals.Comp_CompanyDateType = xbl_english Then
                 Lbl_Header3.Text = "Date From : " & xeng(ReportFilters.Item(3)) & " To : " & xeng(ReportFilters.Item(4))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -201,7 +201,7 @@ Partial Public Class MixReport
                     ' added stay, and the totals hold only those rows. Because this method leaves
                     ' reportAbort True on exit, it has to be set back to False before the next
                     ' run. Otherwise that run stops here and adds no rows.
-                    If xrep.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo exitreport
                     End If
                     ' pubvalue restarts at 1 for each item, so the bar shows progress through the
@@ -246,7 +246,7 @@ Partial Public Class MixReport
                             ' NULL means no sales line for the item was found in the range. The
                             ' cell then shows 0.00 and the footer is left unchanged.
                             If IsDBNull(rssumry.Fields("saleqty").Value) = False Then
-                                ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleqty").Value, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleqty").Value, 2)
                                 ' Footer slots hold strings. A blank one is set to 0 first because
                                 ' adding a number to an empty string under late binding throws a
                                 ' conversion error. The sum is stored back as a formatted string
@@ -254,35 +254,35 @@ Partial Public Class MixReport
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
                                 index = index + 1
                             Else
-                                ChildNames(index) = xrep.xformatnumber(0, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                 index = index + 1
                             End If
                             If IsDBNull(rssumry.Fields("salereturnqty").Value) = False Then
-                                ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
                                 index = index + 1
                             Else
-                                ChildNames(index) = xrep.xformatnumber(0, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                 index = index + 1
                             End If
 
                             ' In the combined mode, the net quantity column follows the sale and
                             ' return quantities, in the same order as the headers.
                             If IsDBNull(rssumry.Fields("netqty").Value) = False Then
-                                ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netqty").Value, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netqty").Value, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
                                 index = index + 1
                             Else
-                                ChildNames(index) = xrep.xformatnumber(0, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                 index = index + 1
                             End If
 
@@ -291,38 +291,38 @@ Partial Public Class MixReport
                             ' header test. Without them, the GST column moves up to the next slot.
                             If ReportFilters.Item(6) = "Y" Then
                                 If IsDBNull(rssumry.Fields("saleamt").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleamt").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleamt").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
                                 If IsDBNull(rssumry.Fields("salereturnamt").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
                                 If IsDBNull(rssumry.Fields("netamt").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netamt").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netamt").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
@@ -349,27 +349,27 @@ Partial Public Class MixReport
                                 End If
 
 
-                                ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
                                 ' The Avg. Price total adds up the row averages. Rows at 100.00
                                 ' and 50.00 give 150.00.
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                 index = index + 1
                             End If
                             ' The combined and Nett Sale modes show netgst here. Sales Only shows
                             ' salegst and Sales Return Only shows salereturngst.
                             If ReportFilters.Item(8) = "Y" Then
                                 If IsDBNull(rssumry.Fields("netgst").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netgst").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netgst").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
                             End If
@@ -381,7 +381,7 @@ Partial Public Class MixReport
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
                                     index = index + 1
                                 Else
                                     ChildNames(index) = 0
@@ -395,33 +395,33 @@ Partial Public Class MixReport
                                     End If
                                     ' index is not moved on because the return voucher count is
                                     ' always the last column in this layout.
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
                                 Else
                                     ChildNames(index) = 0
                                 End If
                             End If
                         ElseIf ReportFilters.Item(10) = "Nett Sale" Then
                             If IsDBNull(rssumry.Fields("netqty").Value) = False Then
-                                ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netqty").Value, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netqty").Value, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
                                 index = index + 1
                             Else
-                                ChildNames(index) = xrep.xformatnumber(0, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                 index = index + 1
                             End If
                             If ReportFilters.Item(6) = "Y" Then
                                 If IsDBNull(rssumry.Fields("netamt").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netamt").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netamt").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
@@ -443,23 +443,23 @@ Partial Public Class MixReport
                                     searchitemrate = amt / qty
                                 End If
 
-                                ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                 index = index + 1
                             End If
                             If ReportFilters.Item(8) = "Y" Then
                                 If IsDBNull(rssumry.Fields("netgst").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netgst").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netgst").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
@@ -471,7 +471,7 @@ Partial Public Class MixReport
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
                                     index = index + 1
                                 Else
                                     ChildNames(index) = 0
@@ -481,26 +481,26 @@ Partial Public Class MixReport
 
                         ElseIf ReportFilters.Item(10) = "Sales Only" Then
                             If IsDBNull(rssumry.Fields("saleqty").Value) = False Then
-                                ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleqty").Value, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleqty").Value, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
                                 index = index + 1
                             Else
-                                ChildNames(index) = xrep.xformatnumber(0, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                 index = index + 1
                             End If
                             If ReportFilters.Item(6) = "Y" Then
                                 If IsDBNull(rssumry.Fields("saleamt").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleamt").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleamt").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
@@ -526,24 +526,24 @@ Partial Public Class MixReport
                                     searchitemrate = amt / qty
                                 End If
 
-                                ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                 index = index + 1
                             End If
 
                             If ReportFilters.Item(8) = "Y" Then
                                 If IsDBNull(rssumry.Fields("salegst").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salegst").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salegst").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salegst").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salegst").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
                             End If
@@ -553,37 +553,37 @@ Partial Public Class MixReport
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
                             End If
 
                         ElseIf ReportFilters.Item(10) = "Sales Return Only" Then
                             If IsDBNull(rssumry.Fields("salereturnqty").Value) = False Then
-                                ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
                                 index = index + 1
                             Else
-                                ChildNames(index) = xrep.xformatnumber(0, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                 index = index + 1
                             End If
 
                             If ReportFilters.Item(6) = "Y" Then
                                 If IsDBNull(rssumry.Fields("salereturnamt").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
@@ -607,23 +607,23 @@ Partial Public Class MixReport
                                     searchitemrate = amt / qty
                                 End If
 
-                                ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                 If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                     Throw_Total_Footer(index) = 0
                                 End If
-                                Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                 index = index + 1
                             End If
                             If ReportFilters.Item(8) = "Y" Then
                                 If IsDBNull(rssumry.Fields("salereturngst").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturngst").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturngst").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then
                                         Throw_Total_Footer(index) = 0
                                     End If
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturngst").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturngst").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
                             End If
@@ -636,7 +636,7 @@ Partial Public Class MixReport
                                     End If
                                     ' This is the last column of the Sales Return Only layout, so
                                     ' index stays where it is.
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
                                 Else
                                     ChildNames(index) = 0
                                 End If
@@ -681,9 +681,9 @@ Partial Public Class MixReport
                                 ChildNames(1) = rssumry.Fields("itemunit").Value ' unitname
 
                                 If IsDBNull(rssumry.Fields("saleqty").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleqty").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleqty").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
                                     index = index + 1
                                 Else
                                     ChildNames(index) = ""
@@ -691,53 +691,53 @@ Partial Public Class MixReport
                                 End If
 
                                 If IsDBNull(rssumry.Fields("salereturnqty").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
                                 If IsDBNull(rssumry.Fields("netqty").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netqty").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netqty").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
                                 If ReportFilters.Item(6) = "Y" Then
                                     If IsDBNull(rssumry.Fields("saleamt").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleamt").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
                                     If IsDBNull(rssumry.Fields("salereturnamt").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
                                     If IsDBNull(rssumry.Fields("netamt").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netamt").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
@@ -759,20 +759,20 @@ Partial Public Class MixReport
                                     Else
                                         searchitemrate = amt / qty
                                     End If
-                                    ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                     index = index + 1
                                 End If
 
                                 If ReportFilters.Item(8) = "Y" Then
                                     If IsDBNull(rssumry.Fields("netgst").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netgst").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netgst").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                 End If
@@ -781,19 +781,19 @@ Partial Public Class MixReport
                                     If IsDBNull(rssumry.Fields("salevchcount").Value) = False Then
                                         ChildNames(index) = rssumry.Fields("salevchcount").Value
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
                                     If IsDBNull(rssumry.Fields("sreturnvchcount").Value) = False Then
                                         ChildNames(index) = rssumry.Fields("sreturnvchcount").Value
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     End If
                                 End If
 
@@ -803,23 +803,23 @@ Partial Public Class MixReport
                                 ChildNames(1) = rssumry.Fields("itemunit").Value ' unitname
 
                                 If IsDBNull(rssumry.Fields("netqty").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netqty").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netqty").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netqty").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
                                 If ReportFilters.Item(6) = "Y" Then
                                     If IsDBNull(rssumry.Fields("netamt").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netamt").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netamt").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
@@ -842,19 +842,19 @@ Partial Public Class MixReport
                                         searchitemrate = amt / qty
                                     End If
 
-                                    ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                     index = index + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
                                     If IsDBNull(rssumry.Fields("netgst").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("netgst").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("netgst").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("netgst").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                 End If
@@ -863,10 +863,10 @@ Partial Public Class MixReport
                                     If IsDBNull(rssumry.Fields("salevchcount").Value) = False Then
                                         ChildNames(index) = rssumry.Fields("salevchcount").Value
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                 End If
@@ -893,22 +893,22 @@ Partial Public Class MixReport
                                 ChildNames(0) = rssumry.Fields("nme").Value ' name
                                 ChildNames(1) = rssumry.Fields("itemunit").Value ' unitname
                                 If IsDBNull(rssumry.Fields("saleqty").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleqty").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleqty").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleqty").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
                                 If ReportFilters.Item(6) = "Y" Then
                                     If IsDBNull(rssumry.Fields("saleamt").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("saleamt").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("saleamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("saleamt").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
 
@@ -930,19 +930,19 @@ Partial Public Class MixReport
                                         searchitemrate = amt / qty
                                     End If
 
-                                    ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                     index = index + 1
                                 End If
                                 If ReportFilters.Item(8) = "Y" Then
                                     If IsDBNull(rssumry.Fields("salegst").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salegst").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salegst").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salegst").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salegst").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                 End If
@@ -950,10 +950,10 @@ Partial Public Class MixReport
                                     If IsDBNull(rssumry.Fields("salevchcount").Value) = False Then
                                         ChildNames(index) = rssumry.Fields("salevchcount").Value
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salevchcount").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                 End If
@@ -970,24 +970,24 @@ Partial Public Class MixReport
                                 ChildNames(0) = rssumry.Fields("nme").Value ' name
                                 ChildNames(1) = rssumry.Fields("itemunit").Value ' unitname
                                 If IsDBNull(rssumry.Fields("salereturnqty").Value) = False Then
-                                    ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnqty").Value, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnqty").Value, 2)
                                     index = index + 1
                                 Else
-                                    ChildNames(index) = xrep.xformatnumber(0, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                     index = index + 1
                                 End If
 
 
                                 If ReportFilters.Item(6) = "Y" Then
                                     If IsDBNull(rssumry.Fields("salereturnamt").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturnamt").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturnamt").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                     Dim qty As Double
@@ -1008,20 +1008,20 @@ Partial Public Class MixReport
                                         searchitemrate = amt / qty
                                     End If
 
-                                    ChildNames(index) = xrep.xformatnumber(searchitemrate, 2)
+                                    ChildNames(index) = AppGlobals.xformatnumber(searchitemrate, 2)
                                     If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                    Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
+                                    Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + searchitemrate, 2)
                                     index = index + 1
                                 End If
 
                                 If ReportFilters.Item(8) = "Y" Then
                                     If IsDBNull(rssumry.Fields("salereturngst").Value) = False Then
-                                        ChildNames(index) = xrep.xformatnumber(rssumry.Fields("salereturngst").Value, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(rssumry.Fields("salereturngst").Value, 2)
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturngst").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("salereturngst").Value, 2)
                                         index = index + 1
                                     Else
-                                        ChildNames(index) = xrep.xformatnumber(0, 2)
+                                        ChildNames(index) = AppGlobals.xformatnumber(0, 2)
                                         index = index + 1
                                     End If
                                 End If
@@ -1030,7 +1030,7 @@ Partial Public Class MixReport
                                     If IsDBNull(rssumry.Fields("sreturnvchcount").Value) = False Then
                                         ChildNames(index) = rssumry.Fields("sreturnvchcount").Value
                                         If Len(Trim(Throw_Total_Footer(index))) = 0 Then Throw_Total_Footer(index) = 0
-                                        Throw_Total_Footer(index) = xrep.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
+                                        Throw_Total_Footer(index) = AppGlobals.xformatnumber(Throw_Total_Footer(index) + rssumry.Fields("sreturnvchcount").Value, 2)
                                     Else
                                         ChildNames(index) = 0
                                     End If
@@ -1057,8 +1057,8 @@ Partial Public Class MixReport
 ' This point is reached by the abort jump and by falling out of either branch. So reportAbort and
 ' tmpentercnt are True after every call, including a full, uninterrupted run.
 exitreport:
-        xrep.tmpentercnt = True
-        xrep.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -16,8 +16,8 @@ Partial Public Class MixReport
         ' When a reload is already marked and refresh is checked, nothing is rebuilt. Only the
         ' shared flags and the progress bar are reset.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobals.tmpentercnt = True
-            objGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -105,7 +105,7 @@ Partial Public Class MixReport
             Rsrep = objExecQuery.RunSqlQueryReturn(MainStr, 1)
             Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
 
-            If objGlobals.Comp_CompanyDateType = M_EngDate Then
+            If AppGlobals.Comp_CompanyDateType = M_EngDate Then
                 Lbl_Header3.Text = "Date From : " & ChangeOrignalDateFormat(CDate(ReportFilters(3))) & " To : " & ChangeOrignalDateFormat(CDate(ReportFilters(4)))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -117,8 +117,8 @@ Partial Public Class MixReport
 
             i = 1
             While Not Rsrep.EOF
-                ' Rows stop being added as soon as objGlobals.reportAbort is set.
-                If objGlobals.reportAbort Then
+                ' Rows stop being added as soon as AppGlobals.reportAbort is set.
+                If AppGlobals.reportAbort Then
                     Exit While
                 End If
                 ' With 4 records, rows 1 to 4 give 25, 50, 75 and 100.
@@ -140,7 +140,7 @@ Partial Public Class MixReport
                 ' Index of the next column after date and voucher number. It also indexes
                 ' Throw_Total_Footer, so the totals line up under their columns.
                 totalcolcnt = 2
-                If objGlobals.Comp_CompanyDateType = M_EngDate Then
+                If AppGlobals.Comp_CompanyDateType = M_EngDate Then
                     RepCols(0) = ChangeOrignalDateFormat(CDate(Rsrep.Fields("dated").Value))
                 Else
                     RepCols(0) = Format(Rsrep.Fields("dated").Value, "dd-MM-yyyy")
@@ -203,8 +203,8 @@ Partial Public Class MixReport
         End If
 
         ' Runs after both branches, whether the list was rebuilt or not.
-        objGlobals.tmpentercnt = True
-        objGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

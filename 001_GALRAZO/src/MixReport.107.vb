@@ -40,8 +40,8 @@ Partial Public Class MixReport
         ' list. It only raises the abort flags, hides the progress bar and returns, so the rows
         ' already shown stay in place.
         If RefreshReport.Checked And ReportReload = True Then
-            cmn.gv.tmpentercnt = True
-            cmn.gv.reportAbort = True
+            AppGlobals.gv.tmpentercnt = True
+            AppGlobals.gv.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the method returns.
             Application.DoEvents()
@@ -173,7 +173,7 @@ Partial Public Class MixReport
         End If
         ' With the company's normal date type, the range is shown through dateNormal. Any other
         ' type prints both dates as dd-MM-yyyy.
-        If cmn.gv.Comp_CompanyDateType = DateTypeNormal Then
+        If AppGlobals.gv.Comp_CompanyDateType = DateTypeNormal Then
             Lbl_Header3.Text = "Date From : " & dateNormal(CDate(ReportFilters.Item(2))) & " To : " & dateNormal(CDate(ReportFilters.Item(3)))
         Else
             Lbl_Header3.Text = "Date From : " & Microsoft.VisualBasic.Strings.Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Microsoft.VisualBasic.Strings.Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -275,7 +275,7 @@ Partial Public Class MixReport
             ' This method sets cmn.gv.reportAbort to True on every exit and never back to False.
             ' The caller therefore has to clear it before each run, or the loop stops before the
             ' first row.
-            If cmn.gv.reportAbort = True Then
+            If AppGlobals.gv.reportAbort = True Then
                 Exit Do
             End If
 
@@ -1193,8 +1193,8 @@ Partial Public Class MixReport
 
         ' Normal completion leaves the same end state as the early exit above: tmpentercnt and
         ' reportAbort both True and the progress bar hidden.
-        cmn.gv.tmpentercnt = True
-        cmn.gv.reportAbort = True
+        AppGlobals.gv.tmpentercnt = True
+        AppGlobals.gv.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

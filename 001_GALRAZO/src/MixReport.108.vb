@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' When Refresh is checked and a load has already happened, this call only stops the report
         ' by raising the abort flag that the row loop checks.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentSession.tmpentercnt = True
-            CurrentSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -93,7 +93,7 @@ Partial Public Class MixReport
             RsTran2 = QueryExec.RunSqlQueryReturn(strSqlQuery, 1)
 
             Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
-            If CurrentSession.Comp_CompanyDateType = DateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                 Lbl_Header3.Text = "Date From : " & GetDate(ReportFilters(3)) & " To : " & GetDate(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -111,7 +111,7 @@ Partial Public Class MixReport
             While (RsTran2.EOF = False)
 
                 ' Checked before each row, so an abort keeps the rows already added.
-                If (CurrentSession.reportAbort = True) Then Exit While
+                If (AppGlobals.reportAbort = True) Then Exit While
 
                 PrgressBar.Value = (ReportOnDisplay_progress / RsTran2.RecordCount) * 100
                 ReportOnDisplay_progress = ReportOnDisplay_progress + 1
@@ -120,7 +120,7 @@ Partial Public Class MixReport
                     List(x) = ""
                 Next
 
-                If CurrentSession.Comp_CompanyDateType = DateType_AD Then
+                If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                     List(0) = GetDate(RsTran2.Fields("dated").Value)
                 Else
                     List(0) = Format(RsTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -191,8 +191,8 @@ Partial Public Class MixReport
 
         ' Both branches end here, so the flags are raised and the bar hidden whether the load
         ' finished, was aborted or was only stopped.
-        CurrentSession.tmpentercnt = True
-        CurrentSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         ' Lets the form repaint the hidden progress bar and the filled list before returning.

@@ -11,7 +11,7 @@ Partial Public Class MixReport
         ' When Refresh is ticked and a report is already loaded, this call only stops the running
         ' load and builds nothing.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Bk_RS.tmpentercnt = True : Bk_RS.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ReportReload = True : LableHading.Text = "Party Transaction Sales Analysis"
             MastList.Items.Clear() : MastList.Columns.Clear() : MastList.Refresh()
@@ -55,7 +55,7 @@ Partial Public Class MixReport
             RSSQL = QueryRunner.RunSqlQueryReturn(SQRY, 1)
 
             Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
-            If Bk_RS.Comp_CompanyDateType = TDateTypeBS Then
+            If AppGlobals.Comp_CompanyDateType = TDateTypeBS Then
                 Lbl_Header3.Text = "Date From : " & ConvertAdToBs(ReportFilters(3)) & " To : " & ConvertAdToBs(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -73,11 +73,11 @@ Partial Public Class MixReport
             Do While RSSQL.EOF = False
                 ' The abort flag is checked on every row. Rows already added stay in the list when
                 ' loading is cancelled.
-                If Bk_RS.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = tabRow / RSSQL.RecordCount * 100 : tabRow = tabRow + 1
                 ItmArr(0) = "" : ItmArr(1) = "" : ItmArr(2) = "" : ItmArr(3) = "" : ItmArr(4) = "" : ItmArr(5) = "" : ItmArr(6) = ""
 
-                If Bk_RS.Comp_CompanyDateType = TDateTypeBS Then
+                If AppGlobals.Comp_CompanyDateType = TDateTypeBS Then
                     ItmArr(0) = ConvertAdToBs(RSSQL("dated").Value)
                 Else
                     ItmArr(0) = Format(RSSQL("dated").Value, "dd-MM-yyyy")
@@ -130,7 +130,7 @@ Partial Public Class MixReport
             RSSQL.Close()
         End If
         ' This runs on both paths. It leaves the abort flag set and hides the progress bar.
-        Bk_RS.tmpentercnt = True : Bk_RS.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
 End Class

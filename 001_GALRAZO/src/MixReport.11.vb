@@ -29,8 +29,8 @@ Partial Public Class MixReport
         ' When refresh is ticked and a load has already run, nothing is rebuilt; only the
         ' completion flags are set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -154,7 +154,7 @@ Partial Public Class MixReport
             MastList.FullRowSelect = True
 
             ' The header date format follows the company's date type.
-            If AppState.Comp_CompanyDateType = EnglishDateType Then
+            If AppGlobals.Comp_CompanyDateType = EnglishDateType Then
                 Lbl_Header2.Text = "From : " & Date_Format_MixReport(CDate(ReportFilters(5))) & " To : " & Date_Format_MixReport(CDate(ReportFilters(6)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -194,10 +194,10 @@ Partial Public Class MixReport
                 TempStr = " in (  " & GetAllChildNew(ReportFilters(3)) & " )"
                 TempMasterCode = " and  code in (" & GetAllChildNew(ReportFilters(3)) & " )"
             ElseIf ReportFilters(2) = "SELECTED" Then
-                ' AppState.TempSelectedMC must already hold a comma-separated list of location
+                ' AppGlobals.TempSelectedMC must already hold a comma-separated list of location
                 ' codes when SELECTED is chosen.
-                TempStr = " in (" & AppState.TempSelectedMC & ")"
-                TempMasterCode = " and  code in (" & AppState.TempSelectedMC & " )"
+                TempStr = " in (" & AppGlobals.TempSelectedMC & ")"
+                TempMasterCode = " and  code in (" & AppGlobals.TempSelectedMC & " )"
             End If
 
             Dim _TempGrpQry As String = " "
@@ -553,8 +553,8 @@ Partial Public Class MixReport
         End If
         ' Both branches end here, so the abort and enter flags are always set and the progress bar
         ' hidden. DoEvents lets the form repaint before control returns.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -27,8 +27,8 @@ Partial Public Class MixReport
         ' requests an abort. It sets reportAbort, which the item loop checks before each item, and
         ' it does not rebuild the list.
         If RefreshReport.Checked And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -43,7 +43,7 @@ Partial Public Class MixReport
             clearFormHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim QtrAr(12), Qtrmonths(12) As Object
             Dim i As Integer
-            Dim FinBegins As Date = AppVars.Comp_BooksFrom
+            Dim FinBegins As Date = AppGlobals.Comp_BooksFrom
 
             ' Qtrmonths(i) holds the calendar month number of the i-th month of the financial
             ' year. For books starting 1 April it is 4,5,6,7,8,9,10,11,12,1,2,3, so Qtr1 is April
@@ -123,7 +123,7 @@ Partial Public Class MixReport
             Do While readv.EOF = False
                 ' On abort, rows already added stay in the list and the footer holds totals for
                 ' those rows only.
-                If AppVars.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit Do
                 End If
                 ' The counter is taken before it is incremented, so with 4 items the bar reads 25,
@@ -770,8 +770,8 @@ Partial Public Class MixReport
 
         ' Both branches reach this point, so reportAbort is left True after every call, whether
         ' the run finished, stopped early, or only requested the abort.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

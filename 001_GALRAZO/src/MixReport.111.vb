@@ -19,8 +19,8 @@ Partial Public Class MixReport
         ' starting one: it sets the abort flag and hides the progress bar without touching the
         ' list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -40,7 +40,7 @@ Partial Public Class MixReport
             MastList.Columns.Add("IGST Amt ", 110, HorizontalAlignment.Right)
             MastList.Columns.Add("CGST Amt ", 110, HorizontalAlignment.Right)
             ' Only the header text changes for a UT state. The value still comes from sgstamt1.
-            If GlobalVars.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 MastList.Columns.Add("UTSGST Amt ", 110, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("SGST Amt ", 110, HorizontalAlignment.Right)
@@ -76,7 +76,7 @@ Partial Public Class MixReport
             SreachData = New ADODB.Recordset
             SreachData = QueryExecutor.RunSqlQueryReturn(strsql, 1)
             Lbl_Header2.Text = "Purchase Type :  " & ReportFilters(0)
-            If GlobalVars.Comp_CompanyDateType = SpecialDateType Then
+            If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                 Lbl_Header3.Text = "Date From : " & ToCompanyDateString(CDate(ReportFilters(2))) & " To : " & ToCompanyDateString(CDate(ReportFilters(3)))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -84,7 +84,7 @@ Partial Public Class MixReport
             rcnt = 1
             While SreachData.EOF = False
                 ' The abort check runs between rows, so rows already added stay in the list.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' rcnt starts at 1, so the bar counts the current row. For example, the 3rd of 4
@@ -102,7 +102,7 @@ Partial Public Class MixReport
                 mitem(8) = ""
                 mitem(9) = ""
                 mitem(10) = ""
-                If GlobalVars.Comp_CompanyDateType = SpecialDateType Then
+                If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                     mitem(0) = ToCompanyDateString(CDate(SreachData.Fields("dated").Value))
                 Else
                     mitem(0) = Format(SreachData.Fields("dated").Value, "dd-MM-yyyy")
@@ -160,8 +160,8 @@ Partial Public Class MixReport
 
         End If
         ' Both paths end here, marking the load finished and hiding the progress bar.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -14,8 +14,8 @@ Partial Public Class MixReport
         ' A call made while a report is already loaded and RefreshReport is ticked only stops the
         ' report. It sets the abort flags and hides the progress bar without rebuilding anything.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -34,11 +34,11 @@ Partial Public Class MixReport
 
             ' With "ALL", or with a group value other than ONE or GROUP, no branch filter is
             ' added.
-            If GlobalVar.ReportBranchName <> "ALL" Then
-                If GlobalVar.ReportBranchGroup = "ONE" Then
-                    BranchCodes = BranchCodes & " and seriescode in (" & GroupToCode(GlobalVar.ReportBranchName, False) & " ) "
-                ElseIf GlobalVar.ReportBranchGroup = "GROUP" Then
-                    BranchCodes = BranchCodes & " and seriescode in (" & GroupToCode(GlobalVar.ReportBranchName, True) & " ) "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    BranchCodes = BranchCodes & " and seriescode in (" & GroupToCode(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    BranchCodes = BranchCodes & " and seriescode in (" & GroupToCode(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
 
@@ -49,7 +49,7 @@ Partial Public Class MixReport
             MastList.Columns.Add("Taxabale Amt ", 110, HorizontalAlignment.Right)
             MastList.Columns.Add("IGST Amt ", 110, HorizontalAlignment.Right)
             MastList.Columns.Add("CGST Amt ", 110, HorizontalAlignment.Right)
-            If GlobalVar.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 MastList.Columns.Add("UTSGST Amt ", 110, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("SGST Amt ", 110, HorizontalAlignment.Right)
@@ -86,7 +86,7 @@ Partial Public Class MixReport
             MyRsTmp1 = ExecQuery.RunSqlQueryReturn(SQlStrMain & SQlStr, 1)
 
             Lbl_Header2.Text = "Purchase Type :  " & ReportFilters(0)
-            If GlobalVar.Comp_CompanyDateType = CompDateTypeBE Then
+            If AppGlobals.Comp_CompanyDateType = CompDateTypeBE Then
                 Lbl_Header3.Text = "Date From : " & CDateToStringForDMY(ReportFilters(2)) & " To : " & CDateToStringForDMY(ReportFilters(3))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -95,7 +95,7 @@ Partial Public Class MixReport
             vcntr = 1
             While MyRsTmp1.EOF = False
                 ' Rows and footer totals added before the abort are kept.
-                If GlobalVar.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' For example, the 10th of 50 records gives 20. With no records the loop never
                 ' runs, so there is no division by zero.
                 PrgressBar.Value = (vcntr / MyRsTmp1.RecordCount) * 100
@@ -103,7 +103,7 @@ Partial Public Class MixReport
 
                 ' All eleven slots are cleared so no value from the previous voucher carries over.
                 ListSel(0) = "" : ListSel(1) = "" : ListSel(2) = "" : ListSel(3) = "" : ListSel(4) = "" : ListSel(5) = "" : ListSel(6) = "" : ListSel(7) = "" : ListSel(8) = "" : ListSel(9) = "" : ListSel(10) = ""
-                If GlobalVar.Comp_CompanyDateType = CompDateTypeBE Then
+                If AppGlobals.Comp_CompanyDateType = CompDateTypeBE Then
                     ListSel(0) = CDateToStringForDMY(MyRsTmp1.Fields("dated").Value)
                 Else
                     ListSel(0) = Format(MyRsTmp1.Fields("dated").Value, "dd-MM-yyyy")
@@ -180,8 +180,8 @@ Partial Public Class MixReport
         End If
         ' Runs on both branches, leaving the abort flag set and the progress bar hidden once
         ' loading ends or is stopped.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

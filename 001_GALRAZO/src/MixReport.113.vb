@@ -22,8 +22,8 @@ Partial Public Class MixReport
         ' ReportReload is ByRef, so a second call made while it is True acts as an abort instead
         ' of starting a new load.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalValues.tmpentercnt = True
-            GlobalValues.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -48,7 +48,7 @@ Partial Public Class MixReport
 
             ' Only the header text changes for a union territory company; column 7 always shows
             ' sgstamt1.
-            If GlobalValues.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 MastList.Columns.Add("UTSGST Amt ", 110, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("SGST Amt ", 110, HorizontalAlignment.Right)
@@ -87,7 +87,7 @@ Partial Public Class MixReport
 
             Lbl_Header2.Text = "Sales Return Type :  " & ReportFilters(0)
 
-            If GlobalValues.Comp_CompanyDateType = SITE_WEB Then
+            If AppGlobals.Comp_CompanyDateType = SITE_WEB Then
                 Lbl_Header3.Text = "Date From : " & ShowDateInSelectedSiteFormat(CDate(ReportFilters(2))) & " To : " & ShowDateInSelectedSiteFormat(CDate(ReportFilters(3)))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -95,7 +95,7 @@ Partial Public Class MixReport
             tmpcnt = 1
 
             Do While GeneralReader.EOF = False
-                If GlobalValues.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' tmpcnt starts at 1, so the last record reaches 100; for example, record 3 of 12
@@ -117,7 +117,7 @@ Partial Public Class MixReport
                 Row(9) = ""
                 Row(10) = ""
 
-                If GlobalValues.Comp_CompanyDateType = SITE_WEB Then
+                If AppGlobals.Comp_CompanyDateType = SITE_WEB Then
                     Row(0) = ShowDateInSelectedSiteFormat(CDate(GeneralReader!dated.Value))
                 Else
                     Row(0) = Format((GeneralReader!dated.Value), "dd-MM-yyyy")
@@ -176,8 +176,8 @@ Partial Public Class MixReport
 
         ' Both the abort path and a finished load end here, leaving reportAbort set and the
         ' progress bar hidden.
-        GlobalValues.tmpentercnt = True
-        GlobalValues.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -10,8 +10,8 @@ Partial Public Class MixReport
         ' A call made while the Refresh box is checked and a load is flagged becomes a stop
         ' request: it raises the abort flags and ends without rebuilding the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo ResetSetting
@@ -121,7 +121,7 @@ Partial Public Class MixReport
         Dim key As String = "-99999999"
         While Rs.EOF = False
             ' The loop stops at the first row where reportAbort is True.
-            If objGlobal.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo ResetSetting
             End If
 
@@ -200,7 +200,7 @@ Partial Public Class MixReport
 
                 If MastList.Columns.Item(Cnt1).Text = Rs.Fields("pName").Value & " In" Then
                     If IsDBNull(Rs.Fields("indate1").Value) = False Then
-                        If objGlobal.Comp_CompanyDateType = A_D Then
+                        If AppGlobals.Comp_CompanyDateType = A_D Then
                             st(Cnt1) = Rs.Fields("indate1").Value
                         Else
                             st(Cnt1) = Format(Rs.Fields("indate1").Value, num2dec)
@@ -216,7 +216,7 @@ Partial Public Class MixReport
                     End If
                 ElseIf MastList.Columns.Item(Cnt1).Text = Rs.Fields("pName").Value & " Out" Then
                     If IsDBNull(Rs.Fields("outdate1").Value) = False Then
-                        If objGlobal.Comp_CompanyDateType = A_D Then
+                        If AppGlobals.Comp_CompanyDateType = A_D Then
                             st(Cnt1) = Rs.Fields("outdate1").Value
                         Else
                             st(Cnt1) = Format(Rs.Fields("outdate1").Value, num2dec)
@@ -240,8 +240,8 @@ Partial Public Class MixReport
 ' path.
 ResetSetting:
         If Rs IsNot Nothing AndAlso Rs.State = ObjectStateEnum.adStateOpen Then Rs.Close()
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

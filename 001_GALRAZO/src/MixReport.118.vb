@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' the abort flags and hides the progress bar. Otherwise it loads and sets ReportReload, so
         ' the next such call cancels.
         If RefreshReport.Checked And ReportReload = True Then
-            udtGlobal.tmpentercnt = True
-            udtGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -178,7 +178,7 @@ Partial Public Class MixReport
         End If
 
 
-        If udtGlobal.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header2.Text = "Date From : " + ConvertDatetoBSDate(CDate(ReportFilters(0))) + " To : " + ConvertDatetoBSDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header2.Text = "Date From : " + Format(CDate(ReportFilters(0)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -222,7 +222,7 @@ Partial Public Class MixReport
         Do While CustRdr.EOF = False
             ' The loop stops at once while reportAbort is True, so it must be False before a load
             ' starts.
-            If udtGlobal.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 CustRdr.Close()
                 GoTo ReportEnd
             Else
@@ -314,8 +314,8 @@ Partial Public Class MixReport
 ' Normal completion, abort and cancel all end here, resetting the flags and hiding the progress
 ' bar.
 ReportEnd:
-        udtGlobal.tmpentercnt = True
-        udtGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

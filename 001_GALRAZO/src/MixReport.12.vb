@@ -18,8 +18,8 @@ Partial Public Class MixReport
         ' list is left as it is. Otherwise ReportReload is set (ByRef) so the caller sees that a
         ' load has happened.
         If RefreshReport.Checked = True And ReportReload = True Then
-            PubVar.tmpentercnt = True
-            PubVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo ReportEnd
@@ -74,7 +74,7 @@ Partial Public Class MixReport
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        If PubVar.Comp_CompanyDateType = CompType_DateType Then
+        If AppGlobals.Comp_CompanyDateType = CompType_DateType Then
             Lbl_Header2.Text = "From : " & FormatDateEntery(CDate(ReportFilters.Item(5))) & " To : " & FormatDateEntery(CDate(ReportFilters.Item(6)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -136,8 +136,8 @@ Partial Public Class MixReport
         ElseIf ReportFilters.Item(2) = "SELECTED" Then
             ' TempSelectedMC is inserted into the SQL as it stands, so it must be a
             ' comma-separated list of codes.
-            MasterName = "   and mastercode2 in (" & PubVar.TempSelectedMC & ") "
-            OpnMasterName = " and code in (" & PubVar.TempSelectedMC & ") "
+            MasterName = "   and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
+            OpnMasterName = " and code in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         TempRs = New ADODB.Recordset
@@ -154,7 +154,7 @@ Partial Public Class MixReport
         While TempRs.EOF = False
             ' An abort is only noticed between groups, not while one group's items are being
             ' processed.
-            If PubVar.reportAbort = True Then GoTo ReportEnd
+            If AppGlobals.reportAbort = True Then GoTo ReportEnd
             ' The value is a percentage of group rows done. Example: the 3rd of 4 rows gives 75.
             PrgressBar.Value = (I / TempRs.RecordCount) * 100
             I = I + 1
@@ -522,8 +522,8 @@ Partial Public Class MixReport
 ' This point is reached on a normal finish, on abort and on a skipped refresh. Each path hides the
 ' progress bar and lets the form repaint.
 ReportEnd:
-        PubVar.tmpentercnt = True
-        PubVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

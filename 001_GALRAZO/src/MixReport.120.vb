@@ -15,7 +15,7 @@ Partial Public Class MixReport
         ' The first call always loads and sets ReportReload. A later call with Refresh checked
         ' skips the query and only runs the closing steps at the label.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gblSettings.tmpentercnt = True : gblSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo SKIP_POINTLEDGERREPORT
@@ -79,7 +79,7 @@ Partial Public Class MixReport
 
         '----11 Aug 2011
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
-        If gblSettings.Comp_CompanyDateType = gblBikramSambat Then
+        If AppGlobals.Comp_CompanyDateType = gblBikramSambat Then
             Lbl_Header3.Text = "Date From : " + BsDate(ReportFilters(1)) & " To : " & BsDate(ReportFilters(2))
         Else
             Lbl_Header3.Text = "Date From : " + Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -108,7 +108,7 @@ Partial Public Class MixReport
         Do While Not mrsLoc.EOF
             ' Rows already added stay in the list. The footer keeps partial totals when the user
             ' stops the report.
-            If gblSettings.reportAbort = True Then Exit Do '09 Nov 2010
+            If AppGlobals.reportAbort = True Then Exit Do '09 Nov 2010
             ' TranCntr starts at 1, so the bar reaches 100 on the last row.
             PrgressBar.Value = CInt((TranCntr / mrsLoc.RecordCount) * 100)
             TranCntr = TranCntr + 1
@@ -133,7 +133,7 @@ Partial Public Class MixReport
                 PointsOutTotal = CDbl(mrsLoc.Fields("pointsOut").Value)
             End If
 
-            If gblSettings.Comp_CompanyDateType = gblBikramSambat Then
+            If AppGlobals.Comp_CompanyDateType = gblBikramSambat Then
                 ColArr(ColArrcounter) = BsDate(CDate(mrsLoc.Fields("dated").Value))
             Else
                 ColArr(ColArrcounter) = Format(CDate(mrsLoc.Fields("dated").Value), "dd-MM-yyyy")
@@ -252,7 +252,7 @@ Partial Public Class MixReport
 SKIP_POINTLEDGERREPORT:
         ' This runs after both a full load and a skipped one. It leaves the abort flag set and
         ' hides the progress bar.
-        gblSettings.tmpentercnt = True : gblSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

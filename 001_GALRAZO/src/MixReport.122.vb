@@ -12,8 +12,8 @@ Partial Public Class MixReport
         ' When refresh is ticked and a report is already loaded, nothing is rebuilt and only the
         ' finishing steps below run.
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtGlobal.tmpentercnt = True
-            udtGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -61,32 +61,32 @@ Partial Public Class MixReport
             strQuery1 = strQuery1 & "(Select Sum(Points) from vchpoints as vp1 where vp1.mastercode1=vchpoints.mastercode1"
             ' Opening takes points dated before the start date where B1 is 0, or B1 is -1 with a
             ' due date on or after the start date. Rows with B1 = -1 due earlier are left out.
-            strQuery1 = strQuery1 & "  and dated <" & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "" & "and (B1=0  Or (B1=-1 and DueDate >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "))) as opn ,"
+            strQuery1 = strQuery1 & "  and dated <" & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "" & "and (B1=0  Or (B1=-1 and DueDate >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "))) as opn ,"
             strQuery1 = strQuery1 & "(select sum(pointsval) from vchpoints as vp1 where vp1.mastercode1=vchpoints.mastercode1"
-            strQuery1 = strQuery1 & "  and dated <" & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "" & "and (B1=0  Or (B1=-1 and DueDate >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "))) as opnval ,"
+            strQuery1 = strQuery1 & "  and dated <" & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "" & "and (B1=0  Or (B1=-1 and DueDate >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "))) as opnval ,"
             strQuery1 = strQuery1 & " (select sum(points) from vchpoints as vp1 where  vp1.method=1 and vp1.mastercode1=Vchpoints.mastercode1"
             ' Earned is method 1 and redeemed is method 2. Both the start and end dates are
             ' inclusive.
-            strQuery1 = strQuery1 & " and dated >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & "  ) as eraned,"
+            strQuery1 = strQuery1 & " and dated >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & "  ) as eraned,"
             strQuery1 = strQuery1 & " (select sum(points) from vchpoints as vp1 where vp1.method=2 and vp1.mastercode1=Vchpoints.mastercode1"
-            strQuery1 = strQuery1 & " and dated >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & " ) as redeem,"
+            strQuery1 = strQuery1 & " and dated >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & " ) as redeem,"
             strQuery1 = strQuery1 & "    (select sum(pointsVal) from vchpoints as vp1 where  vp1.method=1 and vp1.mastercode1=Vchpoints.mastercode1"
-            strQuery1 = strQuery1 & " and dated >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & " ) as eranedval,"
+            strQuery1 = strQuery1 & " and dated >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & " ) as eranedval,"
             strQuery1 = strQuery1 & "  (select sum(pointsVal) from vchpoints as vp1 where  vp1.method=2 and vp1.mastercode1=Vchpoints.mastercode1"
-            strQuery1 = strQuery1 & " and dated >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & " ) as redeemval, "
+            strQuery1 = strQuery1 & " and dated >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & " ) as redeemval, "
             strQuery1 = strQuery1 & "(select sum(points) from vchpoints as vp1 where vp1.mastercode1=vchpoints.mastercode1"
             ' All methods and all B1 values up to the end date count here, unlike the opening and
             ' period columns, so the balance need not equal opening plus earned minus redeemed.
-            strQuery1 = strQuery1 & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & "" & ") as clopn"
+            strQuery1 = strQuery1 & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & "" & ") as clopn"
             'Now take  closing Point value 
             strQuery1 = strQuery1 & ",(select sum(pointsval) from vchpoints as vp1 where vp1.mastercode1=vchpoints.mastercode1"
-            strQuery1 = strQuery1 & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & "" & ") as clopnval"
+            strQuery1 = strQuery1 & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & "" & ") as clopnval"
             strQuery1 = strQuery1 & " from vchpoints"
             ' Only vchtype 9 rows in the range decide which parties are listed, but the subqueries
             ' sum every vchtype for that party. A party with no vchtype 9 row in the range does
             ' not appear.
             strQuery1 = strQuery1 & " Where vchtype=9  "
-            strQuery1 = strQuery1 & " and dated >= " & DateUtil.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & DateUtil.DBFormat(CDate(ReportFilters(4)), 0, False) & "  "
+            strQuery1 = strQuery1 & " and dated >= " & SqlFormatter.DBFormat(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & SqlFormatter.DBFormat(CDate(ReportFilters(4)), 0, False) & "  "
             If ReportFilters(0) = "ALL" Then
                 strQuery1 = strQuery1 & " "
             ElseIf ReportFilters(0) = "GROUP" Then
@@ -95,18 +95,18 @@ Partial Public Class MixReport
                 strQuery1 = strQuery1 & " and mastercode1  in (select m1.code from master1 as m1 where m1.parentgrp in (" & GetGroupMaterCode(CStr(ReportFilters(1)), False) & "-1))"
 
             ElseIf ReportFilters(0) = "ONE" Then
-                strQuery1 = strQuery1 & " and mastercode1 = " & AppData.Masters.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
+                strQuery1 = strQuery1 & " and mastercode1 = " & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount is inserted as SQL text. It must hold at least one
                 ' comma-separated code, or "in ( )" is invalid.
-                strQuery1 = strQuery1 & " and mastercode1 in ( " & udtGlobal.TempSelectedAccount & ") "
+                strQuery1 = strQuery1 & " and mastercode1 in ( " & AppGlobals.TempSelectedAccount & ") "
             End If
 
             ' With vchtype fixed to 9, grouping gives one row per party.
             strQuery1 = strQuery1 & "   group by mastercode1,vchtype"
 
             Dim rbooksget1 As New ADODB.Recordset
-            rbooksget1 = AppData.Query.RunSqlQueryReturn(strQuery1, 1)
+            rbooksget1 = AppGlobals.Query.RunSqlQueryReturn(strQuery1, 1)
 
             If ReportFilters(0) = "ALL" Then
                 Lbl_Header2.Text = "All Account"
@@ -118,7 +118,7 @@ Partial Public Class MixReport
                 Lbl_Header2.Text = "Selected Account"
             End If
 
-            If udtGlobal.Comp_CompanyDateType = DateType_Gregg Then
+            If AppGlobals.Comp_CompanyDateType = DateType_Gregg Then
                 Lbl_Header3.Text = "Date From : " & FormatGreggDate(CDate(ReportFilters(3))) & " To : " & FormatGreggDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -127,7 +127,7 @@ Partial Public Class MixReport
             Do While Not rbooksget1.EOF
                 ' The loop stops as soon as reportAbort is True, so it must be False on entry or
                 ' no rows are listed.
-                If udtGlobal.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' This is the share of rows done. For example, row 3 of 12 gives 25.
                 PrgressBar.Value = (cnt / rbooksget1.RecordCount) * 100
                 cnt = cnt + 1
@@ -149,47 +149,47 @@ Partial Public Class MixReport
                 Item_Colm(dblIndex) = rbooksget1.Fields("Partyname").Value
                 dblIndex = dblIndex + 1
                 If IsDBNull(rbooksget1.Fields("Vchtype").Value) = False Then
-                    Item_Colm(dblIndex) = AppData.Masters.Vchtype2ShortName(rbooksget1.Fields("vchtype").Value)
+                    Item_Colm(dblIndex) = AppGlobals.Masters.Vchtype2ShortName(rbooksget1.Fields("vchtype").Value)
                 End If
                 dblIndex = dblIndex + 1
                 If IsDBNull(rbooksget1.Fields("opn").Value) = False Then
-                    Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("opn").Value, 2)
+                    Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("opn").Value, 2)
                 End If
                 dblIndex = dblIndex + 1
                 If ReportFilters(5) = "Y" Then
                     If IsDBNull(rbooksget1.Fields("opnval").Value) = False Then
-                        Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("opnval").Value, 2)
+                        Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("opnval").Value, 2)
                     End If
                     dblIndex = dblIndex + 1
                 End If
                 If IsDBNull(rbooksget1.Fields("eraned").Value) = False Then
-                    Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("eraned").Value, 2)
+                    Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("eraned").Value, 2)
                 End If
                 dblIndex = dblIndex + 1
                 If ReportFilters(5) = "Y" Then
                     If IsDBNull(rbooksget1.Fields("eranedval").Value) = False Then
-                        Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("eranedval").Value, 2)
+                        Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("eranedval").Value, 2)
                     End If
                     dblIndex = dblIndex + 1
                 End If
                 If IsDBNull(rbooksget1.Fields("redeem").Value) = False Then
                     ' The sign is flipped for display, so a stored sum of -40 shows as 40.00.
-                    Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("redeem").Value * -1, 2)
+                    Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("redeem").Value * -1, 2)
                 End If
                 dblIndex = dblIndex + 1
                 If ReportFilters(5) = "Y" Then
                     If IsDBNull(rbooksget1.Fields("redeemval").Value) = False Then
-                        Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("redeemval").Value * -1, 2)
+                        Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("redeemval").Value * -1, 2)
                     End If
                     dblIndex = dblIndex + 1
                 End If
                 If IsDBNull(rbooksget1.Fields("clopn").Value) = False Then
-                    Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("clopn").Value, 2)
+                    Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("clopn").Value, 2)
                 End If
                 dblIndex = dblIndex + 1
                 If ReportFilters(5) = "Y" Then
                     If IsDBNull(rbooksget1.Fields("clopnval").Value) = False Then
-                        Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("clopnval").Value, 2)
+                        Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("clopnval").Value, 2)
                     End If
                     dblIndex = dblIndex + 1
                 End If
@@ -205,8 +205,8 @@ Partial Public Class MixReport
 
         ' These steps run on both the skip and load paths. reportAbort is left True, so the next
         ' load needs it cleared before rows will list.
-        udtGlobal.tmpentercnt = True
-        udtGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -220,8 +220,8 @@ Partial Public Class MixReport
         Dim cnt As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtGlobal.tmpentercnt = True
-            udtGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -237,7 +237,7 @@ Partial Public Class MixReport
             ' Vchtype 39 is excluded only when jobwork transfer quantity is off. Otherwise those
             ' vouchers are compared too.
             Dim StrNonJobworksale As String = ""
-            If AppData.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.Settings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 StrNonJobworksale = " vchtype not in(12,13,26,27,30,31,32,36) "
             Else
                 StrNonJobworksale = " vchtype not in(12,13,26,27,30,31,32,39,36) "
@@ -268,7 +268,7 @@ Partial Public Class MixReport
             ' Here ReportFilters(0) is the as-on date, (1) the item and (2) the MC name. This
             ' layout differs from the point summary.
             Lbl_Header2.Text = "Item Name : " & ReportFilters(1)
-            If udtGlobal.Comp_CompanyDateType = DateType_Gregg Then
+            If AppGlobals.Comp_CompanyDateType = DateType_Gregg Then
                 Lbl_Header3.Text = "Report Date As On : " & FormatGreggDate(CDate(ReportFilters(0)))
             Else
                 Lbl_Header3.Text = "Report Date As On : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy")
@@ -280,18 +280,18 @@ Partial Public Class MixReport
             strQuery1 = strQuery1 & "  from tran2 where " & StrNonJobworksale & " "
             ' A name that does not resolve still yields a code, and the query then matches
             ' whatever that code selects.
-            strQuery1 = strQuery1 & "  and mastercode1=" & AppData.Masters.MasterName2Code(CStr(ReportFilters(1)), 6, 0)
-            strQuery1 = strQuery1 & " and mastercode2= " & AppData.Masters.MasterName2Code(CStr(ReportFilters(2)), 11, 0)
-            strQuery1 = strQuery1 + "" + " and dated < = " & DateUtil.DBFormat(CDate(ReportFilters(0)), 0, False) & ""
+            strQuery1 = strQuery1 & "  and mastercode1=" & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(1)), 6, 0)
+            strQuery1 = strQuery1 & " and mastercode2= " & AppGlobals.Masters.MasterName2Code(CStr(ReportFilters(2)), 11, 0)
+            strQuery1 = strQuery1 + "" + " and dated < = " & SqlFormatter.DBFormat(CDate(ReportFilters(0)), 0, False) & ""
             ' Rows are grouped by srno, so each voucher line is compared on its own and one
             ' voucher can appear more than once. A line with no parameter rows has a NULL
             ' itempara_qty, and is listed as well when it has a quantity.
             strQuery1 = strQuery1 & " group by vchcode,VchNo,Dated,VchType,seriescode,srno ) as v where (item_qty<>itempara_qty or (itempara_qty is null and item_qty<>0)) order by Dated,vchno,vchcode"
             Dim rbooksget1 As New ADODB.Recordset
-            rbooksget1 = AppData.Query.RunSqlQueryReturn(strQuery1, 1)
+            rbooksget1 = AppGlobals.Query.RunSqlQueryReturn(strQuery1, 1)
             cnt = 1
             Do While Not rbooksget1.EOF
-                If udtGlobal.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' This is the share of rows done. For example, row 5 of 20 gives 25.
                 PrgressBar.Value = (cnt / rbooksget1.RecordCount) * 100
                 cnt = cnt + 1
@@ -311,11 +311,11 @@ Partial Public Class MixReport
                 dblIndex = dblIndex + 1
                 Item_Colm(dblIndex) = Trim(rbooksget1.Fields("vchno").Value)
                 dblIndex = dblIndex + 1
-                Item_Colm(dblIndex) = AppData.Masters.Vchtype2LongName(rbooksget1.Fields("VchType").Value)
+                Item_Colm(dblIndex) = AppGlobals.Masters.Vchtype2LongName(rbooksget1.Fields("VchType").Value)
                 dblIndex = dblIndex + 1
-                Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("item_qty").Value, 2)
+                Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("item_qty").Value, 2)
                 dblIndex = dblIndex + 1
-                If IsDBNull(rbooksget1.Fields("itempara_qty").Value) = False Then Item_Colm(dblIndex) = NumUtil.RoundText(rbooksget1.Fields("itempara_qty").Value, 2)
+                If IsDBNull(rbooksget1.Fields("itempara_qty").Value) = False Then Item_Colm(dblIndex) = NumberToWords.RoundText(rbooksget1.Fields("itempara_qty").Value, 2)
                 dblIndex = dblIndex + 1
 
                 ListVw = New ListViewItem(Item_Colm)
@@ -328,8 +328,8 @@ Partial Public Class MixReport
             rbooksget1.Close()
         End If
 
-        udtGlobal.tmpentercnt = True
-        udtGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' This branch only raises the abort flag that the row loop polls. The grid is left as
         ' it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            BasePlateForm.tmpentercnt = True
-            BasePlateForm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint and process pending input before returning.
             System.Windows.Forms.Application.DoEvents()
@@ -105,7 +105,7 @@ Partial Public Class MixReport
                 Else
                     Lbl_Header4.Text = "All MCs"
                 End If
-                If BasePlateForm.Comp_CompanyDateType = AlternateDateType Then
+                If AppGlobals.Comp_CompanyDateType = AlternateDateType Then
                     Lbl_Header5.Text = "Date From : " & ToAlternateDate(CDate(ReportFilters.Item(8))) & " To : " & ToAlternateDate(CDate(ReportFilters.Item(9)))
                 Else
                     Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
@@ -133,7 +133,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
                     ' TempSelectedItem is placed straight into the IN list. An empty value
                     ' leaves "in ( )", which does not parse.
-                    strSql = strSql & " and Mastercode1 in ( " & BasePlateForm.TempSelectedItem & ") "
+                    strSql = strSql & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
                     strSql = strSql & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterServices.MasterName2Code(ReportFilters.Item(2), 121, 0) & ") "
                 End If
@@ -146,7 +146,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters.Item(3) = "SELECTED" Then
                     ' TempSelectedAccount is placed straight into the IN list, under the same
                     ' rule as TempSelectedItem.
-                    strSql = strSql & " and v150 in ( " & BasePlateForm.TempSelectedAccount & ") "
+                    strSql = strSql & " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
                 ElseIf ReportFilters.Item(3) = "CATEGORY" Then
                     strSql = strSql & " and v150 in (select mastercode from mastercategory where catecode=" & MasterServices.MasterName2Code(ReportFilters.Item(4), 101, 0) & ") "
                 End If
@@ -186,7 +186,7 @@ Partial Public Class MixReport
                     While Not rsmastBal.EOF
                         ' On abort the jump skips adding the row still being built, so the
                         ' grid keeps only the items finished so far.
-                        If BasePlateForm.reportAbort Then GoTo FinishReport
+                        If AppGlobals.reportAbort Then GoTo FinishReport
                         PrgressBar.Value = (Abs / rsmastBal.RecordCount) * 100
                         Abs = Abs + 1
 
@@ -363,8 +363,8 @@ Partial Public Class MixReport
 ' Every path ends here, including the abort branch and the delegated loaders. reportAbort is left
 ' True, so it has to be cleared before the next load, or the row loop stops on its first record.
 FinishReport:
-        BasePlateForm.tmpentercnt = True
-        BasePlateForm.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

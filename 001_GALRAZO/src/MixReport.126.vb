@@ -21,8 +21,8 @@ Partial Public Class MixReport
         ' A call with Refresh ticked after a load has already run does not rebuild the report. It
         ' only raises the stop flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -57,7 +57,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(4) = "ONE" Then
                 Lbl_Header4.Text = "Bin Name : " & ReportFilters(6)
             End If
-            If GlobalVars.Comp_CompanyDateType = CmpDaTy1 Then
+            If AppGlobals.Comp_CompanyDateType = CmpDaTy1 Then
                 Lbl_Header5.Text = "Report Date As On : " & FormatDispDate(CDate(ReportFilters(0)))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy")
@@ -110,7 +110,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(1) = "ONE" Then
                 sqlStr = sqlStr & " and mastercode = " & masterfobj.MasterName2Code(ReportFilters(3), 6) & " "
             ElseIf ReportFilters(1) = "SELECTED" Then
-                sqlStr = sqlStr & " and mastercode in ( " & GlobalVars.TempSelectedItem & ") "
+                sqlStr = sqlStr & " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
 
 
@@ -257,8 +257,8 @@ Partial Public Class MixReport
 
         ' This runs on both paths, so the stop flags and the hidden progress bar always end up
         ' set.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -9,7 +9,7 @@ Partial Public Class MixReport
         ' A second call with Refresh ticked, after a load has already started, stops the report
         ' instead of rebuilding it.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gAppState.tmpentercnt = True : gAppState.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the window repaint the hidden progress bar before returning.
             Application.DoEvents()
@@ -85,13 +85,13 @@ Partial Public Class MixReport
         If ReportFilters.Item(0) = "GROUP" Then Lbl_Header2.Text = "Group Name : " & ReportFilters.Item(1)
         If ReportFilters.Item(4) = "Y" Then Lbl_Header4.Text = "MC : " & ReportFilters.Item(5) Else Lbl_Header4.Text = "All MCs"
         If ReportFilters.Item(6) = "Voucher-Wise" Then
-            If gAppState.Comp_CompanyDateType = CompDate_Computer Then
+            If AppGlobals.Comp_CompanyDateType = CompDate_Computer Then
                 Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
             Else
                 Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
             End If
         Else
-            If gAppState.Comp_CompanyDateType = CompDate_Computer Then
+            If AppGlobals.Comp_CompanyDateType = CompDate_Computer Then
                 Lbl_Header5.Text = "Date From : " & Common_Procedures.ConvertDateSqlToDDMMYYYY(ReportFilters.Item(8)) & " To : " & Common_Procedures.ConvertDateSqlToDDMMYYYY(ReportFilters.Item(10))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(10)), "dd-MM-yyyy")
@@ -165,7 +165,7 @@ Partial Public Class MixReport
         PrgCnt = 1
         If rsitem.RecordCount > 0 Then
             Do While Not rsitem.EOF
-                If gAppState.reportAbort = True Then GoTo hell
+                If AppGlobals.reportAbort = True Then GoTo hell
                 ' PrgCnt starts at 1. For example, with 50 records the bar reads 50 at the 25th.
                 PrgressBar.Value = ((PrgCnt / rsitem.RecordCount) * 100)
                 PrgCnt = PrgCnt + 1
@@ -357,7 +357,7 @@ Partial Public Class MixReport
 ' Every exit passes through here: the refresh stop, an abort and a normal finish. reportAbort is
 ' left True each time, and while it stays True the loop above stops at its first record.
 hell:
-        gAppState.tmpentercnt = True : gAppState.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

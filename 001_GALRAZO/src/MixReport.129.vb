@@ -11,8 +11,8 @@ Partial Public Class MixReport
         ' report through the shared exit. Any other call marks ReportReload so that the next
         ' refresh call stops.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo Label4
@@ -88,13 +88,13 @@ Partial Public Class MixReport
             Lbl_Header4.Text = "All MCs"
         End If
         If ReportFilters(6) = "Voucher-Wise" Then
-            If AppVars.Comp_CompanyDateType = NepaliDateType Then
+            If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
                 Lbl_Header5.Text = "Date From : " & showNepaliDates(CDate(ReportFilters(7))) & " To : " & showNepaliDates(CDate(ReportFilters(9)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
             End If
         Else
-            If AppVars.Comp_CompanyDateType = NepaliDateType Then
+            If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
                 Lbl_Header5.Text = "Date From : " & showNepaliDates(CDate(ReportFilters(8))) & " To : " & showNepaliDates(CDate(ReportFilters(10)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
@@ -167,7 +167,7 @@ Partial Public Class MixReport
         reccnt = 1
         If recSalItems.RecordCount > 0 Then
             While Not (recSalItems.EOF)
-                If AppVars.reportAbort = True Then GoTo Label4
+                If AppGlobals.reportAbort = True Then GoTo Label4
                 ' reccnt starts at 1, so the last row shows 100. For example, the 3rd of 4 rows
                 ' gives 75.
                 PrgressBar.Value = (reccnt / recSalItems.RecordCount) * 100
@@ -341,8 +341,8 @@ Partial Public Class MixReport
 ' Shared exit for the refresh-stop, the abort inside the loop and the normal end. It leaves
 ' reportAbort set and hides the progress bar.
 Label4:
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

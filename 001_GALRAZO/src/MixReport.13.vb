@@ -44,8 +44,8 @@ Partial Public Class MixReport
         ' anything. It raises reportAbort so that a load still running in the loop below stops,
         ' then exits through label1.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo label1
@@ -126,7 +126,7 @@ Partial Public Class MixReport
 
         ' The alternate calendar format is used when the company is set to AltDateType. Otherwise
         ' dates show as dd-MM-yyyy.
-        If AppState.Comp_CompanyDateType = AltDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltDateType Then
             Lbl_Header2.Text = "From : " & FormatAltDate(CDate(ReportFilters(5))) & " To : " & FormatAltDate(CDate(ReportFilters(6)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -179,7 +179,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters(2) = "ONE" Then
             tmpParentCode = " and mastercode2 in (" & MasterSrv.MasterName2Code(CStr(ReportFilters(4)), 11, 0) & ")"
         ElseIf ReportFilters(2) = "SELECTED" Then
-            tmpParentCode = "   and mastercode2 in (" & AppState.TempSelectedMC & ")"
+            tmpParentCode = "   and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
         End If
 
         Dim Rs_SelectedMaterials As New ADODB.Recordset
@@ -197,7 +197,7 @@ Partial Public Class MixReport
         While Rs_SelectedMaterials.EOF = False
             ' The abort flag is checked once per group, so a stop request takes effect before the
             ' next group's query starts.
-            If AppState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo label1
             End If
             ' The progress value is a percentage of the groups processed. For example, the 3rd of
@@ -654,8 +654,8 @@ Partial Public Class MixReport
 ' Both normal completion and an abort end here, and both leave reportAbort and tmpentercnt set to
 ' True with the progress bar hidden.
 label1:
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

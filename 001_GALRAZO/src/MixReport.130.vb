@@ -8,7 +8,7 @@ Partial Public Class MixReport
         ' A second call while a load is marked active and RefreshReport is checked does not
         ' reload. It only sets the abort flag that the row loop checks between groups.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
             Application.DoEvents()
         Else
             ' Marks the load as active, so the next call with RefreshReport checked takes the
@@ -25,7 +25,7 @@ Partial Public Class MixReport
             If ReportFilters(0) = "Y" Then Lbl_Header4.Text = "Material Center : " & ReportFilters(1)
             ' Only the special date type goes through getDateStr. Every other type is shown as
             ' dd-MM-yyyy.
-            If GlobalVar.Comp_CompanyDateType = SpecialDateType Then
+            If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                 Lbl_Header5.Text = "Date From : " & getDateStr(ReportFilters(2)) & " To : " & getDateStr(ReportFilters(3))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -118,7 +118,7 @@ Partial Public Class MixReport
                 ' The abort is noticed only between groups, so a group whose query is running
                 ' still completes. reportAbort must be False when loading starts, because this
                 ' method never clears it and sets it True on exit.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' The bar is set before the counter moves on, so with 4 groups it shows 25, 50, 75
@@ -500,7 +500,7 @@ Partial Public Class MixReport
         End If
         ' Both the abort branch and a finished load reach this point. Each sets reportAbort and
         ' tmpentercnt to True and hides the progress bar, and DoEvents lets the form repaint.
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
 

@@ -17,8 +17,8 @@ Partial Public Class MixReport
         ' raises the abort flags and hides the progress bar; the list keeps whatever rows were
         ' already added.
         If RefreshReport.Checked = True And ReportReload = True Then
-            bk.tmpentercnt = True
-            bk.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -83,7 +83,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(4) = "ONE" Then
                 Lbl_Header4.Text = "Bin Name : " & ReportFilters(6)
             End If
-            If bk.Comp_CompanyDateType = englishDate Then
+            If AppGlobals.Comp_CompanyDateType = englishDate Then
                 Lbl_Header5.Text = "Report Date As On : " & GetDateText(CDate(ReportFilters(0)))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy")
@@ -100,7 +100,7 @@ Partial Public Class MixReport
             ' dd-MM-yyyy, so the filter must use that same format for the match to work. On the
             ' first day of the year, vchtype=0 limits the figures to opening entries only. Type 39
             ' is excluded only when job-work transfer quantities are turned off.
-            If (ReportFilters(0)) <> Format(bk.Comp_FYBegin, "dd-MM-yyyy") Then
+            If (ReportFilters(0)) <> Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
                 If vGeneral.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                     query = "vchtype not in(12,13,26,27,30,31,32,36)"
                 Else
@@ -248,9 +248,9 @@ Partial Public Class MixReport
             ElseIf ReportFilters(1) = "ONE" Then
                 stk_qry += " and mastercode = " & objMaster.MasterName2Code(ReportFilters(3), 6, 0) & " "
             ElseIf ReportFilters(1) = "SELECTED" Then
-                ' bk.TempSelectedItem must already hold a non-empty, comma-separated list of item
+                ' AppGlobals.TempSelectedItem must already hold a non-empty, comma-separated list of item
                 ' codes. An empty value leaves the IN list empty and the SQL invalid.
-                stk_qry += " and mastercode in ( " & bk.TempSelectedItem & ") "
+                stk_qry += " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(1) = "CATEGORY" Then
                 stk_qry += " and mastercode in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(3), 121, 0) & ")"
             End If
@@ -280,7 +280,7 @@ Partial Public Class MixReport
             While rsStk.EOF <> True
                 ' The abort flag is never cleared in this method. If it is already True when a run
                 ' starts, the loop stops before the first row.
-                If bk.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = CInt((tmpentercnt / rsStk.RecordCount) * 100)
                 tmpentercnt += 1
                 Lst(0) = ""
@@ -405,7 +405,7 @@ Partial Public Class MixReport
                         ElseIf ReportFilters(1) = "ONE" Then
                             StkItem += " and mastercode = " & objMaster.MasterName2Code(ReportFilters(3), 6, 0) & " "
                         ElseIf ReportFilters(1) = "SELECTED" Then
-                            StkItem += " and mastercode in ( " & bk.TempSelectedItem & ") "
+                            StkItem += " and mastercode in ( " & AppGlobals.TempSelectedItem & ") "
                         ElseIf ReportFilters(1) = "CATEGORY" Then
                             StkItem += " and mastercode in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(3), 121, 0) & ")"
                         End If
@@ -512,8 +512,8 @@ Partial Public Class MixReport
         End If
         ' Both the stop path and a finished run reach this point. The progress bar is always
         ' hidden, and reportAbort is left True when the method returns.
-        bk.tmpentercnt = True
-        bk.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

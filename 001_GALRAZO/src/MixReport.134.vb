@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' With refresh checked and a report already loaded, this call only stops the running load
         ' and hides the progress bar; nothing is rebuilt.
         If ((RefreshReport.Checked) And (ReportReload)) Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint after the bar is hidden.
             Application.DoEvents()
@@ -86,7 +86,7 @@ Partial Public Class MixReport
 
             ' The date goes through ENG2BS only when the company date type is SysDate. The queries
             ' below use ReportFilters(6) as given either way.
-            If GlobalVars.Comp_CompanyDateType = SysDate Then
+            If AppGlobals.Comp_CompanyDateType = SysDate Then
                 Lbl_Header5.Text = "Report Date As On : " & ENG2BS(ReportFilters(6))
 
             Else
@@ -147,7 +147,7 @@ Partial Public Class MixReport
                 Sql1 = Sql1 & " and Code = " & MasterSvc.MasterName2Code(ReportFilters(5), 11, 0) & " "
 
             ElseIf ReportFilters(3) = "SELECTED" Then
-                Sql1 = Sql1 & " and Code in ( " & GlobalVars.TempSelectedMC & ") "
+                Sql1 = Sql1 & " and Code in ( " & AppGlobals.TempSelectedMC & ") "
 
             End If
             Sql1 = Sql1 & " order by name "
@@ -188,7 +188,7 @@ Partial Public Class MixReport
                     ' The abort flag is checked once per MC. This method ends by setting
                     ' reportAbort to True, so the flag must be cleared before the next load, or
                     ' the loop stops at the first MC.
-                    If GlobalVars.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         Exit Do
                     End If
                     PrgressBar.Value = CInt((SrNo / rsmaster1.RecordCount) * 100)
@@ -278,7 +278,7 @@ Partial Public Class MixReport
                                 Sql = Sql & " and (parentgrp in (" & GetGrpCodes(ReportFilters(1)) & "-1)) "
 
                             ElseIf ReportFilters(0) = "SELECTED" Then
-                                Sql = Sql & " and code in (" & GlobalVars.TempSelectedItem & ") "
+                                Sql = Sql & " and code in (" & AppGlobals.TempSelectedItem & ") "
 
                             ElseIf ReportFilters(0) = "CATEGORY" Then
                                 Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -325,7 +325,7 @@ Partial Public Class MixReport
                                 Sql = Sql & " and (parentgrp in (" & GetGrpCodes(ReportFilters(1)) & "-1)) "
 
                             ElseIf ReportFilters(0) = "SELECTED" Then
-                                Sql = Sql & " and code in (" & GlobalVars.TempSelectedItem & ") "
+                                Sql = Sql & " and code in (" & AppGlobals.TempSelectedItem & ") "
 
                             ElseIf ReportFilters(0) = "CATEGORY" Then
                                 Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -372,7 +372,7 @@ Partial Public Class MixReport
                                 Sql = Sql & " and (parentgrp in (" & GetGrpCodes(ReportFilters(1)) & "-1)) "
 
                             ElseIf ReportFilters(0) = "SELECTED" Then
-                                Sql = Sql & " and code in (" & GlobalVars.TempSelectedItem & ") "
+                                Sql = Sql & " and code in (" & AppGlobals.TempSelectedItem & ") "
 
                             ElseIf ReportFilters(0) = "CATEGORY" Then
                                 Sql = Sql & " and code in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -820,19 +820,19 @@ Partial Public Class MixReport
                             If ReportFilters(0) = "ONE" Then
 
                                 If udtinvclass.SerialNoWiseDetails Then
-                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
+                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                                 End If
                                 If udtinvclass.ParameterDetails Then
-                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
+                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                                 End If
                                 If udtinvclass.EnableBatch Then
-                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";"
+                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "N" & ";" & "Y" & ";"
                                 End If
                                 If udtinvclass.MRPWiseDetails Then
-                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";"
+                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";" & "Y" & ";"
                                 End If
                                 If (udtinvclass.SerialNoWiseDetails = False And udtinvclass.ParameterDetails = False And udtinvclass.EnableBatch = False And udtinvclass.MRPWiseDetails = False) Then
-                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
+                                    Lsvitm2.Tag = "StockLedgerItemWiseOpen;" & ReportFilters(2) & ";" & "ONE" & ";" & "" & ";" & rsmaster1.Fields("Name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "Y" & ";"
                                 End If
                             Else
                                 ' For any item filter other than ONE, the row opens the
@@ -851,8 +851,8 @@ Partial Public Class MixReport
         End If
         ' This runs on both paths, so the flags are set and the bar hidden whether the report was
         ' rebuilt or stopped.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -20,8 +20,8 @@ Partial Public Class MixReport
         ' closing steps run. Otherwise ReportReload is set so that the next refresh call takes
         ' this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gTrn.tmpentercnt = True
-            gTrn.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         Else
@@ -73,7 +73,7 @@ Partial Public Class MixReport
                 Lbl_Header4.Text = "Selected MC"
             End If
 
-            If gTrn.Comp_CompanyDateType = gRoman_BooksFrom_CurrentPeriod_Date Then
+            If AppGlobals.Comp_CompanyDateType = gRoman_BooksFrom_CurrentPeriod_Date Then
                 Lbl_Header5.Text = "Report Date As On : " & gABL(CDate(ReportFilters(6)))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -133,7 +133,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "SELECTED" Then
                 ' TempSelectedMC must be a non-empty comma-separated code list, or the IN clause
                 ' is invalid.
-                Sqlstring_5 = Sqlstring_5 & " and Code in ( " & gTrn.TempSelectedMC & ") "
+                Sqlstring_5 = Sqlstring_5 & " and Code in ( " & AppGlobals.TempSelectedMC & ") "
             End If
             Sqlstring_5 = Sqlstring_5 & " order by name "
 
@@ -176,7 +176,7 @@ Partial Public Class MixReport
                 Do While Not rs_Mc.EOF
                     ' Nothing in this method clears reportAbort. It must be False on entry, or the
                     ' loop stops at the first machine.
-                    If gTrn.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         Exit Do
                     End If
 
@@ -222,7 +222,7 @@ Partial Public Class MixReport
                         ' As with machine groups, -1 completes a list that ends with a comma.
                         SqlStr3 = SqlStr3 & " and M1.parentgrp in (" & GetItemGroupList(ReportFilters(1)) & "-1) "
                     ElseIf ReportFilters(0) = "SELECTED" Then
-                        SqlStr3 = SqlStr3 & " and M1.code in (" & gTrn.TempSelectedItem & ") "
+                        SqlStr3 = SqlStr3 & " and M1.code in (" & AppGlobals.TempSelectedItem & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         SqlStr3 = SqlStr3 & " and M1.code in (" & gMaster.MasterName2Code(ReportFilters(2), 121, 0) & ")"
                     End If
@@ -463,7 +463,7 @@ Partial Public Class MixReport
                                 If gItemStock.SerialNoWiseDetails = True Then
                                     lvItem1.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & _
                                                     "ONE" & ";" & "" & ";" & rs_Mc.Fields("Name").Value & ";" & _
-                                                    gTrn.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
+                                                    AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
                                                     ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & _
                                                     ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & _
                                                     ";" & ReportFilters(13) & ";" & "Y" & ";" & "N" & ";" & "N" & _
@@ -473,7 +473,7 @@ Partial Public Class MixReport
                                 If gItemStock.ParameterDetails = True Then
                                     lvItem1.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & _
                                                     "ONE" & ";" & "" & ";" & rs_Mc.Fields("Name").Value & ";" & _
-                                                    gTrn.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
+                                                    AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
                                                     ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & _
                                                     ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & _
                                                     ";" & ReportFilters(13) & ";" & "N" & ";" & "Y" & ";" & "N" & _
@@ -483,7 +483,7 @@ Partial Public Class MixReport
                                 If gItemStock.EnableBatch = True Then
                                     lvItem1.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & _
                                                     "ONE" & ";" & "" & ";" & rs_Mc.Fields("Name").Value & ";" & _
-                                                    gTrn.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
+                                                    AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
                                                     ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & _
                                                     ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & _
                                                     ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "Y" & _
@@ -493,7 +493,7 @@ Partial Public Class MixReport
                                 If gItemStock.MRPWiseDetails = True Then
                                     lvItem1.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & _
                                                     "ONE" & ";" & "" & ";" & rs_Mc.Fields("Name").Value & ";" & _
-                                                    gTrn.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
+                                                    AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
                                                     ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & _
                                                     ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & _
                                                     ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & _
@@ -505,7 +505,7 @@ Partial Public Class MixReport
                                 If gItemStock.SerialNoWiseDetails = False And gItemStock.ParameterDetails = False And gItemStock.EnableBatch = False And gItemStock.MRPWiseDetails = False Then
                                     lvItem1.Tag = "StockLedgerItemWise" & ";" & ReportFilters(2) & ";" & _
                                                     "ONE" & ";" & "" & ";" & rs_Mc.Fields("Name").Value & ";" & _
-                                                    gTrn.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
+                                                    AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(6) & ";" & _
                                                     ReportFilters(7) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & _
                                                     ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & "N" & _
                                                     ";" & ReportFilters(13) & ";" & "N" & ";" & "N" & ";" & "N" & _
@@ -531,8 +531,8 @@ Partial Public Class MixReport
 
         ' Runs on both paths. It leaves reportAbort True and hides the progress bar, whether the
         ' build finished, was aborted or was skipped.
-        gTrn.tmpentercnt = True
-        gTrn.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
 

@@ -9,8 +9,8 @@ Partial Public Class MixReport
         ' When refresh is ticked and a load has already run, this call only stops it by setting
         ' the abort flag and hiding the progress bar. Otherwise it builds the report.
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -32,7 +32,7 @@ Partial Public Class MixReport
             MastList.Columns.Add("Sale Amt", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("CGST Amt", 100, HorizontalAlignment.Right)
             ' Only the header text changes. The column still shows the sgst sum.
-            If AppState.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 MastList.Columns.Add("UTSGST Amt", 100, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("SGST Amt", 100, HorizontalAlignment.Right)
@@ -106,7 +106,7 @@ Partial Public Class MixReport
             While rs.EOF = False
                 ' The loop stops as soon as reportAbort is True. This method leaves it True on
                 ' exit, so it must be cleared before a later load, or no rows are listed.
-                If AppState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' The counter starts at 1, so the last row reaches 100. With 200 rows, row 1 gives
@@ -122,7 +122,7 @@ Partial Public Class MixReport
                 StockValueCol(4) = ""
                 StockValueCol(5) = ""
                 StockValueCol(6) = ""
-                If AppState.Comp_CompanyDateType = Entry_Format Then
+                If AppGlobals.Comp_CompanyDateType = Entry_Format Then
                     StockValueCol(0) = GetGlobalDateType(CDate(rs.Fields("dated").Value))
                 Else
                     StockValueCol(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -172,8 +172,8 @@ Partial Public Class MixReport
         End If
         ' This runs after both branches. It leaves the abort flag set and hides the bar, and
         ' DoEvents lets pending UI messages run.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' ReportReload is ByRef and is set to True below, so the caller's flag stays set after the
         ' first load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            frmReport.tmpentercnt = True
-            frmReport.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form process the hidden progress bar before control returns.
             Application.DoEvents()
@@ -39,7 +39,7 @@ Partial Public Class MixReport
         MastList.Columns.Add("CGST ", 150, HorizontalAlignment.Right)
         ' Only the header text changes with Comp_UTState. The column is filled from the sgst sum
         ' either way.
-        If frmReport.Comp_UTState = True Then
+        If AppGlobals.Comp_UTState = True Then
             MastList.Columns.Add("UTSGST ", 150, HorizontalAlignment.Right)
         Else
             MastList.Columns.Add("SGST ", 150, HorizontalAlignment.Right)
@@ -401,7 +401,7 @@ Partial Public Class MixReport
         While RsTotal.EOF = False
             ' This is the only abort check. The row loop above always runs to the end, and an
             ' abort here jumps past the closing separator.
-            If frmReport.reportAbort = True Then GoTo ReportEnd
+            If AppGlobals.reportAbort = True Then GoTo ReportEnd
 
             ' The progress value is the fraction of total rows processed times 100. It is assigned
             ' before cnt is incremented, so the first row shows its full share.
@@ -474,8 +474,8 @@ Partial Public Class MixReport
 ' the totals loop would jump straight here on the next run unless the flag is cleared before this
 ' method is called again.
 ReportEnd:
-        frmReport.tmpentercnt = True
-        frmReport.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

@@ -9,8 +9,8 @@ Partial Public Class MixReport
         ' When refresh is checked and the report has already loaded once, the rebuild is skipped
         ' and only the abort flags and progress bar are reset.
         If RefreshReport.Checked = True And ReportReload = True Then
-            myGlobal.tmpentercnt = True
-            myGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -27,17 +27,17 @@ Partial Public Class MixReport
 		MastList.Columns.Add("IGST ", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		MastList.Columns.Add("CGST ", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		' Only the header text changes. The cell under it is always filled from the sgst field.
-		If myGlobal.Comp_UTState Then
+		If AppGlobals.Comp_UTState Then
 			MastList.Columns.Add("UTSGST", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		Else
 			MastList.Columns.Add("SGST", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		End If
 		' This condition must match the one guarding the cess cells below. Otherwise the cells
 		' shift one column away from their headers and footer slots.
-		If myGlobal.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
+		If AppGlobals.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
 			MastList.Columns.Add("Cess ", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		End If
-		If myGlobal.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
+		If AppGlobals.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
 			MastList.Columns.Add("Acess ", 150, System.Windows.Forms.HorizontalAlignment.Right)
 		End If
 		MastList.Columns.Add("Total Tax ", 150, System.Windows.Forms.HorizontalAlignment.Right)
@@ -62,7 +62,7 @@ Partial Public Class MixReport
 			CRDRVchCode = " and dated >= " & GetSQLDateString(CDate(ReportFilters(0)), 0, False) & " and  dated <= " & GetSQLDateString(CDate(ReportFilters(1)), 0, False) & ""
 		Else
 			CRDRVchCode = " and vchcode in (select vchcode from tran1 as g where "
-			If myGlobal.Comp_CompanyDateType = G_GSTDate Then
+			If AppGlobals.Comp_CompanyDateType = G_GSTDate Then
 				CRDRVchCode = CRDRVchCode & " g.PurcBillDate >= " & GetSQLDateString(GSTStringtoDate(ReportFilters(0)), 0, False) & " and  g.PurcBillDate <= " & GetSQLDateString(GSTStringtoDate(ReportFilters(1)), 0, False) & ""
 			Else
 				CRDRVchCode = CRDRVchCode & " g.PurcBillDate >= " & GetSQLDateString(CDate(ReportFilters(0)), 0, False) & " and  g.PurcBillDate <= " & GetSQLDateString(CDate(ReportFilters(1)), 0, False) & ""
@@ -70,7 +70,7 @@ Partial Public Class MixReport
 			CRDRVchCode = CRDRVchCode & ")"
 		End If
 		
-		If myGlobal.Comp_CompanyDateType = G_GSTDate Then
+		If AppGlobals.Comp_CompanyDateType = G_GSTDate Then
 			Lbl_Header2.Text = "Date From : " & GSTDateToString(CDate(ReportFilters(0))) & " To : " & GSTDateToString(CDate(ReportFilters(1)))
 		Else
 			Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -229,7 +229,7 @@ Partial Public Class MixReport
 				TotRowData(Cnt) = FormatAmount(0, 2)
 				Cnt = Cnt + 1
 			End If
-			If myGlobal.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
+			If AppGlobals.Comp_EnableCess = True Or CompanyOptions.EnableCess = True Then
 				If Not IsDBNull(RsT1.Fields("cess").Value) Then
 					TotRowData(Cnt) = FormatAmount(RsT1.Fields("cess").Value, 2)
 					If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
@@ -242,7 +242,7 @@ Partial Public Class MixReport
 					Cnt = Cnt + 1
 				End If
 			End If
-			If myGlobal.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
+			If AppGlobals.Comp_EnableACess = True Or CompanyOptions.EnableAddCess = True Then
 				If Not IsDBNull(RsT1.Fields("acess").Value) Then
 					TotRowData(Cnt) = FormatAmount(RsT1.Fields("acess").Value, 2)
 					If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then
@@ -287,8 +287,8 @@ Partial Public Class MixReport
 		End If
 		' Both paths reach this point, so the flags and progress bar are reset whether or not the
 		' report was rebuilt.
-		myGlobal.tmpentercnt = True
-		myGlobal.reportAbort = True
+		AppGlobals.tmpentercnt = True
+		AppGlobals.reportAbort = True
 		PrgressBar.Visible = False
 		System.Windows.Forms.Application.DoEvents()
 		

@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' With Refresh ticked and ReportReload already True, this call cancels instead of
         ' rebuilding. It sets the abort flags, hides the bar and returns.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gGlobal.tmpentercnt = True
-            gGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -148,7 +148,7 @@ Partial Public Class MixReport
                     MastList.FullRowSelect = True
                     ' UK company date type goes through UKCnvt, and all others use dd-MM-yyyy.
                     ' ReportFilters(5) must convert with CDate, or the call throws here.
-                    If gGlobal.Comp_CompanyDateType = UK Then
+                    If AppGlobals.Comp_CompanyDateType = UK Then
                         Lbl_Header5.Text = "Date From : " & UKCnvt(CDate(ReportFilters(5))) & " , Work Order No. : " & ReportFilters(4)
                     Else
                         Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " , Work Order No. : " & ReportFilters(4)
@@ -429,7 +429,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         ' TempSelectedItem is placed inside IN () as it is. It must be a
                         ' non-empty, comma-separated list of item codes.
-                        sql_string = sql_string & " and V2.itemcode in (" & gGlobal.TempSelectedItem & ")"
+                        sql_string = sql_string & " and V2.itemcode in (" & AppGlobals.TempSelectedItem & ")"
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         sql_string = sql_string & " and V2.itemcode in (select mastercode from mastercategory where catecode=" & M2M.MasterName2Code(ReportFilters(2), 121, 0) & " )"
                     End If
@@ -443,7 +443,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(0) = "GROUP" Then
                         sql_string = sql_string & " and V1.itemcode in (" & M2M.MasterName2Code(ReportFilters(1), 5, 0) & ")"
                     ElseIf ReportFilters(0) = "SELECTED" Then
-                        sql_string = sql_string & " and V1.itemcode in (" & gGlobal.TempSelectedItem & ")"
+                        sql_string = sql_string & " and V1.itemcode in (" & AppGlobals.TempSelectedItem & ")"
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         sql_string = sql_string & " and V1.itemcode in (select mastercode from mastercategory where catecode=" & M2M.MasterName2Code(ReportFilters(2), 121, 0) & " )"
                     End If
@@ -482,7 +482,7 @@ Partial Public Class MixReport
                         While Not rs23111.EOF
                             ' The flag is checked before each record. When it is set, filling
                             ' stops and the rows already added stay in the list.
-                            If gGlobal.reportAbort = True Then
+                            If AppGlobals.reportAbort = True Then
                                 rs23111.Close()
                                 rs_Para.Close()
                                 GoTo CloseReport
@@ -806,7 +806,7 @@ Partial Public Class MixReport
                 MastList.View = View.Details
                 MastList.GridLines = True
                 MastList.FullRowSelect = True
-                If gGlobal.Comp_CompanyDateType = UK Then
+                If AppGlobals.Comp_CompanyDateType = UK Then
                     ' This path writes the date and work order into Lbl_Header2 with a "Date :"
                     ' label. The parameter path writes into Lbl_Header5 with "Date From :".
                     Lbl_Header2.Text = "Date : " & UKCnvt(CDate(ReportFilters(5))) & " , Work Order No. : " & ReportFilters(4)
@@ -1061,7 +1061,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(0) = "GROUP" Then
                     sql_string = sql_string & " and V2.itemcode in (" & M2M.MasterName2Code(ReportFilters(1), 5, 0) & ")"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sql_string = sql_string & " and V2.itemcode in (" & gGlobal.TempSelectedItem & ")"
+                    sql_string = sql_string & " and V2.itemcode in (" & AppGlobals.TempSelectedItem & ")"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sql_string = sql_string & " and V2.itemcode in (select mastercode from mastercategory where catecode=" & M2M.MasterName2Code(ReportFilters(2), 121, 0) & " )"
                 End If
@@ -1075,7 +1075,7 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(0) = "GROUP" Then
                     sql_string = sql_string & " and V1.itemcode in (" & M2M.MasterName2Code(ReportFilters(1), 5, 0) & ")"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    sql_string = sql_string & " and V1.itemcode in (" & gGlobal.TempSelectedItem & ")"
+                    sql_string = sql_string & " and V1.itemcode in (" & AppGlobals.TempSelectedItem & ")"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     sql_string = sql_string & " and V1.itemcode in (select mastercode from mastercategory where catecode=" & M2M.MasterName2Code(ReportFilters(2), 121, 0) & " )"
                 End If
@@ -1107,7 +1107,7 @@ Partial Public Class MixReport
                 If WorkOrderDetailReportRS111.RecordCount > 0 Then
                     Dim iCnt As Integer
                     While Not WorkOrderDetailReportRS111.EOF
-                        If gGlobal.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             WorkOrderDetailReportRS111.Close()
                             GoTo CloseReport
                         End If
@@ -1279,8 +1279,8 @@ Partial Public Class MixReport
 ' Reached both at normal completion and on abort. It always leaves reportAbort and tmpentercnt
 ' True and hides the progress bar.
 CloseReport:
-        gGlobal.tmpentercnt = True
-        gGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

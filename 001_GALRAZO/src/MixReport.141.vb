@@ -26,8 +26,8 @@ Partial Public Class MixReport
         ' With Refresh checked and a load already done, this call only stops any running load and
         ' hides the progress bar. It does not rebuild the list.
         If RefreshReport.Checked And ReportReload = True Then
-            RptVar.tmpentercnt = True
-            RptVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -43,11 +43,11 @@ Partial Public Class MixReport
 
             BranchQuery = ""
             ' "ALL" adds no branch filter. A group value other than ONE or GROUP also adds none.
-            If RptVar.ReportBranchName <> "ALL" Then
-                If RptVar.ReportBranchGroup = "ONE" Then
-                    BranchQuery = BranchQuery & " and seriescode in (" & GenerateString(RptVar.ReportBranchName, False) & " ) "
-                ElseIf RptVar.ReportBranchGroup = "GROUP" Then
-                    BranchQuery = BranchQuery & " and seriescode in (" & GenerateString(RptVar.ReportBranchName, True) & " ) "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    BranchQuery = BranchQuery & " and seriescode in (" & GenerateString(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    BranchQuery = BranchQuery & " and seriescode in (" & GenerateString(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
 
@@ -63,10 +63,10 @@ Partial Public Class MixReport
             MastList.Columns.Add("IGST Amt", 150, HorizontalAlignment.Right)
             ' The cess column appears if either the company or the global setting enables it, and
             ' the loop uses the same test.
-            If RptVar.Comp_EnableCess Or G_Setting.EnableCess Then
+            If AppGlobals.Comp_EnableCess Or G_Setting.EnableCess Then
                 MastList.Columns.Add("Cess Amt", 150, HorizontalAlignment.Right)
             End If
-            If RptVar.Comp_EnableACess Or G_Setting.EnableAddCess Then
+            If AppGlobals.Comp_EnableACess Or G_Setting.EnableAddCess Then
                 MastList.Columns.Add("Acess Amt", 150, HorizontalAlignment.Right)
             End If
             MastList.View = View.Details
@@ -104,7 +104,7 @@ Partial Public Class MixReport
             End If
             ' The header date format follows the company date type, the same rule used for the
             ' Date column.
-            If RptVar.Comp_CompanyDateType = TP_FinDate Then
+            If AppGlobals.Comp_CompanyDateType = TP_FinDate Then
                 Lbl_Header3.Text = "Date From : " & ShowYrFrom(ReportFilters(0)) & " To : " & ShowYrFrom(ReportFilters(1))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -258,14 +258,14 @@ Partial Public Class MixReport
 
 
             ReportProgFileCnt = 1
-            RptVar.reportAbort = False
+            AppGlobals.reportAbort = False
 
             While Not rsResults.EOF
 
 
                 ' The flag is cleared just before the loop. Once it is set, the loop stops and
                 ' rows already added stay listed.
-                If RptVar.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 ' The counter starts at 1, so the first row shows 1/N and the last shows 100. For
                 ' example, row 3 of 8 gives 37.5, which the Integer Value rounds to 38.
                 PrgressBar.Value = (ReportProgFileCnt / rsResults.RecordCount) * 100
@@ -283,7 +283,7 @@ Partial Public Class MixReport
                 ' Restarting m keeps each value in the slot of its column and lets footer slot m
                 ' line up with column m.
                 m = 0
-                If RptVar.Comp_CompanyDateType = TP_FinDate Then
+                If AppGlobals.Comp_CompanyDateType = TP_FinDate Then
                     DisplayValue(m) = ShowYrFrom(rsResults.Fields("dated").Value)
                 Else
                     DisplayValue(m) = Format((rsResults.Fields("dated").Value), "dd-MM-yyyy")
@@ -305,13 +305,13 @@ Partial Public Class MixReport
                 If Len(Trim(Throw_Total_Footer(m))) = 0 Then Throw_Total_Footer(m) = 0
                 Throw_Total_Footer(m) = GetFormattedNumber_View(CDbl(Throw_Total_Footer(m)) + CDbl(rsResults.Fields("IgstAmount").Value), 2)
                 m = m + 1
-                If RptVar.Comp_EnableCess Or G_Setting.EnableCess Then
+                If AppGlobals.Comp_EnableCess Or G_Setting.EnableCess Then
                     DisplayValue(m) = GetFormattedNumber_View((rsResults.Fields("CessAmount").Value), 2)
                     If Len(Trim(Throw_Total_Footer(m))) = 0 Then Throw_Total_Footer(m) = 0
                     Throw_Total_Footer(m) = GetFormattedNumber_View(CDbl(Throw_Total_Footer(m)) + CDbl(rsResults.Fields("CessAmount").Value), 2)
                     m = m + 1
                 End If
-                If RptVar.Comp_EnableACess Or G_Setting.EnableAddCess Then
+                If AppGlobals.Comp_EnableACess Or G_Setting.EnableAddCess Then
                     DisplayValue(m) = GetFormattedNumber_View((rsResults.Fields("AcessAmount").Value), 2)
                     If Len(Trim(Throw_Total_Footer(m))) = 0 Then Throw_Total_Footer(m) = 0
                     Throw_Total_Footer(m) = GetFormattedNumber_View(CDbl(Throw_Total_Footer(m)) + CDbl(rsResults.Fields("AcessAmount").Value), 2)
@@ -329,8 +329,8 @@ Partial Public Class MixReport
         End If
         ' This runs on both paths, so after a normal finish reportAbort is left True and the bar
         ' is hidden.
-        RptVar.tmpentercnt = True
-        RptVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -17,7 +17,7 @@ Partial Public Class MixReport
         ' With refresh ticked, a call after an earlier load leaves the list as it is and only runs
         ' the exit steps.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
             Application.DoEvents() : GoTo ExitReport
         End If
         ' Set before loading, so the next call with the refresh box ticked takes the early exit
@@ -43,7 +43,7 @@ Partial Public Class MixReport
         Dim ReportTable As New ADODB.Recordset
         Dim da As String, db As String
         '--------OP_IGST -----------
-        If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+        If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
             '-----------OPBal --------------
             SQLquery = " select sum(v12*-1) as OpnIGST from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0 "
         Else
@@ -76,7 +76,7 @@ Partial Public Class MixReport
 
             ReportCol(2) = "" : ReportCol(3) = ""
             '------------List OP BAL IN Ledger--------------
-            If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+            If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                 '-----------OPBal --------------
                 SQLquery = " select v12 * -1 as OpnIGST1  , name as name1 from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=0 "
             Else
@@ -97,7 +97,7 @@ Partial Public Class MixReport
                 Do While ReportTable.EOF = False
                     ' Checked once per row so a long list can be stopped. The jump skips the
                     ' remaining sections and the footer formatting.
-                    If GlobalVar.reportAbort = True Then GoTo ExitReport
+                    If AppGlobals.reportAbort = True Then GoTo ExitReport
                     If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                     If Not IsDBNull(ReportTable.Fields("OpnIGST1").Value) Then
                         ' Zero counts as a credit. A debit is shown as a positive amount with "
@@ -132,7 +132,7 @@ Partial Public Class MixReport
         ' The master1-only path is taken only when ReportFilters(0) is text in dd-MM-yyyy form
         ' equal to the formatted books-from date, since this is a string comparison. A date in any
         ' other form falls to the master1 plus tran2 path.
-        If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+        If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
             '-----------OPBal --------------
             SQLquery = " select sum(v12*-1) as OpnCGST from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1 "
         Else
@@ -152,7 +152,7 @@ Partial Public Class MixReport
 
             ReportCol(2) = "" : ReportCol(3) = ""
             '------------List OP BAL IN Ledger--------------
-            If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+            If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                 '-----------OPBal --------------
                 SQLquery = " select v12*-1 as OpnCGST1 , name as name1 from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=1 "
             Else
@@ -166,7 +166,7 @@ Partial Public Class MixReport
             ReportTable = db_Connection.RunSqlQueryReturn(SQLquery, 1)
             If ReportTable.RecordCount > 0 Then
                 Do While ReportTable.EOF = False
-                    If GlobalVar.reportAbort = True Then GoTo ExitReport
+                    If AppGlobals.reportAbort = True Then GoTo ExitReport
                     If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                     If Not IsDBNull(ReportTable.Fields("OpnCGST1").Value) Then
                         If ReportTable.Fields("OpnCGST1").Value >= 0 Then
@@ -193,7 +193,7 @@ Partial Public Class MixReport
 
         '-------------------OP_SGST/UTGSTTT-------------------
         SQLquery = ""
-        If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+        If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
             '-----------OPBal --------------
             SQLquery = " select sum(v12*-1) as OpnSGST from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2 "
         Else
@@ -208,7 +208,7 @@ Partial Public Class MixReport
             If Not IsDBNull(ReportTable.Fields("OpnSGST").Value) Then OPBal_SGST = ReportTable.Fields("OpnSGST").Value
             If OPBal_SGST < 0 Then OPBal_SGST = 0
             ' Only the label changes; both cases use the v25=2 ledgers.
-            If GlobalVar.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 ReportCol(0) = "UTGST"
             Else
                 ReportCol(0) = "SGST"
@@ -219,7 +219,7 @@ Partial Public Class MixReport
 
             ReportCol(2) = "" : ReportCol(3) = ""
             '------------List OP BAL IN Ledger--------------
-            If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+            If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                 '-----------OPBal --------------
                 SQLquery = " select v12*-1 as OpnSGST1  , name as name1 from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=2 "
             Else
@@ -233,7 +233,7 @@ Partial Public Class MixReport
             ReportTable = db_Connection.RunSqlQueryReturn(SQLquery, 1)
             If ReportTable.RecordCount > 0 Then
                 Do While ReportTable.EOF = False
-                    If GlobalVar.reportAbort = True Then GoTo ExitReport
+                    If AppGlobals.reportAbort = True Then GoTo ExitReport
                     If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                     If Not IsDBNull(ReportTable.Fields("OpnSGST1").Value) Then
                         If ReportTable.Fields("OpnSGST1").Value >= 0 Then
@@ -258,12 +258,12 @@ Partial Public Class MixReport
         End If
         '---------------SGSTUTGST GROop
         '---------------CESS GROop
-        If GlobalVar.Comp_EnableCess = True Or ComPanyPre_IndexDesc.EnableCess Then
+        If AppGlobals.Comp_EnableCess = True Or ComPanyPre_IndexDesc.EnableCess Then
             '-------------------OP_CESS-------------------
             SQLquery = ""
             ' The CESS section runs only when the global flag or the company preference enables
             ' it. Otherwise its ledgers add nothing to either footer.
-            If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+            If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                 '-----------OPBal --------------
                 SQLquery = " select sum(v12*-1) as OpnCess from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=6 "
             Else
@@ -283,7 +283,7 @@ Partial Public Class MixReport
 
                 ReportCol(2) = "" : ReportCol(3) = ""
                 '------------List OP BAL IN Ledger--------------
-                If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+                If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                     '-----------OPBal --------------
                     SQLquery = " select v12 *-1 as OpnCess1 , name as name1 from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=6 "
                 Else
@@ -297,7 +297,7 @@ Partial Public Class MixReport
                 ReportTable = db_Connection.RunSqlQueryReturn(SQLquery, 1)
                 If ReportTable.RecordCount > 0 Then
                     Do While ReportTable.EOF = False
-                        If GlobalVar.reportAbort = True Then GoTo ExitReport
+                        If AppGlobals.reportAbort = True Then GoTo ExitReport
                         If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                         If Not IsDBNull(ReportTable.Fields("OpnCess1").Value) Then
                             If ReportTable.Fields("OpnCess1").Value >= 0 Then
@@ -323,12 +323,12 @@ Partial Public Class MixReport
         End If
         '---------------CESS GROop
         '---------------A CESS GROop
-        If GlobalVar.Comp_EnableACess = True Or ComPanyPre_IndexDesc.EnableAddCess Then
+        If AppGlobals.Comp_EnableACess = True Or ComPanyPre_IndexDesc.EnableAddCess Then
             '-------------------OP_AddCess-------------------
             SQLquery = ""
             ' The ACESS section runs only when the global flag or the company preference enables
             ' it. Otherwise its ledgers add nothing to either footer.
-            If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+            If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                 '-----------OPBal --------------
                 SQLquery = " select sum(v12*-1) as OpnACess from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=7 "
             Else
@@ -348,7 +348,7 @@ Partial Public Class MixReport
 
                 ReportCol(2) = "" : ReportCol(3) = ""
                 '------------List OP BAL IN Ledger--------------
-                If Format(GlobalVar.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
+                If Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy") = ReportFilters(0) Then
                     '-----------OPBal --------------
                     SQLquery = " select v12 *-1 as OpnACess1 , name as name1 from master1 as m where m.mastertype=2 and m.parentgrp=118 and m.v25=7 "
                 Else
@@ -362,7 +362,7 @@ Partial Public Class MixReport
                 ReportTable = db_Connection.RunSqlQueryReturn(SQLquery, 1)
                 If ReportTable.RecordCount > 0 Then
                     Do While ReportTable.EOF = False
-                        If GlobalVar.reportAbort = True Then GoTo ExitReport
+                        If AppGlobals.reportAbort = True Then GoTo ExitReport
                         If Not IsDBNull(ReportTable.Fields("name1").Value) Then ReportCol(2) = ReportTable.Fields("name1").Value
                         If Not IsDBNull(ReportTable.Fields("OpnACess1").Value) Then
                             If ReportTable.Fields("OpnACess1").Value >= 0 Then
@@ -406,7 +406,7 @@ ExitReport:
         ' True. The caller must set it back to False before the next run, or each ledger loop
         ' stops at its first row. After an abort the footers keep their raw running totals without
         ' the Cr./Dr. suffix.
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
 

@@ -23,8 +23,8 @@ Partial Public Class MixReport
 		' running load and exits. Otherwise ReportReload is set, and the caller sees it because it
 		' is passed ByRef, so the next call with refresh ticked acts as the stop.
 		If RefreshReport.Checked And ReportReload = True Then
-			GlobalVars.tmpentercnt = True
-			GlobalVars.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			' DoEvents lets the form repaint with the progress bar hidden before the method
 			' returns.
@@ -117,7 +117,7 @@ Partial Public Class MixReport
 
 
 		' Dates follow the company's date type setting, both here and in the rows.
-		If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+		If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
 			Lbl_Header4.Text = "Date From : " & FormatDateText(CDate(ReportFilters(7))) & " To : " & FormatDateText(CDate(ReportFilters(8)))
 		Else
 			Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -173,8 +173,8 @@ Partial Public Class MixReport
 			Condn5 = " and mccode = " & Masters.MasterName2Code(ReportFilters(3), 11, 0) & " "
 			Condn6 = " and mastercode2 = " & Masters.MasterName2Code(ReportFilters(3), 11, 0) & " "
 		ElseIf ReportFilters(1) = "SELECTED" Then
-			Condn5 = " and mccode in (" & GlobalVars.TempSelectedMC & ")"
-			Condn6 = " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")"
+			Condn5 = " and mccode in (" & AppGlobals.TempSelectedMC & ")"
+			Condn6 = " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
 		End If
 
 		' The opening balance is the item's opening stock from MasterOpnItem plus all tran2
@@ -267,7 +267,7 @@ Partial Public Class MixReport
 		RecCtr = 1
 		Do While Not RsMast.EOF
 			Application.DoEvents()
-			If GlobalVars.reportAbort Then GoTo ExitReport
+			If AppGlobals.reportAbort Then GoTo ExitReport
 
 			' RecCtr starts at 1, so the last row shows 100. With 3 rows the values are 33, 67 and
 			' 100.
@@ -300,7 +300,7 @@ Partial Public Class MixReport
 			TotalOpnQty = TotalOpnQty + Mqty
 			TotalOpnAQty = TotalOpnAQty + Aqty
 			TotalOpnSQty = TotalOpnSQty + Sqty
-			If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+			If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
 				tmpArr(tmpCtr) = FormatDateText(CDate(RsMast.Fields("dated").Value))
 				tmpCtr = tmpCtr + 1
 			Else
@@ -486,8 +486,8 @@ Partial Public Class MixReport
 ' Every path ends here and leaves reportAbort True. The caller must reset reportAbort to False
 ' before the next run, or the loop stops before it shows a single row.
 ExitReport:
-		GlobalVars.tmpentercnt = True
-		GlobalVars.reportAbort = True
+		AppGlobals.tmpentercnt = True
+		AppGlobals.reportAbort = True
 		PrgressBar.Visible = False
 		Application.DoEvents()
 

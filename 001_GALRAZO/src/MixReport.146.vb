@@ -16,11 +16,11 @@ Partial Public Class MixReport
         Dim Comp_TempEnterCnt As Long
 
         ' When Refresh is ticked and a load has already been started through this method, the call
-        ' cancels instead of loading. It raises gh.reportAbort, which the row loop checks before
+        ' cancels instead of loading. It raises AppGlobals.reportAbort, which the row loop checks before
         ' each record, and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gh.tmpentercnt = True
-            gh.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -108,7 +108,7 @@ Partial Public Class MixReport
             MastList.FullRowSelect = True
             ' The same date-type check is repeated for each row's date in the loop, so the header
             ' and the rows always use the same format.
-            If gh.Comp_CompanyDateType = BindingDate Then
+            If AppGlobals.Comp_CompanyDateType = BindingDate Then
                 Lbl_Header4.Text = "Date From : " & BRLLDateFormat(CDate(ReportFilters(7))) & " To : " & BRLLDateFormat(CDate(ReportFilters(8)))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -512,164 +512,164 @@ Partial Public Class MixReport
                 If CompSetting.EnableBin Then
                     If ReportFilters(4) = "ALL" Then
                         If ReportFilters(10) = "All" Then
-                            ' gh.TempSelectedMC is placed inside IN (...) as it stands. It must be
+                            ' AppGlobals.TempSelectedMC is placed inside IN (...) as it stands. It must be
                             ' a non-empty comma-separated list of codes, because "in ()" is not
                             ' valid SQL.
-                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as mopqty,"
-                            SQLstring = SQLstring & "(select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as mqty,"
+                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as mopqty,"
+                            SQLstring = SQLstring & "(select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as mqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as munit, "
 
-                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as aopqty,"
-                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as aqty,"
+                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as aopqty,"
+                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as aqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as aunit, "
 
-                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as sopqty,"
-                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as sqty,"
+                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as sopqty,"
+                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as sqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as sunit "
                         ElseIf ReportFilters(10) = "Main" Then
-                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as opqty,"
-                            SQLstring = SQLstring & "(select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as qty,"
+                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as opqty,"
+                            SQLstring = SQLstring & "(select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         ElseIf ReportFilters(10) = "Alternate" Then
-                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as opqty,"
+                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as opqty,"
 
-                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as qty,"
+                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         ElseIf ReportFilters(10) = "Sub" Then
-                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as opqty,"
+                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as opqty,"
 
-                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as qty,"
+                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         End If
-                        SQLstring = SQLstring & ",(select v4  from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as opamt"
+                        SQLstring = SQLstring & ",(select v4  from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as opamt"
 
-                        SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & gh.TempSelectedMC & "))as amt"
+                        SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0 and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as amt"
 
                     ElseIf ReportFilters(4) = "Under MC" Then
                         If ReportFilters(10) = "All" Then
-                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as mopqty,"
+                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as mopqty,"
 
-                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as mqty,"
+                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as mqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as munit, "
 
-                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as aopqty,"
+                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as aopqty,"
 
-                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
+                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as aunit, "
 
-                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as sopqty,"
+                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as sopqty,"
 
-                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
+                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as sunit "
                         ElseIf ReportFilters(10) = "Main" Then
-                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opqty,"
+                            SQLstring = SQLstring & "(select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opqty,"
 
-                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         ElseIf ReportFilters(10) = "Alternate" Then
-                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opqty,"
+                            SQLstring = SQLstring & "(select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opqty,"
 
-                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         ElseIf ReportFilters(10) = "Sub" Then
-                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opqty,"
+                            SQLstring = SQLstring & "(select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opqty,"
 
-                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         End If
 
-                        SQLstring = SQLstring & ",(select v4 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opamt"
+                        SQLstring = SQLstring & ",(select v4 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & ")as opamt"
 
-                        SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as amt"
+                        SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.mccode=" & Master.MasterName2Code(ReportFilters(5), 11, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as amt"
 
                     ElseIf ReportFilters(4) = "ONE" Then
                         If ReportFilters(10) = "All" Then
-                            SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "))as mopqty,"
+                            SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "))as mopqty,"
 
-                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as mqty,"
+                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as mqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as munit, "
 
-                            SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as aopqty,"
+                            SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as aopqty,"
 
-                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
+                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as aunit, "
 
-                            SQLstring = SQLstring & "  (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as sopqty,"
-                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
+                            SQLstring = SQLstring & "  (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as sopqty,"
+                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as sunit "
                         ElseIf ReportFilters(10) = "Main" Then
-                            SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "))as opqty,"
-                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                            SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "))as opqty,"
+                            SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         ElseIf ReportFilters(10) = "Alternate" Then
-                            SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as opqty,"
+                            SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as opqty,"
 
-                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                            SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & " and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         ElseIf ReportFilters(10) = "Sub" Then
-                            SQLstring = SQLstring & "  (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as opqty,"
-                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                            SQLstring = SQLstring & "  (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as opqty,"
+                            SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                             SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                         End If
-                        SQLstring = SQLstring & " ,(select v4 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as opamt"
-                        SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as amt"
+                        SQLstring = SQLstring & " ,(select v4 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ") and mb.mastercode2 in(select mccode from masterbundle as m where m.bincode= " & Master.MasterName2Code(ReportFilters(6), 130, 0) & ")) as opamt"
+                        SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.bincode = " & Master.MasterName2Code(ReportFilters(6), 130, 0) & "  and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as amt"
 
                     End If
                 Else
                     If ReportFilters(10) = "All" Then
-                        SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as mopqty,"
-                        SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as mqty,"
+                        SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as mopqty,"
+                        SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as mqty,"
 
                         SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as munit, "
 
-                        SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ")) as aopqty,"
-                        SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
+                        SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as aopqty,"
+                        SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as aqty,"
 
                         SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as aunit, "
 
-                        SQLstring = SQLstring & " (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ")) as sopqty,"
-                        SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
+                        SQLstring = SQLstring & " (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sopqty,"
+                        SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as sqty,"
 
                         SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as sunit "
                     ElseIf ReportFilters(10) = "Main" Then
-                        SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & "))as opqty,"
-                        SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                        SQLstring = SQLstring & " (select v1 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & "))as opqty,"
+                        SQLstring = SQLstring & " (select sum(v145) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                         SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                     ElseIf ReportFilters(10) = "Alternate" Then
-                        SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ")) as opqty,"
+                        SQLstring = SQLstring & " (select v2 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as opqty,"
 
-                        SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                        SQLstring = SQLstring & " (select sum(v146) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                         SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                     ElseIf ReportFilters(10) = "Sub" Then
-                        SQLstring = SQLstring & " (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ")) as opqty,"
+                        SQLstring = SQLstring & " (select v3 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as opqty,"
 
-                        SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
+                        SQLstring = SQLstring & " (select sum(v147) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as qty,"
 
                         SQLstring = SQLstring & "(select name from master1 where code in (select v1 from master1 as m where m.code =masterbundle.itemcode))as unit "
                     End If
-                    SQLstring = SQLstring & " ,(select v4 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & gh.TempSelectedMC & ")) as opamt"
+                    SQLstring = SQLstring & " ,(select v4 from masteropnitem as mb where mb.mastercode1=masterbundle.itemcode and mb.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as opamt"
 
-                    SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & gh.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as amt"
+                    SQLstring = SQLstring & ",(select sum(v151) from tran2 as mb where mb.vchtype not in(12,13,26,27,30,31,32) and mb.rectype<>16 and  mb.mastercode1=masterbundle.itemcode  and mb.mccode in (" & AppGlobals.TempSelectedMC & ") and mb.vchtype=masterbundle.vchtype and mb.vchcode=masterbundle.vchcode and mb.vchtype<>0)as amt"
 
                 End If
             Else
@@ -873,7 +873,7 @@ Partial Public Class MixReport
                 ' name stays inside the literal.
                 SQLstring = SQLstring & " and mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(3)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(3)), "'", "''") & "') )"
             ElseIf ReportFilters(1) = "SELECTED" Then
-                SQLstring = SQLstring & " and mccode in (" & gh.TempSelectedMC & ")"
+                SQLstring = SQLstring & " and mccode in (" & AppGlobals.TempSelectedMC & ")"
             End If
             ' The GROUP BY collapses duplicate masterbundle lines of the same voucher, MC and bin
             ' into one output row. The ORDER BY sets the order in which the running balances are
@@ -887,10 +887,10 @@ Partial Public Class MixReport
             Comp_TempEnterCnt = 1
             Do While Not I_Records.EOF
                 ' An abort stops the load between rows and keeps the rows already added. The exit
-                ' path at ResetProgress sets gh.reportAbort back to True on every run, including a
+                ' path at ResetProgress sets AppGlobals.reportAbort back to True on every run, including a
                 ' normal finish. It must therefore be cleared before the next load, or that load
                 ' stops at its first row.
-                If gh.reportAbort Then
+                If AppGlobals.reportAbort Then
                     I_Records.Close()
                     GoTo ResetProgress
                 Else
@@ -923,7 +923,7 @@ Partial Public Class MixReport
                 ' writes values or blanks. This keeps each value under its header and each total
                 ' in the matching Throw_Total_Footer slot.
                 Dim i As Integer = 1
-                If gh.Comp_CompanyDateType = BindingDate Then
+                If AppGlobals.Comp_CompanyDateType = BindingDate Then
                     ITM(0) = BRLLDateFormat(CDate(I_Records("dated").Value))
                 Else
                     ITM(0) = Format(I_Records("dated").Value, "dd-MM-yyyy")
@@ -1446,11 +1446,11 @@ Partial Public Class MixReport
                 Lbl_Footer4.Text = " Closing Bal. : " & GetRoundNumericString(lbl_closing_qty, 2) & "(" & unit & ")" & GetRoundNumericString(lbl_closing_amt, 2) & "/-"
             End If
         End If
-' Reached on abort, on cancel and after a normal finish. Each of these leaves gh.reportAbort True
+' Reached on abort, on cancel and after a normal finish. Each of these leaves AppGlobals.reportAbort True
 ' and hides the progress bar.
 ResetProgress:
-        gh.tmpentercnt = True
-        gh.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets the form repaint after the progress bar is hidden, before control returns.
         Application.DoEvents()

@@ -32,8 +32,8 @@ Partial Public Class MixReport
         ' It only raises the abort flags so a running load stops at its next check, then falls
         ' through to exithandler.
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtGlobal.tmpentercnt = True
-            udtGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 
@@ -69,7 +69,7 @@ Partial Public Class MixReport
             Lbl_Header4.Text = "Group : - " & ReportFilters.Item(1)
             ' With the Comp_AD date type the label is built by CompanyAsOn; otherwise the date is
             ' shown as dd-MM-yyyy.
-            If udtGlobal.Comp_CompanyDateType = Comp_AD Then
+            If AppGlobals.Comp_CompanyDateType = Comp_AD Then
                 Lbl_Header5.Text = "Report Date As On : " & CompanyAsOn(ReportFilters.Item(0))
             Else
                 Lbl_Header5.Text = "Report Date As On : " + Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy")
@@ -110,7 +110,7 @@ Partial Public Class MixReport
             While Not RSR1.EOF
                 ' Only this subgroup loop checks the abort flag; the item loop below runs to the
                 ' end once started.
-                If udtGlobal.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo exithandler
                 Else
                     ' The counter starts at 1, so with 4 subgroups the bar shows 25, 50, 75 and
@@ -654,7 +654,7 @@ Partial Public Class MixReport
                                     RSR3.MoveNext()
                                 End While
                                 Dim ItemCostDate As String
-                                If udtGlobal.Comp_CompanyDateType = Comp_AD Then
+                                If AppGlobals.Comp_CompanyDateType = Comp_AD Then
                                     ' The costing date is the day before the as-on date, converted
                                     ' with CompanyBSDate when the company date type is Comp_AD.
                                     ItemCostDate = CompanyBSDate(CStr(tempdate))
@@ -709,9 +709,9 @@ Partial Public Class MixReport
                             ' the location slot is empty; with ONE it carries the location name.
                             ' The books-from date and the as-on date are passed along with the
                             ' other filters.
-                            Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ALL;" & "" & ";" & "" & ";" & udtGlobal.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
+                            Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ALL;" & "" & ";" & "" & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
                         Else
-                            Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ONE;" & "" & ";" & ReportFilters.Item(4) & ";" & udtGlobal.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
+                            Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ONE;" & "" & ";" & ReportFilters.Item(4) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
                         End If
 
                         MastList.Items.Add(Listrow)
@@ -731,9 +731,9 @@ Partial Public Class MixReport
 
                     Listrow = New ListViewItem(Mylist)
                     If ReportFilters.Item(3) = "ALL" Then
-                        Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ALL;" & "" & ";" & "" & ";" & udtGlobal.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
+                        Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ALL;" & "" & ";" & "" & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
                     Else
-                        Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ONE;" & "" & ";" & ReportFilters.Item(4) & ";" & udtGlobal.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
+                        Listrow.Tag = "StockLedgerItemWise;" & RS1.Fields("ItemName").Value & ";ONE;" & "" & ";" & ReportFilters.Item(4) & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(0) & ";Name;Y;N;N;" & ReportFilters.Item(6) & ";N;" & ReportFilters.Item(2) & ";N;N;N;N;N;"
                     End If
                     MastList.Items.Add(Listrow)
                 End If
@@ -744,8 +744,8 @@ Partial Public Class MixReport
 ' reportAbort is left True here, so it must be cleared before the next load or the subgroup loop
 ' stops at its first row.
 exithandler:
-        udtGlobal.tmpentercnt = True
-        udtGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -12,8 +12,8 @@ Partial Public Class MixReport
         Dim rowscount As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtSelectionFrm.tmpentercnt = True
-            udtSelectionFrm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -91,7 +91,7 @@ Partial Public Class MixReport
                     ' //heading
                     If ReportFilters(2) = "Date-Wise" Then
                         '//trancationdate
-                        If udtSelectionFrm.Comp_CompanyDateType = gEnglishDateType Then
+                        If AppGlobals.Comp_CompanyDateType = gEnglishDateType Then
                             Lbl_Header2.Text = "Date From : " & ConvDateFormat(CDate(ReportFilters(4))) & " To : " & ConvDateFormat(CDate(ReportFilters(6)))
                         Else
                             Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -297,7 +297,7 @@ Partial Public Class MixReport
                     If dum.RecordCount > 0 Then
                         Do While dum.EOF = False
 
-                            If udtSelectionFrm.reportAbort = True Then
+                            If AppGlobals.reportAbort = True Then
                                 dum.Close()
                                 Rs.Close()
                                 GoTo ExitNow
@@ -334,7 +334,7 @@ Partial Public Class MixReport
 
                             itemid = dum.Fields.Item("itemcode").Value
 
-                            If udtSelectionFrm.Comp_CompanyDateType = gEnglishDateType Then
+                            If AppGlobals.Comp_CompanyDateType = gEnglishDateType Then
                                 TempArr(j) = ConvDateFormat(CDate(dum.Fields.Item("dated").Value))
                             Else
                                 TempArr(j) = Format((dum.Fields.Item("dated").Value), "dd-MM-yyyy")
@@ -486,7 +486,7 @@ Partial Public Class MixReport
                 If ReportFilters(2) = "Date-Wise" Then
 
                     '//trancationdate
-                    If udtSelectionFrm.Comp_CompanyDateType = gEnglishDateType Then
+                    If AppGlobals.Comp_CompanyDateType = gEnglishDateType Then
                         Lbl_Header2.Text = "Date From : " & ConvDateFormat(CDate(ReportFilters(4))) & " To : " & ConvDateFormat(CDate(ReportFilters(6)))
                     Else
                         Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -746,7 +746,7 @@ Partial Public Class MixReport
                 If dumo.RecordCount > 0 Then
                     Do While dumo.EOF = False
 
-                        If udtSelectionFrm.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             Exit Do
                         End If
                         'writing data
@@ -781,7 +781,7 @@ Partial Public Class MixReport
 
                         iid = dumo.Fields.Item("itemcode").Value
 
-                        If udtSelectionFrm.Comp_CompanyDateType = gEnglishDateType Then
+                        If AppGlobals.Comp_CompanyDateType = gEnglishDateType Then
                             TempArr(j) = ConvDateFormat(CDate(dumo.Fields.Item("dated").Value))
                         Else
                             TempArr(j) = Format((dumo.Fields.Item("dated").Value), "dd-MM-yyyy")
@@ -880,8 +880,8 @@ Partial Public Class MixReport
 
 ExitNow:
 
-            udtSelectionFrm.tmpentercnt = True
-            udtSelectionFrm.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -16,8 +16,8 @@ Partial Public Class MixReport
         ' while RefreshReport stays checked, each call only raises the abort flags, hides the
         ' progress bar and returns without rebuilding.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalData.tmpentercnt = True
-            GlobalData.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -64,7 +64,7 @@ Partial Public Class MixReport
 
 
         ' The dates in the header use the same format as the invoice dates in the rows.
-        If GlobalData.Comp_CompanyDateType = Company_Mix Then
+        If AppGlobals.Comp_CompanyDateType = Company_Mix Then
             Lbl_Header5.Text = "Date From : " & FormatMixDate(ReportFilters(0)) & " To : " & FormatMixDate(ReportFilters(1))
         Else
             Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -123,7 +123,7 @@ Partial Public Class MixReport
         While rsMast.EOF = False
             ' This method never clears reportAbort and sets it True on both exits. It must
             ' therefore be False on entry, or the loop stops before the first row.
-            If GlobalData.reportAbort = True Then Exit While
+            If AppGlobals.reportAbort = True Then Exit While
             ' The value is the share of rows read so far, as a percentage. For example, the 3rd of
             ' 12 rows gives 25, and the last row gives 100.
             PrgressBar.Value = (counter / rsMast.RecordCount) * 100
@@ -214,7 +214,7 @@ Partial Public Class MixReport
                                 IncrCount = IncrCount + 1
 
                                 If Not IsDBNull(rsMast.Fields("dated").Value) Then
-                                    If GlobalData.Comp_CompanyDateType = Company_Mix Then
+                                    If AppGlobals.Comp_CompanyDateType = Company_Mix Then
                                         MastArr(IncrCount) = FormatMixDate(rsMast.Fields("dated").Value)
                                     Else
                                         MastArr(IncrCount) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
@@ -382,7 +382,7 @@ Partial Public Class MixReport
                                 IncrCount = IncrCount + 1
 
                                 If Not IsDBNull(rsMast.Fields("dated").Value) Then
-                                    If GlobalData.Comp_CompanyDateType = Company_Mix Then
+                                    If AppGlobals.Comp_CompanyDateType = Company_Mix Then
                                         MastArr(IncrCount) = FormatMixDate(rsMast.Fields("dated").Value)
                                     Else
                                         MastArr(IncrCount) = Format(rsMast.Fields("dated").Value, "dd-MM-yyyy")
@@ -528,8 +528,8 @@ Partial Public Class MixReport
         rsMast.Close()
 
         ' A normal finish leaves the same flags set as the early exit at the top.
-        GlobalData.tmpentercnt = True
-        GlobalData.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

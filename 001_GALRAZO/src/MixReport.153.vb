@@ -7,8 +7,8 @@ Partial Public Class MixReport
         ' checked, a repeat call only resets the flags and hides the progress bar, leaving the
         ' list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -141,27 +141,27 @@ Partial Public Class MixReport
             End If
         ElseIf ReportFilters(0) = "SELECTED" Then
             If ReportFilters(5) = "N" Then
-                ' GlobalVars.TempSelectedItem is inserted unchanged into the IN list. It must
+                ' AppGlobals.TempSelectedItem is inserted unchanged into the IN list. It must
                 ' already be a non-empty, comma-separated list of item codes.
-                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9) "
+                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by igstper   "
-                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0  and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9) "
+                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0  and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by CGSTPer   "
 
-                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9) "
+                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + "group by SGSTPer  order by rectype,per1 "
             Else
-                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9,3) "
+                SqlStr = "  select  1 as RecType, igstper as per1 from gstsummary    where  igstper>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9,3) "
                 SqlStr = SqlStr & "and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by igstper   "
-                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0  and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9,3) "
+                SqlStr = SqlStr + " Union All    select 2 as RecType,CGSTPer  from gstsummary    where  CGSTPer>0  and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by CGSTPer   "
 
-                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9,3) "
+                SqlStr = SqlStr + " Union All    select 3 as RecType ,SGSTPer  from gstsummary    where  SGSTPer>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9,3) "
                 SqlStr = SqlStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 SqlStr = SqlStr + " group by SGSTPer  order by rectype,per1 "
             End If
@@ -227,7 +227,7 @@ Partial Public Class MixReport
                     ' The SGST labels switch to UTSGST on Comp_UTState. The data loop picks its
                     ' label prefix from the same flag, and the two must agree or SGST amounts find
                     ' no column.
-                    If GlobalVars.Comp_UTState = True Then
+                    If AppGlobals.Comp_UTState = True Then
                         HeadTempArr(rowcount) = "UTSGST Taxable amt @ " & rsListHead.Fields("per1").Value & " %"
                         HeadTempArr(rowcount + 1) = "UTSGST Tax amt @ " & rsListHead.Fields("per1").Value & " %"
                         TotalArr(Temp_rowcount) = rsListHead.Fields("per1").Value & "-" & rsListHead.Fields("rectype").Value
@@ -267,7 +267,7 @@ Partial Public Class MixReport
         Lbl_Header2.Text = "From : " & ReportFilters(3) & " To : " & ReportFilters(4)
         ' With company date type M_MITI, both dates are shown through ADToBS. Otherwise they are
         ' shown as dd-MM-yyyy. This text replaces the caption set just above.
-        If GlobalVars.Comp_CompanyDateType = M_MITI Then
+        If AppGlobals.Comp_CompanyDateType = M_MITI Then
             Lbl_Header2.Text = "Date From : " & ADToBS(ReportFilters(3)) & " To : " & ADToBS(ReportFilters(4))
         Else
             Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -373,23 +373,23 @@ Partial Public Class MixReport
 
         ElseIf ReportFilters(0) = "SELECTED" Then
             If ReportFilters(5) = "N" Then
-                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9) "
+                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by igstper ,itemcode "
-                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9) "
+                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by cgstper ,itemcode  "
-                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9) "
+                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by sgstper ,itemcode   order by itemcode , rectype"
             Else
-                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9,3) "
+                tempStr = " select  1 as rectype, itemcode ,(select name from master1 where code =gstsummary.itemcode  ) as itmname, igstper as per1,sum(igstamt) as taxva,sum(taxamt) as taxable  from gstsummary where igstper <>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by igstper ,itemcode "
-                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9,3) "
+                tempStr = tempStr + " union all  select  2 as rectype,itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,cgstper as per1 ,sum(cgstamt),sum(taxamt)  from gstsummary where cgstper <>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + "  group by cgstper ,itemcode  "
-                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (" & GlobalVars.TempSelectedItem & ") and vchtype in (9,3) "
+                tempStr = tempStr + " union all  select   3 as rectype, itemcode,(select name from master1 where code =gstsummary.itemcode  ) as itmname,sgstper as per1 ,sum(sgstamt),sum(taxamt)  from gstsummary where sgstper <>0 and itemcode in (" & AppGlobals.TempSelectedItem & ") and vchtype in (9,3) "
                 tempStr = tempStr & " and dated >= " & Date2StrQ(CDate(ReportFilters(3))) & " and  dated <= " & Date2StrQ(CDate(ReportFilters(4))) & " "
                 tempStr = tempStr + " group by sgstper ,itemcode   order by itemcode , rectype"
             End If
@@ -427,7 +427,7 @@ Partial Public Class MixReport
         rsListData = ExecuteQueryObj.RunSqlQueryReturn(tempStr, 1)
         reportcount = 1
         While rsListData.EOF = False
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 ' On abort, rows already added stay in the list. The row being built for the
                 ' current item is not added.
                 GoTo ReportEnd
@@ -475,7 +475,7 @@ Partial Public Class MixReport
                     End If
                     ' The prefix check follows Comp_UTState, matching the header labels built
                     ' earlier.
-                    If GlobalVars.Comp_UTState = True Then
+                    If AppGlobals.Comp_UTState = True Then
                         If rsListData.Fields("rectype").Value = 3 AndAlso MastList.Columns(tmpcount1).Text = "UTSGST Taxable amt @ " & rsListData.Fields("per1").Value & " %" Then
                             TempArr(tmpcount1) = FormatAmount(rsListData.Fields("taxable").Value, 2)
                             TempArr(tmpcount1 + 1) = FormatAmount(rsListData.Fields("taxva").Value, 2)
@@ -523,10 +523,10 @@ Partial Public Class MixReport
             TempArr(Temp_rowcount) = ""
         Next
 ReportEnd:
-        GlobalVars.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' This method only ever sets reportAbort to True. The row loop above runs past its first
         ' check only when reportAbort is False on entry.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets the hidden progress bar repaint before control returns.
         Application.DoEvents()

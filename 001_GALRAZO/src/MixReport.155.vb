@@ -9,8 +9,8 @@ Partial Public Class MixReport
         Dim reportSerial As Long
 
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -48,7 +48,7 @@ Partial Public Class MixReport
 
 
                 ResetHeaderFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-                If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+                If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
                     Lbl_Header3.Text = "Date From : " & ToAltDate(ReportFilters(1)) & " To : " & ToAltDate(ReportFilters(2))
                 Else
                     Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -77,7 +77,7 @@ Partial Public Class MixReport
                         List(8) = ""
                         List(9) = ""
                         List(10) = ""
-                        If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+                        If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
                             List(0) = ToAltDate(rsOPN.Fields("entrydate").Value)
                         Else
                             List(0) = Format(rsOPN.Fields("entrydate").Value, "dd-MM-yyyy")
@@ -102,7 +102,7 @@ Partial Public Class MixReport
 
                         If Not IsDBNull(rsOPN.Fields("status").Value) Then
                             If rsOPN.Fields("status").Value = -1 Then 'cleared
-                                If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+                                If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
                                     List(6) = ToAltDate(rsOPN.Fields("cleardate").Value)
                                 Else
                                     List(6) = Format(rsOPN.Fields("cleardate").Value, "dd-MM-yyyy")
@@ -183,7 +183,7 @@ Partial Public Class MixReport
                 Dim PrvVchCode As Double = 0, colsp As Integer
                 If rs.RecordCount > 0 Then
                     Do While Not rs.EOF
-                        If GlobalVars.reportAbort Then Exit Do
+                        If AppGlobals.reportAbort Then Exit Do
                         PrgressBar.Value = (reportSerial / rs.RecordCount) * 100
                         reportSerial = reportSerial + 1
                         List(0) = ""
@@ -198,7 +198,7 @@ Partial Public Class MixReport
                         List(9) = ""
                         List(10) = ""
                         If PrvVchCode <> rs.Fields("vchcode").Value Then
-                            If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+                            If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
                                 List(0) = ToAltDate(rs.Fields("dated").Value)
                             Else
                                 List(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -227,7 +227,7 @@ Partial Public Class MixReport
                             If rs.Fields("clrvch").Value = -1 Then
 
                                 If Not IsDBNull(rs.Fields("clrdated").Value) Then
-                                    If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+                                    If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
                                         List(6) = ToAltDate(rs.Fields("clrdated").Value)
                                     Else
                                         List(6) = Format(rs.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -304,7 +304,7 @@ Partial Public Class MixReport
                         If rs.Fields("clrvch").Value = -1 Then
                             If Not IsDBNull(rs.Fields("clrdated").Value) Then
                                 If Not IsDBNull(rs.Fields("clrdated").Value) Then
-                                    If GlobalVars.Comp_CompanyDateType = AltDateTypeName Then
+                                    If AppGlobals.Comp_CompanyDateType = AltDateTypeName Then
                                         List(6) = ToAltDate(rs.Fields("clrdated").Value)
                                     Else
                                         List(6) = Format(rs.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -360,8 +360,8 @@ Partial Public Class MixReport
             End If
         End If
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

@@ -9,8 +9,8 @@ Partial Public Class MixReport
         Dim oDbmaster As GALRAZO.ExecuteQuery = AppGlobals.QueryExecutor
         Dim cCompany As ConfigurationInfo.udtDefaultInfoConfiguration = AppGlobals.DefaultInfoSettings
         If RefreshReport.Checked = True And ReportReload = True Then
-            cFRID.tmpentercnt = True
-            cFRID.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -56,7 +56,7 @@ Partial Public Class MixReport
 
 
             Showrptfooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            If cFRID.Comp_CompanyDateType = CalanderTypeC Then
+            If AppGlobals.Comp_CompanyDateType = CalanderTypeC Then
                 Lbl_Header3.Text = "Date From : " & GetEnglishDate(ReportFilters(1)) & " To : " & GetEnglishDate(ReportFilters(2))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -89,7 +89,7 @@ Partial Public Class MixReport
                     colarr(8) = ""
                     colarr(9) = ""
                     colarr(10) = ""
-                    If cFRID.Comp_CompanyDateType = CalanderTypeC Then
+                    If AppGlobals.Comp_CompanyDateType = CalanderTypeC Then
                         colarr(0) = GetEnglishDate(SrvrRs.Fields("entrydate").Value)
                     Else
                         colarr(0) = Format(SrvrRs.Fields("entrydate").Value, "dd-MM-yyyy")
@@ -118,7 +118,7 @@ Partial Public Class MixReport
 
                     If Not IsDBNull(SrvrRs.Fields("status").Value) Then
                         If SrvrRs.Fields("status").Value = -1 Then
-                            If cFRID.Comp_CompanyDateType = CalanderTypeC Then
+                            If AppGlobals.Comp_CompanyDateType = CalanderTypeC Then
                                 colarr(6) = GetEnglishDate(SrvrRs.Fields("cleardate").Value)
                             Else
                                 colarr(6) = Format(SrvrRs.Fields("cleardate").Value, "dd-MM-yyyy")
@@ -201,7 +201,7 @@ Partial Public Class MixReport
 
                 Do While Not EntrRs.EOF
 
-                    If cFRID.reportAbort = True Then Exit Do
+                    If AppGlobals.reportAbort = True Then Exit Do
                     PrgressBar.Value = (tmpentercnt / EntrRs.RecordCount) * 100
                     tmpentercnt = tmpentercnt + 1
 
@@ -219,7 +219,7 @@ Partial Public Class MixReport
                     If vchcode <> EntrRs.Fields("vchcode").Value Then
 
 
-                        If cFRID.Comp_CompanyDateType = CalanderTypeC Then
+                        If AppGlobals.Comp_CompanyDateType = CalanderTypeC Then
                             colarr(0) = GetEnglishDate(EntrRs.Fields("dated").Value)
                         Else
                             colarr(0) = Format(EntrRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -250,7 +250,7 @@ Partial Public Class MixReport
                         If EntrRs.Fields("clrvch").Value = -1 Then
 
                             If Not IsDBNull(EntrRs.Fields("clrdated").Value) Then
-                                If cFRID.Comp_CompanyDateType = CalanderTypeC Then
+                                If AppGlobals.Comp_CompanyDateType = CalanderTypeC Then
                                     colarr(6) = GetEnglishDate(EntrRs.Fields("clrdated").Value)
                                 Else
                                     colarr(6) = Format(EntrRs.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -333,7 +333,7 @@ Partial Public Class MixReport
                         End If
                         If EntrRs.Fields("clrvch").Value = -1 Then
                             If Not IsDBNull(EntrRs.Fields("clrdated").Value) Then
-                                If cFRID.Comp_CompanyDateType = CalanderTypeC Then
+                                If AppGlobals.Comp_CompanyDateType = CalanderTypeC Then
                                     colarr(6) = GetEnglishDate(EntrRs.Fields("clrdated").Value)
                                 Else
                                     colarr(6) = Format(EntrRs.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -386,8 +386,8 @@ Partial Public Class MixReport
             End If
         End If
 
-        cFRID.tmpentercnt = True
-        cFRID.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

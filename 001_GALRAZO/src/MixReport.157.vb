@@ -16,8 +16,8 @@ Partial Public Class MixReport
         ' When Refresh is ticked and a report is already loaded, this call only stops the running
         ' report and does not rebuild the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True 'To Skip the Action Process
-            GlobalVar.reportAbort = True 'To Abort the Running Report Or stop Processing Process
+            AppGlobals.tmpentercnt = True 'To Skip the Action Process
+            AppGlobals.reportAbort = True 'To Abort the Running Report Or stop Processing Process
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -44,7 +44,7 @@ Partial Public Class MixReport
 
             Range_Selection("GroupClsstk1", MastList)
             Lbl_Header4.Text = "Group : - " & ReportFilters(1)
-            If GlobalVar.Comp_CompanyDateType = dbtype Then
+            If AppGlobals.Comp_CompanyDateType = dbtype Then
                 Lbl_Header5.Text = "Report Date As On : " & FormatCompanyDate(ReportFilters(0))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format$(CDate(ReportFilters(0)), "dd-MM-yyyy")
@@ -68,7 +68,7 @@ Partial Public Class MixReport
             Do While Not Master1Rs.EOF
                 ' Abort is tested only once per top-level row; the group and item loops below run
                 ' to completion once started.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -255,8 +255,8 @@ Partial Public Class MixReport
         End If
         ' Every path ends here: the flags stay set and the progress bar is hidden, whether the
         ' report completed, was aborted or was only cancelled.
-        GlobalVar.tmpentercnt = True 'To Skip the Action Process
-        GlobalVar.reportAbort = True 'To Abort the Running Report Or stop Processing Process
+        AppGlobals.tmpentercnt = True 'To Skip the Action Process
+        AppGlobals.reportAbort = True 'To Abort the Running Report Or stop Processing Process
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -22,8 +22,8 @@ Partial Public Class MixReport
         CCode = -1
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -45,7 +45,7 @@ Partial Public Class MixReport
             MastList.Columns.Add("Cost Amt.", 150, HorizontalAlignment.Right)
             MastList.Columns.Add("Profit/Loss", 150, HorizontalAlignment.Right)
 
-            If GlobalVars.Comp_CompanyDateType = DateTypeLocal Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                 Lbl_Header2.Text = "Date From : " & dsql(ReportFilters.Item(5)) & " To : " & dsql(ReportFilters.Item(6))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -71,8 +71,8 @@ Partial Public Class MixReport
                     StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where  ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oqty"
                     StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oamt"
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ") ) as oqty"
-                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ") ) as oamt"
+                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ") ) as oqty"
+                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ") ) as oamt"
                 Else
                     StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2 ) as oqty"
                     StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2 ) as oamt"
@@ -87,8 +87,8 @@ Partial Public Class MixReport
                     StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where  ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oqty"
                     StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1))   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & funcMasterGroupSet(ReportFilters.Item(1)) & "-1)) ) as oamt"
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ") ) as oqty"
-                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & GlobalVars.TempSelectedMC & ") ) as oamt"
+                    StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ") ) as oqty"
+                    StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")   and ip.vchcode=tran2.vchcode) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ") ) as oamt"
                 Else
                     StrSql = StrSql & " (select sum(v145) from tran2 as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as qty,(select sum(v145) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as sqty,(select sum(v1) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2 ) as oqty"
                     StrSql = StrSql & " ,(select sum(v151) from tran2 as ip where ip.vchtype in(9) and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as samt,(select sum(v151) from tran2 as ip where ip.vchtype=2 and ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2  and ip.vchcode=tran2.vchcode ) as pamt,(select sum(v4) from masteropnitem as ip where ip.mastercode1=tran2.mastercode1 and ip.mastercode2=tran2.mastercode2 ) as oamt"
@@ -112,7 +112,7 @@ Partial Public Class MixReport
                 StrSql = StrSql & " and mastercode2 in (select code from master1 where " & _
                                   " mastertype=11  and (name='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters.Item(2)), "'", "''") & "') )"
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                StrSql = StrSql & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ")"
+                StrSql = StrSql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
             End If
             StrSql = StrSql & " group by mastercode1,mastercode2,vchno,dated,vchcode,vchtype,seriescode ) as v order by Iname,dated,vchno,vchcode,vchtype,mastercode1,mastercode2,seriescode"
             Dim RS As ADODB.Recordset
@@ -127,7 +127,7 @@ Partial Public Class MixReport
             Totamt = 0
             Costamt = 0
             While Not RS.EOF
-                If GlobalVars.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 PrgressBar.Value = (count1 / RS.RecordCount) * 100
                 count1 = count1 + 1
                 Throw_Values(0) = ""
@@ -193,7 +193,7 @@ Partial Public Class MixReport
                     Retamt = RS.Fields("pamt").Value
                 End If
                 Result = Totamt - Costamt
-                If GlobalVars.Comp_CompanyDateType = DateTypeLocal Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                     Throw_Values(j) = dsql(RS.Fields("dated").Value)
                 Else
                     Throw_Values(j) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
@@ -253,8 +253,8 @@ Partial Public Class MixReport
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ArrangereportData("ProfitabilityBillWise", MastList)
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -52,8 +52,8 @@ Partial Public Class MixReport
         Dim rst As ADODB.Recordset
         Dim ClliengVal, RateVal, AmtVal, OpeningVal, OpeningRate, OpeningAmt, alternateqty As Double
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -134,7 +134,7 @@ Partial Public Class MixReport
                 ' The header uses the company date format when it matches DbDatePattern, and
                 ' dd-MM-yyyy otherwise, the same rule as the row dates.
                 If ReportFilters(2) = "Date-Wise" Then
-                    If GlobalVars.Comp_CompanyDateType = DbDatePattern Then
+                    If AppGlobals.Comp_CompanyDateType = DbDatePattern Then
                         Lbl_Header2.Text = "Date From : " & FormatCompanyDate(ReportFilters(4)) & " To : " & FormatCompanyDate(ReportFilters(6))
                     Else
                         Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -312,7 +312,7 @@ Partial Public Class MixReport
                     Do While rst.EOF = False
                         ' ReportEnd leaves reportAbort True. The caller must clear it before each
                         ' run, or the first row stops the loop.
-                        If GlobalVars.reportAbort Then GoTo ReportEnd
+                        If AppGlobals.reportAbort Then GoTo ReportEnd
                         ' bki starts at 1, so the bar reaches 100 on the last row. For example,
                         ' with 3 rows the values are 33, 67 and 100 after conversion to Integer.
                         PrgressBar.Value = bki / rst.RecordCount * 100
@@ -349,7 +349,7 @@ Partial Public Class MixReport
                             alternateqty = 0
                         End If
                         Reportitemcode = rst.Fields("itemcode").Value
-                        If GlobalVars.Comp_CompanyDateType = DbDatePattern Then
+                        If AppGlobals.Comp_CompanyDateType = DbDatePattern Then
                             ItemDetails(ColCnt) = FormatCompanyDate(rst.Fields("dated").Value)
                         Else
                             ItemDetails(ColCnt) = Format(rst.Fields("dated").Value, "dd-MM-yyyy")
@@ -497,7 +497,7 @@ Partial Public Class MixReport
             MastList.GridLines = True
             MastList.FullRowSelect = True
             If ReportFilters(2) = "Date-Wise" Then
-                If GlobalVars.Comp_CompanyDateType = DbDatePattern Then
+                If AppGlobals.Comp_CompanyDateType = DbDatePattern Then
                     Lbl_Header2.Text = "Date From : " & FormatCompanyDate(ReportFilters(4)) & " To : " & FormatCompanyDate(ReportFilters(6))
                 Else
                     Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -649,7 +649,7 @@ Partial Public Class MixReport
                 Do While rst.EOF = False
                     ' Exit Do falls through to ReportEnd, which gives the same cleanup as the GoTo
                     ' in the parameter branch.
-                    If GlobalVars.reportAbort Then Exit Do
+                    If AppGlobals.reportAbort Then Exit Do
                     PrgressBar.Value = bki / rst.RecordCount * 100
                     bki = bki + 1
                     ItemDetails(0) = ""
@@ -679,7 +679,7 @@ Partial Public Class MixReport
                         alternateqty = 0
                     End If
                     Reportitemcode = rst.Fields("itemcode").Value
-                    If GlobalVars.Comp_CompanyDateType = DbDatePattern Then
+                    If AppGlobals.Comp_CompanyDateType = DbDatePattern Then
                         ItemDetails(ColCnt) = FormatCompanyDate(rst.Fields("dated").Value)
                     Else
                         ItemDetails(ColCnt) = Format(rst.Fields("dated").Value, "dd-MM-yyyy")
@@ -758,8 +758,8 @@ Partial Public Class MixReport
             End If
         End If
 ReportEnd:
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

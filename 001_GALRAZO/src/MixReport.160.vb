@@ -39,8 +39,8 @@ Partial Public Class MixReport
         Dim tmpMC As String = ""
 
         If RefreshReport.Checked And ReportReload = True Then  'If Reloads Now
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -187,10 +187,10 @@ Partial Public Class MixReport
                 TempQryStr = TempQryStr & " ,(select v4 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & tmpMC & ")) as openingAmt"
 
             ElseIf ReportFilters(3) = "SELECTED" Then
-                TempQryStr = TempQryStr & " ,(select v1 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as mopeningStock"
-                TempQryStr = TempQryStr & " ,(select v2 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as aopeningStock"
-                TempQryStr = TempQryStr & " ,(select v3 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as sopeningStock"
-                TempQryStr = TempQryStr & " ,(select v4 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & GlobalVars.TempSelectedMC & ")) as openingAmt"
+                TempQryStr = TempQryStr & " ,(select v1 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mopeningStock"
+                TempQryStr = TempQryStr & " ,(select v2 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as aopeningStock"
+                TempQryStr = TempQryStr & " ,(select v3 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sopeningStock"
+                TempQryStr = TempQryStr & " ,(select v4 from masteropnitem where mastercode1=master1.code and mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as openingAmt"
             End If
             TempQryStr = TempQryStr & " from master1  "
             TempQryStr = TempQryStr & " where mastertype=6 and b18=-1 "
@@ -200,7 +200,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "GROUP" Then
                 TempQryStr = TempQryStr & " and parentgrp in (" & GetItemGroupCodes(ReportFilters(1)) & "-1)"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                TempQryStr = TempQryStr & " and code in (" & GlobalVars.TempSelectedItem & ")"
+                TempQryStr = TempQryStr & " and code in (" & AppGlobals.TempSelectedItem & ")"
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 TempQryStr = TempQryStr & " and code in (select mastercode from mastercategory where catecode = " & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
@@ -213,7 +213,7 @@ Partial Public Class MixReport
             Counter = 1
             RepText = ""
             Call Reportheading(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            If GlobalVars.Comp_CompanyDateType = DefCompDatesymbol Then
+            If AppGlobals.Comp_CompanyDateType = DefCompDatesymbol Then
                 Lbl_Header2.Text = "Date From : " & DefaultDateFormat(CDate(ReportFilters(6))) & " To : " & DefaultDateFormat(CDate(ReportFilters(7)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -249,7 +249,7 @@ Partial Public Class MixReport
 
             If AllItmRS.RecordCount > 0 Then
                 Do While AllItmRS.EOF = False
-                    If GlobalVars.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         Exit Do
                     End If
                     PrgressBar.Value = Counter / AllItmRS.RecordCount * 100
@@ -351,7 +351,7 @@ Partial Public Class MixReport
                         ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & tmpMC & ") "
                     End If
                     If ReportFilters(3) = "SELECTED" Then
-                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     End If
 
                     ourQryStr = ourQryStr & " union all "
@@ -372,7 +372,7 @@ Partial Public Class MixReport
                         ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & tmpMC & ") "
                     End If
                     If ReportFilters(3) = "SELECTED" Then
-                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     End If
 
                     ourQryStr = ourQryStr & " union all "
@@ -393,7 +393,7 @@ Partial Public Class MixReport
                         ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & tmpMC & ") "
                     End If
                     If ReportFilters(3) = "SELECTED" Then
-                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     End If
 
                     ourQryStr = ourQryStr & " union all "
@@ -414,7 +414,7 @@ Partial Public Class MixReport
                         ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & tmpMC & ") "
                     End If
                     If ReportFilters(3) = "SELECTED" Then
-                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                        ourQryStr = ourQryStr & " and mastercode1=" & AllItmRS.Fields("Code").Value & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     End If
 
 
@@ -437,7 +437,7 @@ Partial Public Class MixReport
                             ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & tmpMC & ") "
                         End If
                         If ReportFilters(3) = "SELECTED" Then
-                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & AppGlobals.TempSelectedMC & ") "
                         End If
 
                         ourQryStr = ourQryStr & " union all "
@@ -456,7 +456,7 @@ Partial Public Class MixReport
                             ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & tmpMC & ") "
                         End If
                         If ReportFilters(3) = "SELECTED" Then
-                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & AppGlobals.TempSelectedMC & ") "
                         End If
 
                         ourQryStr = ourQryStr & " union all "
@@ -476,7 +476,7 @@ Partial Public Class MixReport
                             ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & tmpMC & ") "
                         End If
                         If ReportFilters(3) = "SELECTED" Then
-                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & AppGlobals.TempSelectedMC & ") "
                         End If
 
                         ourQryStr = ourQryStr & " union all "
@@ -497,7 +497,7 @@ Partial Public Class MixReport
                             ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & tmpMC & ") "
                         End If
                         If ReportFilters(3) = "SELECTED" Then
-                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & GlobalVars.TempSelectedMC & ") "
+                            ourQryStr = ourQryStr & " and ItemCode=" & AllItmRS.Fields("Code").Value & "  and mccode in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                     End If
                     ourQryStr = ourQryStr & ") as v  group by mastercode1  order by mastercode1"
@@ -617,7 +617,7 @@ Partial Public Class MixReport
                         ElseIf ReportFilters(3) = "GROUP" Then
                             sMC = sMC & " and parentgrp in (" & tmpMC & "-1) "
                         ElseIf ReportFilters(3) = "SELECTED" Then
-                            sMC = sMC & " and code in (" & GlobalVars.TempSelectedMC & ") "
+                            sMC = sMC & " and code in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         Dim rsMC As ADODB.Recordset
                         rsMC = New ADODB.Recordset
@@ -1056,8 +1056,8 @@ Partial Public Class MixReport
                 Loop
             End If
         End If
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

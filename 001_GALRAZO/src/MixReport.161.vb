@@ -113,8 +113,8 @@ Partial Public Class MixReport
         ' return sets the same two globals and hides the bar, just as the normal end of the method
         ' does.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -216,12 +216,12 @@ Partial Public Class MixReport
             ' refno@@@@@symbol@@@@@refcode. A real key always contains "@@@@@", so this starting
             ' value can never match one. The first reference therefore always prints in full.
             DateFrom = "99999999999.99"
-            If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+            If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                 Lbl_Header5.Text = "Report Date As On : " & ConvertDisplayDate(ReportFilters(9))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
             End If
-            If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+            If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                 Lbl_Header4.Text = "Date From : " & ConvertDisplayDate(ReportFilters(7)) & " To : " & ConvertDisplayDate(ReportFilters(8))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -398,7 +398,7 @@ Partial Public Class MixReport
                         If Not DateFrom = rstBillsReceivableDetails.Fields("refno").Value & "@@@@@" & MulCurrSymbol & "@@@@@" & rstBillsReceivableDetails.Fields("refcode").Value Then
                             TmpInsert(0) = rstBillsReceivableDetails.Fields("refno").Value
                             TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                            If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                            If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                 TmpInsert(2) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                             Else
                                 TmpInsert(2) = Format(rstBillsReceivableDetails.Fields("dated").Value, "dd-MM-yyyy")
@@ -614,7 +614,7 @@ Partial Public Class MixReport
 
                                 TmpInsert(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                 dayansajmt = dayansajmt + 1
-                                If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     TmpInsert(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                                 Else
                                     TmpInsert(dayansajmt) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -657,7 +657,7 @@ Partial Public Class MixReport
                         If Not DateFrom = rstBillsReceivableDetails.Fields("refno").Value & "@@@@@" & MulCurrSymbol & "@@@@@" & rstBillsReceivableDetails.Fields("refcode").Value Then
                             TmpInsert(0) = rstBillsReceivableDetails.Fields("refno").Value
                             TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                            If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                            If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                 TmpInsert(2) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                             Else
                                 TmpInsert(2) = Format(rstBillsReceivableDetails.Fields("dated").Value, "dd-MM-yyyy")
@@ -841,7 +841,7 @@ Partial Public Class MixReport
 
                                 TmpInsert(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                 dayansajmt = dayansajmt + 1
-                                If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     TmpInsert(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                                 Else
                                     TmpInsert(dayansajmt) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -1044,7 +1044,7 @@ Partial Public Class MixReport
                     If DueDays >= ReportFilters(11) Then
                         TmpInsert(0) = rstBillsReceivableDetails.Fields("refno").Value
                         TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                        If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                        If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                             TmpInsert(2) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                         Else
                             TmpInsert(2) = Format(rstBillsReceivableDetails.Fields("dated").Value, "dd-MM-yyyy")
@@ -1335,7 +1335,7 @@ Partial Public Class MixReport
                     If Not tmpsalesman1 = 0 Then
                         TmpInsert(0) = Trim(rstAdjTran2.Fields("vchno").Value)
                         TmpInsert(1) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
-                        If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                        If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                             TmpInsert(2) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                         Else
                             TmpInsert(2) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -1436,12 +1436,12 @@ Partial Public Class MixReport
             ' every account prints in full.
             DateFrom = "99999999999.99"
             ClosingBalAmt = 0
-            If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+            If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                 Lbl_Header5.Text = "Report Date As On : " & ConvertDisplayDate(ReportFilters(9))
             Else
                 Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
             End If
-            If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+            If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                 Lbl_Header4.Text = "Date From : " & ConvertDisplayDate(ReportFilters(7)) & " To : " & ConvertDisplayDate(ReportFilters(8))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -1472,9 +1472,9 @@ Partial Public Class MixReport
                 ' list must therefore be empty or end with a comma for the IN clause to parse.
                 rststr = rststr & " where mastercode in (select code from master1 where mastertype=2 and parentgrp in (" & getstringautofill(ReportFilters(1), False) & "-1)) "
             ElseIf ReportFilters(0) = "SELECTED" Then
-                ' GlobalVar.TempSelectedAccount is placed inside IN (...) as it stands, so it must
+                ' AppGlobals.TempSelectedAccount is placed inside IN (...) as it stands, so it must
                 ' hold at least one account code, separated by commas.
-                rststr = rststr & " where mastercode in (" & GlobalVar.TempSelectedAccount & ") "
+                rststr = rststr & " where mastercode in (" & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 ' Accounts are taken from mastercategory for the category named in
                 ' ReportFilters(2).
@@ -1627,7 +1627,7 @@ Partial Public Class MixReport
                                     CenterStr(0) = rstres.Fields("pname").Value
                                     CenterStr(1) = rstBillsReceivableDetails.Fields("refno").Value
                                     CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                                    If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                    If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                         CenterStr(3) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                                     Else
                                         CenterStr(3) = Format(rstBillsReceivableDetails.Fields("dated").Value, "dd-MM-yyyy")
@@ -1833,7 +1833,7 @@ Partial Public Class MixReport
 
                                         CenterStr(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                         dayansajmt = dayansajmt + 1
-                                        If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                        If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                             CenterStr(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                                         Else
                                             CenterStr(dayansajmt) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -1872,7 +1872,7 @@ Partial Public Class MixReport
                                     CenterStr(0) = rstres.Fields("pname").Value
                                     CenterStr(1) = rstBillsReceivableDetails.Fields("refno").Value
                                     CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                                    If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                    If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                         CenterStr(3) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                                     Else
                                         CenterStr(3) = Format(rstBillsReceivableDetails.Fields("dated").Value, "dd-MM-yyyy")
@@ -2064,7 +2064,7 @@ Partial Public Class MixReport
 
                                         CenterStr(dayansajmt) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
                                         dayansajmt = dayansajmt + 1
-                                        If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                        If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                             CenterStr(dayansajmt) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                                         Else
                                             CenterStr(dayansajmt) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -2255,7 +2255,7 @@ Partial Public Class MixReport
                                 ' lines show the account name.
                                 CenterStr(1) = rstBillsReceivableDetails.Fields("refno").Value
                                 CenterStr(2) = MasterSvc.Vchtype2ShortName(rstBillsReceivableDetails.Fields("vchtype").Value)
-                                If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     CenterStr(3) = ConvertDisplayDate(rstBillsReceivableDetails.Fields("dated").Value)
                                 Else
                                     CenterStr(3) = Format(rstBillsReceivableDetails.Fields("dated").Value, "dd-MM-yyyy")
@@ -2530,7 +2530,7 @@ Partial Public Class MixReport
                                 CenterStr(0) = ""
                                 CenterStr(1) = Trim(rstAdjTran2.Fields("vchno").Value)
                                 CenterStr(2) = MasterSvc.Vchtype2ShortName(rstAdjTran2.Fields("vchtype").Value)
-                                If GlobalVar.Comp_CompanyDateType = ConvertDateType Then
+                                If AppGlobals.Comp_CompanyDateType = ConvertDateType Then
                                     CenterStr(3) = ConvertDisplayDate(rstAdjTran2.Fields("dated").Value)
                                 Else
                                     CenterStr(3) = Format(rstAdjTran2.Fields("dated").Value, "dd-MM-yyyy")
@@ -2561,8 +2561,8 @@ Partial Public Class MixReport
 
         ' These closing steps match the early return at the top. DoEvents lets the form repaint
         ' with the progress bar hidden before control returns.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

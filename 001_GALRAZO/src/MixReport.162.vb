@@ -39,8 +39,8 @@ Partial Public Class MixReport
         ' Otherwise the report is built, and ReportReload, passed ByRef, is set so the caller's
         ' next call takes the abort path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gAppVar.tmpentercnt = True
-            gAppVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets pending window messages run so the hidden bar repaints.
             Application.DoEvents()
@@ -179,7 +179,7 @@ Partial Public Class MixReport
 
 
         Lbl_Header2.Text = "Unit : " & ReportFilters(9) & ""
-        If gAppVar.Comp_CompanyDateType = ApplicationDateTypeEnglish Then
+        If AppGlobals.Comp_CompanyDateType = ApplicationDateTypeEnglish Then
 
             ' The English date type goes through Format_Date; otherwise both dates are shown as
             ' dd-MM-yyyy.
@@ -418,7 +418,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is placed into the query as it is and has to be a non-empty,
             ' comma-separated list of item codes.
-            FilterQRY = FilterQRY & " and  itemcode in ( " & gAppVar.TempSelectedItem & ") "
+            FilterQRY = FilterQRY & " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
 
         ElseIf ReportFilters(0) = "CATEGORY" Then
             FilterQRY = FilterQRY & " and  itemcode in(select mastercode from mastercategory where catecode in (" & G_Master_Service.MasterName2Code(ReportFilters(2), 121) & "))"
@@ -455,7 +455,7 @@ Partial Public Class MixReport
         AddData = False
         Do While rsMain.EOF = False
 
-            If gAppVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Do
             End If
             ' Itr starts at 1, so the first row already reports 1/RecordCount; with 4 rows the bar
@@ -1233,8 +1233,8 @@ Partial Public Class MixReport
 
         ' The normal end and the abort path leave the same state: tmpentercnt and reportAbort True
         ' and the progress bar hidden.
-        gAppVar.tmpentercnt = True
-        gAppVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -12,8 +12,8 @@ Partial Public Class MixReport
         ' With Refresh Report ticked, any call after the first that set ReportReload only hides
         ' the progress bar and raises the abort flags, leaving the current list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint so the hidden progress bar disappears before returning.
             Application.DoEvents()
@@ -84,7 +84,7 @@ Partial Public Class MixReport
         flg_lastrecord = False
 
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
-        If GlobalVars.Comp_CompanyDateType = CONS_englishDate Then
+        If AppGlobals.Comp_CompanyDateType = CONS_englishDate Then
             Lbl_Header3.Text = "Date From : " & BetDateToFyYear(ReportFilters(1)) & " To : " & BetDateToFyYear(ReportFilters(2))
         Else
             Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -132,7 +132,7 @@ Partial Public Class MixReport
 
             Do While rsEntry1.EOF = False
 
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -417,8 +417,8 @@ Partial Public Class MixReport
         End If
 
         ' Normal completion leaves the same flag state as the early exit at the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -4,8 +4,8 @@ Partial Public Class MixReport
         ' When refresh is checked and this is a reload, the report is not rebuilt. The method only
         ' sets the end-of-report state and leaves.
         If RefreshReport.Checked And ReportReload Then
-            AppGlobal.tmpentercnt = True
-            AppGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -62,7 +62,7 @@ Partial Public Class MixReport
 
         ' The header date format depends on the company date type. The query dates always go
         ' through RetDateQryFrManat.
-        If AppGlobal.Comp_CompanyDateType = compFinYear Then
+        If AppGlobals.Comp_CompanyDateType = compFinYear Then
             Lbl_Header2.Text = "Date From : " & GetTranDBDate(CDate(ReportFilters.Item(0))) & " To : " & GetTranDBDate(CDate(ReportFilters.Item(1)))
         Else
             Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -94,7 +94,7 @@ Partial Public Class MixReport
         Do While Not rsTrain.EOF
             ' The abort flag is checked once per item. Rows already added stay in the list when
             ' the loop stops.
-            If AppGlobal.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Do
             End If
             ' The row counter starts at 1, so the bar reaches 100 on the last item.
@@ -293,8 +293,8 @@ Partial Public Class MixReport
         Loop
 
         ' This is the same end state as the early exit at the top.
-        AppGlobal.tmpentercnt = True
-        AppGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -49,8 +49,8 @@ Partial Public Class MixReport
         ' instead of rebuilding it. The Else branch sets ReportReload, so the next such call takes
         ' this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -240,7 +240,7 @@ Partial Public Class MixReport
             ReDim Values(TotalColoumns)
 
             ' The header shows only the from date, ReportFilters(6).
-            If GlobalVar.Comp_CompanyDateType = EnglishDateText Then
+            If AppGlobals.Comp_CompanyDateType = EnglishDateText Then
                 Lbl_Header2.Text = "Report Date As On : " & GetEnglishDate(ReportFilters.Item(6))
             Else
                 Lbl_Header2.Text = "Report Date As On : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -291,7 +291,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem is inserted as a raw IN list, so it must be a non-empty,
                 ' comma-separated list of codes.
-                SubQueryOne = SubQueryOne & " and itemcode in ( " & GlobalVar.TempSelectedItem & ") "
+                SubQueryOne = SubQueryOne & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SubQueryOne = SubQueryOne & " and itemcode in(select mastercode from mastercategory where catecode in (" _
                 & MasterSrv.MasterName2Code(ReportFilters(2), 121, 0) & "))"
@@ -313,8 +313,8 @@ Partial Public Class MixReport
 
                 SubQueryThree = " and McCode = " & MasterSrv.MasterName2Code(ReportFilters(5), 11, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SubQueryOne = SubQueryOne & " and  mastercode1 in (" & GlobalVar.TempSelectedMC & ")"
-                SubQueryThree = "and  McCode in (" & GlobalVar.TempSelectedMC & ")"
+                SubQueryOne = SubQueryOne & " and  mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
+                SubQueryThree = "and  McCode in (" & AppGlobals.TempSelectedMC & ")"
             End If
             ' Closes the IN subquery. Rows follow vchno, then date.
             SubQueryOne = SubQueryOne & " ) order by vchno,dated"
@@ -341,7 +341,7 @@ Partial Public Class MixReport
             While Not Qrs.EOF
                 ' Checked once per voucher, so rows already added stay in the list when the build
                 ' stops.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -464,7 +464,7 @@ Partial Public Class MixReport
 
 
                             If Pajy <> 0 Then
-                                If GlobalVar.Comp_CompanyDateType = EnglishDateText Then
+                                If AppGlobals.Comp_CompanyDateType = EnglishDateText Then
                                     Values(tmpcode1) = GetEnglishDate(CDate(Qrs.Fields("dated").Value))
                                 Else
                                     Values(tmpcode1) = Format((Qrs.Fields("dated").Value), "dd-MM-yyyy")
@@ -635,9 +635,9 @@ Partial Public Class MixReport
         ' Runs after both branches, so reportAbort is left True after a normal finish too. This
         ' method never clears it, so it must be False again before the next build reaches the
         ' voucher loop, or that loop exits at the first voucher.
-        GlobalVar.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
 
-        GlobalVar.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

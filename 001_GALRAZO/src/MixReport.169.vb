@@ -56,8 +56,8 @@ Partial Public Class MixReport
         Dim GrIdParentCode As ADODB.Recordset
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -72,7 +72,7 @@ Partial Public Class MixReport
 
             Call Support_Heading_Footer(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            If GlobalObj.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
+            If AppGlobals.InventorySettings.udtInvJobworkOutDet.EnableJobWorkOut_JobTranfQty = True Then
                 JWOutQty_Filter = "vchtype not in(12,13,26,27,30,31,32,36)"
             Else
                 JWOutQty_Filter = "vchtype not in(12,13,26,27,30,31,32,39,36)"
@@ -83,10 +83,10 @@ Partial Public Class MixReport
             ParGrpCode = -1
             If ReportFilters(0) = "ONE" Then
                 'Selected Item  (Store Iteman Name only)
-                ParGrpCode = GlobalObj.MasterSrv.MasterCode2ParGrpCode(GlobalObj.MasterSrv.MasterName2Code(ReportFilters(2), MasterType.ItemName, 0))
+                ParGrpCode = AppGlobals.MasterSrv.MasterCode2ParGrpCode(AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), eMasterType.ItemName, 0))
             ElseIf ReportFilters(0) = "GROUP" Then
                 'Selected Item Group(store. Item Group Name only)
-                ParGrpCode = GlobalObj.MasterSrv.MasterName2Code(ReportFilters(1), MasterType.ItemGrp, 0)
+                ParGrpCode = AppGlobals.MasterSrv.MasterName2Code(ReportFilters(1), eMasterType.ItemGrp, 0)
             End If
 
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
@@ -96,14 +96,14 @@ Partial Public Class MixReport
             ' Code -1 stands for no single item group and is passed on as it is. A group whose
             ' ParameterConfigType is 0 falls back to -1, so its columns are built the same way as
             ' for ALL.
-            ParGrpConfig = GlobalObj.MasterSettings.LoadItemGrpMaster(ParGrpCode)
+            ParGrpConfig = AppGlobals.MasterSettings.LoadItemGrpMaster(ParGrpCode)
             If ParGrpConfig.ParameterConfigType = 0 Then
                 ParGrpCode = -1
             End If
 
             ' SrNo of this configuration chooses the header layout below. The row filling further
             ' down keys on the same SrNo, so both places must agree on column order.
-            udtCurConfigParaCode = GlobalObj.ParaConfig.LoadConfigParameter(ParGrpCode)
+            udtCurConfigParaCode = AppGlobals.ParaConfig.LoadConfigParameter(ParGrpCode)
 
             MastList.Columns.Add("Date", 330, HorizontalAlignment.Left)
             MastList.Columns.Add("W/O No", 330, HorizontalAlignment.Left)
@@ -117,14 +117,14 @@ Partial Public Class MixReport
             If udtCurConfigParaCode.SrNo = 1 Then
                 StrReportRecord1 = ""
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 ' No order by here, so the para1 columns follow whatever order the database
                 ' returns. Only the SrNo 3 layout writes quantities into these value columns; for
                 ' other layouts they stay blank and the row gets only the total.
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
 
@@ -135,11 +135,11 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails  order by para1"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
 
@@ -148,11 +148,11 @@ Partial Public Class MixReport
 
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1, 100, HorizontalAlignment.Left)
                 SQLQueryParaGrp = "select distinct para2 from itemparameterdetails  order by para2"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 3 Then
@@ -167,11 +167,11 @@ Partial Public Class MixReport
                 Else
                     SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3 "
                 End If
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
 
-                    If Len(GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
+                    If Len(AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
                         NoOfPara1 = NoOfPara1 + 1
                         MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & SQLQueryParaGrpRs.Fields("para3").Value & ")", 100, HorizontalAlignment.Right)
                     End If
@@ -189,12 +189,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails order by para1"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 4 Then
@@ -205,12 +205,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para2 from itemparameterdetails order by para2"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 4 Then
@@ -221,12 +221,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 4 Then
@@ -237,12 +237,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para4 from itemparameterdetails order by para4"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -255,12 +255,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para1 from itemparameterdetails order by para1"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption1 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para1").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -272,12 +272,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para2 from itemparameterdetails order by para2"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption2 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para2").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -289,12 +289,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption3 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -306,12 +306,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para4 from itemparameterdetails order by para4"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para4").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
             ElseIf udtCurConfigParaCode.SrNo = 5 Then
@@ -323,12 +323,12 @@ Partial Public Class MixReport
                 MastList.Columns.Add(udtCurConfigParaCode.ParaCaption4, 100, HorizontalAlignment.Left)
 
                 SQLQueryParaGrp = "select distinct para5 from itemparameterdetails order by para5"
-                SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
 
 
                 Do While (SQLQueryParaGrpRs.EOF = False)
                     NoOfPara1 = NoOfPara1 + 1
-                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5 & "(" & GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para5").Value) & ")", 100, HorizontalAlignment.Right)
+                    MastList.Columns.Add(udtCurConfigParaCode.ParaCaption5 & "(" & AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para5").Value) & ")", 100, HorizontalAlignment.Right)
                     SQLQueryParaGrpRs.MoveNext()
                 Loop
 
@@ -345,7 +345,7 @@ Partial Public Class MixReport
 
             ' ReportFilters(6) is the start of the date range and ReportFilters(7) is its end.
             ' Only the start date appears in the header.
-            If GlobalVar.Comp_CompanyDateType = CustomDateType Then
+            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                 Lbl_Header2.Text = "Report Date As On : " & FormatCustomDate(ReportFilters(6))
             Else
                 Lbl_Header2.Text = "Report Date As On : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -401,13 +401,13 @@ Partial Public Class MixReport
                 ' be empty or end with a comma: "" gives in (-1), and "5," gives in (5,-1).
                 SQlqueryJournalCut = SQlqueryJournalCut & " and  itemcode in (select code from master1 where parentgrp in (" & GetPRMID(ReportFilters(1)) & "-1))"
             ElseIf ReportFilters(0) = "ONE" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode = " & GlobalObj.MasterSrv.MasterName2Code(ReportFilters(2), MasterType.ItemName, 0) & ""
+                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), eMasterType.ItemName, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem must be a non-empty comma-separated list of item codes, or the
                 ' IN clause is empty.
-                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in ( " & GlobalVar.TempSelectedItem & ") "
+                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in(select mastercode from mastercategory where catecode in (" & GlobalObj.MasterSrv.MasterName2Code(ReportFilters(2), MasterType.ItemCate, 0) & "))"
+                SQlqueryJournalCut = SQlqueryJournalCut & " and itemcode in(select mastercode from mastercategory where catecode in (" & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), eMasterType.ItemCate, 0) & "))"
             End If
 
             If ReportFilters(3) = "ALL" Then
@@ -419,9 +419,9 @@ Partial Public Class MixReport
                         " and Mccode in (select code from master1 where mastertype=11 " & _
                         "and parentgrp in (" & GetMcID(ReportFilters(4)) & "-1))"
             ElseIf ReportFilters(3) = "ONE" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and Mccode = " & GlobalObj.MasterSrv.MasterName2Code(ReportFilters(5), MasterType.MachineName, 0) & ""
+                SQlqueryJournalCut = SQlqueryJournalCut & " and Mccode = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(5), eMasterType.MachineName, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SQlqueryJournalCut = SQlqueryJournalCut & " and  Mccode in (" & GlobalVar.TempSelectedMC & ")"
+                SQlqueryJournalCut = SQlqueryJournalCut & " and  Mccode in (" & AppGlobals.TempSelectedMC & ")"
             End If
             SQlqueryJournalCut = SQlqueryJournalCut & "  ) order by vchno,dated"
 
@@ -433,7 +433,7 @@ Partial Public Class MixReport
             JournalCutRs = New ADODB.Recordset
             TempRsJournalCut = New ADODB.Recordset
 
-            RsJournalCut = GlobalObj.QueryExec.RunSqlQueryReturn(SQlqueryJournalCut, 1)
+            RsJournalCut = AppGlobals.QueryExec.RunSqlQueryReturn(SQlqueryJournalCut, 1)
             CutCommonParaNo = -1
             ProcessParaador = 0
             ind = 1
@@ -447,7 +447,7 @@ Partial Public Class MixReport
                 ' The loop exits on its first record unless the caller has set reportAbort to
                 ' False before calling, because this method sets it to True at the end of every
                 ' run.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' ind starts at 1, so the bar reaches 100 on the last voucher. For example, record
@@ -459,7 +459,7 @@ Partial Public Class MixReport
                 ' Lists the distinct items on this voucher, so each voucher's rows come out in
                 ' item name order.
                 ItemProcessCode = "select * from master1 where code in (select distinct itemcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & ") order by name  "
-                VchItemRefJournalCutRs = GlobalObj.QueryExec.RunSqlQueryReturn(ItemProcessCode, 1)
+                VchItemRefJournalCutRs = AppGlobals.QueryExec.RunSqlQueryReturn(ItemProcessCode, 1)
 
                 Do While (VchItemRefJournalCutRs.EOF = False)
                     Dim jj As Integer
@@ -476,7 +476,7 @@ Partial Public Class MixReport
                     ' provided a cutting record is found for it.
                     SQLQeryJournalLp = "select distinct para1 from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " "
 
-                    JournalParaForLp = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQeryJournalLp, 1)
+                    JournalParaForLp = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQeryJournalLp, 1)
 
                     Do While (JournalParaForLp.EOF = False)
                         StichingProcess = ""
@@ -486,9 +486,9 @@ Partial Public Class MixReport
                         ' Looks for the Cutting Process detail of the same item and barcode. It
                         ' searches vouchers that share a refcode with this voucher's lines for
                         ' that item and barcode, limited to Vchitemref lines with method = 1.
-                        ItemProcessCode = "select  * from itemparameterdetails where processcode = " & GlobalObj.MasterSrv.MasterName2Code("Cutting Process", MasterType.Member, 0) & " and vchcode in (select vchcode from  Vchitemref where refcode in (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "') and method = 1) and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' "
+                        ItemProcessCode = "select  * from itemparameterdetails where processcode = " & AppGlobals.MasterSrv.MasterName2Code("Cutting Process", eMasterType.Member, 0) & " and vchcode in (select vchcode from  Vchitemref where refcode in (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "') and method = 1) and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' "
 
-                        GrIdParentCode = GlobalObj.QueryExec.RunSqlQueryReturn(ItemProcessCode, 1)
+                        GrIdParentCode = AppGlobals.QueryExec.RunSqlQueryReturn(ItemProcessCode, 1)
 
                         If GrIdParentCode.RecordCount <> 0 Then
                             ' Only the first matching record is used. Trim's string result is
@@ -503,7 +503,7 @@ Partial Public Class MixReport
                         If JobNoset <> 0 Then
 
                             '' Filling Journal Cut Date ''
-                            If GlobalVar.Comp_CompanyDateType = CustomDateType Then
+                            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                                 stritem(ColIndex) = FormatCustomDate(RsJournalCut.Fields("dated").Value)
                             Else
                                 stritem(ColIndex) = Format(RsJournalCut.Fields("dated").Value, "dd-MM-yyyy")
@@ -512,9 +512,9 @@ Partial Public Class MixReport
 
                             ColIndex = ColIndex + 1
                             ''Journal Cut MFG Number ''
-                            If GlobalObj.MasterSrv.MasterCode2Name(StichingProcess) = "Cutting Process" Then
+                            If AppGlobals.MasterSrv.MasterCode2Name(StichingProcess) = "Cutting Process" Then
 
-                                JournalMainRs1 = GlobalObj.QueryExec.RunSqlQueryReturn("select * from tran1 where vchcode  = " & JobNoset & " ", 1)
+                                JournalMainRs1 = AppGlobals.QueryExec.RunSqlQueryReturn("select * from tran1 where vchcode  = " & JobNoset & " ", 1)
                                 If JournalMainRs1.RecordCount <> 0 Then
                                     ' The W/O No is taken from the cutting detail record. The
                                     ' tran1 lookup only decides whether it is shown or left blank.
@@ -530,21 +530,21 @@ Partial Public Class MixReport
 
                                 '' Filling Process ''
                                 If Len(StichingProcess) > 0 Then
-                                    stritem(ColIndex) = GlobalObj.MasterSrv.MasterCode2Name(StichingProcess)
+                                    stritem(ColIndex) = AppGlobals.MasterSrv.MasterCode2Name(StichingProcess)
                                 Else
                                     stritem(ColIndex) = ""
                                 End If
                                 ColIndex = ColIndex + 1
 
                                 '' Filling Barcode ''
-                                stritem(ColIndex) = GlobalObj.MasterSrv.MasterParameterCode2Name(JournalParaForLp.Fields("para1").Value)
+                                stritem(ColIndex) = AppGlobals.MasterSrv.MasterParameterCode2Name(JournalParaForLp.Fields("para1").Value)
                                 ColIndex = ColIndex + 1
 
                                 '' Filling Design No ''
                                 SQlqueryStichingWIPDesignNo = "select distinct para2 from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' "
-                                TempRsJournalCut = GlobalObj.QueryExec.RunSqlQueryReturn(SQlqueryStichingWIPDesignNo, 1)
+                                TempRsJournalCut = AppGlobals.QueryExec.RunSqlQueryReturn(SQlqueryStichingWIPDesignNo, 1)
                                 If TempRsJournalCut.RecordCount <> 0 Then
-                                    stritem(ColIndex) = GlobalObj.MasterSrv.MasterParameterCode2Name(TempRsJournalCut.Fields("para2").Value)
+                                    stritem(ColIndex) = AppGlobals.MasterSrv.MasterParameterCode2Name(TempRsJournalCut.Fields("para2").Value)
                                     ColIndex = ColIndex + 1
                                 Else
                                     stritem(ColIndex) = ""
@@ -565,12 +565,12 @@ Partial Public Class MixReport
                                         SQLQueryParaGrp = "select distinct para3 from itemparameterdetails order by para3 "
                                     End If
 
-                                    SQLQueryParaGrpRs = GlobalObj.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
+                                    SQLQueryParaGrpRs = AppGlobals.QueryExec.RunSqlQueryReturn(SQLQueryParaGrp, 1)
                                     Do While (SQLQueryParaGrpRs.EOF = False)
 
                                         ProcessParaAsJWOutQty = 0
 
-                                        If Len(GlobalObj.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
+                                        If Len(AppGlobals.MasterSrv.MasterParameterCode2Name(SQLQueryParaGrpRs.Fields("para3").Value)) <> 0 Then
 
 
                                             ' Sums only the negative quantities, for this item,
@@ -579,9 +579,9 @@ Partial Public Class MixReport
                                             ' The size code from MasterParaName2Code gets the same
                                             ' "@#@#@#" prefix in both the inner and the outer
                                             ' filter.
-                                            ParaGrpSet = "select sum(mainqty) a1 from Vchitemref where refcode in " & " (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & GlobalObj.MasterSrv.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' " & _
-                                                        ") and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & GlobalObj.MasterSrv.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' and mainqty < 0"
-                                            AddDescriptionRs = GlobalObj.QueryExec.RunSqlQueryReturn(ParaGrpSet, 1)
+                                            ParaGrpSet = "select sum(mainqty) a1 from Vchitemref where refcode in " & " (select refcode from Vchitemref where vchcode  = " & RsJournalCut.Fields("vchcode").Value & " and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & AppGlobals.MasterSrv.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' " & _
+                                                        ") and itemcode = " & VchItemRefJournalCutRs.Fields("code").Value & " and para3 = '" & "@#@#@#" & AppGlobals.MasterSrv.MasterParaName2Code(SQLQueryParaGrpRs.Fields("para3").Value, 3, 0, ParGrpCode) & "' and Para1 = '" & Replace(Convert.ToString(JournalParaForLp.Fields("para1").Value), "'", "''") & "' and mainqty < 0"
+                                            AddDescriptionRs = AppGlobals.QueryExec.RunSqlQueryReturn(ParaGrpSet, 1)
 
                                             ' SUM over no matching lines returns NULL, so the cell
                                             ' shows 0 for that size.
@@ -655,8 +655,8 @@ Partial Public Class MixReport
 
         ' Runs after both a finished load and an abort request. It leaves reportAbort True, hides
         ' the bar, and lets the form repaint.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -8,8 +8,8 @@ Partial Public Class MixReport
         ' Only the flags are set, the progress bar is hidden, and control jumps to the common
         ' exit.
         If RefreshReport.Checked And ReportReload Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo EndReport
@@ -143,7 +143,7 @@ Partial Public Class MixReport
 
             ' Dates are formatted the same way here and in each row's Date cell. Both depend on
             ' the company date type.
-            If ((objGlobal.Comp_CompanyDateType = CompanyDateType_DOTNET)) Then
+            If ((AppGlobals.Comp_CompanyDateType = CompanyDateType_DOTNET)) Then
                 Lbl_Header2.Text = "Date From : " & MastrMix2PrintFormat(CDate(ReportFilters(2))) & " To : " & MastrMix2PrintFormat(CDate(ReportFilters(3)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -489,7 +489,7 @@ Partial Public Class MixReport
                 ' reportAbort is left True on every exit from this method, and nothing here sets
                 ' it back to False. The caller must clear it before calling, or the loop stops at
                 ' the first row.
-                If objGlobal.reportAbort = True Then GoTo EndReport
+                If AppGlobals.reportAbort = True Then GoTo EndReport
                 ' The progress value is the share of rows reached, on the bar's 0 to 100 scale.
                 ' For example, the 3rd of 8 rows gives (3 / 8) * 100 = 37.5, stored in the Integer
                 ' Value as 38. tmpsrno starts at 1, so the first row already counts. RecordCount
@@ -571,7 +571,7 @@ Partial Public Class MixReport
                         ApparelQty = PVrs2.Fields("clqty").Value
                     End If
                 End If
-                If ((objGlobal.Comp_CompanyDateType = CompanyDateType_DOTNET)) Then
+                If ((AppGlobals.Comp_CompanyDateType = CompanyDateType_DOTNET)) Then
                     Throw_Total(q) = MastrMix2PrintFormat(CDate(PVrs2.Fields("dated").Value))
                 Else
                     Throw_Total(q) = Format(PVrs2.Fields("dated").Value, "dd-MM-yyyy")
@@ -1055,8 +1055,8 @@ EndReport:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets the hidden progress bar and the finished list repaint before control
         ' returns.

@@ -120,27 +120,27 @@ Partial Public Class MixReport
             ' Both date bounds are inclusive, and every mode sorts by Dated. A mode other than
             ' these four adds no supplier filter, no date filter and no ordering.
             If ReportFilters(0) = "ONE" Then
-                strQuery = strQuery & " and V1 = " & ModServices.MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
-                strQuery = strQuery & "   and dated >= " & ModDate.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
-                "  and dated <= " & ModDate.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
+                strQuery = strQuery & " and V1 = " & AppGlobals.MasterSvc.MasterName2Code(CStr(ReportFilters(2)), 2, 0)
+                strQuery = strQuery & "   and dated >= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
+                "  and dated <= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
                 strQuery = strQuery & "  order by Dated "
             ElseIf ReportFilters(0) = "GROUP" Then
                 ' The group text from BracketList is followed directly by -1 inside the IN list.
                 ' If BracketList yields nothing, the list is just (-1).
                 strQuery = strQuery & " and V1 in (select code from master1 where parentgrp  in (" & ModGlobal.BracketList(CStr(ReportFilters(1)), False) & "-1)) " & _
-                "and dated >= " & ModDate.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
-                "  and dated <= " & ModDate.ToSqlDate(CDate(ReportFilters(4)), 0, False) & _
+                "and dated >= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
+                "  and dated <= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(4)), 0, False) & _
                 " order by Dated "
             ElseIf ReportFilters(0) = "ALL" Then
-                strQuery = strQuery & "   and dated >= " & ModDate.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
-                "  and dated <= " & ModDate.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
+                strQuery = strQuery & "   and dated >= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
+                "  and dated <= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
                 strQuery = strQuery & "  order by Dated"
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount is placed into the SQL as written. It must hold a
                 ' comma-separated list of account codes, and an empty value leaves "in ()".
                 strQuery = strQuery & " and V1 in (" & AppGlobals.TempSelectedAccount & ")  "
-                strQuery = strQuery & "   and dated >= " & ModDate.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
-                "  and dated <= " & ModDate.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
+                strQuery = strQuery & "   and dated >= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(3)), 0, False) & _
+                "  and dated <= " & SqlFormatter.ToSqlDate(CDate(ReportFilters(4)), 0, False) & " "
                 strQuery = strQuery & "  order by Dated"
             End If
 
@@ -149,7 +149,7 @@ Partial Public Class MixReport
             MySubRecordSet1 = New ADODB.Recordset
             MySubRecordSet3 = New ADODB.Recordset
             MySubRecordSet4 = New ADODB.Recordset
-            MyRecordSet = ModServices.QueryExecutor.RunSqlQueryReturn(strQuery, 1)
+            MyRecordSet = AppGlobals.QueryExecutor.RunSqlQueryReturn(strQuery, 1)
             ModGlobal.ReportRowNo = 1
             While MyRecordSet.EOF = False
                 ' The loop runs only while reportAbort is False. This method itself only ever sets
@@ -173,7 +173,7 @@ Partial Public Class MixReport
                 ' SUM returns one row holding NULL when the voucher has no trantype 1 lines.
                 ' GINAMT then stays 0, and the voucher shows a blank in its ledger column.
                 StrSubQry1 = "select sum(V11) As A1 from tran2 where vchcode = " & MyRecordSet.Fields("vchcode").Value & " and trantype = 1 "
-                MySubRecordSet1 = ModServices.QueryExecutor.RunSqlQueryReturn(StrSubQry1, 1)
+                MySubRecordSet1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(StrSubQry1, 1)
                 If MySubRecordSet1.RecordCount Then
                     If Not IsDBNull(MySubRecordSet1.Fields("A1").Value) Then
                         GINAMT = MySubRecordSet1.Fields("A1").Value
@@ -182,7 +182,7 @@ Partial Public Class MixReport
 
 
                 StrSubQry2 = "select * from tran2 where vchcode = " & MyRecordSet.Fields("vchcode").Value & " and trantype = 2 and mastercode1 in (select code from master1 where name  ='IGST')"
-                MySubRecordSet2 = ModServices.QueryExecutor.RunSqlQueryReturn(StrSubQry2, 1)
+                MySubRecordSet2 = AppGlobals.QueryExecutor.RunSqlQueryReturn(StrSubQry2, 1)
                 If MySubRecordSet2.RecordCount Then
                     ' Only the current row of the IGST result is read. V7 is matched exactly
                     ' against 5, 12 and 18, so any other rate leaves all three IGST amounts at 0
@@ -195,7 +195,7 @@ Partial Public Class MixReport
                 ' The SGST rows are read the same way as IGST: V7 is the rate, V3 the amount, and
                 ' only the current row is used.
                 StrSubQry3 = "select * from tran2 where vchcode = " & MyRecordSet.Fields("vchcode").Value & " and trantype = 2 and mastercode1 in (select code from master1 where name  ='SGST')"
-                MySubRecordSet3 = ModServices.QueryExecutor.RunSqlQueryReturn(StrSubQry3, 1)
+                MySubRecordSet3 = AppGlobals.QueryExecutor.RunSqlQueryReturn(StrSubQry3, 1)
                 If MySubRecordSet3.RecordCount Then
                     ' V7 must equal 2.5, 6 or 9 exactly. Any other SGST rate leaves columns 25 to
                     ' 30 blank for this voucher.
@@ -210,7 +210,7 @@ Partial Public Class MixReport
                 ' supply the number, read from the first row returned. If there is no such
                 ' reference, strPO stays empty.
                 StrSubQry4 = "select * from VchItemRef where refcode in (select top 1 refcode from VchItemRef where vchcode =" & MyRecordSet.Fields("vchcode").Value & " and method = 2) and method = 1"
-                MySubRecordSet4 = ModServices.QueryExecutor.RunSqlQueryReturn(StrSubQry4, 1)
+                MySubRecordSet4 = AppGlobals.QueryExecutor.RunSqlQueryReturn(StrSubQry4, 1)
                 If MySubRecordSet4.RecordCount Then
                     If Not IsDBNull(MySubRecordSet4.Fields("Vchno").Value) Then
                         strPO = LTrim(MySubRecordSet4.Fields("Vchno").Value)
@@ -239,12 +239,12 @@ Partial Public Class MixReport
                     sub_FieldsList(3) = Format(MyRecordSet.Fields("PurcBillDate").Value, "dd-MM-yyyy")
                 End If
                 If Not IsDBNull(MyRecordSet.Fields("AGstNO").Value) Then sub_FieldsList(4) = CStr(MyRecordSet.Fields("AGstNO").Value) ' GST NNO
-                sub_FieldsList(5) = ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V1").Value)
+                sub_FieldsList(5) = AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V1").Value)
                 ' The ledger named by V3 must match one of these texts exactly to get a column.
                 ' Only one of columns 6 to 13 and 17 to 24 can receive GINAMT for a voucher. A
                 ' ledger matching none of them leaves its amount out of every column and every
                 ' total.
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Packing Material IGST 5%" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Packing Material IGST 5%" Then
                     sub_FieldsList(6) = CStr(GINAMT)
                     ' Footer totals are kept as strings. A blank entry is seeded with 0 first so
                     ' that CDbl does not fail on an empty string. Each total is rounded to 2
@@ -252,83 +252,83 @@ Partial Public Class MixReport
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
                     ' Totals are added onto whatever the array already holds when this method is
                     ' called.
-                    Throw_Total_Footer(6) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(6)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(6) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(6)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(6) = ""
                     ' Adding 0 still seeds and reformats the entry. Every footer cell from 6 to 30
                     ' therefore ends up numeric even when no voucher reaches that column.
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(6)) + CDbl(0), 2)
+                    Throw_Total_Footer(6) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(6)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Elastics 5% IGST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Elastics 5% IGST" Then
                     sub_FieldsList(7) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(7)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(7) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(7)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(7) = ""
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(7)) + CDbl(0), 2)
+                    Throw_Total_Footer(7) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(7)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% IGST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% IGST" Then
                     sub_FieldsList(8) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(8)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(8) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(8)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(8) = ""
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(8)) + CDbl(0), 2)
+                    Throw_Total_Footer(8) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(8)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Label IGST 12%" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Label IGST 12%" Then
                     sub_FieldsList(9) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                    Throw_Total_Footer(9) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(9)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(9) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(9)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(9) = ""
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                    Throw_Total_Footer(9) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(9)) + CDbl(0), 2)
+                    Throw_Total_Footer(9) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(9)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares IGST12%" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares IGST12%" Then
                     sub_FieldsList(10) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                    Throw_Total_Footer(10) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(10)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(10) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(10)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(10) = ""
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                    Throw_Total_Footer(10) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(10)) + CDbl(0), 2)
+                    Throw_Total_Footer(10) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(10)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Threads 12% IGST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Threads 12% IGST" Then
                     sub_FieldsList(11) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                    Throw_Total_Footer(11) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(11)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(11) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(11)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(11) = ""
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                    Throw_Total_Footer(11) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(11)) + CDbl(0), 2)
+                    Throw_Total_Footer(11) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(11)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Hooks & Eyes 18% IGST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Hooks & Eyes 18% IGST" Then
                     sub_FieldsList(12) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                    Throw_Total_Footer(12) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(12)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(12) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(12)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(12) = ""
                     If Len(Trim(Throw_Total_Footer(12))) = 0 Then Throw_Total_Footer(12) = 0
-                    Throw_Total_Footer(12) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(12)) + CDbl(0), 2)
+                    Throw_Total_Footer(12) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(12)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% IGST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% IGST" Then
                     sub_FieldsList(13) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                    Throw_Total_Footer(13) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(13)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(13) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(13)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(13) = ""
                     If Len(Trim(Throw_Total_Footer(13))) = 0 Then Throw_Total_Footer(13) = 0
-                    Throw_Total_Footer(13) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(13)) + CDbl(0), 2)
+                    Throw_Total_Footer(13) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(13)) + CDbl(0), 2)
                 End If
 
 
@@ -337,156 +337,156 @@ Partial Public Class MixReport
                 If IGST5Per <> 0 Then
                     sub_FieldsList(14) = CStr(IGST5Per)
                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                    Throw_Total_Footer(14) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(14)) + CDbl(IGST5Per), 2)
+                    Throw_Total_Footer(14) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(14)) + CDbl(IGST5Per), 2)
                 Else
                     sub_FieldsList(14) = ""
                     If Len(Trim(Throw_Total_Footer(14))) = 0 Then Throw_Total_Footer(14) = 0
-                    Throw_Total_Footer(14) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(14)) + CDbl(0), 2)
+                    Throw_Total_Footer(14) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(14)) + CDbl(0), 2)
                 End If
 
                 If IGST12Per <> 0 Then
                     sub_FieldsList(15) = CStr(IGST12Per)
                     If Len(Trim(Throw_Total_Footer(15))) = 0 Then Throw_Total_Footer(15) = 0
-                    Throw_Total_Footer(15) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(15)) + CDbl(IGST12Per), 2)
+                    Throw_Total_Footer(15) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(15)) + CDbl(IGST12Per), 2)
                 Else
                     sub_FieldsList(15) = ""
                     If Len(Trim(Throw_Total_Footer(15))) = 0 Then Throw_Total_Footer(15) = 0
-                    Throw_Total_Footer(15) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(15)) + CDbl(0), 2)
+                    Throw_Total_Footer(15) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(15)) + CDbl(0), 2)
                 End If
 
                 If IGST18Per <> 0 Then
                     sub_FieldsList(16) = CStr(IGST18Per)
                     If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
-                    Throw_Total_Footer(16) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(16)) + CDbl(IGST18Per), 2)
+                    Throw_Total_Footer(16) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(16)) + CDbl(IGST18Per), 2)
                 Else
                     sub_FieldsList(16) = ""
                     If Len(Trim(Throw_Total_Footer(16))) = 0 Then Throw_Total_Footer(16) = 0
-                    Throw_Total_Footer(16) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(16)) + CDbl(0), 2)
+                    Throw_Total_Footer(16) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(16)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% GST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Fabrics 5% GST" Then
                     sub_FieldsList(17) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
-                    Throw_Total_Footer(17) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(17)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(17) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(17)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(17) = ""
                     If Len(Trim(Throw_Total_Footer(17))) = 0 Then Throw_Total_Footer(17) = 0
-                    Throw_Total_Footer(17) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(17)) + CDbl(0), 2)
+                    Throw_Total_Footer(17) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(17)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Packing Materical 5% Gst" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Packing Materical 5% Gst" Then
                     sub_FieldsList(18) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
-                    Throw_Total_Footer(18) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(18)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(18) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(18)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(18) = ""
                     If Len(Trim(Throw_Total_Footer(18))) = 0 Then Throw_Total_Footer(18) = 0
-                    Throw_Total_Footer(18) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(18)) + CDbl(0), 2)
+                    Throw_Total_Footer(18) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(18)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 12% GST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 12% GST" Then
                     sub_FieldsList(19) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
-                    Throw_Total_Footer(19) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(19)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(19) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(19)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(19) = ""
                     If Len(Trim(Throw_Total_Footer(19))) = 0 Then Throw_Total_Footer(19) = 0
-                    Throw_Total_Footer(19) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(19)) + CDbl(0), 2)
+                    Throw_Total_Footer(19) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(19)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 12%" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 12%" Then
                     sub_FieldsList(20) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
-                    Throw_Total_Footer(20) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(20)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(20) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(20)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(20) = ""
                     If Len(Trim(Throw_Total_Footer(20))) = 0 Then Throw_Total_Footer(20) = 0
-                    Throw_Total_Footer(20) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(20)) + CDbl(0), 2)
+                    Throw_Total_Footer(20) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(20)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% GST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Packing Material 18% GST" Then
                     sub_FieldsList(21) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
-                    Throw_Total_Footer(21) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(21)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(21) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(21)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(21) = ""
                     If Len(Trim(Throw_Total_Footer(21))) = 0 Then Throw_Total_Footer(21) = 0
-                    Throw_Total_Footer(21) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(21)) + CDbl(0), 2)
+                    Throw_Total_Footer(21) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(21)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 18%" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchase Stores Tools and Spares GST 18%" Then
                     sub_FieldsList(22) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
-                    Throw_Total_Footer(22) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(22)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(22) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(22)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(22) = ""
                     If Len(Trim(Throw_Total_Footer(22))) = 0 Then Throw_Total_Footer(22) = 0
-                    Throw_Total_Footer(22) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(22)) + CDbl(0), 2)
+                    Throw_Total_Footer(22) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(22)) + CDbl(0), 2)
                 End If
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Label 18% GST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Label 18% GST" Then
                     sub_FieldsList(23) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
-                    Throw_Total_Footer(23) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(23)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(23) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(23)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(23) = ""
                     If Len(Trim(Throw_Total_Footer(23))) = 0 Then Throw_Total_Footer(23) = 0
-                    Throw_Total_Footer(23) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(23)) + CDbl(0), 2)
+                    Throw_Total_Footer(23) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(23)) + CDbl(0), 2)
                 End If
 
-                If ModServices.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Foams 18% IGST" Then
+                If AppGlobals.MasterSvc.MasterCode2Name(MyRecordSet.Fields("V3").Value) = "Purchases Foams 18% IGST" Then
                     sub_FieldsList(24) = CStr(GINAMT)
                     If Len(Trim(Throw_Total_Footer(24))) = 0 Then Throw_Total_Footer(24) = 0
-                    Throw_Total_Footer(24) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(24)) + CDbl(GINAMT), 2)
+                    Throw_Total_Footer(24) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(24)) + CDbl(GINAMT), 2)
                 Else
                     sub_FieldsList(24) = ""
                     If Len(Trim(Throw_Total_Footer(24))) = 0 Then Throw_Total_Footer(24) = 0
-                    Throw_Total_Footer(24) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(24)) + CDbl(0), 2)
+                    Throw_Total_Footer(24) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(24)) + CDbl(0), 2)
                 End If
 
                 If SGST2_5Per <> 0 Then
                     sub_FieldsList(25) = CStr(SGST2_5Per)
                     If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                    Throw_Total_Footer(25) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(25)) + CDbl(SGST2_5Per), 2)
+                    Throw_Total_Footer(25) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(25)) + CDbl(SGST2_5Per), 2)
                     ' The CGST column is filled with the SGST amount, because no CGST rows are
                     ' queried. For example, SGST of 25 at 2.5% puts 25 in both columns 25 and 26,
                     ' and adds 25 to both totals. The 6% and 9% pairs list CGST and SGST in the
                     ' opposite header order, which changes nothing since both values are equal.
                     sub_FieldsList(26) = CStr(SGST2_5Per)
                     If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                    Throw_Total_Footer(26) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(26)) + CDbl(SGST2_5Per), 2)
+                    Throw_Total_Footer(26) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(26)) + CDbl(SGST2_5Per), 2)
                 Else
                     sub_FieldsList(25) = ""
                     sub_FieldsList(26) = ""
                     If Len(Trim(Throw_Total_Footer(25))) = 0 Then Throw_Total_Footer(25) = 0
-                    Throw_Total_Footer(25) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(25)) + CDbl(0), 2)
+                    Throw_Total_Footer(25) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(25)) + CDbl(0), 2)
                     If Len(Trim(Throw_Total_Footer(26))) = 0 Then Throw_Total_Footer(26) = 0
-                    Throw_Total_Footer(26) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(26)) + CDbl(0), 2)
+                    Throw_Total_Footer(26) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(26)) + CDbl(0), 2)
                 End If
 
                 If SGST6Per <> 0 Then
                     sub_FieldsList(27) = CStr(SGST6Per)
                     sub_FieldsList(28) = CStr(SGST6Per)
                     If Len(Trim(Throw_Total_Footer(27))) = 0 Then Throw_Total_Footer(27) = 0
-                    Throw_Total_Footer(27) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(27)) + CDbl(SGST6Per), 2)
+                    Throw_Total_Footer(27) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(27)) + CDbl(SGST6Per), 2)
                     If Len(Trim(Throw_Total_Footer(28))) = 0 Then Throw_Total_Footer(28) = 0
-                    Throw_Total_Footer(28) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(28)) + CDbl(SGST6Per), 2)
+                    Throw_Total_Footer(28) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(28)) + CDbl(SGST6Per), 2)
                 Else
                     sub_FieldsList(27) = ""
                     sub_FieldsList(28) = ""
                     If Len(Trim(Throw_Total_Footer(27))) = 0 Then Throw_Total_Footer(27) = 0
-                    Throw_Total_Footer(27) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(27)) + CDbl(0), 2)
+                    Throw_Total_Footer(27) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(27)) + CDbl(0), 2)
                     If Len(Trim(Throw_Total_Footer(28))) = 0 Then Throw_Total_Footer(28) = 0
-                    Throw_Total_Footer(28) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(28)) + CDbl(0), 2)
+                    Throw_Total_Footer(28) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(28)) + CDbl(0), 2)
                 End If
 
                 If SGST9Per <> 0 Then
                     sub_FieldsList(29) = CStr(SGST9Per)
                     sub_FieldsList(30) = CStr(SGST9Per)
                     If Len(Trim(Throw_Total_Footer(29))) = 0 Then Throw_Total_Footer(29) = 0
-                    Throw_Total_Footer(29) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(29)) + CDbl(SGST9Per), 2)
+                    Throw_Total_Footer(29) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(29)) + CDbl(SGST9Per), 2)
                     If Len(Trim(Throw_Total_Footer(30))) = 0 Then Throw_Total_Footer(30) = 0
-                    Throw_Total_Footer(30) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(30)) + CDbl(SGST9Per), 2)
+                    Throw_Total_Footer(30) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(30)) + CDbl(SGST9Per), 2)
                 Else
                     sub_FieldsList(29) = ""
                     sub_FieldsList(30) = ""
                     If Len(Trim(Throw_Total_Footer(29))) = 0 Then Throw_Total_Footer(29) = 0
-                    Throw_Total_Footer(29) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(29)) + CDbl(0), 2)
+                    Throw_Total_Footer(29) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(29)) + CDbl(0), 2)
                     If Len(Trim(Throw_Total_Footer(30))) = 0 Then Throw_Total_Footer(30) = 0
-                    Throw_Total_Footer(30) = ModFormat.RoundFormat(CDbl(Throw_Total_Footer(30)) + CDbl(0), 2)
+                    Throw_Total_Footer(30) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(30)) + CDbl(0), 2)
                 End If
 
                 ' By position, OP1 lands under "PO ", OP2 under "Security No" and strPO under

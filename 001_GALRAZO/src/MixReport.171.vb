@@ -28,8 +28,8 @@ Partial Public Class MixReport
         ' reportAbort, so the running loop exits at its next check. Otherwise ReportReload is set,
         ' so that the next such call aborts.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False : Application.DoEvents()
         Else
             ReportReload = True
@@ -87,7 +87,7 @@ Partial Public Class MixReport
             End If
 
 
-            If GlobalVars.Comp_CompanyDateType = DateFormatMDY Then
+            If AppGlobals.Comp_CompanyDateType = DateFormatMDY Then
                 Lbl_Header3.Text = "Date From : " & FormatDateMDY(ReportFilters(6)) & " To : " & FormatDateMDY(ReportFilters(7))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -112,7 +112,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedAccount goes into IN (...) exactly as it is, so it must be a
                 ' comma-separated list of codes.
-                GROUPlist = " in (select code from master1  where code in (" & GlobalVars.TempSelectedAccount & ") ) "
+                GROUPlist = " in (select code from master1  where code in (" & AppGlobals.TempSelectedAccount & ") ) "
             End If
 
             If ReportFilters(3) = "ONE" Then
@@ -122,7 +122,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "ALL" Then
                 ItemList = " in (select code from master1  where mastertype = 6) "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                ItemList = " in (select code from master1  where code in (" & GlobalVars.TempSelectedItem & ") ) "
+                ItemList = " in (select code from master1  where code in (" & AppGlobals.TempSelectedItem & ") ) "
             End If
 
 
@@ -145,7 +145,7 @@ Partial Public Class MixReport
                 Application.DoEvents()
                 ' Checked once per row, so an abort stops after the current row, not in the middle
                 ' of one.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = CInt(ReportRowNo / RSPL.RecordCount * 100)
@@ -185,7 +185,7 @@ Partial Public Class MixReport
                 ST1(4) = ""
                 ST1(5) = ""
                 SaleQty = 0
-                If GlobalVars.Comp_CompanyDateType = DateFormatMDY Then
+                If AppGlobals.Comp_CompanyDateType = DateFormatMDY Then
                     ST1(0) = FormatDateMDY(RSPL.Fields("VchDate").Value)
                 Else
                     ST1(0) = RSPL.Fields("VchDate").Value
@@ -317,8 +317,8 @@ Partial Public Class MixReport
 
         ' Runs on both the abort path and the load path, so every call leaves reportAbort set to
         ' True and the progress bar hidden.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -23,9 +23,9 @@ Partial Public Class MixReport
         ' It jumps straight to the exit steps and leaves the current list, labels and totals as
         ' they are.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
 
-            AppState.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo Aborting
@@ -105,8 +105,8 @@ Partial Public Class MixReport
         Dim sql_Branch As String = ""
         ' When specific branches are chosen, only postings whose seriescode is in that list are
         ' read; "ALL" adds no filter.
-        If AppState.ReportBranchName <> "ALL" Then
-            sql_Branch = sql_Branch & " and t2.seriescode in (" & MakeRepString(AppState.ReportBranchName, False) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            sql_Branch = sql_Branch & " and t2.seriescode in (" & MakeRepString(AppGlobals.ReportBranchName, False) & " ) "
         End If
 
         Dim vchtype, vchtype1 As String
@@ -178,7 +178,7 @@ Partial Public Class MixReport
 
         ' Dates follow the company calendar setting: the alternate-calendar formatter when it is
         ' set, dd-MM-yyyy otherwise. Most dates below use the same rule.
-        If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
             Lbl_Header3.Text = "From : " & FormatAltCalendarDate(CDate(ReportFilters(1))) & " To : " & FormatAltCalendarDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -242,7 +242,7 @@ Partial Public Class MixReport
 
         PdqAndDraCrNarr = ""
 
-        If Date.ParseExact(GetCurrentDate(), "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) = AppState.Comp_BooksFrom_Roman.Date Then
+        If Date.ParseExact(GetCurrentDate(), "dd-MM-yyyy", System.Globalization.CultureInfo.InvariantCulture) = AppGlobals.Comp_BooksFrom_Roman.Date Then
 
             MyAdd7 = ""
 
@@ -459,7 +459,7 @@ Partial Public Class MixReport
                     ' already added still get totals. reportAbort must be False on entry, because
                     ' both exits leave it True and a leftover True stops the loop at its first
                     ' row.
-                    If AppState.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo AbortLedger
                     End If
 
@@ -732,7 +732,7 @@ Partial Public Class MixReport
                                 ' The due date is printed only when present, using the company
                                 ' calendar setting like every other date.
                                 If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
-                                    If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                    If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                         Lang_StrPrint = Lang_StrPrint & " Due Date : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("duedate").Value)) & " ; "
                                     Else
                                         Lang_StrPrint = Lang_StrPrint & " Due Date : " & Format(rs_Ledger2.Fields("duedate").Value, "dd-MM-yyyy") & " ; "
@@ -834,7 +834,7 @@ Partial Public Class MixReport
                             While rs_Ledger2.EOF = False
                                 tmpRvcollen(0) = "" : tmpRvcollen(0 + cntcol) = "" : tmpRvcollen(1 + cntcol) = "" : tmpRvcollen(2 + cntcol) = "" : tmpRvcollen(3 + cntcol) = "" : tmpRvcollen(4 + cntcol) = "" : tmpRvcollen(5 + cntcol) = "" : tmpRvcollen(6 + cntcol) = "" : tmpRvcollen(7 + cntcol) = "" : tmpRvcollen(8 + cntcol) = "" : tmpRvcollen(9 + cntcol) = ""
 
-                                If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                     tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("PurcBillDate").Value))
                                 Else
                                     tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & Format(rs_Ledger2.Fields("PurcBillDate").Value, "dd-MM-yyyy")
@@ -911,13 +911,13 @@ Partial Public Class MixReport
                             If IsDBNull(rs_Ledger.Fields("dated").Value) = False Then
                                 ' A trailing "*" on the date marks a row whose t3 is PDC.
                                 If pdcCnt = 1 Then
-                                    If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                    If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                         tmpRvcollen(0 + cntcol) = FormatAltCalendarDate(CDate(rs_Ledger.Fields("dated").Value)) & "*"
                                     Else
                                         tmpRvcollen(0 + cntcol) = Format(rs_Ledger.Fields("dated").Value, "dd-MM-yyyy") & "*"
                                     End If
                                 Else
-                                    If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                    If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                         tmpRvcollen(0 + cntcol) = FormatAltCalendarDate(CDate(rs_Ledger.Fields("dated").Value))
                                     Else
                                         tmpRvcollen(0 + cntcol) = Format(rs_Ledger.Fields("dated").Value, "dd-MM-yyyy")
@@ -1303,7 +1303,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
-                            If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                            If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                 Lang_StrPrint = Lang_StrPrint & " Due Date : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("duedate").Value)) & " ; "
                             Else
                                 Lang_StrPrint = Lang_StrPrint & " Due Date : " & Format(rs_Ledger2.Fields("duedate").Value, "dd-MM-yyyy") & " ; "
@@ -1373,7 +1373,7 @@ Partial Public Class MixReport
                     While rs_Ledger2.EOF = False
                         tmpRvcollen(0) = "" : tmpRvcollen(0 + cntcol) = "" : tmpRvcollen(1 + cntcol) = "" : tmpRvcollen(2 + cntcol) = "" : tmpRvcollen(3 + cntcol) = "" : tmpRvcollen(4 + cntcol) = "" : tmpRvcollen(5 + cntcol) = "" : tmpRvcollen(6 + cntcol) = "" : tmpRvcollen(7 + cntcol) = "" : tmpRvcollen(8 + cntcol) = "" : tmpRvcollen(9 + cntcol) = ""
 
-                        If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                        If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                             tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("PurcBillDate").Value))
                         Else
                             tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & Format(rs_Ledger2.Fields("PurcBillDate").Value, "dd-MM-yyyy")
@@ -1493,7 +1493,7 @@ Partial Public Class MixReport
             If rs_Ledger.RecordCount > 0 Then
                 While rs_Ledger.EOF = False
 
-                    If AppState.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo AbortLedger
                     End If
 
@@ -1725,7 +1725,7 @@ Partial Public Class MixReport
                                     End If
                                 End If
                                 If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
-                                    If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                    If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                         Lang_StrPrint = Lang_StrPrint & " Due Date : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("duedate").Value)) & " ; "
                                     Else
                                         Lang_StrPrint = Lang_StrPrint & " Due Date : " & Format(rs_Ledger2.Fields("duedate").Value, "dd-MM-yyyy") & " ; "
@@ -1820,7 +1820,7 @@ Partial Public Class MixReport
                             While rs_Ledger2.EOF = False
                                 tmpRvcollen(0) = "" : tmpRvcollen(0 + cntcol) = "" : tmpRvcollen(1 + cntcol) = "" : tmpRvcollen(2 + cntcol) = "" : tmpRvcollen(3 + cntcol) = "" : tmpRvcollen(4 + cntcol) = "" : tmpRvcollen(5 + cntcol) = "" : tmpRvcollen(6 + cntcol) = "" : tmpRvcollen(7 + cntcol) = "" : tmpRvcollen(8 + cntcol) = "" : tmpRvcollen(9 + cntcol) = ""
 
-                                If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                     tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("PurcBillDate").Value))
                                 Else
                                     tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & Format(rs_Ledger2.Fields("PurcBillDate").Value, "dd-MM-yyyy")
@@ -1866,13 +1866,13 @@ Partial Public Class MixReport
 
                         If IsDBNull(rs_Ledger.Fields("dated").Value) = False Then
                             If pdcCntPrint = 1 Then
-                                If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                     tmpRvcollen(0 + cntcol) = FormatAltCalendarDate(CDate(rs_Ledger.Fields("dated").Value)) & "*"
                                 Else
                                     tmpRvcollen(0 + cntcol) = Format(rs_Ledger.Fields("dated").Value, "dd-MM-yyyy") & "*"
                                 End If
                             Else
-                                If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                                If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                     tmpRvcollen(0 + cntcol) = FormatAltCalendarDate(CDate(rs_Ledger.Fields("dated").Value))
                                 Else
                                     tmpRvcollen(0 + cntcol) = Format(rs_Ledger.Fields("dated").Value, "dd-MM-yyyy")
@@ -2248,7 +2248,7 @@ Partial Public Class MixReport
                             End If
                         End If
                         If IsDBNull(rs_Ledger2.Fields("duedate").Value) = False Then
-                            If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                            If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                                 Lang_StrPrint = Lang_StrPrint & " Due Date : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("duedate").Value)) & " ; "
                             Else
                                 Lang_StrPrint = Lang_StrPrint & " Due Date : " & Format(rs_Ledger2.Fields("duedate").Value, "dd-MM-yyyy") & " ; "
@@ -2333,7 +2333,7 @@ Partial Public Class MixReport
                     rs_Ledger2 = BalanceRecalc.RunSqlQueryReturn(sSql, 1)
                     While rs_Ledger2.EOF = False
                         tmpRvcollen(0) = "" : tmpRvcollen(0 + cntcol) = "" : tmpRvcollen(1 + cntcol) = "" : tmpRvcollen(2 + cntcol) = "" : tmpRvcollen(3 + cntcol) = "" : tmpRvcollen(4 + cntcol) = "" : tmpRvcollen(5 + cntcol) = "" : tmpRvcollen(6 + cntcol) = "" : tmpRvcollen(7 + cntcol) = "" : tmpRvcollen(8 + cntcol) = "" : tmpRvcollen(9 + cntcol) = ""
-                        If AppState.Comp_CompanyDateType = AltCalendarDateType Then
+                        If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                             tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & FormatAltCalendarDate(CDate(rs_Ledger2.Fields("PurcBillDate").Value))
                         Else
                             tmpRvcollen(3 + cntcol) = rs_Ledger2.Fields("purcBillNo").Value & " ; Dated : " & Format(rs_Ledger2.Fields("PurcBillDate").Value, "dd-MM-yyyy")
@@ -2371,9 +2371,9 @@ AbortLedger:
 ' True and the progress bar hidden. DoEvents lets the hidden bar repaint before control returns.
 Aborting:
 
-        AppState.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
 
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Debug.Print(Now)

@@ -8,8 +8,8 @@ Partial Public Class MixReport
         Dim mdlMasterService As GALRAZO.MasterService = AppGlobals.MasterData
         Dim mintRecordNo As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            CF1.tmpentercnt = True
-            CF1.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportDone
@@ -115,7 +115,7 @@ Partial Public Class MixReport
 
             LoadColumnWidths("WorkOrderStatementParadet", MastList)
 
-            If CF1.Comp_CompanyDateType = TITWODATE Then
+            If AppGlobals.Comp_CompanyDateType = TITWODATE Then
                 Lbl_Header2.Text = "Date From : " & ConvertDateFormat(ReportFilters(2)) & " To : " & ConvertDateFormat(ReportFilters(3))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -213,7 +213,7 @@ Partial Public Class MixReport
 
             Do While Not Recordset_MasterList.EOF = True
 
-                If CF1.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo ReportDone
                 End If
                 PrgressBar.Value = CInt(mintRecordNo / Recordset_MasterList.RecordCount * 100)
@@ -258,7 +258,7 @@ Partial Public Class MixReport
                 vArrColumnValue(37) = ""
 
                 x = 0
-                If CF1.Comp_CompanyDateType = TITWODATE Then
+                If AppGlobals.Comp_CompanyDateType = TITWODATE Then
                     vArrColumnValue(x) = ConvertDateFormat(Recordset_MasterList.Fields("dated").Value)
                 Else
                     vArrColumnValue(x) = Format(Recordset_MasterList.Fields("dated").Value, "dd-MM-yyyy")
@@ -654,7 +654,7 @@ Partial Public Class MixReport
 
                     x = 0
 
-                    If CF1.Comp_CompanyDateType = TITWODATE Then
+                    If AppGlobals.Comp_CompanyDateType = TITWODATE Then
                         vArrColumnValue(x) = ConvertDateFormat(Rec_Master.Fields("dated").Value)
                     Else
                         vArrColumnValue(x) = Format(Rec_Master.Fields("dated").Value, "dd-MM-yyyy")
@@ -987,8 +987,8 @@ ReportDone:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        CF1.tmpentercnt = True
-        CF1.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -46,8 +46,8 @@ Partial Public Class MixReport
         ' rebuild. It only sets the abort flags and hides the progress bar. Any other call sets
         ' ReportReload so that the next such call is skipped.
         If RefreshReport.Checked And ReportReload = True Then
-            Compname.tmpentercnt = True
-            Compname.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the method returns.
             System.Windows.Forms.Application.DoEvents()
@@ -172,7 +172,7 @@ Partial Public Class MixReport
             ReportDesign("PendingStockTransferReportParadet", MastList)
             ' The header date format follows the company date type. The same test formats the date
             ' of each row.
-            If Compname.Comp_CompanyDateType = CompanyDateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                 Lbl_Header2.Text = "Date From : " & AD2MyDate(ReportFilters.Item(2)) & " To : " & AD2MyDate(ReportFilters.Item(3))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -306,7 +306,7 @@ Partial Public Class MixReport
                 ' Checked once per main row. The adjustment loop has no such check, so an abort
                 ' takes effect only before the next main row, and rows already added stay in the
                 ' list.
-                If Compname.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo ReportEnd
                 End If
                 ' The counter starts at 1, so the bar already counts the current row. The 3rd of
@@ -358,7 +358,7 @@ Partial Public Class MixReport
                 ' many columns as the header built for the same filters, or later cells land under
                 ' the wrong heading.
                 s = 0
-                If Compname.Comp_CompanyDateType = CompanyDateType_AD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                     cnt(s) = AD2MyDate(rsSub.Fields("dated").Value)
                 Else
                     cnt(s) = Format(rsSub.Fields("dated").Value, "dd-MM-yyyy")
@@ -882,7 +882,7 @@ Partial Public Class MixReport
                     cnt(37) = ""
 
                     s = 0
-                    If Compname.Comp_CompanyDateType = CompanyDateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                         cnt(s) = AD2MyDate(rsSub1.Fields("dated").Value)
                     Else
                         cnt(s) = Format(rsSub1.Fields("dated").Value, "dd-MM-yyyy")
@@ -1339,11 +1339,11 @@ ReportEnd:
         MastList.View = System.Windows.Forms.View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        Compname.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' reportAbort is left True after every run. It has to be False again when the row loop
         ' starts, or the first per-row check jumps straight to the end with only the columns
         ' built.
-        Compname.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

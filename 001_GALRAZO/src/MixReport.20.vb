@@ -17,8 +17,8 @@ Partial Public Class MixReport
         ' With refresh checked, a second call after a load only ends the run and leaves the list
         ' as it is. ReportReload is ByRef, so the caller carries this state between calls.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -115,7 +115,7 @@ Partial Public Class MixReport
 
         Call MasterSearchingList("TrackingnowiseStatementParadet", MastList)
 
-        If GlobalVar.Comp_CompanyDateType = agAD Then
+        If AppGlobals.Comp_CompanyDateType = agAD Then
             Lbl_Header2.Text = "Date From : " & agAD2Date(ReportFilters.Item(4)) & " To : " & agAD2Date(ReportFilters.Item(5))
         Else
             Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -166,7 +166,7 @@ Partial Public Class MixReport
             ' The abort flag is checked once per generating voucher, so the rows consuming it are
             ' always written in full first. If the flag is already True on entry, no rows are
             ' added.
-            If GlobalVar.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             ' lastJobProgDisplay starts at 1, so the bar reaches 100 on the last record. For
             ' example, record 3 of 12 shows 25.
             PrgressBar.Value = CInt(((lastJobProgDisplay) / Rsmin.RecordCount) * 100)
@@ -176,7 +176,7 @@ Partial Public Class MixReport
             Next
             SNo = 0
 
-            If GlobalVar.Comp_CompanyDateType = agAD Then
+            If AppGlobals.Comp_CompanyDateType = agAD Then
                 arr(SNo) = agAD2Date(Rsmin.Fields("dated").Value)
             Else
                 arr(SNo) = Format(Rsmin.Fields("dated").Value, "dd-MM-yyyy")
@@ -330,7 +330,7 @@ Partial Public Class MixReport
                 SNo = 0
 
 
-                If GlobalVar.Comp_CompanyDateType = agAD Then
+                If AppGlobals.Comp_CompanyDateType = agAD Then
                     arr(SNo) = agAD2Date(Tpm.Fields("dated").Value)
                 Else
                     arr(SNo) = Format(Tpm.Fields("dated").Value, "dd-MM-yyyy")
@@ -442,8 +442,8 @@ Partial Public Class MixReport
         Rsmin.Close()
 
         ' Completion leaves the same flags and progress-bar state as the early exit at the top.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

@@ -18,8 +18,8 @@ Partial Public Class MixReport
         ' request. It sets the abort flag and jumps to the shared tidy-up, leaving the rows
         ' already loaded in place.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo ReportEnd
@@ -257,7 +257,7 @@ Partial Public Class MixReport
                 ' The flag can be set from the UI between rows. ReportEnd leaves it True, so it
                 ' must be reset to False before the next run, or this check stops at the first
                 ' row.
-                If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                If AppGlobals.reportAbort = True Then GoTo ReportEnd
                 ' Progress is the share of entry rows reached. Row 3 of 12 shows 25, and the last
                 ' row shows 100.
                 PrgressBar.Value = ((irow / TotalMasterRep.RecordCount) * 100)
@@ -317,7 +317,7 @@ Partial Public Class MixReport
                 End If
                 ' Dates in the company's mfg format go through FromMfgDbDate, and all others show
                 ' as dd-MM-yyyy.
-                If GlobalVars.Comp_CompanyDateType = mfgDbDate Then
+                If AppGlobals.Comp_CompanyDateType = mfgDbDate Then
                     ReceiptData(p) = FromMfgDbDate(TotalMasterRep.Fields("dated").Value)
                 Else
                     ReceiptData(p) = Format(TotalMasterRep.Fields("dated").Value, "dd-MM-yyyy")
@@ -804,7 +804,7 @@ Partial Public Class MixReport
                     ReceiptData(37) = ""
 
                     p = 0
-                    If GlobalVars.Comp_CompanyDateType = mfgDbDate Then
+                    If AppGlobals.Comp_CompanyDateType = mfgDbDate Then
                         ReceiptData(p) = FromMfgDbDate(ts.Fields("dated").Value)
                     Else
                         ReceiptData(p) = Format(ts.Fields("dated").Value, "dd-MM-yyyy")
@@ -1168,9 +1168,9 @@ ReportEnd:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' The flag is left raised, so any loop that checks it will stop until someone resets it.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets the hidden progress bar and the filled list repaint before control returns.
         Application.DoEvents()

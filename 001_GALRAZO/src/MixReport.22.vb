@@ -32,8 +32,8 @@ Partial Public Class MixReport
             ' With the refresh box checked, a call made after the report has been built once only
             ' resets the session flags and hides the progress bar. The list keeps whatever it
             ' already shows.
-            gSession.tmpentercnt = True
-            gSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -151,7 +151,7 @@ Partial Public Class MixReport
                 ' InternalChallanStatementdet.
                 Call SetListWidth("InternalChallanStatementdet", MastList)
                 '---------------Fill Header--------------------------------
-                If gSession.Comp_CompanyDateType = YearDateFormat Then
+                If AppGlobals.Comp_CompanyDateType = YearDateFormat Then
                     ' Companies using YearDateFormat show dates through Veto; others get
                     ' dd-MM-yyyy. CDate reads ReportFilters(1) and (2) with the current culture,
                     ' so both must be valid date text.
@@ -275,11 +275,11 @@ Partial Public Class MixReport
                 ' row already shows progress.
                 RowProgress = 1
                 While Not rsdet.EOF
-                    ' Nothing in this method clears gSession.reportAbort, and every exit sets it
+                    ' Nothing in this method clears AppGlobals.reportAbort, and every exit sets it
                     ' to True, so the caller has to reset it before each run or the first row ends
                     ' the report at once. On abort, rows already added stay in the list and the
                     ' footer totals cover only those rows.
-                    If gSession.reportAbort Then GoTo Send
+                    If AppGlobals.reportAbort Then GoTo Send
                     ' ProgressBar.Value must stay within 0 to 100, which holds only while
                     ' RecordCount gives the real number of rows. Example: with 4 vouchers the bar
                     ' reads 25, 50, 75 and 100; the adjustment rows do not move it.
@@ -330,7 +330,7 @@ Partial Public Class MixReport
                     ' i is the running column position; every branch below must advance it once
                     ' per column so the next cell lands under its heading.
                     i = 0
-                    If gSession.Comp_CompanyDateType = YearDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = YearDateFormat Then
                         RetData1(i) = Veto(rsdet.Fields("dated").Value)
                     Else
                         RetData1(i) = Format(rsdet.Fields("dated").Value, "dd-MM-yyyy")
@@ -655,7 +655,7 @@ Partial Public Class MixReport
                         RetData1(36) = ""
                         RetData1(37) = ""
                         i = 0
-                        If gSession.Comp_CompanyDateType = YearDateFormat Then
+                        If AppGlobals.Comp_CompanyDateType = YearDateFormat Then
                             RetData1(i) = Veto(rsc.Fields("dated").Value)
                         Else
                             RetData1(i) = Format(rsc.Fields("dated").Value, "dd-MM-yyyy")
@@ -1036,7 +1036,7 @@ Partial Public Class MixReport
             Call SetListWidth("InternalChallanStatementdet", MastList)
 
             '---------------Fill Header--------------------------------
-            If gSession.Comp_CompanyDateType = YearDateFormat Then
+            If AppGlobals.Comp_CompanyDateType = YearDateFormat Then
                 Lbl_Header2.Text = "Date From : " & Veto(ReportFilters(1)) & " To : " & Veto(ReportFilters(2))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -1140,7 +1140,7 @@ Partial Public Class MixReport
             rsdet = gExecuteQuery.RunSqlQueryReturn(fld12, 1)
             RowProgress = 1
             While Not rsdet.EOF
-                If gSession.reportAbort Then GoTo Send
+                If AppGlobals.reportAbort Then GoTo Send
                 PrgressBar.Value = RowProgress / rsdet.RecordCount * 100
                 RowProgress += 1
                 RetData1(0) = ""
@@ -1182,7 +1182,7 @@ Partial Public Class MixReport
                 RetData1(36) = ""
                 RetData1(37) = ""
                 i = 0
-                If gSession.Comp_CompanyDateType = YearDateFormat Then
+                If AppGlobals.Comp_CompanyDateType = YearDateFormat Then
                     RetData1(i) = Veto(rsdet.Fields("dated").Value)
                 Else
                     RetData1(i) = Format(rsdet.Fields("dated").Value, "dd-MM-yyyy")
@@ -1458,7 +1458,7 @@ Partial Public Class MixReport
                     RetData1(37) = ""
 
                     i = 0
-                    If gSession.Comp_CompanyDateType = YearDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = YearDateFormat Then
                         RetData1(i) = Veto(rsdet1.Fields("dated").Value)
                     Else
                         RetData1(i) = Format(rsdet1.Fields("dated").Value, "dd-MM-yyyy")
@@ -1747,8 +1747,8 @@ Send:
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' These flags end up True on every exit, the same as on the early exit at the top.
-        gSession.tmpentercnt = True
-        gSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets Windows Forms handle pending messages, such as the repaint after the bar
         ' is hidden, before control returns.

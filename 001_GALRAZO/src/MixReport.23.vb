@@ -29,8 +29,8 @@ Partial Public Class MixReport
         ' With RefreshReport checked, a second call after a completed load does not rebuild the
         ' list. It only runs the stop and hide steps, so the rows already shown stay.
         If RefreshReport.Checked And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -111,7 +111,7 @@ Partial Public Class MixReport
             Call HideAllColumnsExcept("PendingStockTransferReportAdjdet", MastList)
             ' The same date format test is repeated for each row, so the header and the rows
             ' match.
-            If AppVars.Comp_CompanyDateType = GregorianText Then
+            If AppGlobals.Comp_CompanyDateType = GregorianText Then
                 Lbl_Header2.Text = "Date From : " + EN_FD(CDate(ReportFilters(2))) + " To : " + EN_FD(CDate(ReportFilters(3)))
             Else
                 Lbl_Header2.Text = "Date From : " + Format(CDate(ReportFilters(2)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -237,7 +237,7 @@ Partial Public Class MixReport
             While Not Rs.EOF
                 ' Abort is checked only between voucher rows. A voucher's adjustment rows are
                 ' always listed in full before the check runs again.
-                If AppVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' For example, the 3rd of 12 voucher rows gives CInt(3 / 12 * 100) = 25.
@@ -286,7 +286,7 @@ Partial Public Class MixReport
                 ' sno is the cell cursor. Every branch below must advance it by exactly the width
                 ' of the columns it covers.
                 sno = 0
-                If AppVars.Comp_CompanyDateType = GregorianText Then
+                If AppGlobals.Comp_CompanyDateType = GregorianText Then
                     RowData(sno) = EN_FD(CDate(Rs.Fields("dated").Value))
                 Else
                     RowData(sno) = Format(Rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -749,7 +749,7 @@ Partial Public Class MixReport
                     RowData(36) = ""
                     RowData(37) = ""
                     sno = 0
-                    If AppVars.Comp_CompanyDateType = GregorianText Then
+                    If AppGlobals.Comp_CompanyDateType = GregorianText Then
                         RowData(sno) = EN_FD(CDate(ItemRs.Fields("dated").Value))
                     Else
                         RowData(sno) = Format(ItemRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1209,8 +1209,8 @@ Partial Public Class MixReport
         MastList.FullRowSelect = True
         ' The report is marked finished and the progress bar hidden in both branches. DoEvents
         ' lets the form repaint before the method returns.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

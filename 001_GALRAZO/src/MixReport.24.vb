@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' and does not rebuild it. The else branch sets ReportReload, so the next checked call
         ' takes this path.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalState.tmpentercnt = True
-            GlobalState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form process its pending messages, so it repaints with the
             ' progress bar hidden before returning.
@@ -98,7 +98,7 @@ Partial Public Class MixReport
             showMasterTitles("WorkOrderStatementAdjdet", MastList)
             ' The header dates follow the company date type: ToAltDateString for the alternate
             ' type, otherwise dd-MM-yyyy.
-            If GlobalState.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header2.Text = "Date From : " & ToAltDateString(CDate(ReportFilters(2))) & " To : " & ToAltDateString(CDate(ReportFilters(3)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -269,7 +269,7 @@ Partial Public Class MixReport
                 ' the next run; otherwise this loop ends before listing any row. The check is made
                 ' once per reference, so an abort takes effect only after the current reference's
                 ' adjustment rows have been listed.
-                If GlobalState.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 ' ProgressCounter starts at 1, so row k of n sets k / n * 100. For example, the
                 ' 3rd of 12 references shows 25 and the last shows 100.
                 PrgressBar.Value = ProgressCounter / rstItemSearch.RecordCount * 100
@@ -315,7 +315,7 @@ Partial Public Class MixReport
                 strArr(36) = ""
                 strArr(37) = ""
                 itemrec = 0
-                If GlobalState.Comp_CompanyDateType = AltDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     strArr(itemrec) = ToAltDateString(CDate(rstItemSearch("dated").value))
                 Else
                     strArr(itemrec) = Format(rstItemSearch("dated").value, "dd-MM-yyyy")
@@ -744,7 +744,7 @@ Partial Public Class MixReport
                     strArr(36) = ""
                     strArr(37) = ""
                     itemrec = 0
-                    If GlobalState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         strArr(itemrec) = ToAltDateString(CDate(rstItemPreSearch("dated").value))
                     Else
                         strArr(itemrec) = Format(rstItemPreSearch("dated").value, "dd-MM-yyyy")
@@ -1136,8 +1136,8 @@ Partial Public Class MixReport
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalState.tmpentercnt = True
-        GlobalState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

@@ -23,8 +23,8 @@ Partial Public Class MixReport
             ' This branch runs when Refresh is ticked and a load has already started. It only
             ' raises the abort flag and hides the bar, so the running loop stops at its next
             ' document check. DoEvents lets the UI repaint at once.
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -117,7 +117,7 @@ Partial Public Class MixReport
 
             ' The header dates use the same format rule as the rows' Date column, so they always
             ' match.
-            If AppState.Comp_CompanyDateType = DateTypeEng Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeEng Then
                 Lbl_Header2.Text = "Date From : " & DateConvert(CDate(ReportFilters(2))) & " To : " & DateConvert(CDate(ReportFilters(3)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -141,19 +141,19 @@ Partial Public Class MixReport
                 ' Doubling single quotes keeps the voucher number inside its string literal. Val
                 ' turns a blank or non-numeric filter into 0, which then matches only v4 or v5
                 ' equal to 0.
-                str = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.itemcode = " & masterso.MasterName2Code(ReportFilters(0), MasterType.ItemMaster, 0) & " and V1.rectype in (" & RecordType.JobWorkChalan & ") and V1.t3<>'1' and V1.duedate>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
+                str = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.itemcode = " & masterso.MasterName2Code(ReportFilters(0), eMasterType.ItemMaster, 0) & " and V1.rectype in (" & RecordType.JobWorkChalan & ") and V1.t3<>'1' and V1.duedate>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
 
                 ' This filter differs from str in having no voucher-number test, because issues
                 ' are matched to their document by refcode when each issue query is built.
-                asstr = " V2.Method=2 and V2.itemcode = " & masterso.MasterName2Code(ReportFilters(0), MasterType.ItemMaster, 0) & " and V2.rectype in (" & RecordType.JobWorkChalan & ") and V2.t3<>'1' and V2.duedate>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
+                asstr = " V2.Method=2 and V2.itemcode = " & masterso.MasterName2Code(ReportFilters(0), eMasterType.ItemMaster, 0) & " and V2.rectype in (" & RecordType.JobWorkChalan & ") and V2.t3<>'1' and V2.duedate>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
 
-                Dim pendrstr As String = "  and t.refcode=V1.refcode and t.itemcode = " & masterso.MasterName2Code(ReportFilters(0), MasterType.ItemMaster, 0) & " and t.rectype in (" & RecordType.JobWorkChalan & ") and t.t3<>'1' and t.duedate>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
+                Dim pendrstr As String = "  and t.refcode=V1.refcode and t.itemcode = " & masterso.MasterName2Code(ReportFilters(0), eMasterType.ItemMaster, 0) & " and t.rectype in (" & RecordType.JobWorkChalan & ") and t.t3<>'1' and t.duedate>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
             Else
-                str = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.itemcode = " & masterso.MasterName2Code(ReportFilters(0), MasterType.ItemMaster, 0) & " and V1.rectype in (" & RecordType.JobWorkChalan & ") and V1.t3<>'1' and V1.dated>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
+                str = " V1.Method=1 and V1.vchno='" & Replace(ReportFilters(7) & "", "'", "''") & "'" & " and V1.itemcode = " & masterso.MasterName2Code(ReportFilters(0), eMasterType.ItemMaster, 0) & " and V1.rectype in (" & RecordType.JobWorkChalan & ") and V1.t3<>'1' and V1.dated>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & Val(ReportFilters(1) & "") & " and V1.v5=" & Val(ReportFilters(8) & "") & " and V1.v6 in(1,2) "
 
-                asstr = " V2.Method=2 and V2.itemcode = " & masterso.MasterName2Code(ReportFilters(0), MasterType.ItemMaster, 0) & " and V2.rectype in (" & RecordType.JobWorkChalan & ") and V2.t3<>'1' and V2.dated>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
+                asstr = " V2.Method=2 and V2.itemcode = " & masterso.MasterName2Code(ReportFilters(0), eMasterType.ItemMaster, 0) & " and V2.rectype in (" & RecordType.JobWorkChalan & ") and V2.t3<>'1' and V2.dated>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & Val(ReportFilters(1) & "") & " and V2.v5=" & Val(ReportFilters(8) & "") & " and V2.v6 in(1,2) "
 
-                Dim pendrstr As String = "  and t.refcode=V1.refcode and t.itemcode = " & masterso.MasterName2Code(ReportFilters(0), MasterType.ItemMaster, 0) & " and t.rectype in (" & RecordType.JobWorkChalan & ") and t.t3<>'1' and t.dated>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
+                Dim pendrstr As String = "  and t.refcode=V1.refcode and t.itemcode = " & masterso.MasterName2Code(ReportFilters(0), eMasterType.ItemMaster, 0) & " and t.rectype in (" & RecordType.JobWorkChalan & ") and t.t3<>'1' and t.dated>=" & FromDateEng(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & FromDateEng(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & Val(ReportFilters(1) & "") & " and t.v5=" & Val(ReportFilters(8) & "") & " and t.v6 in(1,2) "
             End If
 
 
@@ -277,7 +277,7 @@ Partial Public Class MixReport
                 ' The abort flag is read only here, before each document. An abort takes effect
                 ' between documents and never in the middle of an issue list. The flag must be
                 ' False on entry, or no rows load.
-                If AppState.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit While
                 End If
                 ' The counter starts at 1 and is advanced after the bar is set, so the last row
@@ -357,7 +357,7 @@ Partial Public Class MixReport
 
                 End If
 
-                If AppState.Comp_CompanyDateType = DateTypeEng Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeEng Then
                     arr(i) = DateConvert(rs.Fields("dated").Value)
                 Else
                     arr(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -863,7 +863,7 @@ Partial Public Class MixReport
 
                     i = 0
 
-                    If AppState.Comp_CompanyDateType = DateTypeEng Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeEng Then
                         arr(i) = DateConvert(rsm.Fields("dated").Value)
                     Else
                         arr(i) = Format(rsm.Fields("dated").Value, "dd-MM-yyyy")
@@ -1210,10 +1210,10 @@ Partial Public Class MixReport
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        AppState.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' Both paths end with the abort flag raised. Any loop still reading it stops, and a new
         ' load needs it cleared before its loop starts.
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

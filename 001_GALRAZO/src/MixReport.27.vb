@@ -16,8 +16,8 @@ Partial Public Class MixReport
         ' the abort flag and hides the bar; nothing is rebuilt. Both arguments must hold for this
         ' branch to be taken.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the call returns.
             Application.DoEvents()
@@ -120,7 +120,7 @@ Partial Public Class MixReport
             Call SetHeading("PendingStockTransferReportdet", MastList)
             ' The header dates use the company's financial date style when that type is set, and
             ' dd-MM-yyyy otherwise. The row dates at 260 and 654 follow the same rule.
-            If GlobalVars.Comp_CompanyDateType = FinancialDateType Then
+            If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                 Lbl_Header2.Text = "Date From : " & Date2Financial(CDate(ReportFilters.Item(2))) & " To : " & Date2Financial(CDate(ReportFilters.Item(3)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -246,7 +246,7 @@ Partial Public Class MixReport
             While ReportRecordcount.EOF = False
                 ' The abort flag is checked once per parent row. The children of the parent
                 ' already being written are still added before the loop stops.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' The progress value is the share of parent rows reached. For example, the 3rd of
                 ' 12 rows gives 25, and the last row gives 100.
                 PrgressBar.Value = (ReportRowNo / ReportRecordcount.RecordCount) * 100
@@ -305,7 +305,7 @@ Partial Public Class MixReport
                 Else
                     If IsDBNull(ReportRecordcount.Fields("qty").Value) = False Then ItmStkConsumed = ReportRecordcount.Fields("qty").Value Else ItmStkConsumed = 0
                 End If
-                If GlobalVars.Comp_CompanyDateType = FinancialDateType Then
+                If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                     Value(x) = Date2Financial(CDate(ReportRecordcount.Fields("dated").Value))
                 Else
                     Value(x) = Format(ReportRecordcount.Fields("dated").Value, "dd-MM-yyyy")
@@ -723,7 +723,7 @@ Partial Public Class MixReport
 
                     ' Child dates follow the same company date type as parent dates, so the Date
                     ' column stays in one format.
-                    If GlobalVars.Comp_CompanyDateType = FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                         Value(x) = Date2Financial(CDate(ReportRecordcount1.Fields("dated").Value))
                     Else
                         Value(x) = Format(ReportRecordcount1.Fields("dated").Value, "dd-MM-yyyy")
@@ -1049,8 +1049,8 @@ Partial Public Class MixReport
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' Both flags are set on every exit path.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         Application.DoEvents()

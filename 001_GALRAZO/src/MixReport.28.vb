@@ -12,8 +12,8 @@ Partial Public Class MixReport
         ' rebuilt and only the closing state is applied. Since ReportReload is ByRef, the
         ' rebuild branch sets it to True so that the next call takes this branch.
         If RefreshReport.Checked And ReportReload = True Then
-            BusinessLogic.tmpentercnt = True
-            BusinessLogic.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -46,11 +46,11 @@ Partial Public Class MixReport
                 MastList.Columns.Add("Main Unit", 100, HorizontalAlignment.Left)
                 ' When both settings are off, "Both" yields the same column count as the
                 ' single-unit case.
-                If mdlTrinity.Trinity.AltUnit = True Then
+                If AppGlobals.Trinity.AltUnit = True Then
                     MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Alt Unit", 100, HorizontalAlignment.Left)
                 End If
-                If mdlTrinity.Trinity.SubUnit = True Then
+                If AppGlobals.Trinity.SubUnit = True Then
                     MastList.Columns.Add("Qty.", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Sub Unit", 100, HorizontalAlignment.Left)
                 End If
@@ -68,13 +68,13 @@ Partial Public Class MixReport
             Dim oRs1 As New ADODB.Recordset
             Sq1 = "select vchno,vchcode from tran1 " & _
                   " where vchtype=" & 42 & " and vchcode=" & SqlNumericLiteral(ReportFilters.Item(0)) & ""
-            oRs1 = mdlTrinity.ExecQuery.RunSqlQueryReturn(Sq1, 1)
+            oRs1 = AppGlobals.ExecQuery.RunSqlQueryReturn(Sq1, 1)
             Do While Not oRs1.EOF
                 oRs1.MoveNext()
             Loop
         End If
-        BusinessLogic.tmpentercnt = True
-        BusinessLogic.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -84,8 +84,8 @@ Partial Public Class MixReport
         ' Same skip-or-rebuild rule as the job card report. ReportFilters(0) to (3) must hold
         ' numeric text, because each one is passed through SqlNumericLiteral.
         If RefreshReport.Checked And ReportReload = True Then
-            BusinessLogic.tmpentercnt = True
-            BusinessLogic.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -104,21 +104,21 @@ Partial Public Class MixReport
             MastList.Columns.Add("Item Name", 200, HorizontalAlignment.Left)
             ' Values other than 1 to 5 add no parameter columns. The row-filling code below
             ' uses the same tests, so headers and cells stay aligned.
-            If mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
+            If AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
-            ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
+            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
-            ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
+            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
                 MastList.Columns.Add("Param 3", 150, HorizontalAlignment.Left) '- Param3
-            ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
+            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
                 MastList.Columns.Add("Param 3", 150, HorizontalAlignment.Left) '- Param3
                 MastList.Columns.Add("Param 4", 150, HorizontalAlignment.Left) '- Param4
-            ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
+            ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
                 MastList.Columns.Add("Param 1", 150, HorizontalAlignment.Left) '- Param1 
                 MastList.Columns.Add("Param 2", 150, HorizontalAlignment.Left) '- Param2
                 MastList.Columns.Add("Param 3", 150, HorizontalAlignment.Left) '- Param3
@@ -141,7 +141,7 @@ Partial Public Class MixReport
                         " and v5=" & SqlNumericLiteral(ReportFilters.Item(2)) & " and v6=" & SqlNumericLiteral(ReportFilters.Item(3)) & " and ltrim(t3)='' and method=1 " & _
                         " order by srno"
             Dim oRsWorkOrder As New ADODB.Recordset
-            oRsWorkOrder = mdlTrinity.ExecQuery.RunSqlQueryReturn(Sq1, 1)
+            oRsWorkOrder = AppGlobals.ExecQuery.RunSqlQueryReturn(Sq1, 1)
             ' Starting at 1 means the first row already shows progress and the last row gives
             ' exactly 100.
             PgIndex = 1
@@ -149,7 +149,7 @@ Partial Public Class MixReport
             Do While Not oRsWorkOrder.EOF
                 ' The flag is checked only here. Once a line has started, all of its linked
                 ' rows are added before the loop stops.
-                If BusinessLogic.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 ' Needs RecordCount to be the real row total. For example, row 3 of 8 gives
                 ' 37.5, which becomes 38 when stored in the Integer Value.
                 PrgressBar.Value = (PgIndex / oRsWorkOrder.RecordCount) * 100
@@ -167,7 +167,7 @@ Partial Public Class MixReport
                 Indexer = Indexer + 1
                 ' Companies on the AD date type get dateAD. All others get a dd-MM-yyyy
                 ' format.
-                If BusinessLogic.Comp_CompanyDateType = DateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                     Pattern(Indexer) = dateAD(oRsWorkOrder.Fields("dated").Value)
                 Else
                     Pattern(Indexer) = Format(oRsWorkOrder.Fields("dated").Value, "dd-MM-yyyy")
@@ -175,33 +175,33 @@ Partial Public Class MixReport
                 Indexer = Indexer + 1
                 Pattern(Indexer) = Trim(oRsWorkOrder.Fields("vchno").Value)
                 Indexer = Indexer + 1
-                Pattern(Indexer) = mdlTrinity.CommonFunc.Vchtype2LongName(oRsWorkOrder.Fields("vchtype").Value)
+                Pattern(Indexer) = AppGlobals.CommonFunc.Vchtype2LongName(oRsWorkOrder.Fields("vchtype").Value)
                 Indexer = Indexer + 1
                 Pattern(Indexer) = oRsWorkOrder.Fields("Iname").Value
                 Indexer = Indexer + 1
 
                 ' Each branch writes as many parameter cells as the header added, leaving
                 ' Indexer at the Qty column.
-                If mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
+                If AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                    Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWorkOrder.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
                 End If
                 ' Only MainQty is shown, even though AltQty and SubQty are also selected.
                 Pattern(Indexer) = DblDisplay(oRsWorkOrder.Fields("MainQty").Value, 2) : Indexer = Indexer + 1
@@ -219,7 +219,7 @@ Partial Public Class MixReport
                 Sq2 = Sq2 & " from vchitemref where refcode=" & SqlNumericLiteral(oRsWorkOrder.Fields("refcode").Value) & _
                             " and ltrim(t3)='' and method=2  "
                 Dim oRsWork As New ADODB.Recordset
-                oRsWork = mdlTrinity.ExecQuery.RunSqlQueryReturn(Sq2, 1)
+                oRsWork = AppGlobals.ExecQuery.RunSqlQueryReturn(Sq2, 1)
                 Do While Not oRsWork.EOF
                     ' Cleared again because the order line row has just been built from this
                     ' same array.
@@ -230,7 +230,7 @@ Partial Public Class MixReport
                     Indexer = 0
                     Pattern(Indexer) = oRsWork.Fields("refno").Value
                     Indexer = Indexer + 1
-                    If BusinessLogic.Comp_CompanyDateType = DateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                         Pattern(Indexer) = dateAD(oRsWork.Fields("dated").Value)
                     Else
                         Pattern(Indexer) = Format(oRsWork.Fields("dated").Value, "dd-MM-yyyy")
@@ -238,33 +238,33 @@ Partial Public Class MixReport
                     Indexer = Indexer + 1
                     Pattern(Indexer) = Trim(oRsWork.Fields("vchno").Value)
                     Indexer = Indexer + 1
-                    Pattern(Indexer) = mdlTrinity.CommonFunc.Vchtype2LongName(oRsWork.Fields("vchtype").Value)
+                    Pattern(Indexer) = AppGlobals.CommonFunc.Vchtype2LongName(oRsWork.Fields("vchtype").Value)
                     Indexer = Indexer + 1
                     Pattern(Indexer) = oRsWork.Fields("Iname").Value
                     Indexer = Indexer + 1
 
                     ' This must match the header branches, in the same way as the order line
                     ' cells.
-                    If mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                    ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                    ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                    ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                    ElseIf mdlTrinity.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
-                        Pattern(Indexer) = mdlTrinity.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
+                    If AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 1 Then
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 2 Then
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 3 Then
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 4 Then
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1           '- Param1 
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                    ElseIf AppGlobals.Trinity.udtInvParameterDet.NumberofParameter = 5 Then
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("Para1").Value) : Indexer = Indexer + 1          '- Param1 
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para2").Value) : Indexer = Indexer + 1          '- Param2
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para3").Value) : Indexer = Indexer + 1          '- Param3
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para4").Value) : Indexer = Indexer + 1          '- Param4
+                        Pattern(Indexer) = AppGlobals.CommonFunc.MasterParameterCode2Name(oRsWork.Fields("para5").Value) : Indexer = Indexer + 1          '- Param5
                     End If
                     Pattern(Indexer) = DblDisplay(oRsWork.Fields("MainQty").Value, 2) : Indexer = Indexer + 1
                     itm = New System.Windows.Forms.ListViewItem(Pattern)
@@ -281,8 +281,8 @@ Partial Public Class MixReport
         End If
         ' reportAbort ends up True however the method exits, whether the rows were loaded or
         ' the rebuild was skipped.
-        BusinessLogic.tmpentercnt = True
-        BusinessLogic.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets pending window messages run, so the hidden progress bar and the new rows are
         ' painted before control returns.

@@ -14,8 +14,8 @@ Partial Public Class MixReport
         ' With Refresh ticked and a report already loaded, nothing is queried or cleared. The
         ' existing rows stay as they are and only the abort/progress state is reset.
         If RefreshReport.Checked = True And ReportReload = True Then
-            tmpConfigSetting.tmpentercnt = True
-            tmpConfigSetting.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo Continue_Here
@@ -125,7 +125,7 @@ Partial Public Class MixReport
         While Not tmpRsPara.EOF
             ' Abort is checked once per generated row, before any cells are filled. The job work
             ' loop below never checks it, so once reached it runs to the end.
-            If tmpConfigSetting.reportAbort = True Then GoTo Continue_Here
+            If AppGlobals.reportAbort = True Then GoTo Continue_Here
             ' Progress is the 1-based row position over the row count. With 4 rows the bar shows
             ' 25, 50, 75, then 100. The division only runs inside the loop, so the count is at
             ' least one there.
@@ -149,7 +149,7 @@ Partial Public Class MixReport
             ' A NULL date leaves the cell blank. Otherwise the date is formatted by the company
             ' date type setting, falling back to day-month-year.
             If Not IsDBNull(tmpRsPara.Fields("dated").Value) Then
-                If tmpConfigSetting.Comp_CompanyDateType = Comp_CompanyDateType_FY Then
+                If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_FY Then
                     mDataArry(cnt) = BDate(tmpRsPara.Fields("dated").Value)
                 Else
                     mDataArry(cnt) = Format(tmpRsPara.Fields("dated").Value, "dd-MM-yyyy")
@@ -316,7 +316,7 @@ Partial Public Class MixReport
 
                 cnt = 0
                 If Not IsDBNull(tmpRsPara2.Fields("dated").Value) Then
-                    If tmpConfigSetting.Comp_CompanyDateType = Comp_CompanyDateType_FY Then
+                    If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_FY Then
                         mDataArry(cnt) = BDate(tmpRsPara2.Fields("dated").Value)
                     Else
                         mDataArry(cnt) = Format(tmpRsPara2.Fields("dated").Value, "dd-MM-yyyy")
@@ -476,7 +476,7 @@ Partial Public Class MixReport
             Next
             cnt = 0
             If Not IsDBNull(tmpRsPara.Fields("dated").Value) Then
-                If tmpConfigSetting.Comp_CompanyDateType = Comp_CompanyDateType_FY Then
+                If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_FY Then
                     mDataArry(cnt) = BDate(tmpRsPara.Fields("dated").Value)
                 Else
                     mDataArry(cnt) = Format(tmpRsPara.Fields("dated").Value, "dd-MM-yyyy")
@@ -601,12 +601,12 @@ Partial Public Class MixReport
         End While
 
 Continue_Here:
-        tmpConfigSetting.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' Every exit ends here and leaves reportAbort True, even after a full run. The caller has
         ' to set it back to False before the next call. Otherwise, when there is at least one
         ' generated row, the first loop jumps here on that row and the list keeps only its
         ' columns.
-        tmpConfigSetting.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -8,8 +8,8 @@ Partial Public Class MixReport
         ' With refresh checked and a report already loaded, the list is left as it is. The method
         ' goes straight to the cleanup at EndPoint.
         If RefreshReport.Checked = True And ReportReload = True Then
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint so the hidden progress bar disappears before the
             ' method returns.
@@ -27,8 +27,8 @@ Partial Public Class MixReport
         ' so rows carry only the HSN code and, when enabled, the amounts.
         If ReportFilters.Item(6) = "All" Then
             showAll = True
-            If EntryPoint.StockMaintains.AltUnit Then showAlt = True
-            If EntryPoint.StockMaintains.SubUnit Then showSub = True
+            If AppGlobals.StockMaintains.AltUnit Then showAlt = True
+            If AppGlobals.StockMaintains.SubUnit Then showSub = True
         ElseIf ReportFilters.Item(6) = "Main" Then
             showAll = True
         ElseIf ReportFilters.Item(6) = "Alternate" Then
@@ -118,7 +118,7 @@ Partial Public Class MixReport
         MastList.FullRowSelect = True
         'Label Headings
 
-        If SessionInfo.Comp_CompanyDateType = BSDateType Then
+        If AppGlobals.Comp_CompanyDateType = BSDateType Then
             ' For the BS date type, only the header text is converted. The query still uses the
             ' dates as entered.
             Lbl_Header2.Text = "From : " & as_BS(CDate(ReportFilters.Item(3))) & " To : " & as_BS(CDate(ReportFilters.Item(4)))
@@ -181,17 +181,17 @@ Partial Public Class MixReport
         SqlString &= " from master1  where mastertype=6 and  b18=-1 "
         ' The item and category names are turned into codes with MasterName2Code, using type 6 for
         ' items and 121 for categories.
-        If ReportFilters.Item(0) = "ONE" Then SqlString &= " and code =  " & EntryPoint.MasterServicex.MasterName2Code(ReportFilters.Item(2), 6) & ""
+        If ReportFilters.Item(0) = "ONE" Then SqlString &= " and code =  " & AppGlobals.MasterServicex.MasterName2Code(ReportFilters.Item(2), 6) & ""
         If ReportFilters.Item(0) = "ALL" Then SqlString &= " "
         If ReportFilters.Item(0) = "GROUP" Then SqlString &= " and parentgrp in (" & qx(ReportFilters.Item(1)) & "-1) "
         ' TempSelectedItem is placed inside IN() as written, so it must already hold a
         ' comma-separated code list before this runs.
-        If ReportFilters.Item(0) = "SELECTED" Then SqlString &= " and code in ( " & SessionInfo.TempSelectedItem & ") "
-        If ReportFilters.Item(0) = "CATEGORY" Then SqlString &= " and code in (select mastercode from mastercategory where  catecode = " & EntryPoint.MasterServicex.MasterName2Code(ReportFilters.Item(2), 121) & ")"
+        If ReportFilters.Item(0) = "SELECTED" Then SqlString &= " and code in ( " & AppGlobals.TempSelectedItem & ") "
+        If ReportFilters.Item(0) = "CATEGORY" Then SqlString &= " and code in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterServicex.MasterName2Code(ReportFilters.Item(2), 121) & ")"
         SqlString &= " order by t5"
 
         rsEntry = New Recordset
-        rsEntry = EntryPoint.QueryExecutor.RunSqlQueryReturn(SqlString)
+        rsEntry = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlString)
         ' EntryNo drives the progress bar. Progress is EntryNo / RecordCount * 100, so the 4th of
         ' 8 items shows 50.
         EntryNo = 1
@@ -200,11 +200,11 @@ Partial Public Class MixReport
         ' run's HSN sums. It is written and read through the Tmp query calls, not the main
         ' connection.
         SqlString = "delete from ReportLoadData"
-        EntryPoint.QueryExecutor.RunTmpSqlQueryExecute(SqlString)
+        AppGlobals.QueryExecutor.RunTmpSqlQueryExecute(SqlString)
         Do Until rsEntry.EOF
             ' The abort flag is checked once per item, so an abort takes effect between items and
             ' skips the grouped display.
-            If SessionInfo.reportAbort Then
+            If AppGlobals.reportAbort Then
                 GoTo EndPoint
             End If
             PrgressBar.Value = (EntryNo / rsEntry.RecordCount) * 100
@@ -280,12 +280,12 @@ Partial Public Class MixReport
                 ' row.
                 SqlString = "select code from master1 as m where m.mastertype=11 and m.b1=-1"
                 rsTemp = New Recordset
-                rsTemp = EntryPoint.QueryExecutor.RunSqlQueryReturn(SqlString)
+                rsTemp = AppGlobals.QueryExecutor.RunSqlQueryReturn(SqlString)
                 Returnvalue = 0
                 Invalue = 0
                 If rsTemp.RecordCount > 0 Then
                     Do While rsTemp.EOF = False
-                        Returnvalue = Returnvalue + EntryPoint.MasterServicex.ItemCostingValue(rsEntry.Fields("code").Value, rsTemp.Fields("code").Value, enddate)
+                        Returnvalue = Returnvalue + AppGlobals.MasterServicex.ItemCostingValue(rsEntry.Fields("code").Value, rsTemp.Fields("code").Value, enddate)
                         rsTemp.MoveNext()
                     Loop
                 End If
@@ -298,9 +298,9 @@ Partial Public Class MixReport
                 If SclosingQty <> 0 Then
                     Scostingvalue = Returnvalue / SclosingQty
                 End If
-                If costingvalue < 0 Then costingvalue = dFormat((costingvalue * -1), EntryPoint.StockMaintains.ItemPriceDecimal)
-                If Acostingvalue < 0 Then Acostingvalue = dFormat((Acostingvalue * -1), EntryPoint.StockMaintains.ItemPriceDecimal)
-                If Scostingvalue < 0 Then Scostingvalue = dFormat((Scostingvalue * -1), EntryPoint.StockMaintains.ItemPriceDecimal)
+                If costingvalue < 0 Then costingvalue = dFormat((costingvalue * -1), AppGlobals.StockMaintains.ItemPriceDecimal)
+                If Acostingvalue < 0 Then Acostingvalue = dFormat((Acostingvalue * -1), AppGlobals.StockMaintains.ItemPriceDecimal)
+                If Scostingvalue < 0 Then Scostingvalue = dFormat((Scostingvalue * -1), AppGlobals.StockMaintains.ItemPriceDecimal)
 
             End If
             ' in String
@@ -349,7 +349,7 @@ Partial Public Class MixReport
                 curObj = Nothing
             Next
             SqlString = SqlString & " )"
-            EntryPoint.QueryExecutor.RunTmpSqlQueryExecute(SqlString)
+            AppGlobals.QueryExecutor.RunTmpSqlQueryExecute(SqlString)
 
             rsEntry.MoveNext()
         Loop
@@ -359,7 +359,7 @@ Partial Public Class MixReport
         ' changing this mapping too.
         SqlString = "select t1 as hsncode, sum(v1 ) as opnqty, sum(v2 ) as altopnqty, sum(v3 ) as subopnqty, sum(v11) as opnamt, sum(v7) as qtyin , sum(v13)as altqtyin , sum(v15)as subqtyin , sum(v9 )as amtin, sum(v8) as qtyout , sum(v14)as altqtyout , sum(v16)as subqtyout,"
         SqlString &= "sum(v10) as amtout, sum(v4) as clqty, sum(v5) as altclqty, sum(v6) as subclqty,sum(v12) as costingamt from reportloaddata group by t1 "
-        rsEntry = EntryPoint.QueryExecutor.RunTmpSqlQueryReturn(SqlString)
+        rsEntry = AppGlobals.QueryExecutor.RunTmpSqlQueryReturn(SqlString)
         Do While rsEntry.EOF = False
             ' Only slots 0 to 13 are blanked at the start of each row.
             ItemArray(0) = ""
@@ -505,15 +505,15 @@ Partial Public Class MixReport
                 ' loop computed for the last item it processed, and that value decides whether
                 ' every HSN row's costing amount has its sign flipped.
                 If ClosingQty < 0 Then
-                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value * -1, EntryPoint.CurrencySettings.CurrencyDecimalPlace)
+                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value * -1, AppGlobals.CurrencySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(EntryCount))) = 0 Then Throw_Total_Footer(EntryCount) = 0
                     ' The footer adds the already formatted cell, rounded to the currency decimal
                     ' places rather than 2.
-                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), EntryPoint.CurrencySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), AppGlobals.CurrencySettings.CurrencyDecimalPlace)
                 Else
-                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value, EntryPoint.CurrencySettings.CurrencyDecimalPlace)
+                    ItemArray(EntryCount) = dFormat(rsEntry.Fields("costingamt").Value, AppGlobals.CurrencySettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(EntryCount))) = 0 Then Throw_Total_Footer(EntryCount) = 0
-                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), EntryPoint.CurrencySettings.CurrencyDecimalPlace)
+                    Throw_Total_Footer(EntryCount) = dFormat(CDbl(Throw_Total_Footer(EntryCount)) + CDbl(ItemArray(EntryCount)), AppGlobals.CurrencySettings.CurrencyDecimalPlace)
 
                 End If
                 EntryCount = EntryCount + 1
@@ -533,8 +533,8 @@ Partial Public Class MixReport
 ' Because this method never sets reportAbort back to False, the caller must clear it before the
 ' next run, or the item loop stops at its first record.
 EndPoint:
-        SessionInfo.tmpentercnt = True
-        SessionInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

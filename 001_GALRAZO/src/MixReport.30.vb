@@ -17,8 +17,8 @@ Partial Public Class MixReport
 
         'If Report Already Loaded Then its A Refresh Call Exit Instead of Reloading Report
         If RefreshReport.Checked = True And ReportReload = True Then
-            gblFuntion.tmpentercnt = True
-            gblFuntion.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo nextStage
@@ -55,7 +55,7 @@ Partial Public Class MixReport
 
         kk = 1
         While TmpRs.EOF = False
-            If gblFuntion.reportAbort Then Exit While
+            If AppGlobals.reportAbort Then Exit While
             PrgressBar.Value = CInt((kk / TmpRs.RecordCount) * 100)
             kk = kk + 1
 
@@ -83,8 +83,8 @@ Partial Public Class MixReport
 nextStage:
 
 
-        gblFuntion.tmpentercnt = True
-        gblFuntion.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()
@@ -104,8 +104,8 @@ nextStage:
 
         'If Report Already Loaded Then its A Refresh Call Exit Instead of Reloading Report
         If RefreshReport.Checked = True And ReportReload = True Then
-            gblFuntion.tmpentercnt = True
-            gblFuntion.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo nextStage
@@ -232,7 +232,7 @@ nextStage:
         End If
 
 
-        If gblFuntion.Comp_CompanyDateType = DB_DATEFORMAT_DMY Then
+        If AppGlobals.Comp_CompanyDateType = DB_DATEFORMAT_DMY Then
             Lbl_Header2.Text = "Date From : " & ConvertDateinDDMMYY(CDate(ReportFilters(6))) & " To : " & ConvertDateinDDMMYY(CDate(ReportFilters(7)))
         Else
             Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -281,7 +281,7 @@ nextStage:
         If ReportFilters(0) = "ONE" Then reportsql &= "      and  itemcode = " & gMasterObj.MasterName2Code(CStr(ReportFilters(2)), eMasterType.Item, 0) & "" & ""
 
         If ReportFilters(0) = "SELECTED" Then
-            reportsql &= " and  itemcode in ( " & gblFuntion.TempSelectedItem & ") "
+            reportsql &= " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         End If
 
         If ReportFilters(0) = "CATEGORY" Then reportsql &= " and  itemcode in (select mastercode from mastercategory where catecode in (" & gMasterObj.MasterName2Code(CStr(ReportFilters(2)), eMasterType.RateLocation, 0) & "))"
@@ -293,7 +293,7 @@ nextStage:
 
         kk = 1
         While TmpRs.EOF = False
-            If gblFuntion.reportAbort Then Exit While
+            If AppGlobals.reportAbort Then Exit While
             PrgressBar.Value = CInt((kk / TmpRs.RecordCount) * 100)
             kk = kk + 1
 
@@ -301,7 +301,7 @@ nextStage:
                 TmpStr(TmpI) = ""
             Next
 
-            If gblFuntion.Comp_CompanyDateType = DB_DATEFORMAT_DMY Then
+            If AppGlobals.Comp_CompanyDateType = DB_DATEFORMAT_DMY Then
                 TmpStr(0) = ConvertDateinDDMMYY(CDate(TmpRs.Fields("dated").Value))
             Else
                 TmpStr(0) = Format(TmpRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -328,8 +328,8 @@ nextStage:
 nextStage:
 
 
-        gblFuntion.tmpentercnt = True
-        gblFuntion.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

@@ -16,7 +16,7 @@ Partial Public Class MixReport
         ' When Refresh is ticked and the report has already loaded, the rows are not rebuilt. The
         ' abort flags are set and the progress bar is hidden, so a running load stops.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ' Marks the report as loaded, so the next call with Refresh ticked takes the branch
             ' above.
@@ -37,7 +37,7 @@ Partial Public Class MixReport
             Dim report_sq_qry As String = "", rsfetch As ADODB.Recordset = Nothing
             Dim vch_date_sql As String = ""
 
-            If GlobalVars.Comp_CompanyDateType = date_format_AD Then
+            If AppGlobals.Comp_CompanyDateType = date_format_AD Then
 
 
                 vch_date_sql = Date_Condition_SQL2(ReportFilters.Item(7), ReportFilters.Item(8))
@@ -89,14 +89,14 @@ Partial Public Class MixReport
             ' When the from and to values are equal, the header shows the period as a month
             ' instead of a range.
             If ReportFilters.Item(7) = ReportFilters.Item(8) Then
-                If GlobalVars.Comp_CompanyDateType = date_format_AD Then
+                If AppGlobals.Comp_CompanyDateType = date_format_AD Then
                     Lbl_Header5.Text = "Report as Shown of : " & ReportFilters.Item(7) & " Month "
                 Else
                     Lbl_Header5.Text = "Report as Shown of: " & ReportFilters.Item(7) & " Month "
                 End If
 
             Else
-                If GlobalVars.Comp_CompanyDateType = date_format_AD Then
+                If AppGlobals.Comp_CompanyDateType = date_format_AD Then
                     Lbl_Header5.Text = "Date From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(8)
                 Else
                     Lbl_Header5.Text = "Date From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(8)
@@ -119,7 +119,7 @@ Partial Public Class MixReport
                 ' comma. An empty group gives "in ( -1 )", which matches no account.
                 report_sq_qry = report_sq_qry & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & account_group & " -1 ) )) "
             ElseIf ReportFilters.Item(1) = "SELECTED" Then
-                report_sq_qry = report_sq_qry & " and  vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVars.TempSelectedAccount & " )) "
+                report_sq_qry = report_sq_qry & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & " )) "
             ElseIf ReportFilters.Item(1) = "CATEGORY" Then
                 report_sq_qry = report_sq_qry & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterCategoryGroup.MasterName2Code(ReportFilters.Item(3), 101, 0) & ")) "
             End If
@@ -132,7 +132,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters.Item(4) = "ALL" Then
                 report_sq_qry = report_sq_qry & ""
             ElseIf ReportFilters.Item(4) = "SELECTED" Then
-                report_sq_qry = report_sq_qry & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                report_sq_qry = report_sq_qry & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
             End If
             ' Grouping also uses v7 and v10, which are not selected, so one voucher can give
             ' several rows for the same party, date and unit.
@@ -145,7 +145,7 @@ Partial Public Class MixReport
 
             While rsfetch.EOF = False
 
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' Progress is the row position out of RecordCount. For example, row 3 of 12 shows
                 ' 25.
                 PrgressBar.Value = (tmpi / rsfetch.RecordCount) * 100 : tmpi = tmpi + 1
@@ -170,7 +170,7 @@ Partial Public Class MixReport
                 End If
 
 
-                If GlobalVars.Comp_CompanyDateType = date_format_AD Then
+                If AppGlobals.Comp_CompanyDateType = date_format_AD Then
                     ViewArray(0) = GetVchDateFormat(CDate(rsfetch.Fields("dated").Value))
                 Else
                     ViewArray(0) = Format(rsfetch.Fields("dated").Value, "dd/MM/yyyy")
@@ -235,7 +235,7 @@ Partial Public Class MixReport
 
         ' This runs on both paths and leaves reportAbort True. Because the loop exits whenever it
         ' is True, a later load must clear it first or it stops before the first row.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
 
     End Sub

@@ -10,8 +10,8 @@ Partial Public Class MixReport
         Const Single_Financial_Year As String = CompanyDateTypeAD
         Dim tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobals.tmpentercnt = True
-            objGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -27,7 +27,7 @@ Partial Public Class MixReport
         MastList.Refresh()
         ClearLabelText(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim _vchdatetimecondition As String = ""
-        If objGlobals.Comp_CompanyDateType = Single_Financial_Year Then
+        If AppGlobals.Comp_CompanyDateType = Single_Financial_Year Then
             _vchdatetimecondition = getVoucherDateTimeCondition(ReportFilters(7), ReportFilters(8))
         Else
             _vchdatetimecondition = getVoucherDateCondition(ReportFilters(7), ReportFilters(8))
@@ -95,7 +95,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters(1) = "GROUP" Then    'group 
             mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & mainGroups & " -1 ) )) "
         ElseIf ReportFilters(1) = "SELECTED" Then
-            mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (" & objGlobals.TempSelectedAccount & " )) "
+            mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & " )) "
         ElseIf ReportFilters(1) = "CATEGORY" Then  'category
             mqrys = mqrys & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & _
                  masterService.MasterName2Code(ReportFilters(3), 101, 0) & ")) "
@@ -107,7 +107,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters(4) = "ALL" Then  'ALL
             mqrys = mqrys & ""
         ElseIf ReportFilters(4) = "SELECTED" Then
-            mqrys = mqrys & "  and mastercode2 in (" & objGlobals.TempSelectedMC & ") "
+            mqrys = mqrys & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         mqrys = mqrys & " order by dated,vchno,vchcode "
 
@@ -118,7 +118,7 @@ Partial Public Class MixReport
         Dim rctr As Object = 0
         tmpcnt = 1
         While rspurchase.EOF = False
-            If objGlobals.reportAbort Then
+            If AppGlobals.reportAbort Then
                 Exit While
             End If
             PrgressBar.Value = CInt((tmpcnt / rspurchase.RecordCount) * 100)
@@ -133,7 +133,7 @@ Partial Public Class MixReport
             mItemArr(7) = ""
             mItemArr(8) = ""
             mItemArr(9) = ""
-            If objGlobals.Comp_CompanyDateType = Single_Financial_Year Then
+            If AppGlobals.Comp_CompanyDateType = Single_Financial_Year Then
                 mItemArr(0) = ConvertFromYYYYMMDD(CDate(rspurchase.Fields("dated").Value))
             Else
                 mItemArr(0) = Format(rspurchase.Fields("dated").Value, "dd/MM/yyyy")
@@ -180,8 +180,8 @@ Partial Public Class MixReport
             MastList.Items.Add(lvi)
             rspurchase.MoveNext()
         End While
-        objGlobals.tmpentercnt = True
-        objGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class MixReport
         ' With the refresh box checked, a call after a load leaves the list as it is and only
         ' resets the flags and the progress bar. ReportReload is passed back set to True below.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -82,13 +82,13 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters.Item(7) = "Date-Wise" Then
-                If GlobalVars.Comp_CompanyDateType = Calender Then
+                If AppGlobals.Comp_CompanyDateType = Calender Then
                     Lbl_Header5.Text = "Date From : " & str_Date(ReportFilters.Item(9)) & " To : " & str_Date(ReportFilters.Item(11))
                 Else
                     Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(11)), "dd-MM-yyyy")
                 End If
             Else
-                If GlobalVars.Comp_CompanyDateType = Calender Then
+                If AppGlobals.Comp_CompanyDateType = Calender Then
                     Lbl_Header5.Text = "Vch No. From : " & ReportFilters.Item(8) & " To : " & ReportFilters.Item(10)
                 Else
                     Lbl_Header5.Text = "Vch No. From : " & ReportFilters.Item(8) & " To : " & ReportFilters.Item(10)
@@ -129,7 +129,7 @@ Partial Public Class MixReport
             ElseIf (ReportFilters.Item(1) = "SELECTED") Then
                 ' TempSelectedItem is pasted in unchanged and must hold at least one
                 ' comma-separated code for the IN list to be valid.
-                sql = sql & "  and mastercode1 in (" & GlobalVars.TempSelectedItem & ") "
+                sql = sql & "  and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
             End If
 
             If ReportFilters.Item(4) = "ONE" Then       ''MC Filter 
@@ -146,7 +146,7 @@ Partial Public Class MixReport
                 sql = sql & ""
             ElseIf (ReportFilters.Item(4) = "SELECTED") Then
                 ' TempSelectedMC follows the same rule as TempSelectedItem.
-                sql = sql & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                sql = sql & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
 
             End If
 
@@ -170,7 +170,7 @@ Partial Public Class MixReport
             i = 1
             While Not rs.EOF
 
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' Progress is the record position over RecordCount, e.g. the 10th of 40 gives 25.
                 ' The recordset must report a real count so the value stays within 0 to 100.
                 PrgressBar.Value = ((i / rs.RecordCount) * 100)
@@ -187,7 +187,7 @@ Partial Public Class MixReport
                 Row(8) = ""
                 Row(9) = ""
 
-                If GlobalVars.Comp_CompanyDateType = Calender Then
+                If AppGlobals.Comp_CompanyDateType = Calender Then
                     Row(0) = str_Date(rs.Fields("dated").Value)
                 Else
                     Row(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -233,8 +233,8 @@ Partial Public Class MixReport
         End If
         ' Runs on both paths and leaves reportAbort True, so the row loop stops at its first check
         ' unless the flag is cleared before the next load.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -243,8 +243,8 @@ Partial Public Class MixReport
         Const Calender As String = CompanyDateTypeAD
         Dim i As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -303,7 +303,7 @@ Partial Public Class MixReport
             call_Report_Header(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
 
-            If GlobalVars.Comp_CompanyDateType = Calender Then
+            If AppGlobals.Comp_CompanyDateType = Calender Then
                 Lbl_Header5.Text = "Date From : " & str_Date(ReportFilters.Item(1)) & " To : " & str_Date(ReportFilters.Item(2))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -312,7 +312,7 @@ Partial Public Class MixReport
             i = 1
             While Not rs.EOF
 
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = ((i / rs.RecordCount) * 100)
                 i = i + 1
 
@@ -332,7 +332,7 @@ Partial Public Class MixReport
                 ' records together.
                 If oldvchcode <> rs.Fields("vchcode").Value Then
                     count = count + 1
-                    If GlobalVars.Comp_CompanyDateType = Calender Then
+                    If AppGlobals.Comp_CompanyDateType = Calender Then
                         Row(0) = str_Date(rs.Fields("dated").Value)
                     Else
                         Row(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -392,8 +392,8 @@ Partial Public Class MixReport
             End While
         End If
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

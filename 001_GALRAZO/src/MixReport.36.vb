@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' A second call while a load is running, with RefreshReport checked, cancels that load
         ' instead of starting another.
         If RefreshReport.Checked = True And ReportReload = True Then
-            bkj.tmpentercnt = True
-            bkj.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

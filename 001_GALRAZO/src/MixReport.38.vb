@@ -46,8 +46,8 @@ Partial Public Class MixReport
         ' When refresh is checked and the report is already loaded, nothing is rebuilt: only the
         ' end-of-run flags are set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompVar.tmpentercnt = True
-            CompVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -135,7 +135,7 @@ Partial Public Class MixReport
             ' three book/difference pairs). Only slots 0 to 19 are cleared per row.
             ReDim Shownstrg(25)
 
-            If CompVar.Comp_CompanyDateType = DateTypeBS Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeBS Then
                 Lbl_Header2.Text = "Date From : " & BetDtFmt(CDate(ReportFilters(0))) & " To : " & BetDtFmt(CDate(ReportFilters(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -216,7 +216,7 @@ Partial Public Class MixReport
                 ' when no code comes back.
                 sqlstring = sqlstring + " and mastercode1 in (" & getSelectedGroupCode(ReportFilters(9)) & "-1)"
             ElseIf ReportFilters(8) = "SELECTED" Then
-                sqlstring = sqlstring + " and mastercode1 in (" & CompVar.TempSelectedMC & ")"
+                sqlstring = sqlstring + " and mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
             End If
             ' Only groups whose master1 row has mastertype 5, b7 non-zero and V21 = 2 are kept.
             ' This also drops rows whose grpcode is NULL.
@@ -226,7 +226,7 @@ Partial Public Class MixReport
             While rsSale.EOF = False
                 ' This method never clears reportAbort and sets it to True on exit. Unless it is
                 ' cleared before this loop, no rows are added.
-                If CompVar.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' ReportRowIndex starts at 1, so the 3rd of 12 rows sets 25 and the last row sets
                 ' 100.
                 PrgressBar.Value = ReportRowIndex / rsSale.RecordCount * 100
@@ -437,7 +437,7 @@ Partial Public Class MixReport
                         MUnit = "" : Aunit = ""
                         ' Both Tag dates are the books-from date, not the report's From and To
                         ' dates.
-                        FromDate = CompVar.Comp_BooksFrom : ToDate = CompVar.Comp_BooksFrom
+                        FromDate = AppGlobals.Comp_BooksFrom : ToDate = AppGlobals.Comp_BooksFrom
                         ' The Tag is a semicolon-separated list read by position: marker, item,
                         ' group, location, then difference and unit code for main, alt and sub,
                         ' MRP, sale rates 1 to 3, location name, the five raw parameter codes,
@@ -456,8 +456,8 @@ Partial Public Class MixReport
         End If
         ' Runs on both paths. It marks the run finished and lets the form repaint before
         ' returning.
-        CompVar.tmpentercnt = True
-        CompVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -7,8 +7,8 @@ Partial Public Class MixReport
         Dim mbuss As GALRAZO.MasterService = AppGlobals.MasterData
         Dim omini As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -102,14 +102,14 @@ Partial Public Class MixReport
 
             Dim Values(20) As String
 
-            If GlobalVars.Comp_CompanyDateType = cDateType Then
+            If AppGlobals.Comp_CompanyDateType = cDateType Then
                 Lbl_Header2.Text = "Date From : " & DisplayDate(CDate(ReportFilters.Item(0))) & " To : " & DisplayDate(CDate(ReportFilters.Item(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
             End If
 
 
-            If GlobalVars.Comp_CompanyDateType = cDateType Then
+            If AppGlobals.Comp_CompanyDateType = cDateType Then
                 Lbl_Header4.Text = "Stock Date : " & DisplayDate(CDate(ReportFilters.Item(2)))
             Else
                 Lbl_Header4.Text = "Stock Date : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -260,14 +260,14 @@ Partial Public Class MixReport
             ElseIf ReportFilters.Item(8) = "GROUP" Then
                 SQry = SQry & " and mastercode1 in (" & GrpCode(CStr(ReportFilters.Item(9))) & "-1)"
             ElseIf ReportFilters.Item(8) = "SELECTED" Then
-                SQry = SQry & " and mastercode1 in (" & GlobalVars.TempSelectedMC & ")"
+                SQry = SQry & " and mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
             End If
             SQry = SQry & " group by itemcode,mastercode1,para1,para2,para3,para4,para5,bcn ) as v where   grpcode in (select code from master1 where b7<>0 and V21=0 and mastertype=5)"
 
             rsRecordset = ExecQuery.RunSqlQueryReturn(SQry, 1)
 
             While rsRecordset.EOF = False
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 PrgressBar.Value = (omini / rsRecordset.RecordCount) * 100
@@ -601,7 +601,7 @@ Partial Public Class MixReport
                         End If
 
                         itmlist.Tag = "ParameterItemWise" & ";" & ItmCode & ";" & MGroup & ";" & MPrimary & ";" & Mstockqty & ";" & MUnit & ";" & AStockqty & ";" & AUnit & ";" & SStockqty & ";" & SUnit & ";" & MRP & ";" & SalesPrice1 & ";" & SalesPrice2 & ";" & SalesPrice3 & ";"
-                        itmlist.Tag = itmlist.Tag & Ubc_tmp6 & ";" & Ubc_tmp1 & ";" & Ubc_tmp2 & ";" & Ubc_tmp3 & ";" & Ubc_tmp4 & ";" & Ubc_tmp5 & ";" & "" & ";" & GlobalVars.Comp_BooksFrom & ";" & GlobalVars.Comp_BooksFrom & ";" & "" & ";"
+                        itmlist.Tag = itmlist.Tag & Ubc_tmp6 & ";" & Ubc_tmp1 & ";" & Ubc_tmp2 & ";" & Ubc_tmp3 & ";" & Ubc_tmp4 & ";" & Ubc_tmp5 & ";" & "" & ";" & AppGlobals.Comp_BooksFrom & ";" & AppGlobals.Comp_BooksFrom & ";" & "" & ";"
                     Else
                         itmlist.Tag = ";"
                     End If
@@ -613,8 +613,8 @@ Partial Public Class MixReport
             End While
             rsRecordset.Close()
         End If
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -17,8 +17,8 @@ Partial Public Class MixReport
         ' ReportReload is set True below when a load starts. A later call that finds it True with
         ' the refresh box ticked only raises the abort flag and does not rebuild the list.
         If (RefreshReport.Checked = True) And ReportReload = True Then
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -86,12 +86,12 @@ Partial Public Class MixReport
             ' There are at most 12 columns (name, group, location, five parameters, three stock
             ' columns, unit), so slots 0 to 19 cover every row.
             Dim tmpFill(25) As String
-            If CompInfo.Comp_CompanyDateType = ACDateType Then
+            If AppGlobals.Comp_CompanyDateType = ACDateType Then
                 Lbl_Header2.Text = "Date From : " & Convert_AC_DisplayDate(CDate(ReportFilters(0))) & " To : " & Convert_AC_DisplayDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
             End If
-            If CompInfo.Comp_CompanyDateType = ACDateType Then
+            If AppGlobals.Comp_CompanyDateType = ACDateType Then
                 Lbl_Header4.Text = "Stock Date : " & Convert_AC_DisplayDate(CDate(ReportFilters(2)))
             Else
                 Lbl_Header4.Text = "Stock Date : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -166,7 +166,7 @@ Partial Public Class MixReport
             Do While Not tmprscnt.EOF = True
                 ' reportAbort is not cleared in this method, so it must be False on entry or the
                 ' loop stops on the first row and the list stays empty.
-                If CompInfo.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt((ReportProgressCount / tmprscnt.RecordCount) * 100)
                 ReportProgressCount = ReportProgressCount + 1
                 ' tmpFill is reused for every row, and a NULL field leaves its slot untouched.
@@ -410,8 +410,8 @@ Partial Public Class MixReport
                     Dim tmppara5code As String = tmppara5
                     Dim tmPLotNo As String = ""
                     Dim tmpAdditional As String = ""
-                    Dim tmpManufacAct As Date = CompInfo.Comp_BooksFrom
-                    Dim tmpExpiryDate As Date = CompInfo.Comp_BooksFrom
+                    Dim tmpManufacAct As Date = AppGlobals.Comp_BooksFrom
+                    Dim tmpExpiryDate As Date = AppGlobals.Comp_BooksFrom
                     ' The tag is a ';'-separated positional record: type, item, group, location,
                     ' then main, alt and sub stock, each followed by its unit code, then MRP, Sp1
                     ' to Sp3, batch, para1 to para5 codes, lot, two dates and an additional field.
@@ -426,8 +426,8 @@ Partial Public Class MixReport
         End If
         ' Runs after both branches: it marks the report as finished or aborted, hides the bar, and
         ' lets the form repaint.
-        CompInfo.tmpentercnt = True
-        CompInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

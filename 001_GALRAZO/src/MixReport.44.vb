@@ -5,7 +5,7 @@ Partial Public Class MixReport
         Dim InvParameter As GALRAZO.MasterService = AppGlobals.MasterData
         Dim prgcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
         ReportReload = True
         LableHading.Text = "Item Missing In PST - Parameter Batch Wise"
@@ -68,8 +68,8 @@ Partial Public Class MixReport
         'Column Sorting
         ColumnSorter("ItemsMissingInPST", MastList)
         Dim arrColWidth(20) As String
-        If GlobalVars.Comp_CompanyDateType = CompType_Accounts Then : Lbl_Header2.Text = "Date From : " & ConvertDateToDisplayDate(ReportFilters.Item(0)) & " To : " & ConvertDateToDisplayDate(ReportFilters.Item(1)) : Else : Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") : End If
-        If GlobalVars.Comp_CompanyDateType = CompType_Accounts Then : Lbl_Header4.Text = "Stock Date As On : " & ConvertDateToDisplayDate(ReportFilters.Item(2)) : Else : Lbl_Header4.Text = "Stock Date As On : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") : End If
+        If AppGlobals.Comp_CompanyDateType = CompType_Accounts Then : Lbl_Header2.Text = "Date From : " & ConvertDateToDisplayDate(ReportFilters.Item(0)) & " To : " & ConvertDateToDisplayDate(ReportFilters.Item(1)) : Else : Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") : End If
+        If AppGlobals.Comp_CompanyDateType = CompType_Accounts Then : Lbl_Header4.Text = "Stock Date As On : " & ConvertDateToDisplayDate(ReportFilters.Item(2)) : Else : Lbl_Header4.Text = "Stock Date As On : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") : End If
         prgcnt = 1
         Dim tmpITM As ListViewItem : Dim tmpQRY As String
         Dim MRS1 As New ADODB.Recordset
@@ -141,7 +141,7 @@ Partial Public Class MixReport
         tmpQRY = tmpQRY & " where grpcode in (select code from master1 where b7<>0 and V21=1 and mastertype=5) order by Iname"
         MRS1 = cmd.RunSqlQueryReturn(tmpQRY, 1)
         Do While Not MRS1.EOF
-            If GlobalVars.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             PrgressBar.Value = (prgcnt / MRS1.RecordCount) * 100 : prgcnt = prgcnt + 1
             ' The array is reused for every row, and a DBNull field leaves its slot untouched.
             ' Without this reset, the previous row's text would show in that cell. The highest
@@ -297,8 +297,8 @@ Partial Public Class MixReport
             Dim GiPara5 As String = para5Code
             Dim NetRateType As String = ""
             Dim NetRateTypeName As String = ""
-            Dim FromDate As Date = GlobalVars.Comp_BooksFrom
-            Dim tmpdate As Date = GlobalVars.Comp_BooksFrom
+            Dim FromDate As Date = AppGlobals.Comp_BooksFrom
+            Dim tmpdate As Date = AppGlobals.Comp_BooksFrom
             ' The Tag holds semicolon-separated fields in this order: the key "ParameterItemWise",
             ' item, group and location codes, then main qty with main unit code, alt qty with alt
             ' unit code, sub qty with sub unit code. MRP and rates 1 to 3 follow, then batch,
@@ -314,7 +314,7 @@ nexrec:
         MRS1.Close()
         End If
         ' This runs after both branches. It leaves the abort flag set and hides the progress bar.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 #End Region
 End Class

@@ -9,8 +9,8 @@ Partial Public Class MixReport
         ' When a reload has already happened and refresh is checked, nothing is rebuilt. Only the
         ' abort flags are raised and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gReportInfo.tmpentercnt = True
-            gReportInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Processes pending window messages so the hidden progress bar is repainted at once.
             Application.DoEvents()
@@ -99,7 +99,7 @@ Partial Public Class MixReport
             Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
             ' Companies using DateTypeAD get getDateForReport. All others get a fixed dd-MM-yyyy
             ' format, and the rows below follow the same rule.
-            If gReportInfo.Comp_CompanyDateType = DateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                 Lbl_Header5.Text = "Date From : " & getDateForReport(CDate(ReportFilters(1))) & " To : " & getDateForReport(CDate(ReportFilters(2)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -108,7 +108,7 @@ Partial Public Class MixReport
             Do While RsList.EOF = False
                 ' A True reportAbort stops the loop before the next record. Rows already added
                 ' stay in the list.
-                If gReportInfo.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' The percentage counts records read so far. With 50 records, the 10th record sets
@@ -133,7 +133,7 @@ Partial Public Class MixReport
                 ' voucher reads as one block.
                 If vchCode <> RsList.Fields("vchcode").Value Then
 
-                    If gReportInfo.Comp_CompanyDateType = DateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                         strArrAccount(0) = getDateForReport(CDate(RsList.Fields("dated").Value))
                     Else
                         strArrAccount(0) = Format(RsList.Fields("dated").Value, "dd-MM-yyyy")
@@ -643,8 +643,8 @@ Partial Public Class MixReport
         End If
         ' Both branches end here. Abort flags are raised and the progress bar hidden whether the
         ' list finished, stopped early or was not rebuilt.
-        gReportInfo.tmpentercnt = True
-        gReportInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets the form repaint the hidden progress bar and the filled list before control
         ' returns.

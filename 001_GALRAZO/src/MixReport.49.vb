@@ -32,8 +32,8 @@ Partial Public Class MixReport
         ' With RefreshReport checked and ReportReload already True, nothing is rebuilt. The call
         ' only raises the abort flag and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobalVars.tmpentercnt = True
-            objGlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -173,7 +173,7 @@ Partial Public Class MixReport
             Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
             ' With the AD date type the filter dates go through ISO2Date; otherwise they are
             ' formatted as dd-MM-yyyy.
-            If objGlobalVars.Comp_CompanyDateType = CmpCmpDateAD Then
+            If AppGlobals.Comp_CompanyDateType = CmpCmpDateAD Then
                 Lbl_Header5.Text = "Date From : " & ISO2Date(ReportFilters.Item(1)) & " To : " & ISO2Date(ReportFilters.Item(2))
             Else
 
@@ -188,7 +188,7 @@ Partial Public Class MixReport
                 ' Checked once per main row. This method never sets reportAbort back to False and
                 ' ends by setting it True. The caller must clear it before each run, or the loop
                 ' stops at the first row.
-                If objGlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' Percent of main rows handled. Row 25 of 50 gives 50,
                 ' and the last row gives exactly 100 because wtoprg starts at 1. The loop body
                 ' runs only when rows exist, so RecordCount is not 0 here.
@@ -211,7 +211,7 @@ Partial Public Class MixReport
                 ' header would print more than once and partywisect would rise for each split.
                 If tmpjk <> RsTmp1.Fields.Item("vchcode").Value Then
                     partywisect = partywisect + 1
-                    If objGlobalVars.Comp_CompanyDateType = CmpCmpDateAD Then
+                    If AppGlobals.Comp_CompanyDateType = CmpCmpDateAD Then
                         itArr(0) = ISO2Date(RsTmp1.Fields.Item("dated").Value)
 
                     Else
@@ -739,8 +739,8 @@ Partial Public Class MixReport
 
         ' Runs after both branches. It leaves reportAbort True and the progress bar hidden;
         ' DoEvents lets the form repaint before returning.
-        objGlobalVars.tmpentercnt = True
-        objGlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

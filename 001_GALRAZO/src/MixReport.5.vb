@@ -25,8 +25,8 @@ Partial Public Class MixReport
         ' request. It sets the abort flags and hides the bar instead of loading. It then falls
         ' through to the same closing steps at the end of the method.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -43,11 +43,11 @@ Partial Public Class MixReport
             ' No branch condition is added for "ALL", or for any group value other than ONE or
             ' GROUP. FilterStr begins with " and", so it can only be appended after an existing
             ' condition in the where clause.
-            If ReportGlobals.ReportBranchName <> "ALL" Then
-                If ReportGlobals.ReportBranchGroup = "ONE" Then
-                    FilterStr = FilterStr & " and seriescode in (" & ConvertBranchGroup2BranchSelection(ReportGlobals.ReportBranchName, False) & " ) "
-                ElseIf ReportGlobals.ReportBranchGroup = "GROUP" Then
-                    FilterStr = FilterStr & " and seriescode in (" & ConvertBranchGroup2BranchSelection(ReportGlobals.ReportBranchName, True) & " ) "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    FilterStr = FilterStr & " and seriescode in (" & ConvertBranchGroup2BranchSelection(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    FilterStr = FilterStr & " and seriescode in (" & ConvertBranchGroup2BranchSelection(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
             SRCount = 0
@@ -111,7 +111,7 @@ Partial Public Class MixReport
                     OptHead19 = "Op19"
                     OptHead20 = "Op20"
                 Else
-                    CurrVchSeriesConfig = ClsMain.ObjVchSerCon.LoadVoucherSeriesConfig(ClsMain.ObjMaster.MasterSeriesName2Code(CStr(ReportFilters(6)), 9), "OptionalWindow", 0)
+                    CurrVchSeriesConfig = AppGlobals.ObjVchSerCon.LoadVoucherSeriesConfig(AppGlobals.ObjMaster.MasterSeriesName2Code(CStr(ReportFilters(6)), 9), "OptionalWindow", 0)
                     ' OptFld = N turns on the first N optional fields, from 1 up to N. Any value
                     ' outside 1 to 20, including 0, leaves them all off, so no optional columns or
                     ' query fields are added.
@@ -504,10 +504,10 @@ Partial Public Class MixReport
             ' the database returns them.
             conc_master1 = conc_master1 & " order by dated"
             rsTmp = New Recordset
-            rsTmp = ClsMain.ObjExecQuery.RunSqlQueryReturn(conc_master1, 1)
+            rsTmp = AppGlobals.ObjExecQuery.RunSqlQueryReturn(conc_master1, 1)
             ' The period in the header follows the company date type. Gregorian companies use
             ' utf_Date; all others show dd-MM-yyyy.
-            If ReportGlobals.Comp_CompanyDateType = DTTYPE_GREGORIAN Then
+            If AppGlobals.Comp_CompanyDateType = DTTYPE_GREGORIAN Then
                 Lbl_Header5.Text = "From : " & utf_Date(ReportFilters(0)) & " To : " & utf_Date(ReportFilters(1))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -518,7 +518,7 @@ Partial Public Class MixReport
                 ' so far stay in the list. This method never sets reportAbort back to False; it
                 ' sets it True on every exit. So it must be False on entry, or no rows are read at
                 ' all.
-                If ReportGlobals.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' Progress is the share of rows read so far, with tmpCnt counting from 1. With 8
@@ -553,7 +553,7 @@ Partial Public Class MixReport
                 ' With party and item both shown, quantity lands at 4 and amount at 5. With
                 ' neither shown, they land at 2 and 3.
                 SRCount = 0
-                If ReportGlobals.Comp_CompanyDateType = DTTYPE_GREGORIAN Then
+                If AppGlobals.Comp_CompanyDateType = DTTYPE_GREGORIAN Then
                     rowVal(SRCount) = utf_Date(rsTmp.Fields("dated").Value)
                 Else
                     rowVal(SRCount) = Format(rsTmp.Fields("dated").Value, "dd-MM-yyyy")
@@ -571,7 +571,7 @@ Partial Public Class MixReport
                     rowVal(SRCount) = If(IsDBNull(rsTmp.Fields("ItemName").Value), "", CStr(rsTmp.Fields("ItemName").Value))
                     SRCount += 1
                 End If
-                rowVal(SRCount) = utf_Amt(rsTmp.Fields("quantity").Value, ClsMain.CompSettings.QtyDecimal)
+                rowVal(SRCount) = utf_Amt(rsTmp.Fields("quantity").Value, AppGlobals.CompSettings.QtyDecimal)
                 ' A blank or whitespace footer entry is set to 0 before the sum, because CDbl
                 ' cannot convert an empty string. Totals are added onto whatever the array already
                 ' holds, so this method does not start them from zero itself.
@@ -581,7 +581,7 @@ Partial Public Class MixReport
                 ' not 1.00. CDbl is applied directly, so quantity and amt must not be null here.
                 Throw_Total_Footer(SRCount) = Decimal_Round((CDbl(Throw_Total_Footer(SRCount)) + CDbl(rsTmp.Fields("quantity").Value)), 2)
                 SRCount += 1
-                rowVal(SRCount) = utf_Amt(rsTmp.Fields("amt").Value, ClsMain.CompSettings.QtyDecimal)
+                rowVal(SRCount) = utf_Amt(rsTmp.Fields("amt").Value, AppGlobals.CompSettings.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(SRCount))) = 0 Then Throw_Total_Footer(SRCount) = 0
                 Throw_Total_Footer(SRCount) = Decimal_Round((CDbl(Throw_Total_Footer(SRCount)) + CDbl(rsTmp.Fields("amt").Value)), 2)
                 SRCount += 1
@@ -601,121 +601,121 @@ Partial Public Class MixReport
                 ' keeps every later optional field under its own column heading.
                 If OFC_Op1 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf1").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf1").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf1").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op2 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf2").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf2").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf2").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op3 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf3").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf3").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf3").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op4 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf4").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf4").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf4").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op5 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf5").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf5").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf5").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op6 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf6").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf6").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf6").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op7 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf7").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf7").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf7").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op8 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf8").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf8").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf8").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op9 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf9").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf9").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf9").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op10 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf10").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf10").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf10").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op11 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf11").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf11").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf11").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op12 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf12").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf12").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf12").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op13 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf13").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf13").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf13").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op14 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf14").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf14").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf14").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op15 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf15").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf15").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf15").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op16 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf16").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf16").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf16").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op17 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf17").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf17").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf17").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op18 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf18").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf18").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf18").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op19 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf19").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf19").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf19").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
                 If OFC_Op20 = True Then
                     If Not IsDBNull(rsTmp.Fields("opf20").Value) Then
-                        rowVal(SRCount) = ClsMain.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf20").Value)
+                        rowVal(SRCount) = AppGlobals.ObjMaster.MasterOptFldCode2Name(rsTmp.Fields("opf20").Value)
                     End If
                     SRCount = SRCount + 1
                 End If
@@ -750,8 +750,8 @@ Partial Public Class MixReport
 
         ' These closing steps run after both the stop path and a completed load. They leave
         ' reportAbort and tmpentercnt True and the progress bar hidden.
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -12,8 +12,8 @@ Partial Public Class MixReport
 
         Dim tmppartyc, tmpdatec, tmpitemc, tmpitemc1, tmpmc1, tmpacdelete1, tmpacedit1, tmpacbilled1 As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            gPer.tmpentercnt = True
-            gPer.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -137,7 +137,7 @@ Partial Public Class MixReport
                     End If
                 End If
             End If
-            If gPer.Comp_CompanyDateType = gDateTypeNepali Then
+            If AppGlobals.Comp_CompanyDateType = gDateTypeNepali Then
                 Lbl_Header2.Text = "Date From : " & gDateToDate(ReportFilters(6)) & " To : " & gDateToDate(ReportFilters(7))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -287,54 +287,54 @@ Partial Public Class MixReport
                 TrQry += ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (select code from master1 where mastertype=11  and parentgrp in (" & gGetMasterGroup(ReportFilters(4)) & "-1))) as pamt "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 If ReportFilters(10) = "All" Then
-                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as msqty1,"
-                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as mstqty1,"
-                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as mpqty1,"
-                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as mptqty1,"
+                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as msqty1,"
+                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mstqty1,"
+                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mpqty1,"
+                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mptqty1,"
                     If ReportFilters(9) = "Y" Then
                         TrQry += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as munit ,"
                     End If
-                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as asqty1,"
-                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as astqty1,"
-                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as apqty1,"
-                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as aptqty1,"
+                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as asqty1,"
+                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as astqty1,"
+                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as apqty1,"
+                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as aptqty1,"
                     If ReportFilters(9) = "Y" Then
                         TrQry += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as aunit, "
                     End If
-                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as ssqty1,"
-                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as sstqty1,"
-                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as spqty1,"
-                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as sptqty1,"
+                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ssqty1,"
+                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sstqty1,"
+                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as spqty1,"
+                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sptqty1,"
                     If ReportFilters(9) = "Y" Then
                         TrQry += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as sunit, "
                     End If
                 ElseIf ReportFilters(10) = "Main" Then
-                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as sqty1,"
-                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as stqty1,"
-                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as pqty1,"
-                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as ptqty1,"
+                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sqty1,"
+                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as stqty1,"
+                    TrQry += " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pqty1,"
+                    TrQry += " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ptqty1,"
                     If ReportFilters(9) = "Y" Then
                         TrQry += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit, "
                     End If
                 ElseIf ReportFilters(10) = "Alternate" Then
-                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as sqty1,"
-                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146<0 and  ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as stqty1,"
-                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as pqty1,"
-                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146>0 and  ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as ptqty1,"
+                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sqty1,"
+                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146<0 and  ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as stqty1,"
+                    TrQry += " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pqty1,"
+                    TrQry += " (select sum(v146) from tran2 as ip where ip.v146>0 and  ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ptqty1,"
                     If ReportFilters(9) = "Y" Then
                         TrQry += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit, "
                     End If
                 ElseIf ReportFilters(10) = "Sub" Then
-                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as sqty1,"
-                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as stqty1,"
-                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as pqty1,"
-                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as ptqty1,"
+                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sqty1,"
+                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as stqty1,"
+                    TrQry += " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pqty1,"
+                    TrQry += " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ptqty1,"
                     If ReportFilters(9) = "Y" Then
                         TrQry += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit, "
                     End If
                 End If
-                TrQry += "(select sum(v151) from tran2 as ip where (ip.v145<0 or ip.v146<0 or ip.v147<0) and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as samt "
-                TrQry += ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & gPer.TempSelectedMC & ")) as pamt "
+                TrQry += "(select sum(v151) from tran2 as ip where (ip.v145<0 or ip.v146<0 or ip.v147<0) and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as samt "
+                TrQry += ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pamt "
             Else
                 If ReportFilters(10) = "All" Then
                     TrQry += " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & inqry & " and ip.v150=tran2.v150" & groupqry & ") as msqty1,"
@@ -397,7 +397,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "ONE" Then
                 TrQry += "  and v150 = " & goSearch.MasterName2Code(ReportFilters(2), 2, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                TrQry += "  and v150 in ( " & gPer.TempSelectedAccount & ") "
+                TrQry += "  and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 TrQry += "  and v150 in(select mastercode from mastercategory where catecode in (" & goSearch.MasterName2Code(ReportFilters(2), 101, 0) & "))"
             End If
@@ -408,7 +408,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "ONE" Then
                 TrQry += "  and mastercode2 in (select code from master1 where  mastertype=11   and (name='" & Replace(ReportFilters(5) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(5) & "", "'", "''") & "') )"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                TrQry += "  and mastercode2 in (" & gPer.TempSelectedMC & ")"
+                TrQry += "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
             If ReportFilters(9) = "Y" Then
@@ -427,7 +427,7 @@ Partial Public Class MixReport
             Dim strunits As String
             gPrgBarSize = 1
             Do While rsDetail.EOF = False
-                If gPer.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt((gPrgBarSize / rsDetail.RecordCount) * 100)
                 gPrgBarSize = gPrgBarSize + 1
                 ItemDetail(0) = ""
@@ -1309,8 +1309,8 @@ Partial Public Class MixReport
         MastList.FullRowSelect = True
 
         btnLast("FreeQtyDetailsPartyWise", MastList)
-        gPer.tmpentercnt = True
-        gPer.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -34,8 +34,8 @@ Partial Public Class MixReport
         ' only raises the abort flags and hides the progress bar, which stops a load in progress
         ' at its next checklist row.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalInfo.tmpentercnt = True
-            GlobalInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -71,7 +71,7 @@ Partial Public Class MixReport
 
             ' The date-range header uses the company's alternate date display when that type is
             ' set, and dd-MM-yyyy otherwise.
-            If GlobalInfo.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header2.Text = "Date From : " & DisplayDate(CDate(ReportFilters.Item(1))) & " To : " & DisplayDate(CDate(ReportFilters.Item(2)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -145,7 +145,7 @@ Partial Public Class MixReport
 
             Do While Not rsmast.EOF = True
 
-                If GlobalInfo.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit Do
                 End If
 
@@ -400,8 +400,8 @@ Partial Public Class MixReport
 
         ' This runs on both paths. reportAbort is left True on exit, and the loop stops at its
         ' first row while it is True, so a caller must clear it before the next load.
-        GlobalInfo.tmpentercnt = True
-        GlobalInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -11,8 +11,8 @@ Partial Public Class MixReport
         '============================================================================================================
 
         If RefreshReport.Checked And ReportReload = True Then
-            BusinessLogics.tmpentercnt = True
-            BusinessLogics.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -27,7 +27,7 @@ Partial Public Class MixReport
             If ReportFilters(1) = "Y" Then Lbl_Header4.Text = "Material Center : " & ReportFilters(2)
 
             'Table Values -------
-            If BusinessLogics.Comp_CompanyDateType = fnDateTypeLocal Then
+            If AppGlobals.Comp_CompanyDateType = fnDateTypeLocal Then
                 Lbl_Header3.Text = "Date From : " & fnDateTypeDateLocReverse(ReportFilters(3)) & " To : " & fnDateTypeDateLocReverse(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -123,7 +123,7 @@ Partial Public Class MixReport
             i = 1
             While MastrBalrec.EOF = False
 
-                If BusinessLogics.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = (i / MastrBalrec.RecordCount) * 100
                 i = i + 1
                 salevch = 0
@@ -818,8 +818,8 @@ Partial Public Class MixReport
                 End If
             End If
         End If
-        BusinessLogics.tmpentercnt = True
-        BusinessLogics.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

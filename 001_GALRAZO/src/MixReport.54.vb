@@ -9,7 +9,7 @@ Partial Public Class MixReport
         ' A second click while a report is loaded, with refresh ticked, acts as a stop: it raises
         ' the abort flags the loop checks and leaves without rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True : AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -25,7 +25,7 @@ Partial Public Class MixReport
         ' mode, 7 GST flag, 10 price flag, 11 amount basis.
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
         Lbl_Header3.Text = "Item Name : " & ReportFilters(1)
-        If AppVars.Comp_CompanyDateType = CompanyDateType_AD Then Lbl_Header5.Text = "Date From : " & GetAD(ReportFilters(4)) & " To : " & GetAD(ReportFilters(5)) Else Lbl_Header5.Text = "Date From : " & VB.Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then Lbl_Header5.Text = "Date From : " & GetAD(ReportFilters(4)) & " To : " & GetAD(ReportFilters(5)) Else Lbl_Header5.Text = "Date From : " & VB.Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
         If ReportFilters(2) = "Y" Then Lbl_Header4.Text = "MC Name : " & ReportFilters(3)
         MastList.Columns.Add("Date", 120, HorizontalAlignment.Left)
         MastList.Columns.Add("Vch No.", 120, HorizontalAlignment.Left)
@@ -49,15 +49,15 @@ Partial Public Class MixReport
         ' GST for one item line is the sum of its three components from the voucher's summary,
         ' with the sign flipped.
         Qry = Qry & " (select (igstamt + sgstamt + cgstamt) * -1  from gstsummary where vchcode = tran2.vchcode  and vchtype = tran2.vchtype and itemcode = tran2.Mastercode1 ) as Gst"
-        Qry = Qry & " from tran2 where trantype=1  and mastercode1 in (" & Gbl.gMasterService.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & ") "
+        Qry = Qry & " from tran2 where trantype=1  and mastercode1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(1)), 6, 0) & ") "
         If ReportFilters(6) = "Sales Only" Then
-            Qry = Qry & " and vchtype in (9) and Vchcode in (select vchcode from tran1 where vchtype in (9) and v1 in (" & Gbl.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
+            Qry = Qry & " and vchtype in (9) and Vchcode in (select vchcode from tran1 where vchtype in (9) and v1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
                         & " and dated >= " + GetSqlDate1(CDate(ReportFilters(4)), 0, False) + "  and dated <= " + GetSqlDate1(CDate(ReportFilters(5)), 0, False) & ") "
         ElseIf ReportFilters(6) = "Sales Return Only" Then
-            Qry = Qry & " and vchtype in (3) and Vchcode in (select vchcode from tran1 where vchtype in (3) and v1 in (" & Gbl.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
+            Qry = Qry & " and vchtype in (3) and Vchcode in (select vchcode from tran1 where vchtype in (3) and v1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
                         & " and dated >= " + GetSqlDate1(CDate(ReportFilters(4)), 0, False) + "  and dated <= " + GetSqlDate1(CDate(ReportFilters(5)), 0, False) & ") "
         ElseIf ReportFilters(6) = "Sales And Sales Return" Or ReportFilters(6) = "Nett Sale" Then
-            Qry = Qry & " and vchtype in (9,3)  and Vchcode in (select vchcode from tran1 where vchtype in (9,3) and v1 in (" & Gbl.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
+            Qry = Qry & " and vchtype in (9,3)  and Vchcode in (select vchcode from tran1 where vchtype in (9,3) and v1 in (" & AppGlobals.gMasterService.MasterName2Code(CStr(ReportFilters(0)), 2, 0) & ")" _
                         & "and dated >= " + GetSqlDate1(CDate(ReportFilters(4)), 0, False) + "  and dated <= " + GetSqlDate1(CDate(ReportFilters(5)), 0, False) & ")"
         End If
         ' The date range is applied to tran2 as well as inside the tran1 subquery. If mode 6
@@ -67,13 +67,13 @@ Partial Public Class MixReport
         '*************End of the Query
         Dim Rs_Set As New ADODB.Recordset
 
-        Rs_Set = Gbl.gQueryExecuteService.RunSqlQueryReturn(Qry, 1)
+        Rs_Set = AppGlobals.gQueryExecuteService.RunSqlQueryReturn(Qry, 1)
         '*****Run Query*****
         Dim tmpCommon As Double = 999999999999999
         Dim tmpDrCr As Double
         RowNo = 1
         While Rs_Set.EOF = False
-            If AppVars.reportAbort = True Then Exit While
+            If AppGlobals.reportAbort = True Then Exit While
             ' For example, row 50 of 200 gives 25.
             PrgressBar.Value = (RowNo / Rs_Set.RecordCount) * 100
             RowNo += 1
@@ -86,13 +86,13 @@ Partial Public Class MixReport
             ' Date, voucher number and type are printed only on the first line of each voucher.
             ' This relies on the sort order keeping a voucher's lines together.
             If tmpCommon <> Rs_Set.Fields("Vchcode").Value Then
-                If AppVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                     Md_Row_Footer(0) = GetAD(Rs_Set.Fields("dated").Value)
                 Else
                     Md_Row_Footer(0) = VB.Format(Rs_Set.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 Md_Row_Footer(1) = Trim(Rs_Set.Fields("vchno").Value)
-                Md_Row_Footer(2) = Gbl.gMasterService.Vchtype2ShortName(Rs_Set.Fields("vchtype").Value)
+                Md_Row_Footer(2) = AppGlobals.gMasterService.Vchtype2ShortName(Rs_Set.Fields("vchtype").Value)
             Else
                 Md_Row_Footer(0) = "" : Md_Row_Footer(1) = "" : Md_Row_Footer(2) = ""
             End If
@@ -161,7 +161,7 @@ Partial Public Class MixReport
         End While
         ' The same flags as the stop path are set, so a finished run and an aborted run leave the
         ' form in the same state.
-        AppVars.tmpentercnt = True : AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' A call made while RefreshReport is checked and ReportReload is already True does not
         ' rebuild the list. It only raises the abort flag and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -34,7 +34,7 @@ Partial Public Class MixReport
             If ReportFilters(1) = "Y" Then Lbl_Header4.Text = "Material Center : " & ReportFilters(2) 'Material Center
             ' The dates in the header follow the company date type. Any type other than
             ' BS_DateIcon is shown as dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = BS_DateIcon Then
+            If AppGlobals.Comp_CompanyDateType = BS_DateIcon Then
                 Lbl_Header3.Text = "Date From : " & DateIcon(ReportFilters(3)) & " To : " & DateIcon(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -126,7 +126,7 @@ Partial Public Class MixReport
 
                 ' Abort is checked only once per group. A group whose queries have started is
                 ' finished first, and rows already added stay in the list.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -664,8 +664,8 @@ Partial Public Class MixReport
         ' Runs after both a finished build and an abort. reportAbort is left True on every exit.
         ' Because the group loop stops at once while it is True, it has to be cleared before this
         ' method can fill the list again.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

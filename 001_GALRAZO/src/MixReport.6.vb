@@ -23,8 +23,8 @@ Partial Public Class MixReport
 		Dim Operationsel1, Operationsel2, Operationsel3, Operationsel4, Operationsel5, Operationsel6, Operationsel7, Operationsel8, Operationsel9, Operationsel10, Operationsel11, Operationsel12, Operationsel13, Operationsel14, Operationsel15, Operationsel16, Operationsel17, Operationsel18, Operationsel19, Operationsel20 As Boolean
 		Dim RcRs As Recordset, Query, TempString As String
 		If RefreshReport.Checked And ReportReload Then
-			TempSalesReportEntry.tmpentercnt = True
-			TempSalesReportEntry.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			Application.DoEvents()
 			GoTo L6
@@ -512,7 +512,7 @@ Partial Public Class MixReport
 		ElseIf ReportFilters(3) = "ONE" Then
 			Query += " and itemcode = " & myMaster.MasterName2Code(ReportFilters(5), MasterConfig.eMasterType.Item, 0) & ""
 		ElseIf ReportFilters(3) = "SELECTED" Then
-			Query += " and itemcode in ( " & TempSalesReportEntry.TempSelectedItem & ") "
+			Query += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
 		ElseIf ReportFilters(3) = "CATEGORY" Then
 			Query += " and itemcode in(select mastercode from mastercategory where catecode in (" & myMaster.MasterName2Code(ReportFilters(5), MasterConfig.eMasterType.Category, 0) & "))"
 		End If
@@ -523,7 +523,7 @@ Partial Public Class MixReport
 		ElseIf ReportFilters(0) = "ONE" Then
 			Query += " and partycode = " & myMaster.MasterName2Code(ReportFilters(2), MasterConfig.eMasterType.Account, 0) & " "
 		ElseIf ReportFilters(0) = "SELECTED" Then
-			Query += " and partycode in (" & TempSalesReportEntry.TempSelectedAccount & ")"
+			Query += " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 		ElseIf ReportFilters(0) = "CATEGORY" Then
 			Query += " and partycode in(select mastercode from mastercategory where catecode in (" & myMaster.MasterName2Code(ReportFilters(2), MasterConfig.eMasterType.Customers, 0) & "))"
 		End If
@@ -543,7 +543,7 @@ Partial Public Class MixReport
 		ElseIf ReportFilters(6) = "ONE" Then
 			Query += " and mccode = " & myMaster.MasterName2Code(ReportFilters(8), MasterConfig.eMasterType.MCName, 0) & " "
 		ElseIf ReportFilters(6) = "SELECTED" Then
-			Query += " and mccode in (" & TempSalesReportEntry.TempSelectedMC & ")"
+			Query += " and mccode in (" & AppGlobals.TempSelectedMC & ")"
 		End If
 		Query += " group by refcode,vchcode,vchno,vchtype,partycode,rectype,ItemSrNo,itemcode,mccode,bincode,dated,refno,para1,para2,para3,para4,para5,para6,para7,para8,para9,para10,para11,para12,PostApprovalStatus order by dated,vchno,vchcode"
 		Dim rstSJO As New Recordset
@@ -552,7 +552,7 @@ Partial Public Class MixReport
 		ReportRowCounter = 1
 		MastList.BeginUpdate()
 		Do While rstSJO.EOF = False
-			If TempSalesReportEntry.reportAbort Then GoTo L6
+			If AppGlobals.reportAbort Then GoTo L6
 			PrgressBar.Value = (ReportRowCounter / rstSJO.RecordCount) * 100
 			ReportRowCounter = ReportRowCounter + 1
 			If Not tmpTds1 = rstSJO.Fields("Vchcode").Value Then
@@ -906,7 +906,7 @@ Partial Public Class MixReport
 						Kch1 = Kch1 + 1
 					End If
 					If Not TempVchCode = rstSJO.Fields("vchcode").Value Then
-						If TempSalesReportEntry.Comp_CompanyDateType = CompDateEnglish Then
+						If AppGlobals.Comp_CompanyDateType = CompDateEnglish Then
 							Render_Data(Kch1) = funcFullDate(rstSJO.Fields("dated").Value)
 						Else
 							Render_Data(Kch1) = Format(rstSJO.Fields("dated").Value, "dd-MM-yyyy")
@@ -1233,7 +1233,7 @@ Partial Public Class MixReport
 						Dim rstSJOdetAdj As New Recordset
 						rstSJOdetAdj = objExecuteQuery.RunSqlQueryReturn(ResultString1, 1)
 						Do While rstSJOdetAdj.EOF = False
-							If TempSalesReportEntry.reportAbort Then GoTo L6
+							If AppGlobals.reportAbort Then GoTo L6
 							Render_Data(0) = ""
 							Render_Data(1) = ""
 							Render_Data(2) = ""
@@ -1488,7 +1488,7 @@ Partial Public Class MixReport
 					Kch1 = Kch1 + 1
 				End If
 				If Not TempVchCode = rstSJO.Fields("vchcode").Value Then
-					If TempSalesReportEntry.Comp_CompanyDateType = CompDateEnglish Then
+					If AppGlobals.Comp_CompanyDateType = CompDateEnglish Then
 						Render_Data(Kch1) = funcFullDate(rstSJO.Fields("dated").Value)
 					Else
 						Render_Data(Kch1) = Format(rstSJO.Fields("dated").Value, "dd-MM-yyyy")
@@ -1823,7 +1823,7 @@ Partial Public Class MixReport
 					Dim rstSJOdetAdj As New Recordset
 					rstSJOdetAdj = objExecuteQuery.RunSqlQueryReturn(ResultString1, 1)
 					Do While rstSJOdetAdj.EOF = False
-						If TempSalesReportEntry.reportAbort Then GoTo L6
+						If AppGlobals.reportAbort Then GoTo L6
 						Render_Data(0) = ""
 						Render_Data(1) = ""
 						Render_Data(2) = ""
@@ -2103,8 +2103,8 @@ Partial Public Class MixReport
 		Throw_Total_Footer = funcDisplayReportFooterTotal(MastList, Throw_Total_Footer)
 		MastList.EndUpdate()
 L6:
-		TempSalesReportEntry.tmpentercnt = True
-		TempSalesReportEntry.reportAbort = True
+		AppGlobals.tmpentercnt = True
+		AppGlobals.reportAbort = True
 		PrgressBar.Visible = False
 		Application.DoEvents()
 	End Sub

@@ -7,8 +7,8 @@ Partial Public Class MixReport
         Dim DataBaseType As String = DatabaseHandles.ActiveModel
         Dim pub_tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            PubVar.tmpentercnt = True
-            PubVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -22,7 +22,7 @@ Partial Public Class MixReport
             If ReportFilters(1) = "Y" Then
                 Lbl_Header4.Text = "Material Center : " & ReportFilters(2)
             End If
-            If PubVar.Comp_CompanyDateType = ADC Then
+            If AppGlobals.Comp_CompanyDateType = ADC Then
                 Lbl_Header3.Text = "Date From : " & AD2BS(ReportFilters(3)) & " To : " & AD2BS(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -119,7 +119,7 @@ Partial Public Class MixReport
             rsMasteName = DBMaster.RunSqlQueryReturn(MasterQuery, 1)
             pub_tmpcnt = 1
             Do Until rsMasteName.EOF
-                If PubVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = (pub_tmpcnt / rsMasteName.RecordCount) * 100
@@ -623,8 +623,8 @@ Partial Public Class MixReport
                 End If
             End If
         End If
-        PubVar.tmpentercnt = True
-        PubVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -8,7 +8,7 @@ Partial Public Class MixReport
 
     ''' <summary>
     ''' Fills MastList with one row per child group of the group named in ReportFilters(3). Each row
-    ''' has twelve monthly quantity columns starting at AppState.Comp_BooksFrom, optional amount
+    ''' has twelve monthly quantity columns starting at AppGlobals.Comp_BooksFrom, optional amount
     ''' columns and yearly totals. Each group's figures are also added into Throw_Total_Footer.
     ''' ReportFilters must have entries up to index 6, and Throw_Total_Footer at least 27.
     ''' </summary>
@@ -20,7 +20,7 @@ Partial Public Class MixReport
         ' Otherwise this ByRef flag is set True for the caller, so the next call with the box
         ' checked takes this early exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True : AppState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : GoTo L1
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : GoTo L1
         Else
             ReportReload = True
         End If
@@ -34,7 +34,7 @@ Partial Public Class MixReport
         Dim thcolm(12) As Object
         Dim thmonth(12) As Object
         Dim ix1 As Integer
-        Dim stdate As Date = AppState.Comp_BooksFrom
+        Dim stdate As Date = AppGlobals.Comp_BooksFrom
 
         ' Only indexes 0 to 11 are filled, and index 12 of both arrays stays unused. For a
         ' books-from date in April, thcolm(0) is the first three letters of April's month name and
@@ -191,7 +191,7 @@ Partial Public Class MixReport
                 While Not mRs2.EOF
                     ' Aborting jumps to L1 before the current group's row is added or its footers
                     ' updated. The grid and footers then hold only the groups finished earlier.
-                    If AppState.reportAbort = True Then mRs2.Close() : GoTo L1
+                    If AppGlobals.reportAbort = True Then mRs2.Close() : GoTo L1
 
                     PrgressBar.Value = CInt(ProgressCounter / mRs2.RecordCount * 100)
                     ProgressCounter = ProgressCounter + 1
@@ -721,7 +721,7 @@ L1:
 
         ' Application.DoEvents lets the form repaint after the progress bar is hidden, before
         ' control returns.
-        AppState.tmpentercnt = True : AppState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
 
 
     End Sub

@@ -18,8 +18,8 @@ Partial Public Class MixReport
         ' flags and hides the progress bar. Otherwise ReportReload is set here so that such a
         ' second call is recognised.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -39,7 +39,7 @@ Partial Public Class MixReport
         ' the books year. Index 12 stays empty. Example: books from April gives v2 =
         ' 4,5,...,12,1,2,3.
         ReDim v(12), v2(12)
-        tmpdate = GlobalVars.Comp_BooksFrom
+        tmpdate = AppGlobals.Comp_BooksFrom
         For Cnt = 0 To 11
             v(Cnt) = Mid(MonthName(Month(DateAdd(DateInterval.Month, Cnt, tmpdate))), 1, 3)
             v2(Cnt) = Month(DateAdd(DateInterval.Month, Cnt, tmpdate))
@@ -103,7 +103,7 @@ Partial Public Class MixReport
             Do While Not rstMast.EOF
                 ' The abort flag is only tested between accounts, so an account already being read
                 ' is finished first.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -295,8 +295,8 @@ Partial Public Class MixReport
         End If
         ' Same flag and progress-bar state as the early exit at the top, so the next call starts
         ' from a known state.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

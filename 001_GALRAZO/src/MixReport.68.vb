@@ -15,8 +15,8 @@ Partial Public Class MixReport
         ' session flags and hides the progress bar. Otherwise ReportReload is set, and the caller
         ' sees that because it is ByRef.
         If RefreshReport.Checked = True And ReportReload = True Then
-            localCommon.tmpentercnt = True
-            localCommon.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint the hidden progress bar before returning.
             Application.DoEvents()
@@ -41,7 +41,7 @@ Partial Public Class MixReport
 
         ' CDate parses the filter dates under the current culture before they are shown in either
         ' format.
-        If localCommon.Comp_CompanyDateType = localCommon.SpecialDateType Then
+        If AppGlobals.Comp_CompanyDateType = AppGlobals.SpecialDateType Then
             Lbl_Header3.Text = "Date From : " & cvtdate(CDate(ReportFilters(3))) & " To : " & cvtdate(CDate(ReportFilters(4)))
         Else
             Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -123,16 +123,16 @@ Partial Public Class MixReport
         rowPgroups = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
         Dim Salevch, SrtnVch, SaleQty, Srtnqty, NettSaleQty, saleamt, salegstamt, srtngstamt, SrtnAmt, NettPurAmt As Double
         Dim Recoeditable As Boolean
-        localCommon.ProgressCounter = 1
+        AppGlobals.ProgressCounter = 1
         Do While rowPgroups.EOF = False
             ' The abort flag is checked before each group, so rows already added stay in the list.
             ' The method leaves reportAbort True on exit. It must be cleared before the next run,
             ' or the loop stops before the first group.
-            If localCommon.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             ' Progress is the counter divided by RecordCount, times 100. The counter starts at 1,
             ' so the third of 12 groups shows 25. The last group reaches 100.
-            PrgressBar.Value = (localCommon.ProgressCounter / rowPgroups.RecordCount) * 100
-            localCommon.ProgressCounter += 1
+            PrgressBar.Value = (AppGlobals.ProgressCounter / rowPgroups.RecordCount) * 100
+            AppGlobals.ProgressCounter += 1
             Salevch = 0 : SrtnVch = 0 : SaleQty = 0 : Srtnqty = 0 : NettSaleQty = 0 : saleamt = 0 : salegstamt = 0 : srtngstamt = 0 : SrtnAmt = 0 : NettPurAmt = 0
             Rnoc = 0
             ' Selects one row per distinct party (v1) under this group that has any type 2 or 10
@@ -709,8 +709,8 @@ Partial Public Class MixReport
 
         ' Both session flags are left True on normal exit, the same as in the early return at the
         ' top.
-        localCommon.tmpentercnt = True
-        localCommon.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

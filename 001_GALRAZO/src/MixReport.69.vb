@@ -24,8 +24,8 @@ Partial Public Class MixReport
             ' and only the closing steps at the end run. Any other call rebuilds and sets
             ' ReportReload, so a later refresh-checked call skips.
             If RefreshReport.Checked = True And ReportReload = True Then
-                objGlobal.tmpentercnt = True
-                objGlobal.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 System.Windows.Forms.Application.DoEvents()
             Else
@@ -53,7 +53,7 @@ Partial Public Class MixReport
                 End If
 
                 ''''' Date '''''''''
-                If objGlobal.Comp_CompanyDateType = CalType_BS Then
+                If AppGlobals.Comp_CompanyDateType = CalType_BS Then
                     ' Companies on the CalType_BS calendar show dates through DesignYearFormat.
                     ' All others show dd-MM-yyyy. The SQL filters always use CDate of the same
                     ' filter strings.
@@ -170,7 +170,7 @@ Partial Public Class MixReport
                 While rsrep1.EOF = False
                     ' Checked once per item. When the flag is set the loop stops and keeps the
                     ' rows and footer totals built so far.
-                    If objGlobal.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit While
                     End If
 
@@ -884,8 +884,8 @@ Partial Public Class MixReport
 
             ' Both paths end here, so the flags are set and the progress bar is hidden whether the
             ' loop finished, was stopped or the rebuild was skipped.
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 

@@ -18,8 +18,8 @@ Partial Public Class MixReport
         ' raises the abort flags and hides the bar. It then falls through to ReportEnd, which
         ' calls EndUpdate and sets the same flags again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -713,10 +713,10 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(3) = "ONE" Then
                     SqlStr = SqlStr & " and itemcode = " & CStr(MasterData.MasterName2Code(CStr(ReportFilters(5)), 6, 0))
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    ' GlobalVars.TempSelectedItem goes into the SQL as is. It must hold at
+                    ' AppGlobals.TempSelectedItem goes into the SQL as is. It must hold at
                     ' least one code and be comma separated, because an empty list makes IN (
                     ' ) invalid.
-                    SqlStr = SqlStr & " and itemcode in ( " + GlobalVars.TempSelectedItem + ") "
+                    SqlStr = SqlStr & " and itemcode in ( " + AppGlobals.TempSelectedItem + ") "
                 ElseIf ReportFilters(3) = "CATEGORY" Then
                     SqlStr = SqlStr & " and itemcode in(select mastercode from mastercategory where catecode in (" & CStr(MasterData.MasterName2Code(CStr(ReportFilters(5)), 121, 0)) & "))"
                 End If
@@ -734,9 +734,9 @@ Partial Public Class MixReport
                     SqlStr = SqlStr + " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )"
 
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    ' GlobalVars.TempSelectedAccount must be a non-empty comma-separated code
+                    ' AppGlobals.TempSelectedAccount must be a non-empty comma-separated code
                     ' list, because an empty one makes IN () invalid.
-                    SqlStr = SqlStr & " and partycode in (" & GlobalVars.TempSelectedAccount & ")"
+                    SqlStr = SqlStr & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     SqlStr = SqlStr & " and partycode in(select mastercode from mastercategory where catecode in (" & CStr(MasterData.MasterName2Code(CStr(ReportFilters(2)), 101, 0)) & "))"
                 End If
@@ -765,9 +765,9 @@ Partial Public Class MixReport
                     ' mastertype 11 rows.
                     SqlStr = SqlStr + " and mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias= '" & Replace(CStr(ReportFilters(8)), "'", "''") & "') )"
                 ElseIf ReportFilters(6) = "SELECTED" Then
-                    ' GlobalVars.TempSelectedMC must be a non-empty comma-separated code list
+                    ' AppGlobals.TempSelectedMC must be a non-empty comma-separated code list
                     ' for the same reason.
-                    SqlStr = SqlStr & " and mccode in (" & GlobalVars.TempSelectedMC & ")"
+                    SqlStr = SqlStr & " and mccode in (" & AppGlobals.TempSelectedMC & ")"
                 End If
 
 
@@ -803,7 +803,7 @@ Partial Public Class MixReport
                     ' True on every exit, so the caller has to clear it before the next load.
                     ' Otherwise the loop stops on its first row. The jump skips FitFooter, so
                     ' an aborted run leaves the footer totals unfitted.
-                    If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                    If AppGlobals.reportAbort = True Then GoTo ReportEnd
                     ' When ReportFilters(29) is "Y", Tran1 is read for every row, not once per
                     ' voucher. If no Tran1 row is found, sono, sodate and Seriescode keep the
                     ' previous row's values. These fields are read without the IsDBNull checks
@@ -1357,7 +1357,7 @@ Partial Public Class MixReport
                                 If PVchCode <> RsTemp.Fields("vchcode").Value Then
                                     ' With the Eng date type, the row date goes through
                                     ' FYUDC2AD. Otherwise it is shown as dd-MM-yyyy.
-                                    If GlobalVars.Comp_CompanyDateType = Eng Then
+                                    If AppGlobals.Comp_CompanyDateType = Eng Then
                                         MasterList(V3_H) = FYUDC2AD(CDate(RsTemp.Fields("dated").Value))
                                     Else
                                         MasterList(V3_H) = Format(CDate(RsTemp.Fields("dated").Value), "dd-MM-yyyy")
@@ -1407,7 +1407,7 @@ Partial Public Class MixReport
                                     End If
                                     V3_H = V3_H + 1
                                 End If
-                                If GlobalVars.Comp_CompanyDateType = Eng Then
+                                If AppGlobals.Comp_CompanyDateType = Eng Then
                                     MasterList(V3_H) = FYUDC2AD(CDate(RsTemp.Fields("dated").Value))
                                 Else
                                     MasterList(V3_H) = Format(CDate(RsTemp.Fields("dated").Value), "dd-MM-yyyy")
@@ -1815,7 +1815,7 @@ Partial Public Class MixReport
 
                             'due date
                             If ReportFilters(26) = "Y" Then
-                                If GlobalVars.Comp_CompanyDateType = Eng Then
+                                If AppGlobals.Comp_CompanyDateType = Eng Then
                                     MasterList(V3_H) = FYUDC2AD(CDate(RsTemp.Fields("duedate").Value))
                                 Else
                                     MasterList(V3_H) = Format(RsTemp.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1956,7 +1956,7 @@ Partial Public Class MixReport
                                 ADOVchAdjRef = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
 
                                 Do While ADOVchAdjRef.EOF = False
-                                    If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                                    If AppGlobals.reportAbort = True Then GoTo ReportEnd
                                     SqlStr = "     select dated,vchtype,vchcode,Narration,PartyCode,vchno,sum(mainqty) as mainqty1, sum(amount) as amt1 "
 
                                     SqlStr = SqlStr & "   , (select name from master1 where code = VchItemRef.itemcode) as Itmname  "
@@ -1969,7 +1969,7 @@ Partial Public Class MixReport
                                     ADOVchAdjRef1 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
 
                                     Do While ADOVchAdjRef1.EOF = False
-                                        If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                                        If AppGlobals.reportAbort = True Then GoTo ReportEnd
                                         ' Cells 0 to 67 are cleared here. The cells
                                         ' before the adjustment columns get "" one by one
                                         ' below.
@@ -2237,7 +2237,7 @@ Partial Public Class MixReport
                                             V3_H = V3_H + 1
                                         End If
                                         If ReportFilters(19) = "Y" Then
-                                            If GlobalVars.Comp_CompanyDateType = Eng Then
+                                            If AppGlobals.Comp_CompanyDateType = Eng Then
                                                 MasterList(V3_H) = FYUDC2AD(CDate(ADOVchAdjRef1.Fields("dated").Value))
                                             Else
                                                 MasterList(V3_H) = Format(ADOVchAdjRef1.Fields("dated").Value, "dd-MM-yyyy")
@@ -2323,7 +2323,7 @@ Partial Public Class MixReport
                             ' Reached with a repeat voucher only when ReportFilters(24) = "N",
                             ' which blanks date, number, type and party.
                             If PVchCode <> RsTemp.Fields("vchcode").Value Then
-                                If GlobalVars.Comp_CompanyDateType = Eng Then
+                                If AppGlobals.Comp_CompanyDateType = Eng Then
                                     MasterList(V3_H) = FYUDC2AD(CDate(RsTemp.Fields("dated").Value))
                                 Else
                                     MasterList(V3_H) = Format(CDate(RsTemp.Fields("dated").Value), "dd-MM-yyyy")
@@ -2368,7 +2368,7 @@ Partial Public Class MixReport
                                 End If
                                 V3_H = V3_H + 1
                             End If
-                            If GlobalVars.Comp_CompanyDateType = Eng Then
+                            If AppGlobals.Comp_CompanyDateType = Eng Then
                                 MasterList(V3_H) = FYUDC2AD(CDate(RsTemp.Fields("dated").Value))
                             Else
                                 MasterList(V3_H) = Format(CDate(RsTemp.Fields("dated").Value), "dd-MM-yyyy")
@@ -2749,7 +2749,7 @@ Partial Public Class MixReport
 
                         'due date
                         If ReportFilters(26) = "Y" Then
-                            If GlobalVars.Comp_CompanyDateType = Eng Then
+                            If AppGlobals.Comp_CompanyDateType = Eng Then
                                 MasterList(V3_H) = FYUDC2AD(CDate(RsTemp.Fields("duedate").Value))
                             Else
                                 MasterList(V3_H) = Format(RsTemp.Fields("duedate").Value, "dd-MM-yyyy")
@@ -2871,7 +2871,7 @@ Partial Public Class MixReport
                             ADOVchAdjRef = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
 
                             Do While ADOVchAdjRef.EOF = False
-                                If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                                If AppGlobals.reportAbort = True Then GoTo ReportEnd
                                 ' vchno is not selected here, so Adj. By below shows only the
                                 ' type name.
                                 SqlStr = "     select dated,vchtype,vchcode,Narration,PartyCode,sum(mainqty) as mainqty1, sum(amount) as amt1 "
@@ -2882,7 +2882,7 @@ Partial Public Class MixReport
                                 ADOVchAdjRef1 = QueryRunner.RunSqlQueryReturn(SqlStr, 1)
 
                                 Do While ADOVchAdjRef1.EOF = False
-                                    If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                                    If AppGlobals.reportAbort = True Then GoTo ReportEnd
                                     MasterList(0) = ""
                                     MasterList(1) = ""
                                     MasterList(2) = ""
@@ -3132,7 +3132,7 @@ Partial Public Class MixReport
 
 
                                     If ReportFilters(19) = "Y" Then
-                                        If GlobalVars.Comp_CompanyDateType = Eng Then
+                                        If AppGlobals.Comp_CompanyDateType = Eng Then
                                             MasterList(V3_H) = FYUDC2AD(CDate(ADOVchAdjRef1.Fields("dated").Value))
                                         Else
                                             MasterList(V3_H) = Format(ADOVchAdjRef1.Fields("dated").Value, "dd-MM-yyyy")
@@ -3196,8 +3196,8 @@ Partial Public Class MixReport
 ReportEnd:
         MastList.EndUpdate()
         ' Both flags end True on every exit, whichever path led here.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         ' The bar is hidden on every exit. DoEvents lets the form repaint before control
         ' returns.
         PrgressBar.Visible = False

@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' load and builds nothing. Otherwise it marks ReportReload so that the next call with
         ' Refresh checked becomes the stop request.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Pending window messages are processed so the hidden progress bar repaints at once.
             Application.DoEvents()
@@ -107,7 +107,7 @@ Partial Public Class MixReport
 
             ' Items 2 and 3 are the from and to dates. Non-Gregorian companies show them as
             ' dd-MM-yyyy, and the same items bound the query below.
-            If AppVars.Comp_CompanyDateType = Gregorian Then
+            If AppGlobals.Comp_CompanyDateType = Gregorian Then
 
                 Lbl_Header2.Text = "Date From : " & DateToStr(ReportFilters.Item(2)) & " To : " & DateToStr(ReportFilters.Item(3))
             Else
@@ -152,7 +152,7 @@ Partial Public Class MixReport
             While Not rsSale.EOF
                 ' The stop request is honoured only between groups. Rows already added stay in the
                 ' list, and the footer totals cover just those rows.
-                If AppVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -508,8 +508,8 @@ Partial Public Class MixReport
 
         ' This runs after a stop and after a normal finish alike. It leaves the abort flag set and
         ' the progress bar hidden.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' checked therefore takes this branch: it raises the abort flags and returns without
         ' rebuilding the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets pending window messages run so the hidden progress bar is repainted before
             ' control returns.
@@ -35,7 +35,7 @@ Partial Public Class MixReport
         Dim row As ListViewItem
 
         Dim ss1(12) As Object
-        Dim mcode As DateTime = ReportGlobals.Comp_BooksFrom
+        Dim mcode As DateTime = AppGlobals.Comp_BooksFrom
         For i As Integer = 0 To 11
             ' Month names come from the current culture and are cut to three characters. With
             ' books from April, ss holds Apr to Mar and ss1 holds 4, 5, ... 12, 1, 2, 3.
@@ -118,7 +118,7 @@ Partial Public Class MixReport
             Do While Not RSetCNT2.EOF
                 ' reportAbort is left True at every exit. It must be cleared before a new load, or
                 ' this loop stops before the first party.
-                If ReportGlobals.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' ReportProgressCount starts at 1, so the bar reaches 100 on the last party. With
                 ' 3 parties the values are 33, 67 and 100 after rounding to the Integer Value. The
                 ' bar's range must cover 0 to 100.
@@ -158,7 +158,7 @@ Partial Public Class MixReport
                     Do While Not RSetCNT.EOF
                         ' Leaving here skips adding the current party's row, but the footer keeps
                         ' the amounts already added for that party.
-                        If ReportGlobals.reportAbort = True Then GoTo Label1
+                        If AppGlobals.reportAbort = True Then GoTo Label1
                         ' Starts a new party by clearing the cells and the running sums. Since all
                         ' rows share one partycode, this runs once per party, on its first row.
                         If tmpCode1 = 999999999999999999 Or tmpCode1 <> RSetCNT.Fields("partycode").Value Then
@@ -436,8 +436,8 @@ Partial Public Class MixReport
 ' The normal end and both aborts finish here, leaving tmpentercnt and reportAbort True and the
 ' progress bar hidden.
 Label1:
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -10,8 +10,8 @@ Partial Public Class MixReport
         ' branch sets ReportReload to True, so a later call with the box checked leaves the list
         ' as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Mainclass.tmpentercnt = True
-            Mainclass.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -36,7 +36,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "ONE" Then
                 Lbl_Header4.Text = "Salesman Name" & "  :  " & ReportFilters(1)
             End If
-            If Mainclass.Comp_CompanyDateType = CompType_Financial Then
+            If AppGlobals.Comp_CompanyDateType = CompType_Financial Then
                 Lbl_Header5.Text = "Date From : " & ConvertDate(CDate(ReportFilters(2))) & " To : " & ConvertDate(CDate(ReportFilters(3)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -56,7 +56,7 @@ Partial Public Class MixReport
             RecordsCount = 1
             If MasterRecordset.RecordCount > 0 Then
                 Do While MasterRecordset.EOF = False
-                    If Mainclass.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     ' RecordsCount starts at 1, so with 4 salesmen the bar shows 25, 50, 75, 100.
@@ -180,8 +180,8 @@ Partial Public Class MixReport
         ' Both branches end here, so reportAbort is always True on return. The row loops stop as
         ' soon as it is True, so it must be False when a load starts or the loop exits before the
         ' first row.
-        Mainclass.tmpentercnt = True
-        Mainclass.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -191,8 +191,8 @@ Partial Public Class MixReport
         Dim RecordsCount As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            Mainclass.tmpentercnt = True
-            Mainclass.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -220,7 +220,7 @@ Partial Public Class MixReport
 
             Lbl_Header2.Text = "Item Name  :  " & ReportFilters(0)
             Lbl_Header4.Text = "Salesman Name" & "  :  " & ReportFilters(3)
-            If Mainclass.Comp_CompanyDateType = CompType_Financial Then
+            If AppGlobals.Comp_CompanyDateType = CompType_Financial Then
                 Lbl_Header5.Text = "Date From : " & ConvertDate(CDate(ReportFilters(4))) & " To : " & ConvertDate(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -251,7 +251,7 @@ Partial Public Class MixReport
             RecordsCount = 1
             If tmprecordset.RecordCount > 0 Then
                 Do While tmprecordset.EOF = False
-                    If Mainclass.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     PrgressBar.Value = (RecordsCount / tmprecordset.RecordCount) * 100
@@ -268,7 +268,7 @@ Partial Public Class MixReport
                     arr(7) = ""
                     arr(8) = ""
                     ' Dates follow the company's date type, the same rule the header uses.
-                    If Mainclass.Comp_CompanyDateType = CompType_Financial Then
+                    If AppGlobals.Comp_CompanyDateType = CompType_Financial Then
                         arr(0) = ConvertDate(CDate(tmprecordset.Fields("dated").Value))
                     Else
                         arr(0) = Format(tmprecordset.Fields("dated").Value, "dd-MM-yyyy")
@@ -337,8 +337,8 @@ Partial Public Class MixReport
                 Loop
             End If
         End If
-        Mainclass.tmpentercnt = True
-        Mainclass.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

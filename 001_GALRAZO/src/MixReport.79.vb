@@ -21,8 +21,8 @@ Partial Public Class MixReport
         ' the abort flag, hides the progress bar). Otherwise it marks the report as loaded and
         ' builds it, so with Refresh ticked the calls alternate between stopping and loading.
         If RefreshReport.Checked = True And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -40,11 +40,11 @@ Partial Public Class MixReport
             Dim BranchCheck As String = ""
             ' "ALL" adds no branch filter. ONE and GROUP pass False or True to BranchSeriesCode.
             ' Any other group value also leaves the filter empty.
-            If Not GlobalVars.ReportBranchName = "ALL" Then
-                If GlobalVars.ReportBranchGroup = "ONE" Then
-                    BranchCheck = BranchCheck & " and seriescode in (" & BranchSeriesCode(GlobalVars.ReportBranchName, False) & " ) "
-                ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then
-                    BranchCheck = BranchCheck & " and seriescode in (" & BranchSeriesCode(GlobalVars.ReportBranchName, True) & " ) "
+            If Not AppGlobals.ReportBranchName = "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    BranchCheck = BranchCheck & " and seriescode in (" & BranchSeriesCode(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    BranchCheck = BranchCheck & " and seriescode in (" & BranchSeriesCode(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -66,7 +66,7 @@ Partial Public Class MixReport
 
             ' The header dates follow the company date type: vDateAD for AD companies, dd-MM-yyyy
             ' otherwise. The same rule applies to each row's date.
-            If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                 Lbl_Header4.Text = "Date From : " & vDateAD(ReportFilters(0)) & " To : " & vDateAD(ReportFilters(1))
             Else
                 Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -94,7 +94,7 @@ Partial Public Class MixReport
                 Do While Not rsRep.EOF
                     ' Another handler can set reportAbort to stop the load. Rows added before the
                     ' stop stay in the list.
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     ' The counter starts at 1, so row 3 of 12 shows 3 / 12 * 100 = 25. The
@@ -105,7 +105,7 @@ Partial Public Class MixReport
                     ' carrying over from the previous voucher.
                     rowstr(0) = "" : rowstr(1) = "" : rowstr(2) = "" : rowstr(3) = "" : rowstr(4) = "" : rowstr(5) = ""
                     rowstr(6) = "" : rowstr(7) = "" : rowstr(8) = "" : rowstr(9) = "" : rowstr(10) = ""
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                         rowstr(0) = vDateAD(rsRep.Fields("dated").Value)
                     Else
                         rowstr(0) = Format(rsRep.Fields("dated").Value, "dd-MM-yyyy")
@@ -144,8 +144,8 @@ Partial Public Class MixReport
 
         ' Both paths end here. Setting reportAbort makes any load still looping stop at its next
         ' row.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -164,8 +164,8 @@ Partial Public Class MixReport
                           ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpentercnt As Long
         If RefreshReport.Checked = True And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -229,7 +229,7 @@ Partial Public Class MixReport
 
             If rsRep.RecordCount > 0 Then
                 Do While Not rsRep.EOF
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     PrgressBar.Value = tmpentercnt / rsRep.RecordCount * 100
@@ -316,8 +316,8 @@ Partial Public Class MixReport
             End If
         End If
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -70,8 +70,8 @@ Partial Public Class MixReport
         ' columns it already has. ReportReload is set True just below, so with the box ticked only
         ' the first call after the caller resets the flag does a full load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             GoTo L6
@@ -548,7 +548,7 @@ Partial Public Class MixReport
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
             ' TempSelectedItem is pasted as is into in (...). It must hold a non-empty,
             ' comma-separated list of item codes.
-            StrTemp = StrTemp & " and itemcode in ( " & objGlobal.TempSelectedItem & ") "
+            StrTemp = StrTemp & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(3) = "CATEGORY" Then
             StrTemp = StrTemp & " and itemcode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters.Item(5), EnumMasterType.ItemCategory, 0) & "))"
         End If
@@ -564,7 +564,7 @@ Partial Public Class MixReport
             StrTemp = StrTemp & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters.Item(2), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(2), "'", "''") & "') )"
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedAccount must hold a non-empty, comma-separated list of account codes.
-            StrTemp = StrTemp & " and partycode in (" & objGlobal.TempSelectedAccount & ")"
+            StrTemp = StrTemp & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
             StrTemp = StrTemp & " and partycode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters.Item(2), EnumMasterType.AccountCategory, 0) & "))"
         End If
@@ -592,7 +592,7 @@ Partial Public Class MixReport
             StrTemp = StrTemp & " and mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters.Item(8), "'", "''") & "' or alias='" & Replace(ReportFilters.Item(8), "'", "''") & "') )"
         ElseIf ReportFilters.Item(6) = "SELECTED" Then
             ' TempSelectedMC must hold a non-empty, comma-separated list of machine codes.
-            StrTemp = StrTemp & " and mccode in (" & objGlobal.TempSelectedMC & ")"
+            StrTemp = StrTemp & " and mccode in (" & AppGlobals.TempSelectedMC & ")"
         End If
 
         ' ItemSrNo is grouped on but not selected. Two lines of the same item in one voucher
@@ -613,12 +613,12 @@ Partial Public Class MixReport
         ' exit path reaches.
         MastList.BeginUpdate()
 
-        ' The loop stops before the first row once objGlobal.reportAbort is True. This method only
+        ' The loop stops before the first row once AppGlobals.reportAbort is True. This method only
         ' ever sets that flag to True, here at L6 and in the refresh guard at the top. The caller
         ' must therefore clear it before each run, or the columns are built and no rows are
         ' listed.
         While Not Records.EOF
-            If objGlobal.reportAbort Then Exit While
+            If AppGlobals.reportAbort Then Exit While
 
 
             ' Progress is the row number over RecordCount, times 100. With 50 rows the first row
@@ -871,7 +871,7 @@ Partial Public Class MixReport
                             ' With the month-start date type, dates go through
                             ' CompanyMStartDate2CurrentMonthStartDate. Otherwise they are shown as
                             ' dd-MM-yyyy whatever the system locale.
-                            If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                            If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                                 TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(Records.Fields("dated").Value)
                             Else
                                 TmpStr(ColCnt) = Format(CDate(Records.Fields("dated").Value), "dd-MM-yyyy")
@@ -911,7 +911,7 @@ Partial Public Class MixReport
 
                         PreVchCode = Records.Fields("vchcode").Value
                     Else
-                        If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                        If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                             TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(Records.Fields("dated").Value)
                         Else
                             TmpStr(ColCnt) = Format(CDate(Records.Fields("dated").Value), "dd-MM-yyyy")
@@ -1385,7 +1385,7 @@ Partial Public Class MixReport
                         End If
                     End If
                     If ReportFilters.Item(26) = "Y" Then
-                        If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                        If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                             TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(Records.Fields("duedate").Value)
                         Else
                             TmpStr(ColCnt) = Format(CDate(Records.Fields("duedate").Value), "dd-MM-yyyy")
@@ -1427,7 +1427,7 @@ Partial Public Class MixReport
                                 ' EndUpdate, the flag settings and hiding of the progress bar. An
                                 ' Exit While here would only leave the inner loop, and the outer
                                 ' loop would then add the next row.
-                                If objGlobal.reportAbort Then GoTo L6
+                                If AppGlobals.reportAbort Then GoTo L6
 
 
                                 TmpStr(0) = ""
@@ -1506,7 +1506,7 @@ Partial Public Class MixReport
                                 VchType = ""
                                 ReceiptDCDPartyBal = 0
                                 TReceiptDCDPartyBal = 0
-                                If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                                If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                                     If Not IsDBNull(TmpRecords3.Fields("dated").Value) Then StrNar = CompanyMStartDate2CurrentMonthStartDate(TmpRecords3.Fields("dated").Value)
                                 Else
                                     If Not IsDBNull(TmpRecords3.Fields("dated").Value) Then StrNar = Format(TmpRecords3.Fields("dated").Value, "dd-MM-yyyy")
@@ -1839,7 +1839,7 @@ Partial Public Class MixReport
 
                 If NewGroupLine = True Then
                     If PreVchCode <> Records.Fields("vchcode").Value Then
-                        If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                        If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                             TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(Records.Fields("dated").Value)
                         Else
                             TmpStr(ColCnt) = Format(CDate(Records.Fields("dated").Value), "dd-MM-yyyy")
@@ -1881,7 +1881,7 @@ Partial Public Class MixReport
 
                     PreVchCode = Records.Fields("vchcode").Value
                 Else
-                    If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                    If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                         TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(Records.Fields("dated").Value)
                     Else
                         TmpStr(ColCnt) = Format(CDate(Records.Fields("dated").Value), "dd-MM-yyyy")
@@ -2349,7 +2349,7 @@ Partial Public Class MixReport
                 End If
                 If ReportFilters.Item(26) = "Y" Then
 
-                    If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                    If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                         TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(Records.Fields("duedate").Value)
                     Else
                         TmpStr(ColCnt) = Format(CDate(Records.Fields("duedate").Value), "dd-MM-yyyy")
@@ -2380,7 +2380,7 @@ Partial Public Class MixReport
                     While Not TmpRecords3.EOF
                         ' An abort jumps to L6 for the same reason as in the pending-only branch,
                         ' so EndUpdate and the closing steps always run.
-                        If objGlobal.reportAbort Then GoTo L6
+                        If AppGlobals.reportAbort Then GoTo L6
 
                         TmpStr(0) = ""
                         TmpStr(1) = ""
@@ -2710,7 +2710,7 @@ Partial Public Class MixReport
                         End If
 
                         ' The adjustment date uses the same two formats as the order date.
-                        If objGlobal.Comp_CompanyDateType = PRD_MonthStartDate Then
+                        If AppGlobals.Comp_CompanyDateType = PRD_MonthStartDate Then
                             TmpStr(ColCnt) = CompanyMStartDate2CurrentMonthStartDate(CDate(StrNar))
                         Else
                             TmpStr(ColCnt) = Format(CDate(StrNar), "dd-MM-yyyy")
@@ -2765,8 +2765,8 @@ Partial Public Class MixReport
 ' guard. EndUpdate resumes drawing after BeginUpdate. Both flags are set True, the bar is hidden,
 ' and DoEvents lets the form repaint before returning.
 L6:     MastList.EndUpdate()
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

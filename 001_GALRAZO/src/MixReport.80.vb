@@ -19,8 +19,8 @@ Partial Public Class MixReport
         ' This branch only raises the abort flag. The running loop sees it at its next row and
         ' exits.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentJob.tmpentercnt = True
-            CurrentJob.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -35,11 +35,11 @@ Partial Public Class MixReport
 
             WriteReportFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim filtr As String = ""
-            If CurrentJob.ReportBranchName <> "ALL" Then
-                If CurrentJob.ReportBranchGroup = "ONE" Then
-                    filtr = filtr & " and seriescode in (" & ListAllBranches(CurrentJob.ReportBranchName, False) & " ) "
-                ElseIf CurrentJob.ReportBranchGroup = "GROUP" Then
-                    filtr = filtr & " and seriescode in (" & ListAllBranches(CurrentJob.ReportBranchName, True) & " ) "
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    filtr = filtr & " and seriescode in (" & ListAllBranches(AppGlobals.ReportBranchName, False) & " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    filtr = filtr & " and seriescode in (" & ListAllBranches(AppGlobals.ReportBranchName, True) & " ) "
                 End If
             End If
             MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -56,15 +56,15 @@ Partial Public Class MixReport
             MastList.Columns.Add("IGST Amt", 150, HorizontalAlignment.Right)
             MastList.Columns.Add("CGST Amt", 150, HorizontalAlignment.Right)
             ' Only the header text changes. The amount under it is always the sgstamt sum.
-            If CurrentJob.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 MastList.Columns.Add("UTSGST Amt", 150, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("SGST Amt", 150, HorizontalAlignment.Right)
             End If
-            If CurrentJob.Comp_EnableCess Or adminSetup.EnableCess Then
+            If AppGlobals.Comp_EnableCess Or adminSetup.EnableCess Then
                 MastList.Columns.Add("Cess Amt", 150, HorizontalAlignment.Right)
             End If
-            If CurrentJob.Comp_EnableACess Or adminSetup.EnableAddCess Then
+            If AppGlobals.Comp_EnableACess Or adminSetup.EnableAddCess Then
                 MastList.Columns.Add("Acess Amt", 150, HorizontalAlignment.Right)
             End If
             MastList.Columns.Add("Total Tax", 150, HorizontalAlignment.Right)
@@ -88,7 +88,7 @@ Partial Public Class MixReport
                 Lbl_Header4.Text = "Selected Accounts"
             End If
 
-            If CurrentJob.Comp_CompanyDateType = SeparateDate Then
+            If AppGlobals.Comp_CompanyDateType = SeparateDate Then
                 Lbl_Header5.Text = "Date From : " & getDateSepName(CDate(ReportFilters(4))) & " To : " & getDateSepName(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -145,7 +145,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(1) = "ONE" Then
                 qur = qur & "  and partycode in (" & MasterServiceObj.MasterName2Code(ReportFilters(3), 2, 0) & ")"
             ElseIf ReportFilters(1) = "SELECTED" Then
-                qur = qur & " and partycode in (" & CurrentJob.TempSelectedAccount & ")"
+                qur = qur & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             ' Grouping includes taxrate, so one voucher line item at two rates yields two rows.
@@ -164,7 +164,7 @@ Partial Public Class MixReport
                 Do While Not rsRegister.EOF
                     ' Checked on every row so a second call, or anything else setting reportAbort,
                     ' stops the load. The rows already added and the partial totals are kept.
-                    If CurrentJob.reportAbort = True Then Exit Do
+                    If AppGlobals.reportAbort = True Then Exit Do
                     PrgressBar.Value = (RSi / rsRegister.RecordCount) * 100
                     RSi = RSi + 1
                     MasterName(0) = ""
@@ -181,7 +181,7 @@ Partial Public Class MixReport
                     ' A group whose summed main quantity is NULL is skipped entirely. This also
                     ' applies when the Alternate or Sub unit is being reported.
                     If Not IsDBNull(rsRegister.Fields("mainqty").Value) Then
-                        If CurrentJob.Comp_CompanyDateType = SeparateDate Then
+                        If AppGlobals.Comp_CompanyDateType = SeparateDate Then
                             MasterName(0) = getDateSepName(CDate(rsRegister.Fields("dated").Value))
                         Else
                             MasterName(0) = Format(rsRegister.Fields("dated").Value, "dd-MM-yyyy")
@@ -265,7 +265,7 @@ Partial Public Class MixReport
 
                         ' When cess is disabled the amount stays 0, so neither total value nor
                         ' total tax includes a column that is not shown.
-                        If CurrentJob.Comp_EnableCess Or adminSetup.EnableCess Then
+                        If AppGlobals.Comp_EnableCess Or adminSetup.EnableCess Then
                             If Not IsDBNull(rsRegister.Fields("CessAmt1").Value) Then
                                 CessAmt = rsRegister.Fields("CessAmt1").Value
                                 If CessAmt < 0 Then
@@ -274,7 +274,7 @@ Partial Public Class MixReport
                             End If
                         End If
 
-                        If CurrentJob.Comp_EnableACess Or adminSetup.EnableAddCess Then
+                        If AppGlobals.Comp_EnableACess Or adminSetup.EnableAddCess Then
                             If Not IsDBNull(rsRegister.Fields("ACessAmt1").Value) Then
                                 ACessAmt = rsRegister.Fields("ACessAmt1").Value
                                 If ACessAmt < 0 Then
@@ -329,14 +329,14 @@ Partial Public Class MixReport
                         Throw_Total_Footer(count) = toDecimal(CDbl(Throw_Total_Footer(count)) + CDbl(SgstAmt), 2)
                         count = count + 1
 
-                        If CurrentJob.Comp_EnableCess Or adminSetup.EnableCess Then
+                        If AppGlobals.Comp_EnableCess Or adminSetup.EnableCess Then
                             MasterName(count) = (toDecimal(CessAmt, 2))
                             If Len(Trim(Throw_Total_Footer(count))) = 0 Then Throw_Total_Footer(count) = 0
                             Throw_Total_Footer(count) = toDecimal(CDbl(Throw_Total_Footer(count)) + CDbl(CessAmt), 2)
                             count = count + 1
                         End If
 
-                        If CurrentJob.Comp_EnableACess Or adminSetup.EnableAddCess Then
+                        If AppGlobals.Comp_EnableACess Or adminSetup.EnableAddCess Then
                             MasterName(count) = (toDecimal(ACessAmt, 2))
                             If Len(Trim(Throw_Total_Footer(count))) = 0 Then Throw_Total_Footer(count) = 0
                             Throw_Total_Footer(count) = toDecimal(CDbl(Throw_Total_Footer(count)) + CDbl(ACessAmt), 2)
@@ -359,8 +359,8 @@ Partial Public Class MixReport
         End If
         ' Runs after both a completed load and an abort request, always ending with the job
         ' flagged and the progress bar hidden.
-        CurrentJob.tmpentercnt = True
-        CurrentJob.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

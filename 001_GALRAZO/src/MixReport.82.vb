@@ -24,8 +24,8 @@ Partial Public Class MixReport
         ' With refresh checked on a report already loaded, this call only sets reportAbort, which
         ' stops the record loop below.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportStatus.tmpentercnt = True
-            ReportStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -93,7 +93,7 @@ Partial Public Class MixReport
 
                 Do While MstRec.EOF = False
 
-                    If ReportStatus.reportAbort = True Then Exit Do
+                    If AppGlobals.reportAbort = True Then Exit Do
 
                     ' i counts every record, so with 50 records the first shows 2% and the last
                     ' 100%.
@@ -129,8 +129,8 @@ Partial Public Class MixReport
         End If
 
         ' Runs after either branch, so the progress bar is always hidden at the end.
-        ReportStatus.tmpentercnt = True
-        ReportStatus.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

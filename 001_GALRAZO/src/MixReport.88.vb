@@ -21,8 +21,8 @@ Partial Public Class MixReport
 		' hides the progress bar, and the list keeps its rows. With Refresh unticked the report is
 		' always rebuilt.
 		If RefreshReport.Checked And ReportReload = True Then
-			GlobalVar.tmpentercnt = True
-			GlobalVar.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			' DoEvents lets the hidden progress bar take effect on screen before returning.
 			System.Windows.Forms.Application.DoEvents()
@@ -45,7 +45,7 @@ Partial Public Class MixReport
 			Dim RsHead As ADODB.Recordset
 			Dim i As Integer
 			Dim FromDate As Date
-			FromDate = GlobalVar.Comp_BooksFrom
+			FromDate = AppGlobals.Comp_BooksFrom
 			' Both arrays start at the books-from month and roll over the year through DateAdd.
 			' With books from 1 April, Headmonthn is 4, 5 ... 12, 1, 2, 3. Index 0 is the first
 			' column after the name, whatever calendar month it is.
@@ -191,7 +191,7 @@ Partial Public Class MixReport
 			Do While Not RsHead.EOF
 				' This flag is checked once per group. When it is set, the loop stops, and rows
 				' already added, with their footer totals, stay in place.
-				If GlobalVar.reportAbort = True Then Exit Do
+				If AppGlobals.reportAbort = True Then Exit Do
 				' Percentage of groups reached. Example: the 3rd of 12 groups gives 3 / 12 × 100 =
 				' 25.
 				PrgressBar.Value = (ProgressCounter / RsHead.RecordCount) * 100
@@ -1598,8 +1598,8 @@ Partial Public Class MixReport
 		End If
 		' Runs on both paths. It sets both run flags, hides the progress bar and lets pending
 		' window messages run so the new state paints.
-		GlobalVar.tmpentercnt = True
-		GlobalVar.reportAbort = True
+		AppGlobals.tmpentercnt = True
+		AppGlobals.reportAbort = True
 		PrgressBar.Visible = False
 		System.Windows.Forms.Application.DoEvents()
 	End Sub

@@ -17,8 +17,8 @@ Partial Public Class MixReport
         ' is set True just below, so the next call with both true only raises the flags and hides
         ' the progress bar, and the list keeps its previous contents.
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before the early exit.
             System.Windows.Forms.Application.DoEvents()
@@ -451,7 +451,7 @@ Partial Public Class MixReport
         tmpsql = tmpsql & " Where vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ")  And mainqty <> 0"
         ' The range runs from the start of the books to the report date, inclusive at both ends,
         ' so the figures are stock as on that date.
-        tmpsql = tmpsql & " And dated >=" & DateToSqlString(AppState.Comp_BooksFrom_Roman, 0, False) & " AND dated <=" & DateToSqlString(CDate(ReportFilters(0)), 0, False)
+        tmpsql = tmpsql & " And dated >=" & DateToSqlString(AppGlobals.Comp_BooksFrom_Roman, 0, False) & " AND dated <=" & DateToSqlString(CDate(ReportFilters(0)), 0, False)
         tmpsql = tmpsql & " GROUP BY expdated, mfgdated, MasterCode1, BinCode, ManufactureName, SupplierName, MasterCode2, batchno"
         tmpsql = tmpsql & " ) AS b2"
         tmpsql = tmpsql & " Left Join master1 AS mc1 ON mc1.code = b2.MasterCode1)"
@@ -463,7 +463,7 @@ Partial Public Class MixReport
         ' the same totals, whatever its location, batch or supplier. The total amount is the sum
         ' of v3.
         tmpsql = tmpsql & " Left Join( SELECT mastercode2, BinCode, SUM(mainqty) As tqty, SUM(altqty) As tqty1, SUM(subqty) As tqty2, SUM(v3) AS tAmt FROM BatchDetails"
-        tmpsql = tmpsql & " WHERE vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ") And dated >=" & DateToSqlString(AppState.Comp_BooksFrom_Roman, 0, False)
+        tmpsql = tmpsql & " WHERE vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ") And dated >=" & DateToSqlString(AppGlobals.Comp_BooksFrom_Roman, 0, False)
         tmpsql = tmpsql & "   And dated  <=" & DateToSqlString(CDate(ReportFilters(0)), 0, False) & " GROUP BY mastercode2,BinCode"
         ' A NULL BinCode never satisfies "=" in SQL, so such rows get no tq match. The NULL checks
         ' in the loop then show their totals as 0.
@@ -472,7 +472,7 @@ Partial Public Class MixReport
         ' key, so rows of one batch that differ only in those show the same batch quantity.
         tmpsql = tmpsql & " Left Join( SELECT mastercode2, SupplierName, BinCode, batchno, SUM(mainqty) As m1, SUM(altqty) As a1,"
         tmpsql = tmpsql & "     SUM(subqty) As s1, SUM(v5) As amt FROM BatchDetails"
-        tmpsql = tmpsql & " WHERE vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ")  And dated >=" & DateToSqlString(AppState.Comp_BooksFrom_Roman, 0, False)
+        tmpsql = tmpsql & " WHERE vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ")  And dated >=" & DateToSqlString(AppGlobals.Comp_BooksFrom_Roman, 0, False)
         tmpsql = tmpsql & "     And dated <=" & DateToSqlString(CDate(ReportFilters(0)), 0, False) & " GROUP BY mastercode2,SupplierName,BinCode,batchno) AS bt"
         ' The join also needs SupplierName to be equal, so a NULL supplier finds no bt match and
         ' its batch quantities show as 0.
@@ -482,7 +482,7 @@ Partial Public Class MixReport
         ' within the range. These are maxima, not the latest prices.
         tmpsql = tmpsql & " Left Join( SELECT mastercode2, mastercode1, batchno, max(mrp) As mrp1, max(saleprice1) As SalePrice11,"
         tmpsql = tmpsql & " max(saleprice2) As SalePrice22,max(SalePrice3) As SalePrice33 FROM BatchDetails"
-        tmpsql = tmpsql & " WHERE vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ")  And dated>=" & DateToSqlString(AppState.Comp_BooksFrom_Roman, 0, False)
+        tmpsql = tmpsql & " WHERE vchtype Not In (" & ExcludeVchtypes & " ) And   vchcode not in (" & Temptran1 & ") And   vchcode not in (" & Temptran2 & ")  And dated>=" & DateToSqlString(AppGlobals.Comp_BooksFrom_Roman, 0, False)
         tmpsql = tmpsql & " And dated <=" & DateToSqlString(CDate(ReportFilters(0)), 0, False) & " GROUP BY mastercode2,mastercode1,batchno ) AS pr"
         tmpsql = tmpsql & "  On pr.mastercode2 = b2.mastercode2 And pr.mastercode1 = b2.mastercode1 And pr.batchno = b2.batchno)"
         tmpsql = tmpsql & "  Left Join(SELECT mastercode1, mastercode2, batchno, max(narration) AS narration1 FROM BatchDetails"
@@ -497,9 +497,9 @@ Partial Public Class MixReport
         ElseIf ReportFilters(5) = "ONE" Then
             tmpsql = tmpsql + " and b2.MasterCode1= " & MasterSvc.MasterName2Code(ReportFilters(7), 11, 0) & ""
         ElseIf ReportFilters(5) = "SELECTED" Then
-            ' AppState.TempSelectedMC is inserted as is and must be a non-empty comma-separated
+            ' AppGlobals.TempSelectedMC is inserted as is and must be a non-empty comma-separated
             ' list of codes. An empty value leaves "in ( )", which SQL rejects.
-            tmpsql = tmpsql & " and b2.MasterCode1 in ( " & AppState.TempSelectedMC & ") "
+            tmpsql = tmpsql & " and b2.MasterCode1 in ( " & AppGlobals.TempSelectedMC & ") "
         End If
         If ReportFilters(1) = "ALL" Then
             tmpsql = tmpsql & ""
@@ -510,8 +510,8 @@ Partial Public Class MixReport
         ElseIf ReportFilters(1) = "ONE" Then
             tmpsql = tmpsql + " and b2.mastercode2 = " & MasterSvc.MasterName2Code(ReportFilters(3), 6, 0) & " "
         ElseIf ReportFilters(1) = "SELECTED" Then
-            ' AppState.TempSelectedItem follows the same rule as the selected location list.
-            tmpsql = tmpsql & " and b2.mastercode2 in ( " & AppState.TempSelectedItem & ") "
+            ' AppGlobals.TempSelectedItem follows the same rule as the selected location list.
+            tmpsql = tmpsql & " and b2.mastercode2 in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(1) = "CATEGORY" Then
             ' In CATEGORY mode, ReportFilters(3) holds the category name, the same slot the ONE
             ' mode uses for the item name.
@@ -529,10 +529,10 @@ Partial Public Class MixReport
         MastList.BeginUpdate()
         While Rs.EOF = False
 
-            ' Callers must set AppState.reportAbort to False before calling. Every exit through
+            ' Callers must set AppGlobals.reportAbort to False before calling. Every exit through
             ' exitnow leaves it True, so a stale True ends the run on the first record and leaves
             ' an empty list under fresh columns.
-            If AppState.reportAbort Then GoTo exitnow
+            If AppGlobals.reportAbort Then GoTo exitnow
             ' RptRowCount runs from 1 to N, so the bar reaches 100 on the last row. With 3 rows it
             ' shows 33, 67 and 100 after conversion to Integer. An empty result never enters the
             ' loop, so a RecordCount of 0 is never used as a divisor.
@@ -1235,7 +1235,7 @@ Partial Public Class MixReport
             LvItem = New ListViewItem(Row)
             ' The tag packs the drill-down parameters in a fixed order separated by ";". An item,
             ' location or batch name that contains ";" adds an extra field.
-            LvItem.Tag = "BatchRefDtl" & ";" & Format(AppState.Comp_FYBegin, "dd-MM-yyyy") & ";" & ReportFilters(0) & ";" & "Y" & ";" & Rs.Fields.Item("IName").Value & ";" & Rs.Fields.Item("MCName").Value & ";" & Rs.Fields.Item("BatchNo").Value & ";" & "Y" & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";"
+            LvItem.Tag = "BatchRefDtl" & ";" & Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") & ";" & ReportFilters(0) & ";" & "Y" & ";" & Rs.Fields.Item("IName").Value & ";" & Rs.Fields.Item("MCName").Value & ";" & Rs.Fields.Item("BatchNo").Value & ";" & "Y" & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(12) & ";" & ReportFilters(13) & ";"
             MastList.Items.Add(LvItem)
             Rs.MoveNext()
         End While
@@ -1243,9 +1243,9 @@ Partial Public Class MixReport
 ' loop stops early.
 exitnow:
         MastList.EndUpdate()
-        AppState.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' Left True on every exit, so a later run must clear it before it starts.
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets pending window messages run so the hidden progress bar and the list repaint before
         ' the method returns.

@@ -35,8 +35,8 @@ Partial Public Class MixReport
         ' A call with RefreshReport checked after a build has already run only raises the abort
         ' flags and hides the bar. The existing list is left as it is.
         If RefreshReport.Checked And ReportReload = True Then
-            BL_ReportEngine.tmpentercnt = True
-            BL_ReportEngine.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -49,7 +49,7 @@ Partial Public Class MixReport
             MastList.Refresh()
             Call ResetDirectMenu(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            FromDate = BL_ReportEngine.Comp_BooksFrom
+            FromDate = AppGlobals.Comp_BooksFrom
             For i = 0 To 11
                 ' Example: books from 1 April give 4,5,...,12,1,2,3, so Qtr1 is April to June and
                 ' Qtr4 is January to March. Only the month is kept. DateAdd clamps the day, so 31
@@ -105,7 +105,7 @@ Partial Public Class MixReport
                 ' footer totals added so far and skips the rest. The method always ends by setting
                 ' reportAbort True, so it has to be reset before the next build, or this loop
                 ' stops at the first group.
-                If BL_ReportEngine.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' Example: with 50 groups the 10th sets (10/50)*100 = 20 and the last sets 100.
@@ -600,8 +600,8 @@ Partial Public Class MixReport
 
         ' This is reached on both paths. DoEvents lets the hidden progress bar repaint before
         ' returning.
-        BL_ReportEngine.tmpentercnt = True
-        BL_ReportEngine.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class MixReport
         ' ReportReload is set True below when a build starts, so a second call while the box is
         ' ticked takes this cancel branch.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -38,7 +38,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "ONE" Then
                 tsql1 = "select code,name from master1 as m where m.code=" & MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & " and mastertype=6"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                tsql1 = "select code,name from master1 as m where m.code in(" & GlobalVars.TempSelectedItem & ") and mastertype=6"
+                tsql1 = "select code,name from master1 as m where m.code in(" & AppGlobals.TempSelectedItem & ") and mastertype=6"
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 tsql1 = "select code,name from master1 as m where m.code in(select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ") and mastertype=6"
             End If
@@ -123,7 +123,7 @@ Partial Public Class MixReport
             End If
 
             ' Finyear companies show dates through PV. Others show them as dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = Finyear Then
+            If AppGlobals.Comp_CompanyDateType = Finyear Then
                 Lbl_Header5.Text = "Date From : " & PV(CDate(ReportFilters(8))) & " To : " & PV(CDate(ReportFilters(9)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
@@ -154,7 +154,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "ONE" Then
                 tsql = tsql & " and v150 = " & MasterSvc.MasterName2Code(ReportFilters(2), 2, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                tsql = tsql & " and v150 in ( " & GlobalVars.TempSelectedAccount & ") "
+                tsql = tsql & " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 tsql = tsql & " and v150 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ") "
             End If
@@ -167,7 +167,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "ONE" Then
                 tsql = tsql & " and Mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(5), 6, 0) & ""
             ElseIf ReportFilters(3) = "SELECTED" Then
-                tsql = tsql & " and Mastercode1 in ( " & GlobalVars.TempSelectedItem & ") "
+                tsql = tsql & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 tsql = tsql & " and Mastercode1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ") "
             End If
@@ -211,7 +211,7 @@ Partial Public Class MixReport
                 Do While Not RsTempTable.EOF
                     ' Checked on every row. On abort, rows already added stay in the list, and the
                     ' pending party row is dropped.
-                    If GlobalVars.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         RsTempTable.Close()
                         GoTo label
                     End If
@@ -375,8 +375,8 @@ Partial Public Class MixReport
         End If
 ' Both the cancel path and a finished build end here, which hides the progress bar.
 label:
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

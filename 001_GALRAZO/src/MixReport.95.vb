@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' reportAbort. A load still in its row loop stops at its next row; no new report is
         ' built.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.Session.tmpentercnt = True
-            ReportGlobals.Session.reportAbort = True
+            AppGlobals.Session.tmpentercnt = True
+            AppGlobals.Session.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -29,7 +29,7 @@ Partial Public Class MixReport
             MastList.Columns.Clear()
             MastList.Refresh()
 
-            ReportGlobals.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             Dim masterslctquery As String
 
@@ -39,11 +39,11 @@ Partial Public Class MixReport
             If ReportFilters(2) = "ALL" Then
                 masterslctquery = "select code, name from master1 as m where m.code in(select mastercode1 from tran2 as t where t.trantype=1 and t.vchtype in(2,10)) and mastertype=6"
             Else
-                masterslctquery = "select code,name from master1 as m where m.code in(" & (Services.Masters.MasterName2Code(ReportFilters(3), 5, 0)) & ") and mastertype=5"
+                masterslctquery = "select code,name from master1 as m where m.code in(" & (AppGlobals.Masters.MasterName2Code(ReportFilters(3), 5, 0)) & ") and mastertype=5"
             End If
 
             Dim rsSlctMaster As New ADODB.Recordset
-            rsSlctMaster = Services.Query.RunSqlQueryReturn(masterslctquery, 1)
+            rsSlctMaster = AppGlobals.Query.RunSqlQueryReturn(masterslctquery, 1)
 
             Dim i As Integer = 0
             Dim j As Integer = 0
@@ -76,7 +76,7 @@ Partial Public Class MixReport
                 Next
             End If
 
-            ReportGlobals.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ResetReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
             'create column header
             MastList.Columns.Add("Group", 100, HorizontalAlignment.Left)
@@ -115,14 +115,14 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(6) = "Voucher-Wise" Then
-                If ReportGlobals.Session.Comp_CompanyDateType = ReportGlobals.AltDateType Then
+                If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.AltDateType Then
                     Lbl_Header5.Text = "Vchno. From : " & ReportFilters(7) & " To : " & ReportFilters(9)
                 Else
                     Lbl_Header5.Text = "Vchno. From : " & ReportFilters(7) & " To : " & ReportFilters(9)
                 End If
             Else
-                If ReportGlobals.Session.Comp_CompanyDateType = ReportGlobals.AltDateType Then
-                    Lbl_Header5.Text = "Date From : " & DateUtil.ToAltDateString(CDate(ReportFilters(8))) & " To : " & DateUtil.ToAltDateString(CDate(ReportFilters(10)))
+                If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.AltDateType Then
+                    Lbl_Header5.Text = "Date From : " & SqlFormatter.ToAltDateString(CDate(ReportFilters(8))) & " To : " & SqlFormatter.ToAltDateString(CDate(ReportFilters(10)))
                 Else
                     Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
                 End If
@@ -145,7 +145,7 @@ Partial Public Class MixReport
             If ReportFilters(2) = "ALL" Then
                 mastquery = mastquery & ""
             ElseIf ReportFilters(2) = "GROUP" Then
-                mastquery = mastquery & " and mastercode1 in(select code from master1 where parentgrp = " & (Services.Masters.MasterName2Code(ReportFilters(3), 5, 0)) & ")"
+                mastquery = mastquery & " and mastercode1 in(select code from master1 where parentgrp = " & (AppGlobals.Masters.MasterName2Code(ReportFilters(3), 5, 0)) & ")"
             End If
 
             If ReportFilters(6) = "Voucher-Wise" Then
@@ -153,7 +153,7 @@ Partial Public Class MixReport
                 ' non-numeric entry throws here.
                 mastquery = mastquery & " and vchno>=" & CLng(ReportFilters(7)) & " and vchno<=" & CLng(ReportFilters(9)) & " "
             Else
-                mastquery = mastquery & " and dated>=" & DateFormatter.ToSqlDate(CDate(ReportFilters(8)), 0, False) & " and dated<=" & DateFormatter.ToSqlDate(CDate(ReportFilters(10)), 0, False) & " "
+                mastquery = mastquery & " and dated>=" & SqlFormatter.ToSqlDate(CDate(ReportFilters(8)), 0, False) & " and dated<=" & SqlFormatter.ToSqlDate(CDate(ReportFilters(10)), 0, False) & " "
             End If
 
 
@@ -170,7 +170,7 @@ Partial Public Class MixReport
             End If
 
             If ReportFilters(4) = "Y" Then
-                mastquery = mastquery & " and mastercode2 in (" & (Services.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ")"
+                mastquery = mastquery & " and mastercode2 in (" & (AppGlobals.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ")"
             End If
 
             ' Party breaks are found by comparing consecutive rows, so all rows of one party
@@ -179,7 +179,7 @@ Partial Public Class MixReport
 
             If ReportFilters(13) = "Y" Then
                 mastquery = mastquery & " union all"
-                mastquery = mastquery & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & (Services.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ") order by mastercode1"
+                mastquery = mastquery & " select mastercode1,(select name from master1 as m where m.code=masteropnitem.mastercode1) as Iname,mastercode2,0,(select name from master1 as ms where ms.code in (select v8 from master1 as t where t.code=masteropnitem.mastercode1)) as unit,0,0,0,0 from masteropnitem where mastercode2 in (" & (AppGlobals.Masters.MasterName2Code(ReportFilters(5), 11, 0)) & ") order by mastercode1"
             Else
                 mastquery = mastquery & " order by mastercode1"
             End If
@@ -193,21 +193,21 @@ Partial Public Class MixReport
             Dim QtyAmount As Long = 0
 
             Dim rsQty As New ADODB.Recordset
-            rsQty = Services.Query.RunSqlQueryReturn(mastquery, 1)
+            rsQty = AppGlobals.Query.RunSqlQueryReturn(mastquery, 1)
 
-            ReportGlobals.ReportSerialNo = 1
+            AppGlobals.ReportSerialNo = 1
 
             If rsQty.RecordCount > 0 Then
                 Do Until rsQty.EOF
                     ' An abort jumps straight to L4, so the party being built at that moment
                     ' is left out of the list.
-                    If ReportGlobals.Session.reportAbort = True Then
+                    If AppGlobals.Session.reportAbort = True Then
                         GoTo L4
                     End If
                     ' ReportSerialNo starts at 1 and never passes RecordCount inside the loop,
                     ' so Value stays within 0 to 100. For example, row 10 of 50 gives 20.
-                    PrgressBar.Value = (ReportGlobals.ReportSerialNo / rsQty.RecordCount) * 100
-                    ReportGlobals.ReportSerialNo = ReportGlobals.ReportSerialNo + 1
+                    PrgressBar.Value = (AppGlobals.ReportSerialNo / rsQty.RecordCount) * 100
+                    AppGlobals.ReportSerialNo = AppGlobals.ReportSerialNo + 1
                     ' Rows for the same party keep filling arrCol, and the item built so far
                     ' is added only when the party changes, so each party ends up as one list
                     ' line. Setting -850 makes the party test below differ from the code, so
@@ -265,31 +265,31 @@ Partial Public Class MixReport
                         If ReportFilters(12) = "Y" Then
                             For colIdx = 2 To MastList.Columns.Count - 2
                                 If ReportFilters(2) = "ALL" Then
-                                    If MastList.Columns(colIdx).Text = Services.Masters.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
                                         ' QtyOrder holds the code of the last matched row.
                                         ' When the same item or group comes again, the stored
                                         ' quantity and amount are added to this row's values.
                                         If QtyOrder <> rsQty.Fields("mastercode1").Value Then
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
-                                            QtyPLusVal = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
-                                            arrCol(colIdx + 1) = NumberFormatter.FormatNumeric(rsQty.Fields("amount").Value, 2)
-                                            QtyAmount = NumberFormatter.FormatNumeric(rsQty.Fields("amount").Value, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            arrCol(colIdx + 1) = NumberToWords.FormatNumeric(rsQty.Fields("amount").Value, 2)
+                                            QtyAmount = NumberToWords.FormatNumeric(rsQty.Fields("amount").Value, 2)
                                         Else
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
-                                            arrCol(colIdx + 1) = NumberFormatter.FormatNumeric(rsQty.Fields("amount").Value + QtyAmount, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
+                                            arrCol(colIdx + 1) = NumberToWords.FormatNumeric(rsQty.Fields("amount").Value + QtyAmount, 2)
                                         End If
                                         QtyOrder = rsQty.Fields("mastercode1").Value
                                     End If
                                 Else
-                                    If MastList.Columns(colIdx).Text = Services.Masters.MasterCode2Name(rsQty.Fields("grp").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("grp").Value) Then
                                         If QtyOrder <> rsQty.Fields("grp").Value Then
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
-                                            QtyPLusVal = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
-                                            arrCol(colIdx + 1) = NumberFormatter.FormatNumeric(rsQty.Fields("amount").Value, 2)
-                                            QtyAmount = NumberFormatter.FormatNumeric(rsQty.Fields("amount").Value, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            arrCol(colIdx + 1) = NumberToWords.FormatNumeric(rsQty.Fields("amount").Value, 2)
+                                            QtyAmount = NumberToWords.FormatNumeric(rsQty.Fields("amount").Value, 2)
                                         Else
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
-                                            arrCol(colIdx + 1) = NumberFormatter.FormatNumeric(rsQty.Fields("amount").Value + QtyAmount, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
+                                            arrCol(colIdx + 1) = NumberToWords.FormatNumeric(rsQty.Fields("amount").Value + QtyAmount, 2)
                                         End If
                                         QtyOrder = rsQty.Fields("grp").Value
                                     End If
@@ -298,22 +298,22 @@ Partial Public Class MixReport
                         Else
                             For colIdx = 2 To MastList.Columns.Count - 1
                                 If ReportFilters(2) = "ALL" Then
-                                    If MastList.Columns(colIdx).Text = Services.Masters.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("mastercode1").Value) Then
                                         If QtyOrder <> rsQty.Fields("mastercode1").Value Then
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
-                                            QtyPLusVal = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
                                         Else
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
                                         End If
                                         QtyOrder = rsQty.Fields("mastercode1").Value
                                     End If
                                 Else
-                                    If MastList.Columns(colIdx).Text = Services.Masters.MasterCode2Name(rsQty.Fields("grp").Value) Then
+                                    If MastList.Columns(colIdx).Text = AppGlobals.Masters.MasterCode2Name(rsQty.Fields("grp").Value) Then
                                         If QtyOrder <> rsQty.Fields("grp").Value Then
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
-                                            QtyPLusVal = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
+                                            QtyPLusVal = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value, 2)
                                         Else
-                                            arrCol(colIdx) = NumberFormatter.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
+                                            arrCol(colIdx) = NumberToWords.FormatNumeric(rsQty.Fields("mqty").Value + QtyPLusVal, 2)
                                         End If
                                         QtyOrder = rsQty.Fields("grp").Value
                                     End If
@@ -332,7 +332,7 @@ Partial Public Class MixReport
                     If ReportFilters(6) = "Voucher-Wise" Then
                         mastquery1 = mastquery1 & " and vchno>=" & CLng(ReportFilters(7)) & " and vchno<=" & CLng(ReportFilters(9)) & " "
                     Else
-                        mastquery1 = mastquery1 & " and dated>=" & DateFormatter.ToSqlDate(CDate(ReportFilters(8)), 0, False) & " and dated<=" & DateFormatter.ToSqlDate(CDate(ReportFilters(10)), 0, False) & " "
+                        mastquery1 = mastquery1 & " and dated>=" & SqlFormatter.ToSqlDate(CDate(ReportFilters(8)), 0, False) & " and dated<=" & SqlFormatter.ToSqlDate(CDate(ReportFilters(10)), 0, False) & " "
                     End If
 
                     If ReportFilters(14) = "Nett Purchase" Then
@@ -351,7 +351,7 @@ Partial Public Class MixReport
                     End If
 
                     Dim rsQty1 As New ADODB.Recordset
-                    rsQty1 = Services.Query.RunSqlQueryReturn(mastquery1, 1)
+                    rsQty1 = AppGlobals.Query.RunSqlQueryReturn(mastquery1, 1)
 
                     Dim Qty As Double
                     Dim Amount As Double
@@ -378,10 +378,10 @@ Partial Public Class MixReport
                         iCol = MastList.Columns.Count - 1
                     End If
 
-                    arrCol(iCol) = NumberFormatter.FormatNumeric(Qty, 2)
+                    arrCol(iCol) = NumberToWords.FormatNumeric(Qty, 2)
 
                     If ReportFilters(12) = "Y" Then
-                        arrCol(iCol + 1) = NumberFormatter.FormatNumeric(Amount, 2)
+                        arrCol(iCol + 1) = NumberToWords.FormatNumeric(Amount, 2)
                     End If
 
 
@@ -424,8 +424,8 @@ Partial Public Class MixReport
 ' Reached both on abort and on normal finish. reportAbort is left True after every run, so the row
 ' loop stops at its first row unless the flag is cleared before the next call.
 L4:
-        ReportGlobals.Session.tmpentercnt = True
-        ReportGlobals.Session.reportAbort = True
+        AppGlobals.Session.tmpentercnt = True
+        AppGlobals.Session.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -20,8 +20,8 @@ Partial Public Class MixReport
         ' With refresh checked and a build already started, this call only stops the running
         ' build.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint so the hidden progress bar disappears right away.
             System.Windows.Forms.Application.DoEvents()
@@ -97,13 +97,13 @@ Partial Public Class MixReport
             ' Voucher-Wise reads slots 7 and 9 and date mode reads 8 and 10. The header and both
             ' queries must use the same pair.
             If ReportFilters.Item(6) = "Voucher-Wise" Then
-                If AppState.Comp_CompanyDateType = DateTypeBS Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeBS Then
                     Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
                 Else
                     Lbl_Header5.Text = "Voucher From : " & ReportFilters.Item(7) & " To : " & ReportFilters.Item(9)
                 End If
             Else
-                If AppState.Comp_CompanyDateType = DateTypeBS Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeBS Then
                     Lbl_Header5.Text = "Date From : " & FromBStoAD(ReportFilters.Item(8)) & " To : " & FromBStoAD(ReportFilters.Item(10))
                 Else
                     Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(10)), "dd-MM-yyyy")
@@ -170,7 +170,7 @@ Partial Public Class MixReport
             If WholeData.RecordCount > 0 Then
                 While WholeData.EOF = False
                     ' Checked once per row so another call can stop a long build between records.
-                    If AppState.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo NextLoop
                     End If
                     ' Percent of rows read. The 5th of 20 rows gives 25.
@@ -340,8 +340,8 @@ Partial Public Class MixReport
 ' Every path ends here: refresh short-circuit, abort and normal completion. reportAbort is always
 ' left True, so the caller must set it False before the next build or the row loop reads nothing.
 NextLoop:
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -9,8 +9,8 @@ Partial Public Class MixReport
         ' ReportReload is passed ByRef and set True below, so later refresh calls keep skipping
         ' until the caller clears it.
         If RefreshReport.Checked = True And ReportReload = True Then
-            FrmMDI.tmpentercnt = True
-            FrmMDI.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -90,7 +90,7 @@ Partial Public Class MixReport
             End If
 
             'Report Heading3
-            If FrmMDI.Comp_CompanyDateType = CompListCode_DateType Then
+            If AppGlobals.Comp_CompanyDateType = CompListCode_DateType Then
                 Lbl_Header5.Text = "Date From : " & SystemDateFormat(CDate(ReportFilters.Item(8))) & " To : " & SystemDateFormat(CDate(ReportFilters.Item(9)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
@@ -116,7 +116,7 @@ Partial Public Class MixReport
             ElseIf CStr(ReportFilters.Item(0)) = "ONE" Then
                 sql = sql & " and Mastercode1 = " & MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & ""
             ElseIf CStr(ReportFilters.Item(0)) = "SELECTED" Then
-                sql = sql & " and Mastercode1 in ( " & FrmMDI.TempSelectedItem & ") "
+                sql = sql & " and Mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf CStr(ReportFilters.Item(0)) = "CATEGORY" Then
                 sql = sql & " and Mastercode1 in ( select mastercode from mastercategory where catecode=" & MasterService.MasterName2Code(CStr(ReportFilters.Item(2)), 121, 0) & ") "
             End If
@@ -128,7 +128,7 @@ Partial Public Class MixReport
             ElseIf CStr(ReportFilters.Item(3)) = "ONE" Then
                 sql = sql & " and v150 = " & MasterService.MasterName2Code(CStr(ReportFilters.Item(5)), 2, 0) & ""
             ElseIf CStr(ReportFilters.Item(3)) = "SELECTED" Then
-                sql = sql & " and v150 in ( " & FrmMDI.TempSelectedAccount & ") "
+                sql = sql & " and v150 in ( " & AppGlobals.TempSelectedAccount & ") "
             ElseIf CStr(ReportFilters.Item(3)) = "CATEGORY" Then
                 sql = sql & " and v150 in ( select mastercode from mastercategory where catecode=" & MasterService.MasterName2Code(CStr(ReportFilters.Item(5)), 101, 0) & ") "
             End If
@@ -174,7 +174,7 @@ Partial Public Class MixReport
                     ' Lines at the end of this routine leave reportAbort True. Callers must reset
                     ' it to False before the next load, or this loop exits on its first pass and
                     ' the final row at the end is never added.
-                    If FrmMDI.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     ' For example, with 50 records the first pass shows 2 and the last shows 100.
@@ -310,7 +310,7 @@ Partial Public Class MixReport
                 Loop
                 ' The last item is still pending after the loop and is added here, but not after
                 ' an abort.
-                If FrmMDI.reportAbort = False Then
+                If AppGlobals.reportAbort = False Then
                     TmpItem = New ListViewItem(MainArr)
                     MastList.Items.Add(TmpItem)
                     For mcnt = 0 To accnts.Length Step 1
@@ -321,8 +321,8 @@ Partial Public Class MixReport
         End If
 
         ' This runs on both paths, including when the load is skipped.
-        FrmMDI.tmpentercnt = True
-        FrmMDI.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -332,8 +332,8 @@ Partial Public Class MixReport
         Dim tmp_Progress As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            FrmMDI.tmpentercnt = True
-            FrmMDI.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -374,7 +374,7 @@ Partial Public Class MixReport
 
             Dim TempUserListItem As ListViewItem
             Do While Not RetrieveDcId.EOF
-                If FrmMDI.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
 
                 'Progres of Execution
                 PrgressBar.Value = (tmp_Progress / RetrieveDcId.RecordCount) * 100
@@ -400,8 +400,8 @@ Partial Public Class MixReport
             Loop
         End If
 
-        FrmMDI.tmpentercnt = True
-        FrmMDI.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -23,8 +23,8 @@ Partial Public Class MixReport
         ' check. ReportReload is ByRef, so the Else branch sets the caller's flag to True and the
         ' next call with Refresh ticked takes this branch.
         If RefreshReport.Checked And ReportReload = True Then
-            ReportStatus.tmpentercnt = True
-            ReportStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -60,7 +60,7 @@ Partial Public Class MixReport
             RSMaster = ExecQuery.RunSqlQueryReturn(tmpqr, 0)
             cnt = 1
             While RSMaster.EOF = False
-                If ReportStatus.reportAbort = True Then Exit While 'Exit Loop If Back Button is Pressed
+                If AppGlobals.reportAbort = True Then Exit While 'Exit Loop If Back Button is Pressed
 
                 ' Progress is the share of master rows reached, scaled to 100 and rounded to an
                 ' Integer. For example, row 1 of 3 gives 33 and row 3 of 3 gives 100. It relies on
@@ -84,8 +84,8 @@ Partial Public Class MixReport
         ' This runs on both paths, so reportAbort is always True on exit. Each loop below exits on
         ' its first row while reportAbort is True, so it must be reset to False before the next
         ' report can fill the list.
-        ReportStatus.tmpentercnt = True
-        ReportStatus.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -110,9 +110,9 @@ Partial Public Class MixReport
                              ByRef ReportReload As Boolean)
         Dim cnt As Long
 
-        ' Unlike the user and BOM lists, this path leaves ReportStatus.tmpentercnt unchanged.
+        ' Unlike the user and BOM lists, this path leaves AppGlobals.tmpentercnt unchanged.
         If RefreshReport.Checked And ReportReload = True Then
-            ReportStatus.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -160,7 +160,7 @@ Partial Public Class MixReport
             While RSData.EOF = False
                 ' Abort is checked only once per DBOM header. The detail rows of the current
                 ' header are always added before the loop exits.
-                If ReportStatus.reportAbort = True Then Exit While 'Exit Loop If Back Button is Pressed
+                If AppGlobals.reportAbort = True Then Exit While 'Exit Loop If Back Button is Pressed
 
                 PrgressBar.Value = (cnt / RSData.RecordCount) * 100
                 cnt += 1
@@ -255,7 +255,7 @@ Partial Public Class MixReport
                 RSData.MoveNext()
             End While
         End If
-        ReportStatus.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -283,8 +283,8 @@ Partial Public Class MixReport
         ' Runtime errors in this method are raised to the caller.
 
         If RefreshReport.Checked And ReportReload = True Then
-            ReportStatus.tmpentercnt = True
-            ReportStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -335,7 +335,7 @@ Partial Public Class MixReport
             While RSMaster.EOF = False
                 ' Abort is checked only per BOM header. Raw material and by-product rows of the
                 ' current BOM are always finished first.
-                If ReportStatus.reportAbort = True Then Exit While 'Exit Loop If Back button is pressed
+                If AppGlobals.reportAbort = True Then Exit While 'Exit Loop If Back button is pressed
                 PrgressBar.Value = (cnt / RSMaster.RecordCount) * 100
                 cnt += 1
                 columnvalue(0) = ""
@@ -418,8 +418,8 @@ Partial Public Class MixReport
                 RSMaster.MoveNext()
             End While
         End If
-        ReportStatus.tmpentercnt = True
-        ReportStatus.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -22,11 +22,11 @@ Partial Public Class MixReport
         Dim tmpcounter As Long
 
         ' A call made while RefreshReport is checked and ReportReload is already True does not
-        ' rebuild the list. It only raises GlobalVar.reportAbort and hides the progress bar. Any
+        ' rebuild the list. It only raises AppGlobals.reportAbort and hides the progress bar. Any
         ' other call sets ReportReload so that the next such call takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -224,7 +224,7 @@ Partial Public Class MixReport
             If udtCompanyConfig.EnableDateWiseItemPricing = True Then
                 ' BS-type companies show dates through GetBSDate. All others show dates as
                 ' dd-MM-yyyy. The row dates below follow the same rule.
-                If GlobalVar.Comp_CompanyDateType = CompanyDateTypeBS Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                     Lbl_Header4.Text = "Date From : " & GetBSDate(ReportFilters(6)) & " To : " & GetBSDate(ReportFilters(7))
                 Else
                     Lbl_Header4.Text = "Date From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -284,9 +284,9 @@ Partial Public Class MixReport
                 ref = ref & " and partycode = " & objMasterService.MasterName2Code(ReportFilters(2), 2, 0) & "   "
 
             ElseIf ReportFilters(0) = "SELECTED" Then
-                ' GlobalVar.TempSelectedAccount is inserted into the IN list as it stands. It must
+                ' AppGlobals.TempSelectedAccount is inserted into the IN list as it stands. It must
                 ' already hold a comma-separated list of party codes.
-                ref = ref & " and partycode in (" & GlobalVar.TempSelectedAccount & ")   "
+                ref = ref & " and partycode in (" & AppGlobals.TempSelectedAccount & ")   "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 ' CATEGORY matches parties through mastercategory. The category name is resolved
                 ' with master type 101 here and type 121 for items below.
@@ -300,9 +300,9 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "ONE" Then
                 ref = ref & " and itemcode = " & objMasterService.MasterName2Code(ReportFilters(5), 6, 0) & "   "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                ' GlobalVar.TempSelectedItem is inserted as it stands. It must be a
+                ' AppGlobals.TempSelectedItem is inserted as it stands. It must be a
                 ' comma-separated list of item codes.
-                ref = ref & " and itemcode in ( " & GlobalVar.TempSelectedItem & ")    "
+                ref = ref & " and itemcode in ( " & AppGlobals.TempSelectedItem & ")    "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 ref = ref & " and itemcode in(select mastercode from mastercategory where catecode in (" & objMasterService.MasterName2Code(ReportFilters(5), 121, 0) & "))   "
             End If
@@ -322,10 +322,10 @@ Partial Public Class MixReport
             ' tmpcounter counts rows from 1 for the progress bar.
             tmpcounter = 1
             Do While rs.EOF = False
-                ' The loop stops at the first row it reaches once GlobalVar.reportAbort is True.
+                ' The loop stops at the first row it reaches once AppGlobals.reportAbort is True.
                 ' Rows already added stay in the list. This method only ever sets the flag to
                 ' True, so it must be False on entry for any row to load.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -355,7 +355,7 @@ Partial Public Class MixReport
                 ' i is the next free slot. Each field written advances it by one, so its position
                 ' always matches the column order built above.
                 If udtCompanyConfig.EnableDateWiseItemPricing Then
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateTypeBS Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                         Records(i) = GetBSDate(rs.Fields("dated").Value)
                     Else
                         Records(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -645,7 +645,7 @@ Partial Public Class MixReport
 
         ' The abort flag is raised at the end of every call. Together with ReportReload, this
         ' makes the next checked-refresh call stop instead of reloading.
-        GlobalVar.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

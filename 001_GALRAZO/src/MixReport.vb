@@ -14,8 +14,8 @@ Partial Public Class MixReport
         ' When called again with RefreshReport checked after a build, nothing is rebuilt. The
         ' method only raises reportAbort, the flag the row loop tests before each row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            global1.tmpentercnt = True
-            global1.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -81,7 +81,7 @@ Partial Public Class MixReport
                 Lbl_Header2.Text = "Lot No : " & "ALL"
             End If
 
-            If global1.Comp_CompanyDateType <> DateType_Financial Then
+            If AppGlobals.Comp_CompanyDateType <> DateType_Financial Then
                 Lbl_Header3.Text = "Date From : " & Format(CType(ReportFilters(2), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(3), Date), "dd-MM-yyyy")
             Else
                 Lbl_Header3.Text = " " & "Date From : " & fd(CType(ReportFilters(2), Date)) & "To : " & fd(CType(ReportFilters(3), Date))
@@ -177,7 +177,7 @@ Partial Public Class MixReport
             While Not lotrun.EOF
 
                 ' Rows added before the abort stay in the list.
-                If global1.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit While
                 End If
 
@@ -365,8 +365,8 @@ Partial Public Class MixReport
 
         ' reportAbort is left True on both paths. This method never sets it to False, so on the
         ' next build the row loop exits at once unless a caller clears the flag first.
-        global1.tmpentercnt = True
-        global1.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -9,8 +9,8 @@ Partial Public Class MixReport2
         ' report has loaded, a call with RefreshReport checked only raises the abort flags and
         ' keeps the existing rows.
         If RefreshReport.Checked = True And ReportReload = True Then
-            MixModule.tmpentercnt = True
-            MixModule.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -72,7 +72,7 @@ Partial Public Class MixReport2
 
             ' The header dates use the same two display modes as the date columns in the rows, so
             ' the range and the rows always match.
-            If MixModule.Comp_CompanyDateType = DateMiti Then
+            If AppGlobals.Comp_CompanyDateType = DateMiti Then
                 Lbl_Header2.Text = "From : " & DateMitiSetup(ReportFilters(3)) & " To : " & DateMitiSetup(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -216,7 +216,7 @@ Partial Public Class MixReport2
             While Not (rs.EOF = True)
                 ' reportAbort is checked once per row, so setting it elsewhere stops the fill
                 ' after the current row and keeps the rows already added.
-                If MixModule.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -274,13 +274,13 @@ Partial Public Class MixReport2
                 If rs.Fields("method").Value = 1 Then
                     EXTRAITEM(J) = rs.Fields("refno").Value
                     J = J + 1
-                    If MixModule.Comp_CompanyDateType = DateMiti Then
+                    If AppGlobals.Comp_CompanyDateType = DateMiti Then
                         EXTRAITEM(J) = DateMitiSetup(rs.Fields("dated").Value)
                     Else
                         EXTRAITEM(J) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     J = J + 1
-                    If MixModule.Comp_CompanyDateType = DateMiti Then
+                    If AppGlobals.Comp_CompanyDateType = DateMiti Then
                         EXTRAITEM(J) = DateMitiSetup(rs.Fields("duedate").Value)
                     Else
                         EXTRAITEM(J) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -388,13 +388,13 @@ Partial Public Class MixReport2
                 Else
                     EXTRAITEM(J) = rs.Fields("refno").Value
                     J = J + 1
-                    If MixModule.Comp_CompanyDateType = DateMiti Then
+                    If AppGlobals.Comp_CompanyDateType = DateMiti Then
                         EXTRAITEM(J) = DateMitiSetup(rs.Fields("dated").Value)
                     Else
                         EXTRAITEM(J) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     J = J + 1
-                    If MixModule.Comp_CompanyDateType = DateMiti Then
+                    If AppGlobals.Comp_CompanyDateType = DateMiti Then
                         EXTRAITEM(J) = DateMitiSetup(rs.Fields("duedate").Value)
                     Else
                         EXTRAITEM(J) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -640,8 +640,8 @@ Partial Public Class MixReport2
 
         ' Both flags are set and the progress bar is hidden on every exit, whether the list was
         ' built, aborted or skipped.
-        MixModule.tmpentercnt = True
-        MixModule.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -14,9 +14,9 @@ Partial Public Class MixReport2
         ' the abort flag and hides the progress bar. The running or finished report is left as it
         ' is and nothing is rebuilt.
         If RefreshReport.Checked = True And ReportReload = True Then
-            bkCondn.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' DoEvents lets the form repaint the hidden progress bar before the call returns.
-            bkCondn.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
 
         Else
             ' Set before building so that the next call with the refresh box checked takes the
@@ -144,7 +144,7 @@ Partial Public Class MixReport2
             sqa = sqa & "  from vchitemref where vchtype in(31) and method=1 and Bincode = " & as1.MasterName2Code(ReportFilters.Item(2), 130, 0) & "  and mccode = " & as1.MasterName2Code(ReportFilters.Item(0), 11, 0) & " and itemcode = " & as1.MasterName2Code(ReportFilters.Item(1), 6, 0) & " and rectype = " & 38 & " "
             ' For a company using compdatetypeprev dates, the outer bounds of this half go through
             ' ADDate before DateForSql.
-            If bkCondn.Comp_CompanyDateType = compdatetypeprev Then
+            If AppGlobals.Comp_CompanyDateType = compdatetypeprev Then
                 sqa = sqa & "  and dated>=" & DateForSql(ADDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & DateForSql(ADDate(ReportFilters.Item(5)), 0, False) & "  "
             Else
                 sqa = sqa & "  and dated>=" & DateForSql(CDate(ReportFilters.Item(4)), 0, False) & " and dated<=" & DateForSql(CDate(ReportFilters.Item(5)), 0, False) & "  "
@@ -222,7 +222,7 @@ Partial Public Class MixReport2
             While Not rs.EOF
                 ' Checked before each row, so an abort raised from another call stops the build
                 ' between rows. Rows already added stay in the list.
-                If bkCondn.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' rcnt starts at 1 and is bumped after use. With 4 records the bar reads 25, 50,
                 ' 75 and then 100 on the last row.
                 PrgressBar.Value = ((rcnt / rs.RecordCount) * 100)
@@ -266,13 +266,13 @@ Partial Public Class MixReport2
                     If acccd <> rs.Fields("vchcode").Value Then
                         ' A company using compdatetypeprev dates shows dates through BSDate. Every
                         ' other company shows them as dd-MM-yyyy.
-                        If bkCondn.Comp_CompanyDateType = compdatetypeprev Then
+                        If AppGlobals.Comp_CompanyDateType = compdatetypeprev Then
                             itmArr(j) = BSDate(rs.Fields("dated").Value)
                         Else
                             itmArr(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                         End If
                         j = j + 1
-                        If bkCondn.Comp_CompanyDateType = compdatetypeprev Then
+                        If AppGlobals.Comp_CompanyDateType = compdatetypeprev Then
                             itmArr(j) = BSDate(rs.Fields("duedate").Value)
                         Else
                             itmArr(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -889,7 +889,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
         ' Both branches leave reportAbort True on return. The loop exits at once while this flag
         ' is True, so it has to be False again before the next build reaches that loop.
-        bkCondn.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
     ''' <summary>

@@ -10,8 +10,8 @@ Partial Public Class MixReport2
         ' This is the cancel path. Application.DoEvents lets the form process pending messages
         ' after the bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gReportState.tmpentercnt = True
-            gReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -202,7 +202,7 @@ Partial Public Class MixReport2
             If ReportFilters(3) = "SELECTED" Then
                 ' TempSelectedItem is placed into the IN list as it stands. It must be a
                 ' non-empty, comma-separated list of codes, or the statement is invalid.
-                str_PendingIndentReportPrdOrd &= " and itemcode in ( " & gReportState.TempSelectedItem & ") "
+                str_PendingIndentReportPrdOrd &= " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(3) = "CATEGORY" Then
                 str_PendingIndentReportPrdOrd &= " and itemcode in(select mastercode from mastercategory where catecode in (" & master_one.MasterName2Code(ReportFilters(5), 121, 0) & "))"
@@ -221,7 +221,7 @@ Partial Public Class MixReport2
             If ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedMC follows the same rule: a non-empty, comma-separated list of
                 ' codes.
-                str_PendingIndentReportPrdOrd &= " and partycode in (" & gReportState.TempSelectedMC & ")"
+                str_PendingIndentReportPrdOrd &= " and partycode in (" & AppGlobals.TempSelectedMC & ")"
             End If
             ' Grouping by RefCode first collapses several method 1 rows of one order into a single
             ' row. Without it, an order with two such rows would contribute its subquery totals
@@ -239,7 +239,7 @@ Partial Public Class MixReport2
             Do While RsPendingIndentReportPrdOrd.EOF = False
                 ' The abort flag is checked once per row, so a stop takes effect before the next
                 ' row is read.
-                If gReportState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' The bar counts every fetched row, including skipped ones. With 4 rows it shows
@@ -629,7 +629,7 @@ Partial Public Class MixReport2
         End If
         ' Both the cancel path and the completed path end here: the abort flag is left set and the
         ' progress bar hidden.
-        gReportState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -18,8 +18,8 @@ Partial Public Class MixReport2
         ' True, only flags an abort and hides the progress bar. A build runs when the box is clear
         ' or ReportReload is False, and the build itself sets ReportReload to True.
         If RefreshReport.Checked = True And ReportReload = True Then
-            MaintainReportNavigator.tmpentercnt = True
-            MaintainReportNavigator.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint the hidden progress bar and handle pending input
             ' before returning.
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
                 ' reportAbort is set True at the end of every call and is never set back to False
                 ' in this method. It has to be cleared before a build, or the loop stops at the
                 ' first row and the list stays empty.
-                If MaintainReportNavigator.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' rowcounter runs from 1 up to RecordCount, so the value stays within 0 to 100
                 ' only while RecordCount holds the real row count. Row 3 of 8 gives CInt(37.5) =
                 ' 38.
@@ -271,13 +271,13 @@ Partial Public Class MixReport2
                     If vchPrevious <> vchData.Fields("vchcode").Value Then
                         ' Dates use FININGdate when the company date type is FinancialDateType,
                         ' and the fixed dd-MM-yyyy pattern otherwise.
-                        If MaintainReportNavigator.Comp_CompanyDateType = FinancialDateType Then
+                        If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                             tmpdata(fldindex) = FININGdate(vchData.Fields("dated").Value)
                         Else
                             tmpdata(fldindex) = Format(vchData.Fields("dated").Value, "dd-MM-yyyy")
                         End If
                         fldindex = fldindex + 1
-                        If MaintainReportNavigator.Comp_CompanyDateType = FinancialDateType Then
+                        If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                             tmpdata(fldindex) = FININGdate(vchData.Fields("duedate").Value)
                         Else
                             tmpdata(fldindex) = Format(vchData.Fields("duedate").Value, "dd-MM-yyyy")
@@ -909,7 +909,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        MaintainReportNavigator.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -1,8 +1,8 @@
 Partial Public Class MixReport2
     Public Sub loadpurcorderdet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer As String(), ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster As String(), ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -39,7 +39,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
             Lbl_Header2.Text = "Unit : " & ReportFilters(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If AppState.Comp_CompanyDateType = CustomDateType Then
+            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                 Lbl_Header5.Text = "Date From : " & ToCustomDate(CDate(ReportFilters(5))) & " To : " & ToCustomDate(CDate(ReportFilters(6)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -90,7 +90,7 @@ Partial Public Class MixReport2
             msqty1 = 0.0
             azfd = 0.0
             While rsFill.EOF = False
-                If AppState.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 PrgressBar.Value = (tmpctr / rsFill.RecordCount) * 100
                 tmpctr = tmpctr + 1
                 p(0) = ""
@@ -115,7 +115,7 @@ Partial Public Class MixReport2
                 maqty1 = 0.0
                 paqty1 = 0.0
                 rowrate = 0.0
-                If AppState.Comp_CompanyDateType = CustomDateType Then
+                If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                     p(j) = ToCustomDate(rsFill.Fields("dated").Value)
                 Else
                     p(j) = Format(rsFill.Fields("dated").Value, "dd-MM-yyyy")
@@ -225,7 +225,7 @@ Partial Public Class MixReport2
                     p(14) = ""
                     p(15) = ""
                     j = 0
-                    If AppState.Comp_CompanyDateType = CustomDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                         p(j) = ToCustomDate(rsFillp.Fields("dated").Value)
                     Else
                         p(j) = Format(rsFillp.Fields("dated").Value, "dd-MM-yyyy")
@@ -310,8 +310,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         setdesig("PurcOrderdet", MastList)
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -30,10 +30,10 @@ Partial Public Class MixReport2
         'if report already running and clik again then abort the report
         If RefreshReport.Checked = True And ReportReload = True Then
             'use same line for all reports
-            GlobalVars.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' A second click while the report is still loading sets the abort flag that the row
             ' loop checks, instead of starting another run.
-            GlobalVars.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -112,7 +112,7 @@ Partial Public Class MixReport2
             '******************* END Column Heading Details **************
 
             '********************* Show Company Header ***************************
-            If GlobalVars.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 ' The date range is shown in the company's alternate date format when it uses one,
                 ' otherwise as dd-MM-yyyy.
                 Lbl_Header2.Text = "Date From : " & ToAltDate(ReportFilters(3)) & " To : " & ToAltDate(ReportFilters(4))
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
 
             While (RSItem1.EOF = False)
                 'Function abort use same line in every loop
-                If (GlobalVars.reportAbort = True) Then
+                If (AppGlobals.reportAbort = True) Then
                     Exit While
                 End If
 
@@ -359,14 +359,14 @@ Partial Public Class MixReport2
                     itemArr(col) = RSItem1.Fields("refno").Value
                     col = col + 1
 
-                    If (GlobalVars.Comp_CompanyDateType = AltDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AltDateType) Then
                         itemArr(col) = ToAltDate(RSItem1.Fields("dated").Value)
                     Else
                         itemArr(col) = Format(CDate(RSItem1.Fields("dated").Value), "dd-MM-yyyy")
                     End If
                     col = col + 1
 
-                    If (GlobalVars.Comp_CompanyDateType = AltDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AltDateType) Then
                         itemArr(col) = ToAltDate(RSItem1.Fields("duedate").Value)
                     Else
                         itemArr(col) = Format(CDate(RSItem1.Fields("duedate").Value), "dd-MM-yyyy")
@@ -493,7 +493,7 @@ Partial Public Class MixReport2
                     col = col + 1
 
 
-                    If (GlobalVars.Comp_CompanyDateType = AltDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AltDateType) Then
                         itemArr(col) = ToAltDate(RSItem1.Fields("dated").Value)
                     Else
                         itemArr(col) = Format(CDate(RSItem1.Fields("dated").Value), "dd-MM-yyyy")
@@ -501,7 +501,7 @@ Partial Public Class MixReport2
                     col = col + 1
 
 
-                    If (GlobalVars.Comp_CompanyDateType = AltDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AltDateType) Then
                         itemArr(col) = ToAltDate(RSItem1.Fields("duedate").Value)
                     Else
                         itemArr(col) = Format(CDate(RSItem1.Fields("duedate").Value), "dd-MM-yyyy")
@@ -754,8 +754,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

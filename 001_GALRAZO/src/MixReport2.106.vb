@@ -18,8 +18,8 @@ Partial Public Class MixReport2
         ' the row loop checks, hides the progress bar, and pumps messages so the running loop can
         ' see the flag.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -34,17 +34,17 @@ Partial Public Class MixReport2
             If ReportFilters(9) = 37 Or ReportFilters(9) = 39 Or ReportFilters(9) = 38 Then
                 LableHading.Text = "Pending Indent Details"
                 nvchtype = 31
-                npartycode = AppServices.Masters.MasterName2Code(ReportFilters(0), 11, 0)
+                npartycode = AppGlobals.Masters.MasterName2Code(ReportFilters(0), 11, 0)
             ElseIf ReportFilters(9) = 3 Or ReportFilters(9) = 5 Then
                 LableHading.Text = "Pending Sale Orders Details"
                 nvchtype = 12
-                npartycode = AppServices.Masters.MasterName2Code(ReportFilters(0), 2, 0)
+                npartycode = AppGlobals.Masters.MasterName2Code(ReportFilters(0), 2, 0)
             End If
             MastList.Items.Clear()
             MastList.Columns.Clear()
             MastList.Refresh()
-            ReportGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            ReportGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' These columns must line up with the cells written per row. With ReportFilters(6) =
             ' "All" and prices on, there are 21 columns; with prices off, 17. A single unit gives
             ' 9 columns, or 11 with prices.
@@ -90,15 +90,15 @@ Partial Public Class MixReport2
             End If
             ' Dates follow the company's date type: Date2Str for the English type, dd-MM-yyyy
             ' otherwise.
-            If ReportGlobals.Comp_CompanyDateType = ReportGlobals.EngDateType Then
+            If AppGlobals.Comp_CompanyDateType = AppGlobals.EngDateType Then
                 Lbl_Header2.Text = "Date From : " & Date2Str(ReportFilters(3)) & " To : " & Date2Str(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
             End If
-            If AppServices.Config.EnableBin Then
-                Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(16)) & ""
+            If AppGlobals.Config.EnableBin Then
+                Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(16)) & ""
             Else
-                Lbl_Header3.Text = "Para1:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppServices.Masters.MasterParameterCode2Name(ReportFilters(16)) & ""
+                Lbl_Header3.Text = "Para1:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.Masters.MasterParameterCode2Name(ReportFilters(16)) & ""
             End If
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
             Lbl_Header5.Text = "MC Name : " & ReportFilters(10)
@@ -108,9 +108,9 @@ Partial Public Class MixReport2
             ' date or voucher date, must match the outer WHERE below, or the totals and the listed
             ' rows cover different periods.
             If ReportFilters(5) = "Due" Then
-                q = " and ip.duedate>=" & SqlHelper.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and ip.duedate<=" & SqlHelper.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
+                q = " and ip.duedate>=" & SqlFormatter.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and ip.duedate<=" & SqlFormatter.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                q = " and ip.dated>=" & SqlHelper.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and ip.dated<=" & SqlHelper.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
+                q = " and ip.dated>=" & SqlFormatter.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and ip.dated<=" & SqlFormatter.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             End If
             ' The two selects below are joined with UNION ALL. Both must list the same columns in
             ' the same order: order rows fill the tl* and p* columns with 0 placeholders, and
@@ -141,13 +141,13 @@ Partial Public Class MixReport2
             End If
             r = r & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & nvchtype & ")  and ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=1 " & q & ") as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
-                r = r & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(" & nvchtype & ") and " & " duedate>=" & SqlHelper.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & SqlHelper.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
+                r = r & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(" & nvchtype & ") and " & " duedate>=" & SqlFormatter.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & SqlFormatter.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                r = r & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(" & nvchtype & ") and " & " dated>=" & SqlHelper.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlHelper.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
+                r = r & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(" & nvchtype & ") and " & " dated>=" & SqlFormatter.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             End If
             ' The item is resolved with master type 6, the same type the unit-name subqueries
             ' require. The main, alternate and sub unit names come from that item's v1, v4 and v8.
-            r = r & " and itemcode = " & AppServices.Masters.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & AppServices.Masters.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & AppServices.Masters.MasterName2Code(ReportFilters(11), 130, 0) & " "
+            r = r & " and itemcode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & AppGlobals.Masters.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & AppGlobals.Masters.MasterName2Code(ReportFilters(11), 130, 0) & " "
             r = r & " and partycode = " & npartycode & ""
             ' Single quotes are doubled so that reference and parameter text can sit inside SQL
             ' string literals. Parameters are matched as stored codes; the header shows their
@@ -195,9 +195,9 @@ Partial Public Class MixReport2
             r = r & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=2 " & q & ") as amt,"
             r = r & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & nvchtype & ")  and ip.rectype = " & ReportFilters(9) & "  and ip.refcode=" & ReportFilters(8) & " and ip.method=1 " & q & ") as tlamt"
             If ReportFilters(5) = "Due" Then
-                r = r & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and " & " duedate>=" & SqlHelper.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & SqlHelper.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
+                r = r & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and " & " duedate>=" & SqlFormatter.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & SqlFormatter.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                r = r & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & SqlHelper.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlHelper.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
+                r = r & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & SqlFormatter.DateToSql(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.DateToSql(CDate(ReportFilters(4)), 0, False) & ""
             End If
             r = r & " and refcode =" & ReportFilters(8) & ""
             ' The sort by date, voucher, item line and serial is required. The running pending
@@ -225,17 +225,17 @@ Partial Public Class MixReport2
             prevPndSqty = Nothing
             TlySqty = Nothing
             RsTmp = New ADODB.Recordset
-            RsTmp = AppServices.Query.RunSqlQueryReturn(r, 1)
-            ReportGlobals.ProgressCounter = 1
+            RsTmp = AppGlobals.Query.RunSqlQueryReturn(r, 1)
+            AppGlobals.ProgressCounter = 1
             While Not RsTmp.EOF
                 ' The abort flag is checked before each row, so cancelling stops at a row boundary
                 ' and keeps the rows already added. This method never sets the flag back to False,
                 ' so rows are read only if it is False on entry.
-                If ReportGlobals.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' Progress is the row number over the record count, as a percentage. Row 5 of 20
                 ' gives 25, and the last row gives 100 because the counter starts at 1.
-                PrgressBar.Value = (ReportGlobals.ProgressCounter / RsTmp.RecordCount) * 100
-                ReportGlobals.ProgressCounter = ReportGlobals.ProgressCounter + 1
+                PrgressBar.Value = (AppGlobals.ProgressCounter / RsTmp.RecordCount) * 100
+                AppGlobals.ProgressCounter = AppGlobals.ProgressCounter + 1
                 ' BlankItem is reused for every row, so slots written by the previous row are
                 ' blanked before the next row is built.
                 BlankItem(0) = ""
@@ -295,7 +295,7 @@ Partial Public Class MixReport2
                     ' Order rows, method 1, fill the ordered quantity and leave the adjusted and
                     ' pending cells blank.
                     BlankItem(ic) = RsTmp.Fields("refno").Value : ic = ic + 1
-                    If ReportGlobals.Comp_CompanyDateType = ReportGlobals.EngDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AppGlobals.EngDateType Then
                         BlankItem(ic) = Date2Str(RsTmp.Fields("dated").Value)
                     Else
                         BlankItem(ic) = Format(RsTmp.Fields("dated").Value, "dd-MM-yyyy")
@@ -308,56 +308,56 @@ Partial Public Class MixReport2
                     Else
                         BlankItem(ic) = Trim(RsTmp.Fields("vchno").Value) : ic = ic + 1
                     End If
-                    BlankItem(ic) = AppServices.Masters.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
+                    BlankItem(ic) = AppGlobals.Masters.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
                     BlankItem(ic) = RsTmp.Fields("pname").Value : ic = ic + 1
                     If ReportFilters(6) = "All" Then
                         BlankItem(ic) = RsTmp.Fields("munit").Value : ic = ic + 1
-                        BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("mqty1").Value, 2)
+                        BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("mqty1").Value, 2)
                         ' An empty footer cell is seeded with 0 because CDbl cannot convert an
                         ' empty string. The total is kept as formatted text and parsed again on
                         ' every row, so the FormatNum output must stay readable by CDbl.
                         If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                        Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("mqty1").Value), 2) : ic = ic + 1
+                        Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("mqty1").Value), 2) : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If ReportFilters(7) = "Y" Then
                             ' The order-row price is the total amount divided by the ordered
                             ' quantity in that unit. For example, 5000 / 100 = 50.00.
-                            BlankItem(ic) = NumberHelper.FormatNum(tl_Amount / RsTmp.Fields("mqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tl_Amount / RsTmp.Fields("mqty1").Value, 2) : ic = ic + 1
                         End If
                         BlankItem(ic) = RsTmp.Fields("aunit").Value : ic = ic + 1
-                        BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("aqty1").Value, 2)
+                        BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("aqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                        Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("aqty1").Value), 2) : ic = ic + 1
+                        Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("aqty1").Value), 2) : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tl_Amount / RsTmp.Fields("aqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tl_Amount / RsTmp.Fields("aqty1").Value, 2) : ic = ic + 1
                         End If
                         BlankItem(ic) = RsTmp.Fields("sunit").Value : ic = ic + 1
-                        BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("sqty1").Value, 2)
+                        BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("sqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                        Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("sqty1").Value), 2) : ic = ic + 1
+                        Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("sqty1").Value), 2) : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tl_Amount / RsTmp.Fields("sqty1").Value, 2) : ic = ic + 1
-                            BlankItem(ic) = NumberHelper.FormatNum(tl_Amount, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(tl_Amount / RsTmp.Fields("sqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tl_Amount, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + tl_Amount, 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + tl_Amount, 2) : ic = ic + 1
                         End If
                     Else
                         BlankItem(ic) = RsTmp.Fields("unit").Value : ic = ic + 1
-                        BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("qty1").Value, 2)
+                        BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("qty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                        Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("qty1").Value), 2) : ic = ic + 1
+                        Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("qty1").Value), 2) : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tl_Amount / RsTmp.Fields("qty1").Value, 2) : ic = ic + 1
-                            BlankItem(ic) = NumberHelper.FormatNum(tl_Amount, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(tl_Amount / RsTmp.Fields("qty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tl_Amount, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + tl_Amount, 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + tl_Amount, 2) : ic = ic + 1
                         End If
                     End If
                     ' The first array element becomes the item text, and the rest become subitems
@@ -380,7 +380,7 @@ Partial Public Class MixReport2
                         End If
                     End If
                     BlankItem(ic) = RsTmp.Fields("refno").Value : ic = ic + 1
-                    If ReportGlobals.Comp_CompanyDateType = ReportGlobals.EngDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AppGlobals.EngDateType Then
                         BlankItem(ic) = Date2Str(RsTmp.Fields("dated").Value)
                     Else
                         BlankItem(ic) = Format(RsTmp.Fields("dated").Value, "dd-MM-yyyy")
@@ -391,19 +391,19 @@ Partial Public Class MixReport2
                     Else
                         BlankItem(ic) = Trim(RsTmp.Fields("vchno").Value) : ic = ic + 1
                     End If
-                    BlankItem(ic) = AppServices.Masters.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
+                    BlankItem(ic) = AppGlobals.Masters.Vchtype2ShortName(RsTmp.Fields("vchtype").Value) : ic = ic + 1
                     BlankItem(ic) = RsTmp.Fields("pname").Value : ic = ic + 1
                     If ReportFilters(6) = "All" Then
                         BlankItem(ic) = RsTmp.Fields("munit").Value : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If RsTmp.Fields("mqty1").Value < 0 Then
-                            BlankItem(ic) = NumberHelper.FormatNum((RsTmp.Fields("mqty1").Value) * -1, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum((RsTmp.Fields("mqty1").Value) * -1, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("mqty1").Value) * -1), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("mqty1").Value) * -1), 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("mqty1").Value, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("mqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("mqty1").Value), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("mqty1").Value), 2) : ic = ic + 1
                         End If
                         ' A null order total counts as 0, so the first pending balance is just the
                         ' negated adjustment.
@@ -429,23 +429,23 @@ Partial Public Class MixReport2
                         ' positive. The alt, sub and single-unit balances below store the absolute
                         ' value back, so their next row continues from the positive figure.
                         If TlyPndMqty < 0 Then
-                            BlankItem(ic) = NumberHelper.FormatNum(TlyPndMqty * (-1), 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TlyPndMqty * (-1), 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(TlyPndMqty, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TlyPndMqty, 2) : ic = ic + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tlyAmount / RsTmp.Fields("tlmqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tlyAmount / RsTmp.Fields("tlmqty1").Value, 2) : ic = ic + 1
                         End If
                         BlankItem(ic) = RsTmp.Fields("aunit").Value : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If RsTmp.Fields("aqty1").Value < 0 Then
-                            BlankItem(ic) = NumberHelper.FormatNum((RsTmp.Fields("aqty1").Value) * -1, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum((RsTmp.Fields("aqty1").Value) * -1, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("aqty1").Value) * -1), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("aqty1").Value) * -1), 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("aqty1").Value, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("aqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("aqty1").Value), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("aqty1").Value), 2) : ic = ic + 1
                         End If
                         If IsDBNull(RsTmp.Fields("tlaqty1").Value) Then
                             TlyAqty = Nothing
@@ -465,23 +465,23 @@ Partial Public Class MixReport2
                             ' The balance is stored as its absolute value here, so it feeds the
                             ' next adjustment row in that form.
                             TlyPndAqty = TlyPndAqty * (-1)
-                            BlankItem(ic) = NumberHelper.FormatNum(TlyPndAqty * (-1), 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TlyPndAqty * (-1), 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(TlyPndAqty, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TlyPndAqty, 2) : ic = ic + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tlyAmount / RsTmp.Fields("tlaqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tlyAmount / RsTmp.Fields("tlaqty1").Value, 2) : ic = ic + 1
                         End If
                         BlankItem(ic) = RsTmp.Fields("sunit").Value : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If RsTmp.Fields("sqty1").Value < 0 Then
-                            BlankItem(ic) = NumberHelper.FormatNum((RsTmp.Fields("sqty1").Value) * -1, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum((RsTmp.Fields("sqty1").Value) * -1, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("sqty1").Value) * -1), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("sqty1").Value) * -1), 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("sqty1").Value, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("sqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("sqty1").Value), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("sqty1").Value), 2) : ic = ic + 1
                         End If
                         If IsDBNull(RsTmp.Fields("tlsqty1").Value) Then
                             TlySqty = Nothing
@@ -501,16 +501,16 @@ Partial Public Class MixReport2
                             ' The stored balance becomes the absolute value, and the next
                             ' adjustment row builds on it.
                             TlyPndSqty = TlyPndSqty * (-1)
-                            BlankItem(ic) = NumberHelper.FormatNum(TlyPndSqty, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TlyPndSqty, 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(TlyPndSqty, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TlyPndSqty, 2) : ic = ic + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tlyAmount / RsTmp.Fields("tlsqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tlyAmount / RsTmp.Fields("tlsqty1").Value, 2) : ic = ic + 1
                         End If
                         ' The pending value is the order's average price times the pending main
                         ' quantity. For example, tlamt 5000 / tlmqty1 100 * pending 70 = 3500.00.
-                        BlankItem(ic) = NumberHelper.FormatNum(tlyAmount / RsTmp.Fields("tlmqty1").Value * TlyPndMqty, 2)
+                        BlankItem(ic) = NumberToWords.FormatNum(tlyAmount / RsTmp.Fields("tlmqty1").Value * TlyPndMqty, 2)
                         ' tlyAmount is forced to zero or below before the footer sum. The cell
                         ' shows the positive pending value, but the Amount total subtracts it. An
                         ' order row adding 5000 and an adjustment row with 3500 pending leave a
@@ -521,18 +521,18 @@ Partial Public Class MixReport2
                             tlyAmount = tlyAmount
                         End If
                         If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                        Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(tlyAmount / RsTmp.Fields("tlmqty1").Value * TlyPndMqty), 2) : ic = ic + 1
+                        Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(tlyAmount / RsTmp.Fields("tlmqty1").Value * TlyPndMqty), 2) : ic = ic + 1
                     Else
                         BlankItem(ic) = RsTmp.Fields("unit").Value : ic = ic + 1
                         BlankItem(ic) = "" : ic = ic + 1
                         If RsTmp.Fields("qty1").Value < 0 Then
-                            BlankItem(ic) = NumberHelper.FormatNum((RsTmp.Fields("qty1").Value) * -1, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum((RsTmp.Fields("qty1").Value) * -1, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("qty1").Value) * -1), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl((RsTmp.Fields("qty1").Value) * -1), 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(RsTmp.Fields("qty1").Value, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(RsTmp.Fields("qty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("qty1").Value), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(RsTmp.Fields("qty1").Value), 2) : ic = ic + 1
                         End If
                         If IsDBNull(RsTmp.Fields("tlqty1").Value) Then
                             TlyQty = Nothing
@@ -555,13 +555,13 @@ Partial Public Class MixReport2
                             ' The absolute value is kept as the carried balance, not only as the
                             ' shown one.
                             TdyPndQty = TdyPndQty * (-1)
-                            BlankItem(ic) = NumberHelper.FormatNum(TdyPndQty, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TdyPndQty, 2) : ic = ic + 1
                         Else
-                            BlankItem(ic) = NumberHelper.FormatNum(TdyPndQty, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(TdyPndQty, 2) : ic = ic + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            BlankItem(ic) = NumberHelper.FormatNum(tlyAmount / RsTmp.Fields("tlqty1").Value, 2) : ic = ic + 1
-                            BlankItem(ic) = NumberHelper.FormatNum(tlyAmount / RsTmp.Fields("tlqty1").Value * TdyPndQty, 2)
+                            BlankItem(ic) = NumberToWords.FormatNum(tlyAmount / RsTmp.Fields("tlqty1").Value, 2) : ic = ic + 1
+                            BlankItem(ic) = NumberToWords.FormatNum(tlyAmount / RsTmp.Fields("tlqty1").Value * TdyPndQty, 2)
                             ' Same sign rule as the All branch. The cell is positive, and the
                             ' footer subtracts the pending value.
                             If tlyAmount > 0 Then
@@ -570,7 +570,7 @@ Partial Public Class MixReport2
                                 tlyAmount = tlyAmount
                             End If
                             If Len(Trim(Throw_Total_Footer(ic))) = 0 Then Throw_Total_Footer(ic) = 0
-                            Throw_Total_Footer(ic) = NumberHelper.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(tlyAmount / RsTmp.Fields("tlqty1").Value * TdyPndQty), 2) : ic = ic + 1
+                            Throw_Total_Footer(ic) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(ic)) + CDbl(tlyAmount / RsTmp.Fields("tlqty1").Value * TdyPndQty), 2) : ic = ic + 1
                         End If
                     End If
                     AllItem = New ListViewItem(BlankItem)
@@ -583,8 +583,8 @@ Partial Public Class MixReport2
         ' These lines run after a load and after a cancel alike. Both paths end with the list in
         ' detail view, the abort flag raised and the progress bar hidden.
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -37,8 +37,8 @@ Partial Public Class MixReport2
         ' only the end-of-report steps run. Otherwise ReportReload is set, so the next such call
         ' takes this shortcut.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
 
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
@@ -115,7 +115,7 @@ Partial Public Class MixReport2
         End If
 
 
-        If GlobalVars.Comp_CompanyDateType = dts_financial Then
+        If AppGlobals.Comp_CompanyDateType = dts_financial Then
             Lbl_Header2.Text = "Date From : " + GetFinancialDate(ReportFilters.Item(3)) + " To : " + GetFinancialDate(ReportFilters.Item(4))
         Else
             Lbl_Header2.Text = "Date From : " + Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -354,9 +354,9 @@ Partial Public Class MixReport2
         Dim tmpenteri As Integer
         tmpenteri = 1
         Do While VAR_Rs.EOF = False
-            ' This method always ends by setting GlobalVars.reportAbort to True, so the caller
+            ' This method always ends by setting AppGlobals.reportAbort to True, so the caller
             ' must clear it before the next run, or the loop stops before reading its first row.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Do
             End If
 
@@ -423,7 +423,7 @@ Partial Public Class MixReport2
 
                 Throw_Array(Throwrow) = VAR_Rs.Fields("refno").Value
                 Throwrow = Throwrow + 1
-                If GlobalVars.Comp_CompanyDateType = dts_financial Then
+                If AppGlobals.Comp_CompanyDateType = dts_financial Then
                     Throw_Array(Throwrow) = GetFinancialDate(VAR_Rs.Fields("dated").Value)
                 Else
                     Throw_Array(Throwrow) = Format(VAR_Rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -547,7 +547,7 @@ Partial Public Class MixReport2
 
                 Throw_Array(Throwrow) = VAR_Rs.Fields("refno").Value
                 Throwrow = Throwrow + 1
-                If GlobalVars.Comp_CompanyDateType = dts_financial Then
+                If AppGlobals.Comp_CompanyDateType = dts_financial Then
                     Throw_Array(Throwrow) = GetFinancialDate(VAR_Rs.Fields("dated").Value)
                 Else
                     Throw_Array(Throwrow) = Format(VAR_Rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -818,8 +818,8 @@ Jump1:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

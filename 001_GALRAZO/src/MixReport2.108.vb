@@ -11,8 +11,8 @@ Partial Public Class MixReport2
         ' A call made while a reload is flagged as running, with the refresh box checked, only
         ' requests a stop and does not rebuild the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportStatus.tmpentercnt = True
-            ReportStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -94,7 +94,7 @@ Partial Public Class MixReport2
             While LRs.EOF = False
                 ' The flag is checked before each record, so rows already added stay in the list
                 ' when a stop is requested.
-                If ReportStatus.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' Percentage of records reached, e.g. the 3rd of 12 records gives 3 / 12 * 100 =
@@ -205,8 +205,8 @@ Partial Public Class MixReport2
 
         ' This runs on both branches, so every return leaves the status flags set and the progress
         ' bar hidden.
-        ReportStatus.tmpentercnt = True
-        ReportStatus.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

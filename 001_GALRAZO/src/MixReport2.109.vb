@@ -3,8 +3,8 @@ Partial Public Class MixReport2
 #Region "purchase w/o orders"
     Public Sub loadPurcOrderWO(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            bkj.tmpentercnt = True
-            bkj.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -282,81 +282,81 @@ Partial Public Class MixReport2
             If CompSetting.EnableBin = True Then
                 If ReportFilters(9) = "ALL" Then
                     If ReportFilters(15) = "All" Then
-                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
+                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
+                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
+                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
                     ElseIf ReportFilters(15) = "Main" Then
-                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     ElseIf ReportFilters(15) = "Alternate" Then
-                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     ElseIf ReportFilters(15) = "Sub" Then
-                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     End If
-                    main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
+                    main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
                 ElseIf ReportFilters(9) = "Under MC" Then
                     If ReportFilters(15) = "All" Then
-                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as mqty1,"
+                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as mqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as aqty1,"
+                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as aqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit ,"
-                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as sqty1,"
+                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as sqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
                     ElseIf ReportFilters(15) = "Main" Then
-                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     ElseIf ReportFilters(15) = "Alternate" Then
-                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     ElseIf ReportFilters(15) = "Sub" Then
-                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & "    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     End If
-                    main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0   and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & ") as amt "
+                    main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0   and ip.mccode=" & MasterSrv.MasterName2Code(CStr(ReportFilters(10)), 11, 0) & ") as amt "
                 ElseIf ReportFilters(9) = "ONE" Then
                     If ReportFilters(15) = "All" Then
-                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as mqty1,"
+                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as mqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as aqty1,"
+                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as aqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as sqty1,"
+                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as sqty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
                     ElseIf ReportFilters(15) = "Main" Then
-                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     ElseIf ReportFilters(15) = "Alternate" Then
-                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     ElseIf ReportFilters(15) = "Sub" Then
-                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as qty1,"
+                        main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & "    and ip.method=1)as qty1,"
                         main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                     End If
-                    main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0   and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & ") as amt "
+                    main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0   and ip.bincode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(11)), 130, 0) & ") as amt "
                 End If
             Else
                 If ReportFilters(15) = "All" Then
-                    main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
+                    main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
                     main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit ,"
-                    main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
+                    main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
                     main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit ,"
-                    main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
+                    main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
                     main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
                 ElseIf ReportFilters(15) = "Main" Then
-                    main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+                    main2qty = main2qty & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
                     main2qty = main2qty & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 ElseIf ReportFilters(15) = "Alternate" Then
-                    main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+                    main2qty = main2qty & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
                     main2qty = main2qty & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 ElseIf ReportFilters(15) = "Sub" Then
-                    main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+                    main2qty = main2qty & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
                     main2qty = main2qty & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
                 End If
-                main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & bkj.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
+                main2qty = main2qty & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(13) and ip.rectype in( " & 18 & ") " & "and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
             End If
         Else
             If CompSetting.EnableBin = True Then
@@ -451,7 +451,7 @@ Partial Public Class MixReport2
         ElseIf ReportFilters(0) = "ONE" Then
             main2qty = main2qty & " and itemcode = " & MasterSrv.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            main2qty = main2qty & " and itemcode in ( " & bkj.TempSelectedItem & ") "
+            main2qty = main2qty & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             main2qty = main2qty & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterSrv.MasterName2Code(CStr(ReportFilters(2)), 121, 0) & "))"
         End If
@@ -462,7 +462,7 @@ Partial Public Class MixReport2
         ElseIf ReportFilters(3) = "ONE" Then
             main2qty = main2qty & " and partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )"
         ElseIf ReportFilters(3) = "SELECTED" Then
-            main2qty = main2qty & " and partycode in (" & bkj.TempSelectedAccount & ")"
+            main2qty = main2qty & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
         End If
         If CompSetting.EnableBin = True Then
             If ReportFilters(9) = "ALL" Then
@@ -480,7 +480,7 @@ Partial Public Class MixReport2
         ElseIf ReportFilters(6) = "ONE" Then
             main2qty = main2qty & " and mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') )"
         ElseIf ReportFilters(6) = "SELECTED" Then
-            main2qty = main2qty & " and mccode in (" & bkj.TempSelectedMC & ")"
+            main2qty = main2qty & " and mccode in (" & AppGlobals.TempSelectedMC & ")"
         End If
         main2qty = main2qty & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
         Rs = New ADODB.Recordset
@@ -488,7 +488,7 @@ Partial Public Class MixReport2
         Dim bki As Integer
         bki = 1
         Do While Not Rs.EOF
-            If bkj.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             PrgressBar.Value = ((bki / Rs.RecordCount) * 100)
             bki = bki + 1
             ArrMain(0) = ""
@@ -510,7 +510,7 @@ Partial Public Class MixReport2
             Arr_Cnt = 0
             If ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
                 If prevVchCode <> Rs.Fields("vchcode").Value Then
-                    If bkj.Comp_CompanyDateType = chkAD Then
+                    If AppGlobals.Comp_CompanyDateType = chkAD Then
                         ArrMain(Arr_Cnt) = ConvertDatetoString(Rs.Fields("dated").Value)
                     Else
                         ArrMain(Arr_Cnt) = Format((Rs.Fields("dated").Value), "dd-MM-yyyy")
@@ -644,7 +644,7 @@ Partial Public Class MixReport2
                 End If
             Else
                 If prevVchCode <> Rs.Fields("vchcode").Value Then
-                    If bkj.Comp_CompanyDateType = chkAD Then
+                    If AppGlobals.Comp_CompanyDateType = chkAD Then
                         ArrMain(Arr_Cnt) = ConvertDatetoString(Rs.Fields("dated").Value)
                     Else
                         ArrMain(Arr_Cnt) = Format((Rs.Fields("dated").Value), "dd-MM-yyyy")
@@ -783,8 +783,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         AlternateListColor("PurcOrderWO", MastList)
-        bkj.tmpentercnt = True
-        bkj.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

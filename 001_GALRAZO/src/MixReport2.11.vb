@@ -15,8 +15,8 @@ Partial Public Class MixReport2
         Dim itt As ListViewItem
         ''*************For Refresh
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -100,7 +100,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters(7)
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-            If AppVars.Comp_CompanyDateType = CompanyDateType_DE Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_DE Then
                 Lbl_Header5.Text = "From : " & ConvGregorianToTamil(CDate(ReportFilters(4))) & " To : " & ConvGregorianToTamil(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -112,7 +112,7 @@ Partial Public Class MixReport2
 
             recordno = 1
             While NewRs.EOF = False
-                If AppVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = CInt((recordno / NewRs.RecordCount) * 100)
                 recordno = recordno + 1
 
@@ -120,7 +120,7 @@ Partial Public Class MixReport2
                     PARAMETER(index) = ""
                 Next
 
-                If AppVars.Comp_CompanyDateType = CompanyDateType_DE Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_DE Then
                     PARAMETER(0) = ConvGregorianToTamil(NewRs.Fields("dated").Value)
                 Else
                     PARAMETER(0) = Format(NewRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -198,8 +198,8 @@ Partial Public Class MixReport2
             NewRs.Close()
         End If
 
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

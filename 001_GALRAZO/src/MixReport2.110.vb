@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class MixReport2
 	Public Sub loadSalesOrderWO(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 		If RefreshReport.Checked And ReportReload = True Then
-			gVar.tmpentercnt = True : gVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+			AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
 		Else
 			ReportReload = True
 			LableHading.Text = "Sale w/o Orders"
@@ -279,81 +279,81 @@ Partial Public Class MixReport2
 				If gSettings.EnableBin = True Then
 					If ReportFilters(9) = "ALL" Then
 						If ReportFilters(15) = "All" Then
-							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit, "
 						ElseIf ReportFilters(15) = "Main" Then
-							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						ElseIf ReportFilters(15) = "Alternate" Then
-							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						ElseIf ReportFilters(15) = "Sub" Then
-							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						End If
-						FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
+						FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
 					ElseIf ReportFilters(9) = "Under MC" Then
 						If ReportFilters(15) = "All" Then
-							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as mqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as mqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as aqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as aqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit ,"
-							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as sqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as sqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit ,"
 						ElseIf ReportFilters(15) = "Main" Then
-							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						ElseIf ReportFilters(15) = "Alternate" Then
-							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						ElseIf ReportFilters(15) = "Sub" Then
-							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & "    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						End If
-						FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0   and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & ") as amt "
+						FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0   and ip.mccode=" & MasterSvc.MasterName2Code(CType(ReportFilters(10), String), 11, 0) & ") as amt "
 					ElseIf ReportFilters(9) = "ONE" Then
 						If ReportFilters(15) = "All" Then
-							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as mqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as mqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit, "
-							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as aqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as aqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit, "
-							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as sqty1,"
+							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as sqty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit, "
 						ElseIf ReportFilters(15) = "Main" Then
-							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						ElseIf ReportFilters(15) = "Alternate" Then
-							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						ElseIf ReportFilters(15) = "Sub" Then
-							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as qty1,"
+							FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0 and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & "    and ip.method=1)as qty1,"
 							FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 						End If
-						FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0   and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & ") as amt "
+						FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0   and ip.bincode = " & MasterSvc.MasterName2Code(CType(ReportFilters(11), String), 130, 0) & ") as amt "
 					End If
 				Else
 					If ReportFilters(15) = "All" Then
-						FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
+						FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as mqty1,"
 						FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as munit ,"
-						FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
+						FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as aqty1,"
 						FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as aunit ,"
-						FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
+						FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as sqty1,"
 						FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as sunit "
 					ElseIf ReportFilters(15) = "Main" Then
-						FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+						FilterStr11 = FilterStr11 & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
 						FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 					ElseIf ReportFilters(15) = "Alternate" Then
-						FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+						FilterStr11 = FilterStr11 & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
 						FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 					ElseIf ReportFilters(15) = "Sub" Then
-						FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
+						FilterStr11 = FilterStr11 & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0    and ip.method=1)as qty1,"
 						FilterStr11 = FilterStr11 & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode and m.mastertype=6))as unit "
 					End If
-					FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & gVar.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
+					FilterStr11 = FilterStr11 & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(12) and ip.rectype in( " & 3 & ") and ip.itemcode=vchitemref.itemcode and ip.mccode in (" & AppGlobals.TempSelectedMC & ") and ip.vchtype<>0  ) as amt "
 				End If
 			Else
 				If gSettings.EnableBin = True Then
@@ -448,7 +448,7 @@ Partial Public Class MixReport2
 			ElseIf ReportFilters(0) = "ONE" Then
 				FilterStr11 = FilterStr11 & " and itemcode = " & MasterSvc.MasterName2Code(CType(ReportFilters(2), String), 6, 0) & ""
 			ElseIf ReportFilters(0) = "SELECTED" Then
-				FilterStr11 = FilterStr11 & " and itemcode in ( " & gVar.TempSelectedItem & ") "
+				FilterStr11 = FilterStr11 & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
 			ElseIf ReportFilters(0) = "CATEGORY" Then
 				FilterStr11 = FilterStr11 & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterSvc.MasterName2Code(CType(ReportFilters(2), String), 121, 0) & "))"
 			End If
@@ -459,7 +459,7 @@ Partial Public Class MixReport2
 			ElseIf ReportFilters(3) = "ONE" Then
 				FilterStr11 = FilterStr11 & " and partycode in (select code from master1 where " & " mastertype=2 " & " and (name='" & Replace(CType(ReportFilters(5), String), "'", "''") & "' or alias='" & Replace(CType(ReportFilters(5), String), "'", "''") & "') )"
 			ElseIf ReportFilters(3) = "SELECTED" Then
-				FilterStr11 = FilterStr11 & " and partycode in (" & gVar.TempSelectedAccount & ")"
+				FilterStr11 = FilterStr11 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 			End If
 			If gSettings.EnableBin = True Then
 				If ReportFilters(9) = "ALL" Then
@@ -477,7 +477,7 @@ Partial Public Class MixReport2
 			ElseIf ReportFilters(6) = "ONE" Then
 				FilterStr11 = FilterStr11 & " and mccode in (select code from master1 where " & " mastertype=11 " & " and (name='" & Replace(CType(ReportFilters(8), String), "'", "''") & "' or alias='" & Replace(CType(ReportFilters(8), String), "'", "''") & "') )"
 			ElseIf ReportFilters(6) = "SELECTED" Then
-				FilterStr11 = FilterStr11 & " and mccode in (" & gVar.TempSelectedMC & ")"
+				FilterStr11 = FilterStr11 & " and mccode in (" & AppGlobals.TempSelectedMC & ")"
 			End If
 			FilterStr11 = FilterStr11 & " group by itemcode,refcode,refno,vchcode,vchno,duedate,dated,bincode,mccode,partycode) as v order by Iname,refcode,dated"
 
@@ -487,7 +487,7 @@ Partial Public Class MixReport2
 			Dim repcnt As Integer
 			repcnt = 1
 			Do While FilterRs.EOF = False
-				If gVar.reportAbort = True Then
+				If AppGlobals.reportAbort = True Then
 					Exit Do
 				End If
 				PrgressBar.Value = (repcnt / FilterRs.RecordCount) * 100
@@ -496,7 +496,7 @@ Partial Public Class MixReport2
 				tmpElvCtr = 0
 				If ReportFilters(0) = "ALL" Or ReportFilters(0) = "GROUP" Or ReportFilters(0) = "SELECTED" Or ReportFilters(0) = "CATEGORY" Then
 					If SlNo <> FilterRs.Fields("vchcode").Value Then
-						If gVar.Comp_CompanyDateType = gEnglishDateType Then
+						If AppGlobals.Comp_CompanyDateType = gEnglishDateType Then
 							tmpst(tmpElvCtr) = OnlyDateEnglish(FilterRs.Fields("dated").Value)
 						Else
 							tmpst(tmpElvCtr) = Strings.Format(FilterRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -586,7 +586,7 @@ Partial Public Class MixReport2
 					End If
 				Else
 					If SlNo <> FilterRs.Fields("vchcode").Value Then
-						If gVar.Comp_CompanyDateType = gEnglishDateType Then
+						If AppGlobals.Comp_CompanyDateType = gEnglishDateType Then
 							tmpst(tmpElvCtr) = OnlyDateEnglish(FilterRs.Fields("dated").Value)
 						Else
 							tmpst(tmpElvCtr) = Strings.Format(FilterRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -684,6 +684,6 @@ Partial Public Class MixReport2
 		End If
 		MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
 		addFooterRow("SalesOrderWO", MastList)
-		gVar.tmpentercnt = True : gVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+		AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
 	End Sub
 End Class

@@ -10,8 +10,8 @@ Partial Public Class MixReport2
     Public Sub loadSalesOrderdet(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         Else
@@ -54,7 +54,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Unit : " & ReportFilters(8)
 
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If AppState.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "Date From : " & ToAltDateString(CDate(ReportFilters(5))) & " To : " & ToAltDateString(CDate(ReportFilters(6)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -103,7 +103,7 @@ Partial Public Class MixReport2
             rno = 1
             Dim TotQty As Double = 0, mQty As Double = 0, aQty As Double = 0, sQty As Double = 0, AvgRat As Double = 0, TotQty2 As Double = 0, aQty2 As Double = 0, sQty2 As Double = 0, TotgQty As Double = 0
             While rs.EOF = False
-                If AppState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 PrgressBar.Value = (rno / rs.RecordCount) * 100
@@ -130,7 +130,7 @@ Partial Public Class MixReport2
                 aQty = 0
                 sQty = 0
                 AvgRat = 0
-                If AppState.Comp_CompanyDateType = AltDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     item(i) = ToAltDateString(CDate(rs.Fields("dated").Value))
                 Else
                     item(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -240,7 +240,7 @@ Partial Public Class MixReport2
                     item(14) = ""
                     item(15) = ""
                     i = 0
-                    If AppState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         item(i) = ToAltDateString(CDate(rsa.Fields("dated").Value))
                     Else
                         item(i) = Format(rsa.Fields("dated").Value, "dd-MM-yyyy")
@@ -325,8 +325,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ShowFilterParameters("SalesOrderdet", MastList)
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
     End Sub

@@ -37,8 +37,8 @@ Partial Public Class MixReport2
         ' flags and progress bar. The first pass through the Else branch sets ReportReload, so
         ' later calls with the box checked take this path.
         If RefreshReport.Checked And ReportReload = True Then
-            GenVars.tmpentercnt = True
-            GenVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -95,7 +95,7 @@ Partial Public Class MixReport2
 
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(8) & ""
             Lbl_Header4.Text = "Party Name : " & ReportFilters.Item(0)
-            If GenVars.Comp_CompanyDateType = CDT_Gre Then
+            If AppGlobals.Comp_CompanyDateType = CDT_Gre Then
                 Lbl_Header5.Text = "Date From : " & GreToFy(ReportFilters.Item(5)) & " To : " & GreToFy(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -165,7 +165,7 @@ Partial Public Class MixReport2
 
 
             While Not Rs.EOF
-                If GenVars.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 PrgressBar.Value = tindex / Rs.RecordCount * 100
                 tindex = tindex + 1
                 orderstmt_data(0) = ""
@@ -193,7 +193,7 @@ Partial Public Class MixReport2
                 VQtyFt = 0
                 RateCalc = 0
 
-                If GenVars.Comp_CompanyDateType = CDT_Gre Then
+                If AppGlobals.Comp_CompanyDateType = CDT_Gre Then
                     orderstmt_data(cnt) = GreToFy(Rs.Fields("dated").Value)
                 Else
                     orderstmt_data(cnt) = Format(CDate(Rs.Fields("dated").Value), "dd-MM-yyyy")
@@ -364,7 +364,7 @@ Partial Public Class MixReport2
                     orderstmt_data(15) = ""
 
                     cnt = 0
-                    If GenVars.Comp_CompanyDateType = CDT_Gre Then
+                    If AppGlobals.Comp_CompanyDateType = CDT_Gre Then
                         orderstmt_data(cnt) = GreToFy(Rs1.Fields("dated").Value)
                     Else
                         orderstmt_data(cnt) = Format(CDate(Rs1.Fields("dated").Value), "dd-MM-yyyy")
@@ -502,8 +502,8 @@ Partial Public Class MixReport2
 
         ' Both flags are left True on exit. If reportAbort is still True when the next load
         ' starts, the loop stops before the first record.
-        GenVars.tmpentercnt = True
-        GenVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

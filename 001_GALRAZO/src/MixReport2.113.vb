@@ -4,8 +4,8 @@ Partial Public Class MixReport2
     Public Sub loadSalesOrderParadet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As _
          System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            btnHelp.tmpentercnt = True
-            btnHelp.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -79,7 +79,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & gMasterService.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & gMasterService.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & gMasterService.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & gMasterService.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & gMasterService.MasterParameterCode2Name(ReportFilters(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
 
-            If btnHelp.Comp_CompanyDateType = gCompTypeGregorian Then
+            If AppGlobals.Comp_CompanyDateType = gCompTypeGregorian Then
                 Lbl_Header5.Text = "Date From : " & gGregorianToPersian(ReportFilters(5)) & " To : " & gGregorianToPersian(ReportFilters(6))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -404,7 +404,7 @@ Partial Public Class MixReport2
 
             Do While rs.EOF = False
 
-                If btnHelp.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = (RecordPosition / rs.RecordCount) * 100
@@ -435,7 +435,7 @@ Partial Public Class MixReport2
                 tsqty = 0
                 orateAvg = 0
 
-                If btnHelp.Comp_CompanyDateType = gCompTypeGregorian Then
+                If AppGlobals.Comp_CompanyDateType = gCompTypeGregorian Then
                     tmpstr(ColIndex) = gGregorianToPersian(rs.Fields("dated").Value)
                 Else
                     tmpstr(ColIndex) = Format(CDate(rs.Fields("dated").Value), "dd-MM-yyyy")
@@ -576,7 +576,7 @@ Partial Public Class MixReport2
                     tmpstr(15) = ""
 
                     ColIndex = 0
-                    If btnHelp.Comp_CompanyDateType = gCompTypeGregorian Then
+                    If AppGlobals.Comp_CompanyDateType = gCompTypeGregorian Then
                         tmpstr(ColIndex) = gGregorianToPersian(recset.Fields("dated").Value)
                     Else
                         tmpstr(ColIndex) = Format(CDate(recset.Fields("dated").Value), "dd-MM-yyyy")
@@ -684,8 +684,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
 
         setColumnOrderAndSize("SalesOrderParadet", MastList)
-        btnHelp.tmpentercnt = True
-        btnHelp.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

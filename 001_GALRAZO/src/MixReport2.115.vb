@@ -13,8 +13,8 @@ Partial Public Class MixReport2
         If RefreshReport.Checked And ReportReload Then
             ' When refresh is ticked and a load has already run, this call only stops the running
             ' loop and hides the progress bar. It does not rebuild the list.
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -48,7 +48,7 @@ Partial Public Class MixReport2
 
             Lbl_Header2.Text = "Party Name : " & ReportFilters.Item(0)
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-            If AppState.Comp_CompanyDateType = DateTypeBS Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeBS Then
                 Lbl_Header5.Text = "From : " & BS(ReportFilters.Item(5)) & " To : " & BS(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -62,8 +62,8 @@ Partial Public Class MixReport2
             tmpStr = tmpStr & "    GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode) "
             ' Code type 6 resolves item names and code type 2 resolves party names. Both halves of
             ' the UNION must apply the same item, party and date filters.
-            tmpStr = tmpStr & " where VchType = 11 And vr.ItemCode =" & Services.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 64 "
-            tmpStr = tmpStr & " and PartyCode =" & Services.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between "
+            tmpStr = tmpStr & " where VchType = 11 And vr.ItemCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 64 "
+            tmpStr = tmpStr & " and PartyCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between "
             tmpStr = tmpStr & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & "  and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False)
             tmpStr = tmpStr & "   union all "
             ' VchType is written as the literal 4 here, so both halves return the same column set
@@ -71,20 +71,20 @@ Partial Public Class MixReport2
             tmpStr = tmpStr & " select Dated,DueDate,VchNo,vchcode,4 as VchType,m1.Name as iname,vr.ItemCode,vr.refcode,(SELECT SeriesCode FROM Tran1 t WHERE t.VchCode = VR.VchCode) AS Series,  (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = vr.ItemCode)) AS Unit_name,MainQty,MainQty + IIF(A.AdjQty IS NULL, 0, A.AdjQty) AS Pending,RefNo from (( VchItemRef as vr LEFT JOIN Master1 AS m1 ON VR.ItemCode = m1.Code) "
             tmpStr = tmpStr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 11"
             tmpStr = tmpStr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
-            tmpStr = tmpStr & " where VchType = 4 And vr.ItemCode =" & Services.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 65  "
-            tmpStr = tmpStr & " and PartyCode =" & Services.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
+            tmpStr = tmpStr & " where VchType = 4 And vr.ItemCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 65  "
+            tmpStr = tmpStr & " and PartyCode =" & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
             ' The outer query drops zero-quantity rows, so each row fills exactly one of the two
             ' quantity columns.
             tmpStr = tmpStr & " and dated between " & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & "  and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False) & ") as v where MainQty <>0 "
 
             Temp_Rs = New ADODB.Recordset
-            Temp_Rs = Services.QueryExecutor.RunSqlQueryReturn(tmpStr, 1)
+            Temp_Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpStr, 1)
 
             Dim tmpInt As Integer
             tmpInt = 1
             Do While Not Temp_Rs.EOF
 
-                If AppState.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' Row 25 of 200 gives 12.5, which is rounded when assigned to the Integer Value.
                 ' Because tmpInt starts at 1, the last row gives 100.
                 PrgressBar.Value = (tmpInt / Temp_Rs.RecordCount) * 100
@@ -95,13 +95,13 @@ Partial Public Class MixReport2
                     ListArr(I) = ""
                 Next
                 Col = 0
-                If AppState.Comp_CompanyDateType = DateTypeBS Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeBS Then
                     ListArr(Col) = BS(Temp_Rs.Fields("Dated").Value)
                 Else
                     ListArr(Col) = Format(Temp_Rs.Fields("Dated").Value, "dd-MM-yyyy")
                 End If
                 Col += 1
-                If AppState.Comp_CompanyDateType = DateTypeBS Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeBS Then
                     ListArr(Col) = BS(Temp_Rs.Fields("DueDate").Value)
                 Else
                     ListArr(Col) = Format(Temp_Rs.Fields("DueDate").Value, "dd-MM-yyyy")
@@ -115,7 +115,7 @@ Partial Public Class MixReport2
                     ListArr(Col) = Trim(Temp_Rs.Fields("VchNo").Value)
                     Col += 1
                 End If
-                ListArr(Col) = Services.MasterService.Vchtype2ShortName(Temp_Rs.Fields("vchtype").Value)
+                ListArr(Col) = AppGlobals.MasterService.Vchtype2ShortName(Temp_Rs.Fields("vchtype").Value)
                 Col = Col + 1
                 '----
                 tmpCode = Temp_Rs.Fields("vchcode").Value
@@ -168,7 +168,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Both branches end here, marking the load as finished so that any loop checking this flag
         ' stops.
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -183,8 +183,8 @@ Partial Public Class MixReport2
 
 
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -238,9 +238,9 @@ Partial Public Class MixReport2
             tmpquery = tmpquery & " and  dated between " & Save_Date(CDate(ReportFilters.Item(5)), 0, False) & " and " & Save_Date(CDate(ReportFilters.Item(6)), 0, False)
             ' An empty filter item skips that filter. Item 4 holds the MC name, resolved with code
             ' type 11.
-            If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then tmpquery = tmpquery & " and vr.PartyCode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
-            If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then tmpquery = tmpquery & " and vr.itemCode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
-            If ReportFilters.Item(4) <> "" Then tmpquery = tmpquery & " and vr.mccode = " & Services.MasterService.MasterName2Code(ReportFilters.Item(4), 11, 0)
+            If ReportFilters.Item(0) <> "" AndAlso Array.IndexOf(New String() {"ALL", "GROUP", "ONE", "SELECTED", "CATEGORY"}, CStr(ReportFilters.Item(0))) < 0 Then tmpquery = tmpquery & " and vr.PartyCode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(0), 2, 0)
+            If ReportFilters.Item(1) <> "" AndAlso CStr(ReportFilters.Item(0)) <> "GROUP" Then tmpquery = tmpquery & " and vr.itemCode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(1), 6, 0)
+            If ReportFilters.Item(4) <> "" Then tmpquery = tmpquery & " and vr.mccode = " & AppGlobals.MasterService.MasterName2Code(ReportFilters.Item(4), 11, 0)
 
             If ReportFilters.Item(0) = "ALL" Then
                 tmpquery = tmpquery & ""
@@ -257,14 +257,14 @@ Partial Public Class MixReport2
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount is inserted as is, so it must already be a comma-separated
                 ' list of codes.
-                tmpquery = tmpquery & " and partycode in (" & AppState.TempSelectedAccount & ")"
+                tmpquery = tmpquery & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             ' MC name is part of the grouping, so the same party and item with different MC names
             ' produce separate rows.
             tmpquery = tmpquery & " ) as v " & " group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
 
-            Temp_Rs = Services.QueryExecutor.RunSqlQueryReturn(tmpquery, 1)
+            Temp_Rs = AppGlobals.QueryExecutor.RunSqlQueryReturn(tmpquery, 1)
             Dim tmpInt As Integer
             tmpInt = 1
             If ReportFilters.Item(0) = "ONE" Then
@@ -281,7 +281,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
 
             Do While Temp_Rs.EOF = False
-                If AppState.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = (tmpInt / Temp_Rs.RecordCount) * 100
                 tmpInt += 1
 
@@ -303,13 +303,13 @@ Partial Public Class MixReport2
 
                 ' Quantities display with QtyDecimal, but the footer totals are rounded with
                 ' CurrencyDecimalPlace.
-                ListArr(Col) = format_Number(Temp_Rs.Fields("qty1").Value, Services.InventoryConfig.QtyDecimal)
+                ListArr(Col) = format_Number(Temp_Rs.Fields("qty1").Value, AppGlobals.InventoryConfig.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
-                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("qty1").Value), Services.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("qty1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Col += 1
-                ListArr(Col) = format_Number(Temp_Rs.Fields("Pending1").Value, Services.InventoryConfig.QtyDecimal)
+                ListArr(Col) = format_Number(Temp_Rs.Fields("Pending1").Value, AppGlobals.InventoryConfig.QtyDecimal)
                 If Len(Trim(Throw_Total_Footer(Col))) = 0 Then Throw_Total_Footer(Col) = 0
-                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("Pending1").Value), Services.DefaultInfoSettings.CurrencyDecimalPlace)
+                Throw_Total_Footer(Col) = FormatDecimal(CDbl(Throw_Total_Footer(Col)) + CDbl(Temp_Rs.Fields("Pending1").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
                 Col += 1
                 set_item_w_subtotal(MastList, ListArr, 0, 1, 1, 1, 0)
 
@@ -324,8 +324,8 @@ Partial Public Class MixReport2
         End If
         MastList.EndUpdate()
 
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -9,8 +9,8 @@ Partial Public Class MixReport2
         ' reportAbort, which makes any running fill loop stop at its next row. ReportReload is set
         ' on the first build, so only later calls take this branch.
         If ((RefreshReport.Checked = True) And (ReportReload = True)) Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint and the raised abort flag reach a loop already
             ' running.
@@ -53,7 +53,7 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters(0)
 
             ' Follows the company date setting, and falls back to dd-MM-yyyy otherwise.
-            If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
+            If AppGlobals.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
                 Lbl_Header5.Text = "From : " & FormatCompanyDate(CType(ReportFilters(5), Date)) & " To : " & FormatCompanyDate(CType(ReportFilters(6), Date))
             Else
                 Lbl_Header5.Text = "From : " & Format(CType(ReportFilters(5), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(6), Date), "dd-MM-yyyy")
@@ -102,7 +102,7 @@ Partial Public Class MixReport2
             While rs.EOF = False
                 ' The loop exits at once if reportAbort is already True. This method only ever
                 ' sets it to True, so the caller must clear it before a fresh build.
-                If AppState.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 ' ProgressBar.Value throws outside Minimum..Maximum. The counter starts at 1 so
                 ' the last row gives the full value, e.g. row 3 of 3 gives 100 and row 1 of 3
                 ' gives 33.
@@ -115,14 +115,14 @@ Partial Public Class MixReport2
                 Next
                 LvwSubItemIndex = 0
 
-                If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
+                If AppGlobals.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
                     LvwSubItem(LvwSubItemIndex) = FormatCompanyDate(rs.Fields("Dated").Value)
                 Else
                     LvwSubItem(LvwSubItemIndex) = Format(rs.Fields("Dated").Value, "dd-MM-yyyy")
                 End If
                 LvwSubItemIndex = LvwSubItemIndex + 1
 
-                If AppState.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
+                If AppGlobals.Comp_CompanyDateType = Comp_Company_Date_Type_Date Then
                     LvwSubItem(LvwSubItemIndex) = FormatCompanyDate(rs.Fields("DueDate").Value)
                 Else
                     LvwSubItem(LvwSubItemIndex) = Format(rs.Fields("DueDate").Value, "dd-MM-yyyy")
@@ -194,7 +194,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -205,8 +205,8 @@ Partial Public Class MixReport2
     ''' </summary>
     Public Sub loadDeliveryRentOutItemdl(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean) 'Item wise pending rent out details report.
         If ((RefreshReport.Checked = True) And (ReportReload = True)) Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -277,7 +277,7 @@ Partial Public Class MixReport2
                 ElseIf ReportFilters(0) = "SELECTED" Then
                     ' TempSelectedAccount goes into the IN list as it stands, so it must already
                     ' be a comma-separated list of codes.
-                    tmp_sqlstring = tmp_sqlstring & " and partycode in (" & AppState.TempSelectedAccount & ")"
+                    tmp_sqlstring = tmp_sqlstring & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
             End If
             ' MCCode name is part of the grouping, so one party and item under two MCCode values
@@ -301,7 +301,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "From : " & Format(CType(ReportFilters(5), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(6), Date), "dd-MM-yyyy")
 
             Do While rs.EOF = False
-                If AppState.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 PrgressBar.Value = (tmpRecCnt / rs.RecordCount) * 100
                 tmpRecCnt = tmpRecCnt + 1
 
@@ -354,8 +354,8 @@ Partial Public Class MixReport2
             Loop
         End If
         MastList.EndUpdate()
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

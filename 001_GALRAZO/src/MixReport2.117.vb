@@ -13,8 +13,8 @@ Partial Public Class MixReport2
         ' running load. Otherwise ReportReload is set True, so the next checked call takes the
         ' abort branch.
         If xx.Checked = True And ReportReload = True Then
-            GlobalVariables.tmpentercnt = True
-            GlobalVariables.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -56,7 +56,7 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
 
 
-            If GlobalVariables.Comp_CompanyDateType = EnglishDate Then
+            If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                 Lbl_Header5.Text = "From : " & DateFromulate(CDate(ReportFilters(5))) & " To : " & DateFromulate(CDate(ReportFilters(6)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -105,7 +105,7 @@ Partial Public Class MixReport2
             Dim tmpentercnt As Long
             tmpentercnt = 1
             Do While rs.EOF = False
-                If GlobalVariables.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' The counter starts at 1, so the first row shows a non-zero share and the last
                 ' row shows 100. For example, row 3 of 12 shows 25.
                 PrgressBar.Value = (tmpentercnt / rs.RecordCount) * 100
@@ -132,13 +132,13 @@ Partial Public Class MixReport2
 
 
                 listCol = 0
-                If GlobalVariables.Comp_CompanyDateType = EnglishDate Then
+                If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                     Item(listCol) = DateFromulate(CDate(rs("Dated").Value))
                 Else
                     Item(listCol) = Format(rs("Dated").Value, "dd-MM-yyyy")
                 End If
                 listCol = listCol + 1
-                If GlobalVariables.Comp_CompanyDateType = EnglishDate Then
+                If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                     Item(listCol) = DateFromulate(CDate(rs("DueDate").Value))
                 Else
                     Item(listCol) = Format(rs("DueDate").Value, "dd-MM-yyyy")
@@ -211,7 +211,7 @@ Partial Public Class MixReport2
 
         ' Both the completed path and the abort path leave reportAbort True and hide the progress
         ' bar.
-        GlobalVariables.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()
@@ -224,8 +224,8 @@ Partial Public Class MixReport2
     Sub loadDeliveryRentInPartydl(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim xx As CheckBox = RefreshReport
         If xx.Checked = True And ReportReload = True Then
-            GlobalVariables.tmpentercnt = True
-            GlobalVariables.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -299,7 +299,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
                 ' TempSelectedAccount is inserted as-is, so it must already be a comma-separated
                 ' list of codes.
-                sqlStr = sqlStr + " and partycode in (" & GlobalVariables.TempSelectedAccount & ")"
+                sqlStr = sqlStr + " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             sqlStr = sqlStr + " ) as v  group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
@@ -321,7 +321,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
 
             Do While RsSumGp.EOF = False
-                If GlobalVariables.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
 
 
 
@@ -365,8 +365,8 @@ Partial Public Class MixReport2
         End If
         MastList.EndUpdate()
 
-        GlobalVariables.tmpentercnt = True
-        GlobalVariables.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

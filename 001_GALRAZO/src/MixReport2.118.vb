@@ -4,8 +4,8 @@ Partial Public Class MixReport2
         ' When the report is already loaded and refresh is ticked, this call stops the running
         ' load instead of building it again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVariables.tmpentercnt = True
-            GlobalVariables.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -95,7 +95,7 @@ Partial Public Class MixReport2
 
                 ' The flag is checked on every row so a stop request ends the load partway.
                 ' Rows already added stay in the list.
-                If GlobalVariables.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
 
                 ' This gives a percentage of rows read, e.g. row 5 of 20 gives 25. It depends
                 ' on RecordCount being known before the loop.
@@ -208,7 +208,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVariables.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -216,8 +216,8 @@ Partial Public Class MixReport2
     Public Sub loadDeliveryRentInItemdl(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As Windows.Forms.ProgressBar, ByRef MastList As Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Windows.Forms.Label, ByRef Lbl_Header3 As Windows.Forms.Label, ByRef Lbl_Header4 As Windows.Forms.Label, ByRef Lbl_Header5 As Windows.Forms.Label, ByRef Lbl_Footer1 As Windows.Forms.Label, ByRef Lbl_Footer2 As Windows.Forms.Label, ByRef Lbl_Footer3 As Windows.Forms.Label, ByRef Lbl_Footer4 As Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVariables.tmpentercnt = True
-            GlobalVariables.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -297,7 +297,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' The selected accounts are inserted as they stand, so TempSelectedAccount
                 ' must already be a comma-separated list of codes.
-                TStr = TStr & " and partycode in (" & GlobalVariables.TempSelectedAccount & ")"
+                TStr = TStr & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
 
             TStr = TStr & " ) as v  group by v.Item_name,v.unit_name,v.Mc_name,v.Party_name "
@@ -323,7 +323,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
 
             Do While RsStock.EOF = False
-                If GlobalVariables.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
 
                 PrgressBar.Value = (run_i / RsStock.RecordCount) * 100
                 run_i += 1
@@ -370,8 +370,8 @@ Partial Public Class MixReport2
         End If
 
         MastList.EndUpdate()
-        GlobalVariables.tmpentercnt = True
-        GlobalVariables.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -17,8 +17,8 @@ Partial Public Class MixReport2
         ' flags are set so that any loop checking reportAbort stops, and the progress bar is
         ' hidden.
         If RefreshReport.Checked And ReportReload = True Then
-            CurrentReport.tmpentercnt = True
-            CurrentReport.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -88,7 +88,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(0) = "GROUP" Then
                 Qstring = Qstring & " and vr.partycode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(1), 1, 0) & ")"
             ElseIf ReportFilters(0) = "SELECTED" Then
-                Qstring = Qstring & " and vr.partycode in (" & CurrentReport.TempSelectedAccount & ")"
+                Qstring = Qstring & " and vr.partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             ' The item filter follows the same modes as the party filter, using filter slots 3, 4
             ' and 5.
@@ -97,7 +97,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(3) = "GROUP" Then
                 Qstring = Qstring & " and vr.itemcode in ( select code from master1 where parentgrp = " & MasterSrv.MasterName2Code(ReportFilters(4), 5, 0) & ")"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                Qstring = Qstring & " and vr.itemcode in (" & CurrentReport.TempSelectedItem & ")"
+                Qstring = Qstring & " and vr.itemcode in (" & AppGlobals.TempSelectedItem & ")"
             End If
             Qstring = Qstring & " order by vr.RefCode,vr.method "
             MyRecordSet = QueryRunner.RunSqlQueryReturn(Qstring, 1)
@@ -131,7 +131,7 @@ Partial Public Class MixReport2
             ActQty = 0
             Do While Not MyRecordSet.EOF
                 ' Checked once per row so a refresh request can stop a long load partway through.
-                If CurrentReport.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit Do
                 End If
                 PrgressBar.Value = ((RecordCounter / MyRecordSet.RecordCount) * 100)
@@ -294,8 +294,8 @@ Partial Public Class MixReport2
         MastList.EndUpdate()
 
         ' Runs on both paths to mark the report as finished and to hide the progress bar.
-        CurrentReport.tmpentercnt = True
-        CurrentReport.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

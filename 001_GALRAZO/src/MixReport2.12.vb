@@ -4,8 +4,8 @@ Partial Public Class MixReport2
     Public Sub loadSaleChallanParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim ReportRowNo As Integer
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -525,7 +525,7 @@ Partial Public Class MixReport2
                 Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(0)
                 Lbl_Header3.Text = "Item Name : " & ReportFilters.Item(7)
                 Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3) & ", Para1:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(10)) & ", Para2:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(11)) & ", Para3:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(12)) & ", Para4:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & MasterSvc.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
-                If AppState.Comp_CompanyDateType = AltDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     Lbl_Header5.Text = "From : " & pub_GetDate(CDate(ReportFilters.Item(4))) & " To : " & pub_GetDate(CDate(ReportFilters.Item(5)))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -536,7 +536,7 @@ Partial Public Class MixReport2
 
                 ReportRowNo = 1
                 Do While MyRecordset.EOF = False
-                    If AppState.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo exitproc
                     End If
                     'Report Progress Bar
@@ -546,7 +546,7 @@ Partial Public Class MixReport2
                     For j As Object = 0 To MastList.Columns.Count - 1
                         Drow(j) = ""
                     Next
-                    If AppState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         Drow(0) = pub_GetDate(MyRecordset.Fields.Item("dated").Value)
                     Else
                         Drow(0) = Format(MyRecordset.Fields.Item("dated").Value, "dd-MM-yyyy")
@@ -634,8 +634,8 @@ Partial Public Class MixReport2
         End If
 
 exitproc:
-        AppState.tmpentercnt = True                   '<---This br. is for ENT/ESC Key's
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True                   '<---This br. is for ENT/ESC Key's
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -6,8 +6,8 @@ Partial Public Class MixReport2
         ' If the report has already loaded and refresh is ticked, this call only stops a running
         ' load and rebuilds nothing.
         If RefreshReport.Checked = True And ReportReload = True Then
-            bkj.tmpentercnt = True
-            bkj.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -81,7 +81,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' The selection string is placed as it is inside IN (...), so it must be a
                 ' comma-separated list of codes.
-                SqlStr = SqlStr & " and vr.partycode in (" & bkj.TempSelectedAccount & ")"
+                SqlStr = SqlStr & " and vr.partycode in (" & AppGlobals.TempSelectedAccount & ")"
             End If
             '-----------Item-----------
             If ReportFilters(3) = "ONE" Then
@@ -89,7 +89,7 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(3) = "GROUP" Then
                 SqlStr = SqlStr & " and vr.itemcode in ( select code from master1 where parentgrp = " & vs.MasterName2Code(CStr(ReportFilters(4)), 5, 0) & ")"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SqlStr = SqlStr & " and vr.itemcode in (" & bkj.TempSelectedItem & ")"
+                SqlStr = SqlStr & " and vr.itemcode in (" & AppGlobals.TempSelectedItem & ")"
             End If
 
             ' Sorting by RefCode and then method puts a reference's Method 1 row ahead of its
@@ -132,8 +132,8 @@ Partial Public Class MixReport2
             Dim RefQty As Double = 0.0
             Dim ShowFlag As Boolean
             While PrnRs.EOF = False
-                ' The loop stops as soon as bkj.reportAbort is True.
-                If bkj.reportAbort = True Then
+                ' The loop stops as soon as AppGlobals.reportAbort is True.
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 PrgressBar.Value = CInt((RtCnt / PrnRs.RecordCount) * 100)
@@ -328,8 +328,8 @@ Partial Public Class MixReport2
 
         ' reportAbort is left True on both paths, so the row loop ends at its first row unless
         ' something sets it back to False before the next load.
-        bkj.tmpentercnt = True
-        bkj.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -6,8 +6,8 @@ Partial Public Class MixReport2
         ' instead of reloading. The loop below checks reportAbort before every row, and DoEvents
         ' lets the UI take the change at once.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -43,7 +43,7 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
             ' Dates are shown as BS strings when the company uses BS dates, otherwise as
             ' dd-MM-yyyy.
-            If AppState.Comp_CompanyDateType = DtpBs Then
+            If AppGlobals.Comp_CompanyDateType = DtpBs Then
                 Lbl_Header5.Text = "From : " & ToBsDateString(ReportFilters.Item(5)) & " To : " & ToBsDateString(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -62,36 +62,36 @@ Partial Public Class MixReport2
             ' and 9 rows use method 2 and RecType 67. Each part keeps only refcodes that share a
             ' voucher with the reference code in filter item 8, which Val turns into 0 when it is
             ' not numeric.
-            Qrystr = Qrystr & " where VchType = 4 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " )  And vr.ItemCode =" & AppServices.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 66 "
-            Qrystr = Qrystr & " and PartyCode =" & AppServices.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & DateFuncs.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & DateFuncs.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
+            Qrystr = Qrystr & " where VchType = 4 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " )  And vr.ItemCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 1 And RecType = 66 "
+            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
             Qrystr = Qrystr & "   union all "
             Qrystr = Qrystr & " select Dated,DueDate,VchNo,vchcode, VchType,m1.Name as iname,vr.ItemCode,vr.refcode,(SELECT SeriesCode FROM Tran1 t WHERE t.VchCode = VR.VchCode) AS Series, " & _
                             " (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = vr.ItemCode)) AS Unit_name,MainQty,MainQty + IIF(A.AdjQty IS NULL, 0, A.AdjQty) AS Pending,RefNo from (( VchItemRef as vr" & _
                             " LEFT JOIN Master1 AS m1 ON VR.ItemCode = m1.Code) "
             Qrystr = Qrystr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 4"
             Qrystr = Qrystr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
-            Qrystr = Qrystr & " where VchType = 11 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppServices.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
-            Qrystr = Qrystr & " and PartyCode =" & AppServices.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & DateFuncs.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & DateFuncs.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
+            Qrystr = Qrystr & " where VchType = 11 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
+            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
             Qrystr = Qrystr & "   union all "
             Qrystr = Qrystr & " select Dated,DueDate,VchNo,vchcode,VchType,m1.Name as iname,vr.ItemCode,vr.refcode,(SELECT SeriesCode FROM Tran1 t WHERE t.VchCode = VR.VchCode) AS Series, " & _
                             " (SELECT Name FROM Master1 WHERE Code IN (SELECT v1 FROM Master1 WHERE MasterType = 6 AND Code = vr.ItemCode)) AS Unit_name,MainQty,MainQty + IIF(A.AdjQty IS NULL, 0, A.AdjQty) AS Pending,RefNo from (( VchItemRef as vr" & _
                           " LEFT JOIN Master1 AS m1 ON VR.ItemCode = m1.Code) "
             Qrystr = Qrystr & " LEFT JOIN (SELECT ItemCode, RefCode, SUM(MainQty) AS AdjQty FROM VchItemRef WHERE Method = 1 AND VchType = 4"
             Qrystr = Qrystr & "      GROUP BY ItemCode, RefCode ) A ON A.ItemCode = VR.ItemCode AND A.RefCode = VR.RefCode)"
-            Qrystr = Qrystr & " where VchType = 9 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppServices.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
-            Qrystr = Qrystr & " and PartyCode =" & AppServices.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & DateFuncs.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & DateFuncs.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
+            Qrystr = Qrystr & " where VchType = 9 and vr.refcode in ( select v.refcode  from vchitemref as v left join vchitemref  as v2 on v.vchcode = v2.vchcode  where v2.refcode= " & Val(ReportFilters.Item(8)) & " ) And vr.ItemCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(1), 6, 0) & " And method = 2 And RecType = 67  "
+            Qrystr = Qrystr & " and PartyCode =" & AppGlobals.Masters.MasterName2Code(ReportFilters.Item(0), 2, 0) & " and dated between " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(5)), 0, False) & "  and " & SqlFormatter.CDDate1(CDate(ReportFilters.Item(6)), 0, False)
             ' Rows with zero quantity are dropped after the union, so only real movements are
             ' listed.
             Qrystr = Qrystr & " ) as v where MainQty <>0 "
 
             Dim rst As ADODB.Recordset
             rst = New ADODB.Recordset
-            rst = AppServices.SqlExec.RunSqlQueryReturn(Qrystr, 1)
+            rst = AppGlobals.SqlExec.RunSqlQueryReturn(Qrystr, 1)
             Dim tmpcnt As Integer
             tmpcnt = 1
             While Not rst.EOF
 
-                If AppState.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' The value is a percentage of rows read, for example row 3 of 12 gives 25.
                 PrgressBar.Value = (tmpcnt / rst.RecordCount) * 100
                 tmpcnt = tmpcnt + 1
@@ -117,13 +117,13 @@ Partial Public Class MixReport2
                 Colvalues(15) = ""
 
                 III = 0
-                If AppState.Comp_CompanyDateType = DtpBs Then
+                If AppGlobals.Comp_CompanyDateType = DtpBs Then
                     Colvalues(III) = ToBsDateString(rst.Fields("Dated").Value)
                 Else
                     Colvalues(III) = Format(rst.Fields("Dated").Value, "dd-MM-yyyy")
                 End If
                 III = III + 1
-                If AppState.Comp_CompanyDateType = DtpBs Then
+                If AppGlobals.Comp_CompanyDateType = DtpBs Then
                     Colvalues(III) = ToBsDateString(rst.Fields("DueDate").Value)
                 Else
                     Colvalues(III) = Format(rst.Fields("DueDate").Value, "dd-MM-yyyy")
@@ -138,7 +138,7 @@ Partial Public Class MixReport2
                     III = III + 1
                 End If
 
-                Colvalues(III) = AppServices.Masters.Vchtype2ShortName(rst.Fields("vchtype").Value)
+                Colvalues(III) = AppGlobals.Masters.Vchtype2ShortName(rst.Fields("vchtype").Value)
                 III = III + 1
                 VchCode = rst.Fields("vchcode").Value
                 refcode = rst.Fields("refcode").Value
@@ -153,24 +153,24 @@ Partial Public Class MixReport2
                     ' Qty (index 7) as its absolute value. The footer total uses the same index,
                     ' so -5 shows 5 under Adj. Qty and adds 5 to Throw_Total_Footer(7).
                     If rst.Fields("MainQty").Value > 0 Then
-                        Colvalues(III) = NumberFuncs.RoundFormat(rst.Fields("MainQty").Value, 2)
+                        Colvalues(III) = NumberToWords.RoundFormat(rst.Fields("MainQty").Value, 2)
                         ' A blank footer cell is seeded with 0 so that CDbl below does not fail on
                         ' an empty string.
                         If Len(Trim(Throw_Total_Footer(III))) = 0 Then
                             Throw_Total_Footer(III) = 0
                         End If
-                        Throw_Total_Footer(III) = NumberFuncs.RoundFormat(CDbl(Throw_Total_Footer(III)) + CDbl(rst.Fields("MainQty").Value), 2)
+                        Throw_Total_Footer(III) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(III)) + CDbl(rst.Fields("MainQty").Value), 2)
                         III = III + 1
                     Else
                         Colvalues(III) = ""
                         III = III + 1
                     End If
                     If rst.Fields("MainQty").Value < 0 Then
-                        Colvalues(III) = NumberFuncs.RoundFormat((rst.Fields("MainQty").Value * (-1)), 2)
+                        Colvalues(III) = NumberToWords.RoundFormat((rst.Fields("MainQty").Value * (-1)), 2)
                         If Len(Trim(Throw_Total_Footer(III))) = 0 Then
                             Throw_Total_Footer(III) = 0
                         End If
-                        Throw_Total_Footer(III) = NumberFuncs.RoundFormat(CDbl(Throw_Total_Footer(III)) + CDbl(rst.Fields("MainQty").Value * (-1)), 2)
+                        Throw_Total_Footer(III) = NumberToWords.RoundFormat(CDbl(Throw_Total_Footer(III)) + CDbl(rst.Fields("MainQty").Value * (-1)), 2)
                         III = III + 1
                     Else
                         Colvalues(III) = ""
@@ -194,7 +194,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

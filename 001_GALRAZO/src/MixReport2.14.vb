@@ -10,8 +10,8 @@ Partial Public Class MixReport2
         ' `And` evaluates both sides here, which is harmless because neither side has side
         ' effects.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint with the progress bar hidden before the method
             ' returns.
@@ -92,7 +92,7 @@ Partial Public Class MixReport2
 
             ' Company date type sad_Date formats through Date2StrDMY, and any other type uses
             ' dd-MM-yyyy. The row dates in the loop follow the same rule.
-            If GlobalVar.Comp_CompanyDateType = sad_Date Then
+            If AppGlobals.Comp_CompanyDateType = sad_Date Then
                 Lbl_Header2.Text = "From : " + Date2StrDMY(ReportFilters.Item(3)) + " To : " + Date2StrDMY(ReportFilters.Item(4))
             Else
                 Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -472,7 +472,7 @@ Partial Public Class MixReport2
 
                 ' The flag is checked before each row, including the first. If it is already
                 ' True on entry, no rows are listed.
-                If GlobalVar.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' This is the percent of rows read. For example, the 3rd of 8 rows gives 3 / 8
                 ' * 100 = 37.5, which the Integer Value stores as 38.
                 PrgressBar.Value = (tmpcntr / rs.RecordCount) * 100
@@ -488,7 +488,7 @@ Partial Public Class MixReport2
                 If rs.Fields("method").Value = 1 Then
                     tmpstr(i) = rs.Fields("refno").Value
                     i = i + 1
-                    If GlobalVar.Comp_CompanyDateType = sad_Date Then
+                    If AppGlobals.Comp_CompanyDateType = sad_Date Then
                         tmpstr(i) = Date2StrDMY(rs.Fields("dated").Value)
                     Else
                         tmpstr(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -607,7 +607,7 @@ Partial Public Class MixReport2
                 Else
                     tmpstr(i) = rs.Fields("refno").Value
                     i = i + 1
-                    If GlobalVar.Comp_CompanyDateType = sad_Date Then
+                    If AppGlobals.Comp_CompanyDateType = sad_Date Then
                         tmpstr(i) = Date2StrDMY(rs.Fields("dated").Value)
                     Else
                         tmpstr(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -873,8 +873,8 @@ Partial Public Class MixReport2
 
         ' Both paths leave reportAbort True. A later call lists nothing unless the flag is set
         ' back to False before it.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -17,8 +17,8 @@ Partial Public Class MixReport2
         ' run. Otherwise ReportReload is set to True, so a later call with RefreshReport checked
         ' takes this skip path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlbVars.tmpentercnt = True
-            GlbVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint so the hidden progress bar disappears before the method
             ' returns.
@@ -120,7 +120,7 @@ Partial Public Class MixReport2
             ' The abort flag is only checked once per order row. An abort takes effect after all
             ' adjustments of the current row have been added, and it must be False on entry or
             ' nothing is listed.
-            If GlbVars.reportAbort = True Then Exit While
+            If AppGlobals.reportAbort = True Then Exit While
             ' Integer assignment rounds the percentage. With 3 rows the bar shows 33, 67 and then
             ' 100. This needs rs.RecordCount to hold the real, non-zero row count.
             PrgressBar.Value = tmpcnt / rs.RecordCount * 100 : tmpcnt = tmpcnt + 1
@@ -177,7 +177,7 @@ Partial Public Class MixReport2
 
 
                     ' The date format follows the company date setting.
-                    If GlbVars.Comp_CompanyDateType = CompanyDateType_English Then PrtArr(j) = FormatDateEnglish(CDate(rs1("dated").Value)) Else PrtArr(j) = Format(rs1("dated").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_English Then PrtArr(j) = FormatDateEnglish(CDate(rs1("dated").Value)) Else PrtArr(j) = Format(rs1("dated").Value, "dd-MM-yyyy")
                     j = j + 1
                     PrtArr(j) = MasterFuncs.MasterCode2Name(rs1("partycode").Value)
                     j = j + 1
@@ -238,8 +238,8 @@ ReportEnd:
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        GlbVars.tmpentercnt = True
-        GlbVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -29,7 +29,7 @@ Partial Public Class MixReport2
         ' A call with Refresh checked, made after a load has already set ReportReload, does not
         ' rebuild the list. It raises reportAbort so the row loop below stops at its next check.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint the hidden bar before control returns.
             Application.DoEvents()
@@ -131,7 +131,7 @@ Partial Public Class MixReport2
             ' Each outer row runs a second query that yields the adjustment rows actually listed.
             While rsopbal1.EOF = False 'opening balance loop
                 ' Checked once per outer row, so an abort takes effect only between order lines.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' tmpentercnt starts at 1, so the first row already shows progress. With 4 outer
                 ' rows the bar reads 25, 50, 75, then 100.
                 PrgressBar.Value = (tmpentercnt / rsopbal1.RecordCount) * 100
@@ -209,7 +209,7 @@ Partial Public Class MixReport2
                     If IsDBNull(rsopbal1_item.Fields("vchcode").Value) = False Then
                         ' When the company date type is GR_BS the date is converted with as_bs.
                         ' Otherwise it is shown as dd-MM-yyyy.
-                        If GlobalVars.Comp_CompanyDateType = GR_BS Then
+                        If AppGlobals.Comp_CompanyDateType = GR_BS Then
                             arr(i) = as_bs(rsopbal1_item.Fields("dated").Value)
                         Else
                             arr(i) = Format(rsopbal1_item.Fields("dated").Value, "dd-MM-yyyy")
@@ -281,7 +281,7 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' Both paths end with reportAbort raised and the bar hidden.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

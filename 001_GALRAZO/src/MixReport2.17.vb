@@ -26,8 +26,8 @@ Partial Public Class MixReport2
         ' abort flags and progress bar are reset. ReportReload is ByRef, and the Else branch sets
         ' it, so only the first call with Refresh ticked rebuilds.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -87,7 +87,7 @@ Partial Public Class MixReport2
 
             ' The header dates use ConvDateG2N when the company date type is BSDate, and
             ' dd-MM-yyyy otherwise.
-            If AppVars.Comp_CompanyDateType = BSDate Then
+            If AppGlobals.Comp_CompanyDateType = BSDate Then
                 Lbl_Header2.Text = "From : " + ConvDateG2N(CDate(ReportFilters.Item(2))) + " To : " + ConvDateG2N(CDate(ReportFilters.Item(3)))
             Else
                 Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -236,7 +236,7 @@ Partial Public Class MixReport2
                     ' The loop stops as soon as reportAbort is True. This method itself leaves it
                     ' True on exit, so the caller must clear it before each build or no rows are
                     ' read.
-                    If AppVars.reportAbort = True Then Exit Do
+                    If AppGlobals.reportAbort = True Then Exit Do
 
                     ' abc is not local and is restarted at 1 before the loop. The bar reaches 100
                     ' on the last row only if RecordCount gives the real row count.
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
 
                         Throw_Fields(FC) = .Fields("refno").Value
                         FC = FC + 1
-                        If AppVars.Comp_CompanyDateType = BSDate Then
+                        If AppGlobals.Comp_CompanyDateType = BSDate Then
                             Throw_Fields(FC) = ConvDateG2N(CDate(.Fields("dated").Value))
                         Else
                             Throw_Fields(FC) = Format(.Fields("dated").Value, "dd-MM-yyyy")
@@ -421,7 +421,7 @@ Partial Public Class MixReport2
                     Else
                         Throw_Fields(FC) = .Fields("refno").Value
                         FC = FC + 1
-                        If AppVars.Comp_CompanyDateType = BSDate Then
+                        If AppGlobals.Comp_CompanyDateType = BSDate Then
                             Throw_Fields(FC) = ConvDateG2N(CDate(.Fields("dated").Value))
                         Else
                             Throw_Fields(FC) = Format(.Fields("dated").Value, "dd-MM-yyyy")
@@ -721,8 +721,8 @@ Partial Public Class MixReport2
 
         ' Both flags are left True and the progress bar hidden however the build ends, including
         ' an early exit from the loop.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

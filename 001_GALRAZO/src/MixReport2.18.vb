@@ -30,8 +30,8 @@ Partial Public Class MixReport2
         ' nothing. It only raises the stop flags and hides the progress bar, the same as the
         ' ReportDone exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets pending UI messages run before returning.
             Application.DoEvents()
@@ -128,7 +128,7 @@ Partial Public Class MixReport2
                 Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
                 ' With the Nepali calendar, the raw filter text goes through StrDateFunc.
                 ' Otherwise the dates are printed as dd-MM-yyyy.
-                If GlobalVars.Comp_CompanyDateType = CalenderType_Nepali Then
+                If AppGlobals.Comp_CompanyDateType = CalenderType_Nepali Then
                     Lbl_Header5.Text = "From : " & StrDateFunc(ReportFilters(4)) & " To : " & StrDateFunc(ReportFilters(5))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -140,7 +140,7 @@ Partial Public Class MixReport2
                 i = 1
                 Do While Not RsTemp.EOF
                     ' Checked once per row, so a stop request keeps the rows already added.
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Do
                     End If
                     ' Progress is the share of rows reached so far. Example: row 3 of 12 gives 25,
@@ -157,7 +157,7 @@ Partial Public Class MixReport2
                     ' first row of a voucher. Later rows with the same vchcode leave them blank,
                     ' so this relies on a voucher's lines arriving next to each other.
                     If vchcode <> RsTemp.Fields("vchcode").Value Then
-                        If GlobalVars.Comp_CompanyDateType = CalenderType_Nepali Then
+                        If AppGlobals.Comp_CompanyDateType = CalenderType_Nepali Then
                             itemData(0) = StrDateFunc(RsTemp.Fields("dated").Value)
                         Else
                             itemData(0) = Format(RsTemp.Fields("dated").Value, "dd-MM-yyyy")
@@ -264,7 +264,7 @@ Partial Public Class MixReport2
                     Lbl_Header2.Text = "Item Category : " & ReportFilters(2)
                 End If
                 Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-                If GlobalVars.Comp_CompanyDateType = CalenderType_Nepali Then
+                If AppGlobals.Comp_CompanyDateType = CalenderType_Nepali Then
                     Lbl_Header5.Text = "From : " & StrDateFunc(ReportFilters(4)) & " To : " & StrDateFunc(ReportFilters(5))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -419,7 +419,7 @@ Partial Public Class MixReport2
                         Rs1 = I_ExecuteQuery.RunSqlQueryReturn(strSQLQuery, 1)
                         i = 1
                         Do While Not Rs1.EOF
-                            If GlobalVars.reportAbort = True Then
+                            If AppGlobals.reportAbort = True Then
                                 ' GoTo is used because Exit Do would leave only the detail loop,
                                 ' and the next configuration row would start another pass.
                                 Rs1.Close()
@@ -431,7 +431,7 @@ Partial Public Class MixReport2
                                 itemData(j) = ""
                             Next
                             If vchcode <> Rs1.Fields("vchcode").Value Then
-                                If GlobalVars.Comp_CompanyDateType = CalenderType_Nepali Then
+                                If AppGlobals.Comp_CompanyDateType = CalenderType_Nepali Then
                                     itemData(0) = StrDateFunc(Rs1.Fields("dated").Value)
                                 Else
                                     itemData(0) = Format(Rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -681,11 +681,11 @@ Partial Public Class MixReport2
 ' Reached from every path, including the refresh-skip branch and a stop request.
 ReportDone:
         If RsTemp IsNot Nothing AndAlso RsTemp.State = ADODB.ObjectStateEnum.adStateOpen Then RsTemp.Close()
-        GlobalVars.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' reportAbort is left True on every exit, and both row loops stop at their first row when
         ' it is True. The caller has to set it back to False before the next run, or no rows are
         ' added.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

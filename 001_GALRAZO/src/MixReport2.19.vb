@@ -23,8 +23,8 @@ Partial Public Class MixReport2
         ' Setting reportAbort makes a row loop that is still running stop at its next record.
         If (RefreshReport.Checked) And (ReportReload = True) Then
             ''cancel report runnning
-            RunReport.tmpentercnt = True
-            RunReport.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -108,7 +108,7 @@ Partial Public Class MixReport2
                 strqry &= (" and seriescode = " & objMastService.MasterSeriesName2Code(ReportFilters(3), 11) & " ")
             End If
             ' Both ends of the date range are inclusive.
-            strqry &= (" and dated >= " & MainModule.ConvDateValue(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & MainModule.ConvDateValue(CDate(ReportFilters(5)), 0, False) & "  ")
+            strqry &= (" and dated >= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(5)), 0, False) & "  ")
 
             ' The correlated subqueries refer to mastercode1, vchcode and v4, so those have to
             ' stay in the group by even though v4 is not selected. Rows equal in every grouped
@@ -129,7 +129,7 @@ Partial Public Class MixReport2
             End If
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
             ' Header dates use the same two formats as the row dates.
-            If RunReport.Comp_CompanyDateType = EngDateType Then
+            If AppGlobals.Comp_CompanyDateType = EngDateType Then
                 Lbl_Header5.Text = "From : " & ConvDateValue(CDate(ReportFilters(4))) & " To : " & ConvDateValue(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -142,7 +142,7 @@ Partial Public Class MixReport2
             rc = bq.RunSqlQueryReturn(strqry)
             tmpentercnt = 1
             Do Until rc.EOF
-                If RunReport.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit Do
                 End If
                 ' Progress is the 1-based row position over the record count. Example: the 50th of
@@ -158,7 +158,7 @@ Partial Public Class MixReport2
                 ' row of a run shows date, number, type and party; later rows leave them blank.
                 ' The query sorts by date, voucher number and serial, not by vchcode.
                 If prev_no <> rc.Fields("vchcode").Value Then
-                    If RunReport.Comp_CompanyDateType = EngDateType Then
+                    If AppGlobals.Comp_CompanyDateType = EngDateType Then
                         str(0) = ConvDateValue(CType(rc.Fields("dated").Value, Date))
                     Else
                         str(0) = Format(rc.Fields("dated").Value, "dd-MM-yyyy")
@@ -292,7 +292,7 @@ Partial Public Class MixReport2
                 Lbl_Header2.Text = "Item Category : " & ReportFilters(2)
             End If
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
-            If RunReport.Comp_CompanyDateType = EngDateType Then
+            If AppGlobals.Comp_CompanyDateType = EngDateType Then
                 Lbl_Header5.Text = "From : " & ConvDateValue(CDate(ReportFilters(4))) & " To : " & ConvDateValue(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -462,7 +462,7 @@ Partial Public Class MixReport2
                     Else
                         strqry &= (" and seriescode = " & objMastService.MasterSeriesName2Code(ReportFilters(3), 11) & " ")
                     End If
-                    strqry &= (" and dated >= " & MainModule.ConvDateValue(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & MainModule.ConvDateValue(CDate(ReportFilters(5)), 0, False) & "  ")
+                    strqry &= (" and dated >= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(5)), 0, False) & "  ")
                     ' itemcode, vchcode and mastercode2 stay grouped because the name, series and
                     ' party subqueries use them. Rows equal in every grouped column are merged
                     ' into one.
@@ -477,7 +477,7 @@ Partial Public Class MixReport2
                     ' The progress counter restarts with each configuration pass.
                     tmpentercnt = 1
                     Do Until rcFindUseBook.EOF
-                        If RunReport.reportAbort Then
+                        If AppGlobals.reportAbort Then
                             ' GoTo is needed because this sits inside two loops. Exit Do would
                             ' only leave the inner one, and the outer loop would still add another
                             ' set of columns for the next configuration row.
@@ -491,7 +491,7 @@ Partial Public Class MixReport2
                             str(i) = ""
                         Next
                         If prev_no <> rcFindUseBook.Fields("vchcode").Value Then
-                            If RunReport.Comp_CompanyDateType = EngDateType Then
+                            If AppGlobals.Comp_CompanyDateType = EngDateType Then
                                 str(0) = ConvDateValue(CType(rcFindUseBook.Fields("dated").Value, Date))
                             Else
                                 str(0) = Format(rcFindUseBook.Fields("dated").Value, "dd-MM-yyyy")
@@ -773,8 +773,8 @@ Partial Public Class MixReport2
 ' Every path ends here: a normal finish, the Exit Do or GoTo on abort, and the cancel branch
 ' above. reportAbort is left True afterwards.
 ReportDone:
-        RunReport.tmpentercnt = True
-        RunReport.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -15,8 +15,8 @@ Partial Public Class MixReport2
         ' A repeat call with Refresh ticked after a load does not rebuild the list. It only ends
         ' the abort state and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -142,7 +142,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Account Name : " & ReportFilters.Item(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters.Item(7)
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(3)
-            If AppVars.Comp_CompanyDateType = ACCDate Then
+            If AppGlobals.Comp_CompanyDateType = ACCDate Then
                 Lbl_Header5.Text = "From : " + change_ACC_Date(CDate(ReportFilters.Item(4))) + " To : " + change_ACC_Date(CDate(ReportFilters.Item(5)))
             Else
                 Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") + " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -159,7 +159,7 @@ Partial Public Class MixReport2
             Do While Not RS2.EOF
                 ' The abort flag is checked on every row and stops the fill part way. Rows added
                 ' so far stay in the list.
-                If AppVars.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = reccnt / RS2.RecordCount * 100
                 reccnt = reccnt + 1
                 ' The same array is reused for every row, so cells from the previous row must be
@@ -167,7 +167,7 @@ Partial Public Class MixReport2
                 For C = 0 To MastList.Columns.Count - 1
                     lvwColHdrText(C) = ""
                 Next C
-                If AppVars.Comp_CompanyDateType = ACCDate Then
+                If AppGlobals.Comp_CompanyDateType = ACCDate Then
                     lvwColHdrText(0) = change_ACC_Date(CDate(RS2.Fields("dated").Value))
                 Else
                     lvwColHdrText(0) = Format(RS2.Fields("dated").Value, "dd-MM-yyyy")
@@ -259,8 +259,8 @@ Partial Public Class MixReport2
             Loop
         End If
         ' This runs on both paths and marks the report as finished.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

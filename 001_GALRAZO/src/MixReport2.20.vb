@@ -17,8 +17,8 @@ Partial Public Class MixReport2
         ' With the refresh box ticked and a load already recorded, no query runs. The abort flags
         ' are raised, the bar is hidden and control jumps straight to the final view settings.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Common.tmpentercnt = True
-            Common.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the method returns.
             Application.DoEvents()
@@ -394,7 +394,7 @@ Partial Public Class MixReport2
         Do While Not rs.EOF
             ' The abort flag is checked before each row. Rows already added stay in the list when
             ' the loop stops early.
-            If Common.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             ' Value is the share of rows done as a percentage. Row 3 of 12 gives 25. tmpi starts
             ' at 1, so the last row gives 100, which stays inside the bar's default 0 to 100
             ' range. A fractional result such as 33.33 is rounded when it is converted to the
@@ -431,13 +431,13 @@ Partial Public Class MixReport2
 
                 ' The company date setting picks the format. Otherwise dates are shown day first,
                 ' as two-digit day and month with a four-digit year.
-                If Common.Comp_CompanyDateType = CompanyDateENG Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateENG Then
                     tmpData(fld) = ChangeDateFormat(rs.Fields("dated").value)
                 Else
                     tmpData(fld) = Format(rs.Fields("dated").value, "dd-MM-yyyy")
                 End If
                 fld = fld + 1
-                If Common.Comp_CompanyDateType = CompanyDateENG Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateENG Then
                     tmpData(fld) = ChangeDateFormat(rs.Fields("duedate").value)
                 Else
                     tmpData(fld) = Format(rs.Fields("duedate").value, "dd-MM-yyyy")
@@ -868,8 +868,8 @@ FinishList:
 
         ' The same flags as the early exit are set once the list is filled, and the bar is hidden
         ' whether or not the loop was aborted.
-        Common.tmpentercnt = True
-        Common.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

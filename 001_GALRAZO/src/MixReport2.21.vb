@@ -4,8 +4,8 @@ Partial Public Class MixReport2
         Dim rCnt As Integer
         ' Before Excuting The Query of report Check Refresh Recorrd is True Then Exit 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents() 'Now refresh the screen
 
@@ -41,7 +41,7 @@ Partial Public Class MixReport2
 
         Lbl_Header2.Text = "Unit : " & ReportFilters.Item(8)
         Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-        If GlobalVars.Comp_CompanyDateType = ADDateType Then
+        If AppGlobals.Comp_CompanyDateType = ADDateType Then
             Lbl_Header5.Text = "From : " & StrFromDate(ReportFilters.Item(5)) & " To : " & StrFromDate(ReportFilters.Item(6))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -109,7 +109,7 @@ Partial Public Class MixReport2
         rsGetDeliveryNotes = QueryExec.RunSqlQueryReturn(strt, 1)
         rCnt = 1
         While Not rsGetDeliveryNotes.EOF
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo foundTotals
             End If
             PrgressBar.Value = (rCnt / rsGetDeliveryNotes.RecordCount) * 100
@@ -133,7 +133,7 @@ Partial Public Class MixReport2
             SelectedColumnsdata(14) = ""
             SelectedColumnsdata(15) = ""
             ColumnCounter = 0
-            If GlobalVars.Comp_CompanyDateType = ADDateType Then
+            If AppGlobals.Comp_CompanyDateType = ADDateType Then
                 SelectedColumnsdata(ColumnCounter) = StrFromDate(rsGetDeliveryNotes.Fields("dated").Value)
             Else
                 SelectedColumnsdata(ColumnCounter) = Format(rsGetDeliveryNotes.Fields("dated").Value, "dd-MM-yyyy")
@@ -204,8 +204,8 @@ foundTotals:
         MastList.GridLines = True
         MastList.FullRowSelect = True
         Call ColumnToFit("DeliveryNoteStatementdet", MastList)
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents() 'Now refresh the screen
     End Sub

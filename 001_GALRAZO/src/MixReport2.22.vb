@@ -16,8 +16,8 @@ Partial Public Class MixReport2
         Dim StrArr() As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppSession.tmpentercnt = True
-            AppSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo lstEntry
@@ -98,7 +98,7 @@ Partial Public Class MixReport2
 
             Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & BillPara.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & BillPara.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & BillPara.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & BillPara.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & BillPara.MasterParameterCode2Name(ReportFilters(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If AppSession.Comp_CompanyDateType = CompCDT Then Lbl_Header5.Text = "From : " & ConvertToCompanyDate(ReportFilters(5)) & " To : " & ConvertToCompanyDate(ReportFilters(6)) Else Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
+            If AppGlobals.Comp_CompanyDateType = CompCDT Then Lbl_Header5.Text = "From : " & ConvertToCompanyDate(ReportFilters(5)) & " To : " & ConvertToCompanyDate(ReportFilters(6)) Else Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
 
             If ReportFilters(2) = "Y" Then
                 Lbl_Header3.Text = "MC Name : " & ReportFilters(3)
@@ -352,7 +352,7 @@ Partial Public Class MixReport2
             StockRs = OBJQUERY.RunSqlQueryReturn(StockStr, 1)
             PrgressCnt = 1
             Do While Not StockRs.EOF
-                If AppSession.reportAbort Then GoTo lstEntry
+                If AppGlobals.reportAbort Then GoTo lstEntry
                 PrgressBar.Value = (PrgressCnt / StockRs.RecordCount) * 100
                 PrgressCnt = PrgressCnt + 1
                 AdjVal = 0
@@ -373,7 +373,7 @@ Partial Public Class MixReport2
                 StrArr(14) = ""
                 StrArr(15) = ""
                 n = 0
-                If AppSession.Comp_CompanyDateType = CompCDT Then
+                If AppGlobals.Comp_CompanyDateType = CompCDT Then
                     StrArr(n) = ConvertToCompanyDate(StockRs.Fields("dated").Value)
                 Else
                     StrArr(n) = Format(StockRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -446,8 +446,8 @@ lstEntry:
         MastList.FullRowSelect = True
         Call CustomSizeColumn("DeliveryNoteStatementParadet", MastList)
 
-        AppSession.tmpentercnt = True
-        AppSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

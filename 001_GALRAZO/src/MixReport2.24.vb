@@ -3,8 +3,8 @@ Partial Public Class MixReport2
         Dim ClsMasterConfig As GALRAZO.MasterConfig = MasterSettings
         Dim ReportCounter As Integer
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -67,7 +67,7 @@ Partial Public Class MixReport2
                 'Header Information
                 Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & ClsMaster.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & ClsMaster.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & ClsMaster.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & ClsMaster.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & ClsMaster.MasterParameterCode2Name(ReportFilters(14)) & ""
                 Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-                If GlobalVar.Comp_CompanyDateType = LocalDateType Then
+                If AppGlobals.Comp_CompanyDateType = LocalDateType Then
                     Lbl_Header5.Text = "From : " & Format2Local(CDate(ReportFilters(5))) & " To : " & Format2Local(CDate(ReportFilters(6)))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -227,7 +227,7 @@ Partial Public Class MixReport2
                 rsTranDet = ClsExecQuery.RunSqlQueryReturn(sqlstr1)
                 ReportCounter = 1
                 While rsTranDet.EOF = False
-                    If GlobalVar.reportAbort Then GoTo LoopOut1
+                    If AppGlobals.reportAbort Then GoTo LoopOut1
                     PrgressBar.Value = ReportCounter / rsTranDet.RecordCount * 100
                     ReportCounter += 1
                     AdviceAmt = 0
@@ -248,7 +248,7 @@ Partial Public Class MixReport2
                     ListArr(14) = ""
                     ListArr(15) = ""
                     J = 0
-                    If GlobalVar.Comp_CompanyDateType = LocalDateType Then
+                    If AppGlobals.Comp_CompanyDateType = LocalDateType Then
                         ListArr(J) = Format2Local(CDate(rsTranDet.Fields("dated").Value))
                     Else
                         ListArr(J) = Format(rsTranDet.Fields("dated").Value, "dd-MM-yyyy")
@@ -314,7 +314,7 @@ LoopOut1:
         MastList.GridLines = True
         MastList.FullRowSelect = True
         GridViewColumnWidth("MaterialReceiptNoteStatementParadet", MastList)
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub
 End Class

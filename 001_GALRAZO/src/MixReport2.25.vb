@@ -13,8 +13,8 @@ Partial Public Class MixReport2
         ' A call while a report is loaded and RefreshReport is checked only raises the abort flags
         ' and hides the progress bar, so a running load stops instead of starting again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -95,7 +95,7 @@ Partial Public Class MixReport2
             While mrs.EOF = False
                 ' Abort is checked once per issued row, so the receipts of the current row still
                 ' finish loading.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -107,7 +107,7 @@ Partial Public Class MixReport2
                 Next i
                 mCol = 0
                 mTotal_Qty = 0
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType2_Financial Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType2_Financial Then
                     ItemV(mCol) = Convert_AD2BS(mrs.Fields("dated").Value)
                 Else
                     ItemV(mCol) = Format(mrs.Fields("dated").Value, "dd-MM-yyyy")
@@ -200,7 +200,7 @@ Partial Public Class MixReport2
                         ItemV(i) = ""
                     Next i
                     mCol = 0
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateType2_Financial Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType2_Financial Then
                         ItemV(mCol) = Convert_AD2BS(mrs1.Fields("dated").Value)
                     Else
                         ItemV(mCol) = Format(mrs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -293,8 +293,8 @@ Partial Public Class MixReport2
         End If
 
         ' Both branches end here, marking the report as finished and hiding the progress bar.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -6,8 +6,8 @@ Partial Public Class MixReport2
         Dim ReportRowCounter As Integer
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -57,7 +57,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(6)
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
 
-            If AppState.Comp_CompanyDateType = CalenderType Then
+            If AppGlobals.Comp_CompanyDateType = CalenderType Then
                 Lbl_Header5.Text = "From : " & DateToCalendarString(ReportFilters.Item(3)) & " To : " & DateToCalendarString(ReportFilters.Item(4))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -162,7 +162,7 @@ Partial Public Class MixReport2
 
             While rs.EOF = False
 
-                If AppState.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = ReportRowCounter / rs.RecordCount * 100
                 ReportRowCounter = ReportRowCounter + 1
 
@@ -185,7 +185,7 @@ Partial Public Class MixReport2
 
                 ind = 0
 
-                If AppState.Comp_CompanyDateType = CalenderType Then
+                If AppGlobals.Comp_CompanyDateType = CalenderType Then
                     loopcnt(ind) = DateToCalendarString(rs.Fields("dated").Value)
                 Else
                     loopcnt(ind) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -380,8 +380,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

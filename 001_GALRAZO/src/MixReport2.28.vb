@@ -19,8 +19,8 @@ Partial Public Class MixReport2
         Dim fillcond2 As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            objBKLedMain.tmpentercnt = True
-            objBKLedMain.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -59,7 +59,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(6)
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
 
-            If objBKLedMain.Comp_CompanyDateType = BK_GREGORIAN Then
+            If AppGlobals.Comp_CompanyDateType = BK_GREGORIAN Then
                 Lbl_Header5.Text = "From : " & CBGDate(ReportFilters.Item(3)) & " To : " & CBGDate(ReportFilters.Item(4))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -156,7 +156,7 @@ Partial Public Class MixReport2
             prgcnt = 1
             Do While Not rsSdet.EOF
 
-                If objBKLedMain.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt((prgcnt / rsSdet.RecordCount) * 100)
                 prgcnt = prgcnt + 1
 
@@ -179,7 +179,7 @@ Partial Public Class MixReport2
 
                 cnt = 0
 
-                If objBKLedMain.Comp_CompanyDateType = BK_GREGORIAN Then
+                If AppGlobals.Comp_CompanyDateType = BK_GREGORIAN Then
                     myitem(cnt) = CBGDate(rsSdet.Fields("dated").Value)
                 Else
                     myitem(cnt) = Format(rsSdet.Fields("dated").Value, "dd-MM-yyyy")
@@ -356,8 +356,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        objBKLedMain.tmpentercnt = True
-        objBKLedMain.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -4,7 +4,7 @@ Partial Public Class MixReport2
         ' A second call with Refresh checked after a load only sets the abort flags and hides the
         ' progress bar. It does not rebuild the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True : AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False : Application.DoEvents()
         Else
             ' Marks the report as loaded, so the next refresh-checked call takes the abort path.
@@ -38,7 +38,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Job Id : " & ReportFilters(8)
             ' Companies using the MIS date type get their own date text; all others get
             ' dd-MM-yyyy.
-            If AppVars.Comp_CompanyDateType = MIS_DateType Then
+            If AppGlobals.Comp_CompanyDateType = MIS_DateType Then
                 Lbl_Header3.Text = "From : " & getMisDate(ReportFilters(3)) & " To : " & getMisDate(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -105,7 +105,7 @@ Partial Public Class MixReport2
             Dim Row As Integer = 0
             Dim WastQty As Double = 0
             Do While rsTmp.EOF = False
-                If AppVars.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 ' Progress is a percentage of RecordCount. For example, the 3rd of 12 records
                 ' gives 25.
                 PrgressBar.Value = (Cnt / rsTmp.RecordCount) * 100 : Cnt = Cnt + 1
@@ -113,7 +113,7 @@ Partial Public Class MixReport2
                 ' this row leaves empty.
                 For Dcnt As Integer = 0 To 39 : SelFields(Dcnt) = "" : Next
                 Row = 0 : WastQty = 0
-                If AppVars.Comp_CompanyDateType = MIS_DateType Then
+                If AppGlobals.Comp_CompanyDateType = MIS_DateType Then
                     SelFields(Row) = getMisDate(rsTmp.Fields("dated").Value)
                 Else
                     SelFields(Row) = Format(rsTmp.Fields("dated").Value, "dd-MM-yyyy")
@@ -183,7 +183,7 @@ Partial Public Class MixReport2
                 Do While rsParentTmp.EOF = False
                     For Dcnt As Integer = 0 To 39 : SelFields(Dcnt) = "" : Next
                     Row = 0
-                    If AppVars.Comp_CompanyDateType = MIS_DateType Then
+                    If AppGlobals.Comp_CompanyDateType = MIS_DateType Then
                         SelFields(Row) = getMisDate(rsParentTmp.Fields("dated").Value)
                     Else
                         SelFields(Row) = Format(rsParentTmp.Fields("dated").Value, "dd-MM-yyyy")
@@ -250,6 +250,6 @@ Partial Public Class MixReport2
         End If
 
         ' Runs on both paths: flags the report as done or aborted and hides the progress bar.
-        AppVars.tmpentercnt = True : AppVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 End Class

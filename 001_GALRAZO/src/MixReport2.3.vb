@@ -16,8 +16,8 @@ Partial Public Class MixReport2
         ' stops the report: it sets the abort flag, hides the progress bar and lets the form
         ' repaint, and runs no query.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -134,7 +134,7 @@ Partial Public Class MixReport2
             End If
             ' When the company date type is CompanyDateType_AD, the range goes through
             ' Anni2Bsdate. Otherwise it is shown as dd-MM-yyyy. Rows use the same rule.
-            If GlobalVar.Comp_CompanyDateType = CompanyDateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                 Lbl_Header2.Text = "From : " & Anni2Bsdate(ReportFilters(3)) & " To : " & Anni2Bsdate(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -517,7 +517,7 @@ Partial Public Class MixReport2
             Do While Not InvItemRS.EOF()
                 ' The abort flag is checked once per row. On abort, the rows already added stay in
                 ' the list and the code jumps to the common finishing block.
-                If GlobalVar.reportAbort Then GoTo ReportEnd
+                If AppGlobals.reportAbort Then GoTo ReportEnd
 
                 ' Progress runs from 1/RecordCount up to 100. Example: with 4 records the bar
                 ' shows 25, 50, 75 and 100. The counter starts at 1 so the first row already shows
@@ -578,14 +578,14 @@ Partial Public Class MixReport2
                     [Throw](NoOfColumns) = InvItemRS.Fields("refno").Value
                     NoOfColumns = NoOfColumns + 1
 
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                         [Throw](NoOfColumns) = Anni2Bsdate(InvItemRS.Fields("dated").Value)
                     Else
                         [Throw](NoOfColumns) = Format(InvItemRS.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     NoOfColumns = NoOfColumns + 1
 
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                         [Throw](NoOfColumns) = Anni2Bsdate(InvItemRS.Fields("duedate").Value)
                     Else
                         [Throw](NoOfColumns) = Format(InvItemRS.Fields("duedate").Value, "dd-MM-yyyy")
@@ -774,14 +774,14 @@ Partial Public Class MixReport2
                     [Throw](NoOfColumns) = InvItemRS.Fields("refno").Value
                     NoOfColumns = NoOfColumns + 1
 
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                         [Throw](NoOfColumns) = Anni2Bsdate(InvItemRS.Fields("dated").Value)
                     Else
                         [Throw](NoOfColumns) = Format(InvItemRS.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     NoOfColumns = NoOfColumns + 1
 
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                         [Throw](NoOfColumns) = Anni2Bsdate(InvItemRS.Fields("duedate").Value)
                     Else
                         [Throw](NoOfColumns) = Format(InvItemRS.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1076,8 +1076,8 @@ ReportEnd:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -11,8 +11,8 @@ Partial Public Class MixReport2
         ' This branch is the stop path. It sets the abort flag that the delivery loop checks and
         ' hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompanyVar.tmpentercnt = True
-            CompanyVar.ReportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.ReportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -43,7 +43,7 @@ Partial Public Class MixReport2
             If ReportFilters(7) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
             Lbl_Header2.Text = "Job Id : " & ReportFilters(8)
-            If CompanyVar.Comp_CompanyDateType = DayDateType Then
+            If AppGlobals.Comp_CompanyDateType = DayDateType Then
                 Lbl_Header3.Text = "From : " & FormatDayDate(CDate(ReportFilters(3))) & " To : " & FormatDayDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -123,7 +123,7 @@ Partial Public Class MixReport2
             While RsTmp.EOF = False
                 ' An abort takes effect only between deliveries. Rows already added for earlier
                 ' deliveries stay in the grid.
-                If CompanyVar.ReportAbort = True Then Exit While
+                If AppGlobals.ReportAbort = True Then Exit While
                 PrgressBar.Value = CInt((itemcount / RsTmp.RecordCount) * 100)
                 itemcount = itemcount + 1
                 ' The array is reused for every row, and DBNull fields skip their assignment.
@@ -135,7 +135,7 @@ Partial Public Class MixReport2
 
                 itmindex = 0
                 itmqty = 0
-                If CompanyVar.Comp_CompanyDateType = DayDateType Then
+                If AppGlobals.Comp_CompanyDateType = DayDateType Then
                     StrarWrd(itmindex) = FormatDayDate(CDate(RsTmp.Fields("dated").Value))
                 Else
                     StrarWrd(itmindex) = Format(RsTmp.Fields("dated").Value, "dd-MM-yyyy")
@@ -209,7 +209,7 @@ Partial Public Class MixReport2
                     Next
 
                     itmindex = 0
-                    If CompanyVar.Comp_CompanyDateType = DayDateType Then
+                    If AppGlobals.Comp_CompanyDateType = DayDateType Then
                         StrarWrd(itmindex) = FormatDayDate(CDate(RsTmp2.Fields("dated").Value))
                     Else
                         StrarWrd(itmindex) = Format(RsTmp2.Fields("dated").Value, "dd-MM-yyyy")
@@ -281,8 +281,8 @@ Partial Public Class MixReport2
             End While
         End If
         ' This runs on both paths and leaves the abort flag set and the bar hidden.
-        CompanyVar.tmpentercnt = True
-        CompanyVar.ReportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.ReportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -31,8 +31,8 @@ Partial Public Class MixReport2
         ' only the loading state is closed. Otherwise ReportReload is set, so the next call with
         ' the box ticked takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -106,7 +106,7 @@ Partial Public Class MixReport2
 
         End If
 
-        If GlobalVars.Comp_CompanyDateType = CompanyDateType_FROMTO Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_FROMTO Then
             Lbl_Header2.Text = "From : " + ASharp(ReportFilters(3)) + " To : " + ASharp(ReportFilters(4))
         Else
             Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -420,7 +420,7 @@ Partial Public Class MixReport2
             ' This is checked before each row. Once reportAbort is True the loop stops and keeps
             ' the rows already added. This method sets it True when it finishes, so if it is still
             ' True on entry, no rows load.
-            If GlobalVars.reportAbort Then Exit While
+            If AppGlobals.reportAbort Then Exit While
             ' cnt counts rows from 1, so with 4 rows the bar shows 25, 50, 75 and 100.
             PrgressBar.Value = (cnt / Table.RecordCount) * 100
             cnt += 1
@@ -447,13 +447,13 @@ Partial Public Class MixReport2
                 End If
                 tmpsize(count) = Table.Fields("jobid").Value
                 count = count + 1
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType_FROMTO Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_FROMTO Then
                     tmpsize(count) = ASharp(Table.Fields("dated").Value)
                 Else
                     tmpsize(count) = Format(Table.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 count = count + 1
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType_FROMTO Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_FROMTO Then
                     tmpsize(count) = ASharp(Table.Fields("duedate").Value)
                 Else
                     tmpsize(count) = Format(Table.Fields("duedate").Value, "dd-MM-yyyy")
@@ -569,13 +569,13 @@ Partial Public Class MixReport2
                 End If
                 tmpsize(count) = Table.Fields("jobid").Value
                 count = count + 1
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType_FROMTO Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_FROMTO Then
                     tmpsize(count) = ASharp(Table.Fields("dated").Value)
                 Else
                     tmpsize(count) = Format(Table.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 count = count + 1
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType_FROMTO Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_FROMTO Then
                     tmpsize(count) = ASharp(Table.Fields("duedate").Value)
                 Else
                     tmpsize(count) = Format(Table.Fields("duedate").Value, "dd-MM-yyyy")
@@ -800,8 +800,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Closes the loading state the same way as the skip branch. DoEvents lets the hidden
         ' progress bar repaint before control returns.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -28,8 +28,8 @@ Partial Public Class MixReport2
         ' the Else branch. Once it is True, a call with RefreshReport checked only raises the
         ' abort flags and hides the progress bar, leaving the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -90,7 +90,7 @@ Partial Public Class MixReport2
             End If
 
             Lbl_Header2.Text = "From : " & ReportFilters(3) & ", To : " & ReportFilters(4)
-            If GlobalVars.Comp_CompanyDateType = mDateAsPerAcYear Then
+            If AppGlobals.Comp_CompanyDateType = mDateAsPerAcYear Then
                 Lbl_Header2.Text = "From : " & mGetDate(CDate(ReportFilters(3))) & " To : " & mGetDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CType(ReportFilters(3), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters(4), Date), "dd-MM-yyyy")
@@ -218,7 +218,7 @@ Partial Public Class MixReport2
             Do While fs.EOF = False
                 ' reportAbort is set True at the end of every call, so it must be False on entry
                 ' or the loop stops before the first row.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' rowno runs from 1, so with 4 records the bar shows 25, 50, 75 and 100.
@@ -283,13 +283,13 @@ Partial Public Class MixReport2
                     vidx = vidx + 1
                     ' Dates follow the company date setting, the same choice used for the header
                     ' range.
-                    If GlobalVars.Comp_CompanyDateType = mDateAsPerAcYear Then
+                    If AppGlobals.Comp_CompanyDateType = mDateAsPerAcYear Then
                         Vfields(vidx) = mGetDate(CDate(fs.Fields("dated").Value))
                     Else
                         Vfields(vidx) = Format((fs.Fields("dated").Value), "dd-MM-yyyy")
                     End If
                     vidx = vidx + 1
-                    If GlobalVars.Comp_CompanyDateType = mDateAsPerAcYear Then
+                    If AppGlobals.Comp_CompanyDateType = mDateAsPerAcYear Then
                         Vfields(vidx) = mGetDate(CDate(fs.Fields("duedate").Value))
                     Else
                         Vfields(vidx) = Format((fs.Fields("duedate").Value), "dd-MM-yyyy")
@@ -403,14 +403,14 @@ Partial Public Class MixReport2
 
                     Vfields(vidx) = fs.Fields("refno").Value
                     vidx = vidx + 1
-                    If GlobalVars.Comp_CompanyDateType = mDateAsPerAcYear Then
+                    If AppGlobals.Comp_CompanyDateType = mDateAsPerAcYear Then
                         Vfields(vidx) = mGetDate(CDate(fs.Fields("dated").Value))
                     Else
                         Vfields(vidx) = Format((fs.Fields("dated").Value), "dd-MM-yyyy")
                     End If
                     vidx = vidx + 1
 
-                    If GlobalVars.Comp_CompanyDateType = mDateAsPerAcYear Then
+                    If AppGlobals.Comp_CompanyDateType = mDateAsPerAcYear Then
                         Vfields(vidx) = mGetDate(CDate(fs.Fields("duedate").Value))
                     Else
                         Vfields(vidx) = Format((fs.Fields("duedate").Value), "dd-MM-yyyy")
@@ -654,8 +654,8 @@ Partial Public Class MixReport2
 
         ' Both paths end with reportAbort True and the progress bar hidden, so any loop still
         ' checking the flag stops.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -10,8 +10,8 @@ Partial Public Class MixReport2
         ' is rebuilt: the call only raises the abort flags and hides the progress bar. Otherwise
         ' ReportReload is set to True, so the next call with the box ticked takes the skip path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -74,7 +74,7 @@ Partial Public Class MixReport2
             End If
             ' BS-dated companies get dates through ToBS, and others get dd-MM-yyyy. Row dates
             ' below follow the same rule.
-            If GlobalVars.Comp_CompanyDateType = CompDate_BS Then
+            If AppGlobals.Comp_CompanyDateType = CompDate_BS Then
                 Lbl_Header2.Text = "From : " & ToBS(ReportFilters(3)) & " To : " & ToBS(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -371,7 +371,7 @@ Partial Public Class MixReport2
             Do While RS.EOF <> True
                 ' reportAbort is left True at the end of every call. It must be reset to False
                 ' before the next build, or the loop leaves before the first row.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' ReportRowNo starts at 1, so with 20 rows the bar shows 5 on the first row and
@@ -436,13 +436,13 @@ Partial Public Class MixReport2
                     End If
                     prefix_str(J) = RS.Fields("refno").Value
                     J = J + 1
-                    If GlobalVars.Comp_CompanyDateType = CompDate_BS Then
+                    If AppGlobals.Comp_CompanyDateType = CompDate_BS Then
                         prefix_str(J) = ToBS(RS.Fields("dated").Value)
                     Else
                         prefix_str(J) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     J = J + 1
-                    If GlobalVars.Comp_CompanyDateType = CompDate_BS Then
+                    If AppGlobals.Comp_CompanyDateType = CompDate_BS Then
                         prefix_str(J) = ToBS(RS.Fields("duedate").Value)
                     Else
                         prefix_str(J) = Format(RS.Fields("duedate").Value, "dd-MM-yyyy")
@@ -571,13 +571,13 @@ Partial Public Class MixReport2
                     End If
                     prefix_str(J) = RS.Fields("refno").Value
                     J = J + 1
-                    If GlobalVars.Comp_CompanyDateType = CompDate_BS Then
+                    If AppGlobals.Comp_CompanyDateType = CompDate_BS Then
                         prefix_str(J) = ToBS(RS.Fields("dated").Value)
                     Else
                         prefix_str(J) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     J = J + 1
-                    If GlobalVars.Comp_CompanyDateType = CompDate_BS Then
+                    If AppGlobals.Comp_CompanyDateType = CompDate_BS Then
                         prefix_str(J) = ToBS(RS.Fields("duedate").Value)
                     Else
                         prefix_str(J) = Format(RS.Fields("duedate").Value, "dd-MM-yyyy")
@@ -839,8 +839,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' Both paths end here with tmpentercnt and reportAbort True and the progress bar hidden.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -4,8 +4,8 @@ Partial Public Class MixReport2
         ' When a refresh is requested while ReportReload is still True, nothing is rebuilt. The
         ' abort flag is raised and the progress bar hidden, and then the common tail below runs.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ' Setting ReportReload here sends the next call with RefreshReport checked into the
             ' abort branch above.
@@ -62,7 +62,7 @@ Partial Public Class MixReport2
                     MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 End If
             End If
-            If GlobalSettings.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
+            If AppGlobals.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
                 Lbl_Header2.Text = "From : " & GetCustomDate(ReportFilters.Item(3)) & " To : " & GetCustomDate(ReportFilters.Item(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -210,7 +210,7 @@ Partial Public Class MixReport2
             While RSet.EOF = False
                 ' This method never clears reportAbort, and both exits leave it True. It must
                 ' already be False on entry, or the loop stops before the first row.
-                If GlobalSettings.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 ' The loop only runs when a record exists, so RecordCount is not 0 here. It must
                 ' be the real count, because -1 would give a negative Value, which ProgressBar
                 ' rejects. Example: with 4 records the bar shows 25, 50, 75, 100.
@@ -274,13 +274,13 @@ Partial Public Class MixReport2
                     End If
                     result(pp) = RSet("jobid").Value
                     pp = pp + 1
-                    If GlobalSettings.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
+                    If AppGlobals.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
                         result(pp) = GetCustomDate(RSet("dated").Value)
                     Else
                         result(pp) = Format(RSet("dated").Value, "dd-MM-yyyy")
                     End If
                     pp = pp + 1
-                    If GlobalSettings.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
+                    If AppGlobals.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
                         result(pp) = GetCustomDate(RSet("duedated").Value)
                     Else
                         result(pp) = Format(RSet("duedated").Value, "dd-MM-yyyy")
@@ -409,13 +409,13 @@ Partial Public Class MixReport2
                     End If
                     result(pp) = RSet("jobid").Value
                     pp = pp + 1
-                    If GlobalSettings.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
+                    If AppGlobals.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
                         result(pp) = GetCustomDate(RSet("dated").Value)
                     Else
                         result(pp) = Format(RSet("dated").Value, "dd-MM-yyyy")
                     End If
                     pp = pp + 1
-                    If GlobalSettings.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
+                    If AppGlobals.Comp_CompanyDateType = CompDateType_CHRISTIAN Then
                         result(pp) = GetCustomDate(RSet("duedated").Value)
                     Else
                         result(pp) = Format(RSet("duedated").Value, "dd-MM-yyyy")
@@ -663,8 +663,8 @@ Partial Public Class MixReport2
 
         ' This runs on both paths, including the abort path.
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
-        GlobalSettings.tmpentercnt = True
-        GlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 End Class

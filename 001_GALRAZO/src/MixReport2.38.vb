@@ -19,8 +19,8 @@ Partial Public Class MixReport2
         ' abort flags are set, the progress bar is hidden, and the list keeps its previous rows
         ' and columns.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppGlobal.tmpentercnt = True
-            AppGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -82,7 +82,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            If AppGlobal.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header2.Text = "From : " & AltDateString(CDate(ReportFilters(3))) & " To : " & AltDateString(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -242,7 +242,7 @@ Partial Public Class MixReport2
             ' only the columns and headers remain.
             Do While Not (objRecordSet.EOF = True)
                 ' Aborting keeps the rows already added. Footer totals then cover only those rows.
-                If AppGlobal.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' This needs RecordCount to be known and positive. With 5 records, the first row
@@ -304,13 +304,13 @@ Partial Public Class MixReport2
                     End If
                     Param_Str1(x) = objRecordSet.Fields("refno").Value
                     x += 1
-                    If AppGlobal.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         Param_Str1(x) = AltDateString(objRecordSet.Fields("dated").Value)
                     Else
                         Param_Str1(x) = Format(objRecordSet.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     x += 1
-                    If AppGlobal.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         Param_Str1(x) = AltDateString(objRecordSet.Fields("duedate").Value)
                     Else
                         Param_Str1(x) = Format(objRecordSet.Fields("duedate").Value, "dd-MM-yyyy")
@@ -433,13 +433,13 @@ Partial Public Class MixReport2
                     End If
                     Param_Str1(x) = objRecordSet.Fields("refno").Value
                     x += 1
-                    If AppGlobal.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         Param_Str1(x) = AltDateString(objRecordSet.Fields("dated").Value)
                     Else
                         Param_Str1(x) = Format(objRecordSet.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     x += 1
-                    If AppGlobal.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         Param_Str1(x) = AltDateString(objRecordSet.Fields("duedate").Value)
                     Else
                         Param_Str1(x) = Format(objRecordSet.Fields("duedate").Value, "dd-MM-yyyy")
@@ -696,8 +696,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Both flags are left True on every exit from this method, including after a completed
         ' run.
-        AppGlobal.tmpentercnt = True
-        AppGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets the form repaint the hidden progress bar and handle pending input before control
         ' returns.

@@ -4,8 +4,8 @@ Imports System.Math
 Partial Public Class MixReport2
     Public Sub loadJobChargesChallansSaleSStatement(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -63,7 +63,7 @@ Partial Public Class MixReport2
                 Case "ONE"
                     SSQL += " and PartyCode = " & mas.MasterName2Code(ReportFilters(2), 2, 0) & ""
                 Case "SELECTED"
-                    SSQL += " and PartyCode in (" & AppVars.TempSelectedAccount & ")"
+                    SSQL += " and PartyCode in (" & AppGlobals.TempSelectedAccount & ")"
                 Case "CATEGORY"
                     SSQL += " and PartyCode in(select mastercode from mastercategory where catecode in (" & _
                              mas.MasterName2Code(ReportFilters(2), 101, 0) & "))"
@@ -88,7 +88,7 @@ Partial Public Class MixReport2
             Dim COLADD As Long
 
             While RSFooterMast.EOF = False
-                If AppVars.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
 
                 PrgressBar.Value = (RecCnt / RSFooterMast.RecordCount) * 100
                 RecCnt += 1
@@ -148,12 +148,12 @@ Partial Public Class MixReport2
         End If
 
         MastList.EndUpdate()
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
         Exit Sub

@@ -41,8 +41,8 @@ Partial Public Class MixReport2
         ' reportAbort so that a running loop stops at its next row. It does not rebuild the
         ' report.
         If RefreshReport.Checked And ReportReload Then
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -86,7 +86,7 @@ Partial Public Class MixReport2
                 MastList.Columns.Add("Pending Qty", 80, HorizontalAlignment.Right)
             End If
             ' The header dates follow the company date setting, like the row dates below.
-            If GlobalSettings.Comp_CompanyDateType = BSDateType Then
+            If AppGlobals.Comp_CompanyDateType = BSDateType Then
                 Lbl_Header2.Text = "From : " & BSDate(CDate(ReportFilters(3))) & " To : " & BSDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -207,7 +207,7 @@ Partial Public Class MixReport2
                 ' reportAbort is also set True when this method ends, so it has to be False again
                 ' before a later load reaches this loop. Otherwise the loop exits on its first
                 ' row.
-                If GlobalSettings.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' ReportProgressStatus starts at 1, so with 4 rows the bar shows 25, 50, 75 and
                 ' 100.
                 PrgressBar.Value = CInt(ReportProgressStatus / rs.RecordCount * 100)
@@ -220,8 +220,8 @@ Partial Public Class MixReport2
                 ' cell stays blank.
                 If rs.Fields("method").Value = 1 Then
                     ArrStrData(COLi) = rs.Fields("jobid").Value
-                    COLi = COLi + 1 : If GlobalSettings.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("dated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
-                    COLi = COLi + 1 : If GlobalSettings.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("duedated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("duedated").Value, "dd-MM-yyyy")
+                    COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("dated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
+                    COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("duedated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("duedated").Value, "dd-MM-yyyy")
                     COLi = COLi + 1 : ArrStrData(COLi) = ObjMasterService.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                     COLi = COLi + 1 : ArrStrData(COLi) = rs.Fields("pname").Value
                     COLi = COLi + 1
@@ -264,8 +264,8 @@ Partial Public Class MixReport2
                     MastList.Items.Add(ListLast)
                 Else
                     ArrStrData(COLi) = rs.Fields("jobid").Value
-                    COLi = COLi + 1 : If GlobalSettings.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("dated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
-                    COLi = COLi + 1 : If GlobalSettings.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("duedated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("duedated").Value, "dd-MM-yyyy")
+                    COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("dated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
+                    COLi = COLi + 1 : If AppGlobals.Comp_CompanyDateType = BSDateType Then ArrStrData(COLi) = BSDate(CDate(rs.Fields("duedated").Value)) Else ArrStrData(COLi) = Format(rs.Fields("duedated").Value, "dd-MM-yyyy")
                     COLi = COLi + 1 : ArrStrData(COLi) = ObjMasterService.Vchtype2ShortName(CLng(rs.Fields("vchtype").Value))
                     COLi = COLi + 1 : ArrStrData(COLi) = rs.Fields("pname").Value
                     COLi = COLi + 1
@@ -424,8 +424,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalSettings.tmpentercnt = True
-        GlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

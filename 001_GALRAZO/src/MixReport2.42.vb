@@ -73,9 +73,9 @@ Partial Public Class MixReport2
             ' The same date basis (due date or voucher date) goes into every subquery. This keeps
             ' the summed quantities within the range the outer rows are filtered on.
             If ReportFilters.Item(5) = "Due" Then
-                VDdateStr = " and ip.duedated>=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & " and ip.duedated<=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
+                VDdateStr = " and ip.duedated>=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & " and ip.duedated<=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
             Else
-                VDdateStr = " and ip.dated>=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & " and ip.dated<=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
+                VDdateStr = " and ip.dated>=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
             ' 41 slots, more than the 17 cells of the widest layout. Slots 0 to 37 are cleared
             ' before each row.
@@ -131,13 +131,13 @@ Partial Public Class MixReport2
             If ReportFilters.Item(5) = "Due" Then
                 str = str & " " & " from trackfinishgoods where  method=1 and rectype = " & ReportFilters.Item(7) & " " & _
                              " and vchtype in(" & vou_type & ") " & _
-                             " and duedated>=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
-                             "  and duedated<=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
+                             " and duedated>=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
+                             "  and duedated<=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
             Else
                 str = str & " " & " from trackfinishgoods where  method=1 and rectype = " & ReportFilters.Item(7) & " " & _
                              " and vchtype in(" & vou_type & ") " & _
-                             " and dated>=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
-                             "  and dated<=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
+                             " and dated>=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
+                             "  and dated<=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
             ' The item code is looked up with master type 6, the same type the unit-name
             ' subqueries require of the item master.
@@ -231,12 +231,12 @@ Partial Public Class MixReport2
                 ' Unlike the order half, this half has no voucher-type filter. Every method=2 row
                 ' for the item, party and job in the range is listed.
                 str = str & " " & " from trackfinishgoods where method=2 and rectype = " & ReportFilters.Item(7) & " " & _
-                             " and duedated>=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
-                             "  and duedated<=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
+                             " and duedated>=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
+                             "  and duedated<=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
             Else
                 str = str & " " & " from trackfinishgoods where method=2 and rectype = " & ReportFilters.Item(7) & _
-                             " and dated>=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
-                             "  and dated<=" & CommonFuction.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
+                             " and dated>=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(3)), 0, False) & _
+                             "  and dated<=" & SqlFormatter.DBDateFormate(CDate(ReportFilters.Item(4)), 0, False) & ""
             End If
             str = str & " and itemcode = " & masterfly.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & "  "
             str = str & " and partycode = " & masterfly.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0) & ""

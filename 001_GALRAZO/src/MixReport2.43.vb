@@ -96,9 +96,9 @@ Partial Public Class MixReport2
                 ' duecndn goes into every dated subquery, so the totals use the same date basis as
                 ' the outer rows. That basis is the due date when ReportFilters(5) is "Due" and
                 ' the voucher date otherwise.
-                duecndn = " and ip.duedated>=" & fc.FormatDate(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & fc.FormatDate(CDate(ReportFilters(4)), 0, False)
+                duecndn = " and ip.duedated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False)
             Else
-                duecndn = " and ip.dated>=" & fc.FormatDate(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & fc.FormatDate(CDate(ReportFilters(4)), 0, False)
+                duecndn = " and ip.dated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False)
             End If
 
             ' CLng before CStr means only a number is concatenated into the SQL. A value that is
@@ -151,15 +151,15 @@ Partial Public Class MixReport2
             End If
             SqlStr = SqlStr & " (select sum(v15+v18) from vchjobdetails as ip where ip.vchtype in(" & slctmasters & ")  and ip.rectype = " & jobRecType & "  and ip.mastercode1=vchjobdetails.mastercode1  and ip.vchtype<>0     and ip.refcode=" & jobRefCode & "  and ip.method=1 " & duecndn & ") as amt,0 as tlamt"
             If ReportFilters(5) = "Due" Then
-                SqlStr = SqlStr & "  from vchjobdetails where  method=1 and rectype = " & jobRecType & "  and vchtype in(" & slctmasters & ")  and duedated>=" & fc.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & fc.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
+                SqlStr = SqlStr & "  from vchjobdetails where  method=1 and rectype = " & jobRecType & "  and vchtype in(" & slctmasters & ")  and duedated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                SqlStr = SqlStr & "  from vchjobdetails where  method=1 and rectype = " & jobRecType & "  and vchtype in(" & slctmasters & ")  and dated>=" & fc.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & fc.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
+                SqlStr = SqlStr & "  from vchjobdetails where  method=1 and rectype = " & jobRecType & "  and vchtype in(" & slctmasters & ")  and dated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
             End If
 
             ' mastercode1 is matched to the item named in ReportFilters(2), the name shown in the
             ' header, and mastercode2 to ReportFilters(0).
-            SqlStr = SqlStr & " and mastercode1 = " & ClsMain.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            SqlStr = SqlStr & " and mastercode2 = " & ClsMain.MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SqlStr = SqlStr & " and mastercode1 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SqlStr = SqlStr & " and mastercode2 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
             ' Doubling each single quote keeps it inside the SQL string literal, so A1'B is sent
             ' as 'A1''B'.
             SqlStr = SqlStr & " and jobid = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode = " & jobRefCode & "  and rectype = " & jobRecType & ""
@@ -221,13 +221,13 @@ Partial Public Class MixReport2
             SqlStr = SqlStr & " (select sum(v15+v18)*-1 from vchjobdetails as ip where ip.rectype = " & jobRecType & "  and ip.mastercode1=vchjobdetails.mastercode1 and ip.vchcode=vchjobdetails.vchcode  and ip.vchtype<>0     and ip.refcode=" & jobRefCode & "  and ip.method=2 " & duecndn & ") as amt,"
             SqlStr = SqlStr & " (select sum(v15+v18) from vchjobdetails as ip where ip.vchtype in(" & slctmasters & ")  and ip.rectype = " & jobRecType & "  and ip.mastercode1=vchjobdetails.mastercode1  and ip.vchtype<>0     and ip.refcode=" & jobRefCode & "  and ip.method=1 " & duecndn & ") as tlamt"
             If ReportFilters(5) = "Due" Then
-                SqlStr = SqlStr & "  from vchjobdetails where method=2 and rectype = " & jobRecType & "  and duedated>=" & fc.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & fc.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
+                SqlStr = SqlStr & "  from vchjobdetails where method=2 and rectype = " & jobRecType & "  and duedated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                SqlStr = SqlStr & "  from vchjobdetails where method=2 and rectype = " & jobRecType & " and dated>=" & fc.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & fc.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
+                SqlStr = SqlStr & "  from vchjobdetails where method=2 and rectype = " & jobRecType & " and dated>=" & SqlFormatter.FormatDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDate(CDate(ReportFilters(4)), 0, False) & ""
             End If
 
-            SqlStr = SqlStr & " and mastercode1 = " & ClsMain.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  "
-            SqlStr = SqlStr & " and mastercode2 = " & ClsMain.MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
+            SqlStr = SqlStr & " and mastercode1 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(2), 6, 0) & "  "
+            SqlStr = SqlStr & " and mastercode2 = " & AppGlobals.MasterSrv.MasterName2Code(ReportFilters(0), 2, 0) & ""
             SqlStr = SqlStr & " and jobid = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode = " & jobRefCode & "  and rectype = " & jobRecType & ""
             ' The order by covers both halves of the union. The running pending balance in the
             ' loop follows this order, and on the same date sent rows (method 1) come before
@@ -241,7 +241,7 @@ Partial Public Class MixReport2
             Dim TotalPurchaseQty22 As Double = 0, tSubTotalPurchaseQty22 As Double = 0, tTRunningBal22 As Double = 0, subTotalPurchaseQty22 As Double = 0
 
             Dim rsTmp As New ADODB.Recordset
-            rsTmp = ClsMain.QueryExec.RunSqlQueryReturn(SqlStr, 1)
+            rsTmp = AppGlobals.QueryExec.RunSqlQueryReturn(SqlStr, 1)
             tmpCounter = 1
             ' The loop stops at the next row once AppGlobals.reportAbort is True. The end of this method
             ' always sets it True, so the caller must reset it to False before a new load, or no
@@ -291,7 +291,7 @@ Partial Public Class MixReport2
                     gridsr += 1
                     Fields(gridsr) = Trim(rsTmp.Fields("vchno").Value)
                     gridsr += 1
-                    Fields(gridsr) = ClsMain.MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
+                    Fields(gridsr) = AppGlobals.MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
                     gridsr += 1
                     Fields(gridsr) = rsTmp.Fields("pname").Value
                     gridsr += 1
@@ -408,7 +408,7 @@ Partial Public Class MixReport2
                     gridsr += 1
                     Fields(gridsr) = Trim(rsTmp.Fields("vchno").Value)
                     gridsr += 1
-                    Fields(gridsr) = ClsMain.MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
+                    Fields(gridsr) = AppGlobals.MasterSrv.Vchtype2ShortName(rsTmp.Fields("vchtype").Value)
                     gridsr += 1
                     Fields(gridsr) = rsTmp.Fields("pname").Value
                     gridsr += 1

@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' loads; later calls find ReportReload True and jump to dk, leaving the rows and headings
         ' already on screen.
         If RefreshReport.Checked And ReportReload Then
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before the jump to the common exit.
             System.Windows.Forms.Application.DoEvents()
@@ -109,7 +109,7 @@ Partial Public Class MixReport2
 
         ' Dates in the header follow the company date type, the same rule used for the row dates
         ' below.
-        If CompInfo.Comp_CompanyDateType = fiscalYear Then
+        If AppGlobals.Comp_CompanyDateType = fiscalYear Then
             Lbl_Header2.Text = "From : " & datefinyear(CDate(ReportFilters.Item(3))) & " To : " & datefinyear(CDate(ReportFilters.Item(4)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -458,10 +458,10 @@ Partial Public Class MixReport2
         rs = REP_QUERY.RunSqlQueryReturn(qrystr)
         ipcnt = 1
         Do While Not rs.EOF
-            ' This loop only runs while CompInfo.reportAbort is False, and this method sets it
+            ' This loop only runs while AppGlobals.reportAbort is False, and this method sets it
             ' True on every exit, so the caller has to clear it before each load or no rows are
             ' added.
-            If CompInfo.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Do
             End If
             ' Percent of records read. With 20 records, the fifth sets the bar to 25; because
@@ -531,13 +531,13 @@ Partial Public Class MixReport2
                 ' columns stay blank.
                 master(y) = rs.Fields("jobid").Value
                 y = y + 1
-                If (CompInfo.Comp_CompanyDateType = fiscalYear) Then
+                If (AppGlobals.Comp_CompanyDateType = fiscalYear) Then
                     master(y) = datefinyear(CDate(rs.Fields("dated").Value))
                 Else
                     master(y) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 y = y + 1
-                If (CompInfo.Comp_CompanyDateType = fiscalYear) Then
+                If (AppGlobals.Comp_CompanyDateType = fiscalYear) Then
                     master(y) = datefinyear(CDate(rs.Fields("duedate").Value))
                 Else
                     master(y) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -673,13 +673,13 @@ Partial Public Class MixReport2
                 ' the running pending.
                 master(y) = rs.Fields("jobid").Value
                 y = y + 1
-                If (CompInfo.Comp_CompanyDateType = fiscalYear) Then
+                If (AppGlobals.Comp_CompanyDateType = fiscalYear) Then
                     master(y) = datefinyear(CDate(rs.Fields("dated").Value))
                 Else
                     master(y) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                 End If
                 y = y + 1
-                If (CompInfo.Comp_CompanyDateType = fiscalYear) Then
+                If (AppGlobals.Comp_CompanyDateType = fiscalYear) Then
                     master(y) = datefinyear(CDate(rs.Fields("duedate").Value))
                 Else
                     master(y) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -962,8 +962,8 @@ dk:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        CompInfo.tmpentercnt = True
-        CompInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

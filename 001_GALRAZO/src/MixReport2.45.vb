@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' It only raises the abort flags and hides the bar. The build path sets ReportReload to
         ' True, so the next such call takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -96,7 +96,7 @@ Partial Public Class MixReport2
             ' The header lists the names for parameter filters 10 to 14 even when a filter is
             ' blank.
             Lbl_Header3.Text = "Para 1 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(14))
-            If SessionInfo.Comp_CompanyDateType = SpecialDateType Then
+            If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                 Lbl_Header2.Text = "From : " & Convert2Dmy(ReportFilters(3)) & " To : " & Convert2Dmy(ReportFilters(4))
             Else
                 ' CDate parses the filter dates under the current culture. The same conversions
@@ -423,7 +423,7 @@ Partial Public Class MixReport2
 
                 ' The abort flag is checked before each row. When it is set, the loop stops and
                 ' the rows already added stay in the list.
-                If SessionInfo.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit Do
                 End If
                 PrgressBar.Value = ((ReportRowCount / RS5.RecordCount) * 100)
@@ -486,13 +486,13 @@ Partial Public Class MixReport2
                     ' The Ref. No. column shows the job id.
                     ord(upc) = RS5.Fields("jobid").Value
                     upc = upc + 1
-                    If SessionInfo.Comp_CompanyDateType = SpecialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                         ord(upc) = Convert2Dmy(RS5.Fields("dated").Value)
                     Else
                         ord(upc) = Format(RS5.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     upc = upc + 1
-                    If SessionInfo.Comp_CompanyDateType = SpecialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                         ord(upc) = Convert2Dmy(RS5.Fields("duedate").Value)
                     Else
                         ord(upc) = Format(RS5.Fields("duedate").Value, "dd-MM-yyyy")
@@ -617,13 +617,13 @@ Partial Public Class MixReport2
                     End If
                     ord(upc) = RS5.Fields("jobid").Value
                     upc = upc + 1
-                    If SessionInfo.Comp_CompanyDateType = SpecialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                         ord(upc) = Convert2Dmy(RS5.Fields("dated").Value)
                     Else
                         ord(upc) = Format(RS5.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     upc = upc + 1
-                    If SessionInfo.Comp_CompanyDateType = SpecialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                         ord(upc) = Convert2Dmy(RS5.Fields("duedate").Value)
                     Else
                         ord(upc) = Format(RS5.Fields("duedate").Value, "dd-MM-yyyy")
@@ -870,8 +870,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        SessionInfo.tmpentercnt = True
-        SessionInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -26,8 +26,8 @@ Partial Public Class MixReport2
         ' Both flags are raised, the progress bar is hidden and no query runs. The list settings
         ' and flag handling at the end of the method still run for both branches.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -107,7 +107,7 @@ Partial Public Class MixReport2
 
             ' With DDMMYYYY the stored text goes through DisplayDate. Otherwise it is parsed with
             ' CDate, which follows the current culture, and shown as dd-MM-yyyy.
-            If AppVars.Comp_CompanyDateType = DDMMYYYY Then
+            If AppGlobals.Comp_CompanyDateType = DDMMYYYY Then
                 Lbl_Header2.Text = "From : " & DisplayDate(ReportFilters(3)) & " To : " & DisplayDate(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -510,11 +510,11 @@ Partial Public Class MixReport2
             RecCnt = 1
 
             Do While TmpRs.EOF = False
-                ' The loop only adds rows while AppVars.reportAbort is False. This method only
+                ' The loop only adds rows while AppGlobals.reportAbort is False. This method only
                 ' ever sets the flag to True, in both branches, so it has to be cleared before the
                 ' call for any row to appear. When it is raised mid-run, the rows added so far
                 ' stay in the list.
-                If AppVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -581,13 +581,13 @@ Partial Public Class MixReport2
 
                     PItemArr(NoofColumn) = TmpRs.Fields("refno").Value
                     NoofColumn = NoofColumn + 1
-                    If AppVars.Comp_CompanyDateType = DDMMYYYY Then
+                    If AppGlobals.Comp_CompanyDateType = DDMMYYYY Then
                         PItemArr(NoofColumn) = DisplayDate(TmpRs.Fields("dated").Value)
                     Else
                         PItemArr(NoofColumn) = Format(TmpRs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     NoofColumn = NoofColumn + 1
-                    If AppVars.Comp_CompanyDateType = DDMMYYYY Then
+                    If AppGlobals.Comp_CompanyDateType = DDMMYYYY Then
                         PItemArr(NoofColumn) = DisplayDate(TmpRs.Fields("duedate").Value)
                     Else
                         PItemArr(NoofColumn) = Format(TmpRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -731,14 +731,14 @@ Partial Public Class MixReport2
 
                     PItemArr(NoofColumn) = TmpRs.Fields("refno").Value
                     NoofColumn = NoofColumn + 1
-                    If AppVars.Comp_CompanyDateType = DDMMYYYY Then
+                    If AppGlobals.Comp_CompanyDateType = DDMMYYYY Then
                         PItemArr(NoofColumn) = DisplayDate(TmpRs.Fields("dated").Value)
                     Else
                         PItemArr(NoofColumn) = Format(TmpRs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     NoofColumn = NoofColumn + 1
 
-                    If AppVars.Comp_CompanyDateType = DDMMYYYY Then
+                    If AppGlobals.Comp_CompanyDateType = DDMMYYYY Then
                         PItemArr(NoofColumn) = DisplayDate(TmpRs.Fields("duedate").Value)
                     Else
                         PItemArr(NoofColumn) = Format(TmpRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1033,8 +1033,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' Both flags are left True after every call, whether it finished or stopped.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

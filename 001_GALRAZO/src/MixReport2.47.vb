@@ -5,8 +5,8 @@ Partial Public Class MixReport2
         ' With Refresh checked and a report already loaded, this call only raises the abort flags
         ' and hides the progress bar; the list is not rebuilt.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompSession.tmpentercnt = True
-            CompSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -87,7 +87,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "Para 1 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(14))
             ' Dates follow the company's date setting, either the MDY form or dd-MM-yyyy, here and
             ' in the row columns.
-            If CompSession.Comp_CompanyDateType = DateTypeMDY Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeMDY Then
                 Lbl_Header2.Text = "From : " & CDateMDY(CDate(ReportFilters(3))) & " To : " & CDateMDY(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -463,7 +463,7 @@ Partial Public Class MixReport2
             Do While rs.EOF <> True
                 ' Rows already added stay in the list when the loop stops. This method never sets
                 ' reportAbort to False, so if it is True on entry, no rows are added.
-                If CompSession.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' Progress is the row number as a percentage of the record count. Example: row 25
@@ -488,14 +488,14 @@ Partial Public Class MixReport2
                     colList(j) = rs("refno").Value
 
                     j = j + 1
-                    If CompSession.Comp_CompanyDateType = DateTypeMDY Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeMDY Then
                         colList(j) = CDateMDY(CDate(rs("dated").Value))
                     Else
                         colList(j) = Format(rs("dated").Value, "dd-MM-yyyy")
                     End If
 
                     j = j + 1
-                    If CompSession.Comp_CompanyDateType = DateTypeMDY Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeMDY Then
                         colList(j) = CDateMDY(CDate(rs("duedate").Value))
                     Else
                         colList(j) = Format(rs("duedate").Value, "dd-MM-yyyy")
@@ -631,14 +631,14 @@ Partial Public Class MixReport2
                     colList(j) = rs("refno").Value
 
                     j = j + 1
-                    If CompSession.Comp_CompanyDateType = DateTypeMDY Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeMDY Then
                         colList(j) = CDateMDY(CDate(rs("dated").Value))
                     Else
                         colList(j) = Format(rs("dated").Value, "dd-MM-yyyy")
                     End If
 
                     j = j + 1
-                    If CompSession.Comp_CompanyDateType = DateTypeMDY Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeMDY Then
                         colList(j) = CDateMDY(CDate(rs("duedate").Value))
                     Else
                         colList(j) = Format(rs("duedate").Value, "dd-MM-yyyy")
@@ -918,8 +918,8 @@ Partial Public Class MixReport2
 
         ' Both the abort path and the fill path end here, leaving reportAbort and tmpentercnt True
         ' and the progress bar hidden.
-        CompSession.tmpentercnt = True
-        CompSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -34,8 +34,8 @@ Partial Public Class MixReport2
 
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -104,7 +104,7 @@ Partial Public Class MixReport2
            ",Para 3 : " & objMasterService.MasterParameterCode2Name(ReportFilters(12)) & _
            ",Para 4 : " & objMasterService.MasterParameterCode2Name(ReportFilters(13)) & _
            ",Para 5 : " & objMasterService.MasterParameterCode2Name(ReportFilters(14))
-            If objGlobal.Comp_CompanyDateType = EngDate Then
+            If AppGlobals.Comp_CompanyDateType = EngDate Then
                 Lbl_Header2.Text = "From : " & ConvertDate(ReportFilters(3)) & " To : " & ConvertDate(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -113,10 +113,10 @@ Partial Public Class MixReport2
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
 
             If ReportFilters.Item(5) = "Due" Then
-                Daterng = " and ip.duedated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) _
+                Daterng = " and ip.duedated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) _
                 & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
             Else
-                Daterng = " and ip.dated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) _
+                Daterng = " and ip.dated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) _
                 & " and ip.para1=vchjobdetails.para1 and ip.para2=vchjobdetails.para2 and ip.para3=vchjobdetails.para3 and ip.para4=vchjobdetails.para4 and ip.para5=vchjobdetails.para5"
             End If
 
@@ -179,9 +179,9 @@ Partial Public Class MixReport2
                                           "  and ip.mastercode1=vchjobdetails.mastercode1  and ip.vchtype<>0     and ip.refcode=" & ReportFilters.Item(8) & _
                                           "  and ip.method=1 " & Daterng & ") as amt,0 as tlamt"
             If ReportFilters.Item(5) = "Due" Then
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and duedated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and duedated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and dated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where  method=1 and rectype = " & ReportFilters.Item(9) & "  and vchtype in(" & StrSTRXS & ")  and dated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             End If
             SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
             SELECTQUERY1 = SELECTQUERY1 & " and mastercode2 = " & objMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
@@ -357,9 +357,9 @@ Partial Public Class MixReport2
                                            "  and ip.method=1 " & Daterng & ") as tlamt"
 
             If ReportFilters.Item(5) = "Due" Then
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & "  and duedated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & "  and duedated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & DateFunc.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
+                SELECTQUERY1 = SELECTQUERY1 & "  from vchjobdetails where method=2 and rectype = " & ReportFilters.Item(9) & " and dated>=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & SqlFormatter.FormatDateLiteral(CDate(ReportFilters(4)), 0, False) & ""
 
             End If
             SELECTQUERY1 = SELECTQUERY1 & " and mastercode1 = " & objMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
@@ -477,7 +477,7 @@ Partial Public Class MixReport2
 
             RecCnt = 1
             While Not Rs1.EOF
-                If objGlobal.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
 
@@ -537,13 +537,13 @@ Partial Public Class MixReport2
                     End If
                     str(Cnt) = Rs1.Fields("jobid").Value
                     Cnt = Cnt + 1
-                    If objGlobal.Comp_CompanyDateType = EngDate Then
+                    If AppGlobals.Comp_CompanyDateType = EngDate Then
                         str(Cnt) = ConvertDate(Rs1.Fields("dated").Value)
                     Else
                         str(Cnt) = Format(Rs1.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     Cnt = Cnt + 1
-                    If objGlobal.Comp_CompanyDateType = EngDate Then
+                    If AppGlobals.Comp_CompanyDateType = EngDate Then
                         str(Cnt) = ConvertDate(Rs1.Fields("duedated").Value)
                     Else
                         str(Cnt) = Format(Rs1.Fields("duedated").Value, "dd-MM-yyyy")
@@ -671,13 +671,13 @@ Partial Public Class MixReport2
 
                     str(Cnt) = Rs1.Fields("jobid").Value
                     Cnt = Cnt + 1
-                    If objGlobal.Comp_CompanyDateType = EngDate Then
+                    If AppGlobals.Comp_CompanyDateType = EngDate Then
                         str(Cnt) = ConvertDate(Rs1.Fields("dated").Value)
                     Else
                         str(Cnt) = Format(Rs1.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     Cnt = Cnt + 1
-                    If objGlobal.Comp_CompanyDateType = EngDate Then
+                    If AppGlobals.Comp_CompanyDateType = EngDate Then
                         str(Cnt) = ConvertDate(Rs1.Fields("duedated").Value)
                     Else
                         str(Cnt) = Format(Rs1.Fields("duedated").Value, "dd-MM-yyyy")
@@ -917,8 +917,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -3,8 +3,8 @@ Partial Public Class MixReport2
     Public Sub loadSaleChallanItemwisedet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim ReportRowNo As Integer
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalState.tmpentercnt = True
-            GlobalState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo exitpoint
@@ -501,7 +501,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
             Lbl_Header3.Text = "Item Name : " & ReportFilters(7)
             Lbl_Header4.Text = "Series Name : " & ReportFilters(3) & ", Para1:" & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterSrv.MasterParameterCode2Name(ReportFilters(14)) & ""
-            If GlobalState.Comp_CompanyDateType = CompanyDateType Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType Then
                 Lbl_Header5.Text = "From : " & DisplayDate2(CDate(ReportFilters(4))) & " To : " & DisplayDate2(CDate(ReportFilters(5)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -510,13 +510,13 @@ Partial Public Class MixReport2
             ds = QueryExec.RunSqlQueryReturn(Tmp_QryCondition, 1)
             ReportRowNo = 1
             Do While Not ds.EOF
-                If GlobalState.reportAbort = True Then GoTo exitpoint
+                If AppGlobals.reportAbort = True Then GoTo exitpoint
                 PrgressBar.Value = (ReportRowNo / ds.RecordCount) * 100
                 ReportRowNo = ReportRowNo + 1
                 For ColIndex = 0 To MastList.Columns.Count - 1
                     Tmp_List_Item(ColIndex) = ""
                 Next
-                If GlobalState.Comp_CompanyDateType = CompanyDateType Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType Then
                     Tmp_List_Item(0) = DisplayDate2(ds.Fields("dated").Value)
                 Else
                     Tmp_List_Item(0) = Format(ds.Fields("dated").Value, "dd-MM-yyyy")
@@ -593,8 +593,8 @@ Partial Public Class MixReport2
             dd.MoveNext()
         Loop
 exitpoint:
-        GlobalState.tmpentercnt = True
-        GlobalState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -4,7 +4,7 @@ Partial Public Class MixReport2
     Public Sub loadPendingJobChargesChallansSaleParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpentercnt As Integer
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ReportReload = True
             Dim VchFilt As String = "11,4,39"
@@ -47,7 +47,7 @@ Partial Public Class MixReport2
                 If ReportFilters(7) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             End If
             Lbl_Header3.Text = "Para 1 : " & MasterObj.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterObj.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterObj.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterObj.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterObj.MasterParameterCode2Name(ReportFilters(14))
-            If GlobalVars.Comp_CompanyDateType = DateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                 Lbl_Header2.Text = "From : " & GetNepaliDate(ReportFilters(3)) & " To : " & GetNepaliDate(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -313,7 +313,7 @@ Partial Public Class MixReport2
             rsTmpReg = QueryObj.RunSqlQueryReturn(sqlStr, 1)
             tmpentercnt = 1
             Do While rsTmpReg.EOF = False
-                If GlobalVars.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 PrgressBar.Value = (tmpentercnt / rsTmpReg.RecordCount) * 100
                 tmpentercnt = tmpentercnt + 1
                 For i = 0 To 37
@@ -323,13 +323,13 @@ Partial Public Class MixReport2
                 If rsTmpReg.Fields("method").Value = 1 Then
                     If IsDBNull(rsTmpReg.Fields("amt").Value) Then TmpAmt1 = 0 Else If rsTmpReg.Fields("amt").Value < 0 Then TmpAmt1 = rsTmpReg.Fields("amt").Value * -1 Else TmpAmt1 = rsTmpReg.Fields("amt").Value
                     VchItemRefRecord(cntColumn) = rsTmpReg.Fields("refno").Value : cntColumn = cntColumn + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                         VchItemRefRecord(cntColumn) = GetNepaliDate(rsTmpReg.Fields("dated").Value)
                     Else
                         VchItemRefRecord(cntColumn) = Format(rsTmpReg.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     cntColumn = cntColumn + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                         VchItemRefRecord(cntColumn) = GetNepaliDate(rsTmpReg.Fields("duedate").Value)
                     Else
                         VchItemRefRecord(cntColumn) = Format(rsTmpReg.Fields("duedate").Value, "dd-MM-yyyy")
@@ -391,13 +391,13 @@ Partial Public Class MixReport2
                 Else
                     If IsDBNull(rsTmpReg.Fields("tlamt").Value) Then TmpTotalAmt = 0 Else If rsTmpReg.Fields("tlamt").Value < 0 Then TmpTotalAmt = rsTmpReg.Fields("tlamt").Value * -1 Else TmpTotalAmt = rsTmpReg.Fields("tlamt").Value
                     VchItemRefRecord(cntColumn) = rsTmpReg.Fields("refno").Value : cntColumn = cntColumn + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                         VchItemRefRecord(cntColumn) = GetNepaliDate(rsTmpReg.Fields("dated").Value)
                     Else
                         VchItemRefRecord(cntColumn) = Format(rsTmpReg.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     cntColumn = cntColumn + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                         VchItemRefRecord(cntColumn) = GetNepaliDate(rsTmpReg.Fields("duedate").Value)
                     Else
                         VchItemRefRecord(cntColumn) = Format(rsTmpReg.Fields("duedate").Value, "dd-MM-yyyy")
@@ -500,6 +500,6 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 End Class

@@ -12,7 +12,7 @@ Partial Public Class MixReport2
         ' When refresh is ticked and a build has already happened, nothing is rebuilt: only the
         ' abort flags are set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompInfo.tmpentercnt = True : CompInfo.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
         Else
             ' Marks that a build has run, so the next call with refresh ticked takes the branch
             ' above.
@@ -103,7 +103,7 @@ Partial Public Class MixReport2
                          "Para 4 : " + master2.MasterParameterCode2Name(ReportFilters.Item(11)) + "," +
                          "Para 5 : " + master2.MasterParameterCode2Name(ReportFilters.Item(12))
 
-        If CompInfo.Comp_CompanyDateType = ServerDateFormatType Then
+        If AppGlobals.Comp_CompanyDateType = ServerDateFormatType Then
             Lbl_Header2.Text = "From : " + ConvServerDateTimeToDisplayDate(ReportFilters.Item(3)) + _
                                  " To : " + ConvServerDateTimeToDisplayDate(ReportFilters.Item(4))
         Else
@@ -452,7 +452,7 @@ Partial Public Class MixReport2
 
             ' reportAbort is left True when the method ends. It must be cleared before the next
             ' build, or the loop stops on its first row.
-            If CompInfo.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Do
             End If
 
@@ -475,12 +475,12 @@ Partial Public Class MixReport2
             If RS.Fields("method").Value = 1 Then
 
                 tstring(para) = RS.Fields("jobid").Value : para = para + 1
-                If CompInfo.Comp_CompanyDateType = ServerDateFormatType Then
+                If AppGlobals.Comp_CompanyDateType = ServerDateFormatType Then
                     tstring(para) = ConvServerDateTimeToDisplayDate(RS.Fields("dated").Value) : para = para + 1
                 Else
                     tstring(para) = Format(RS.Fields("dated").Value, "dd-MM-yyyy") : para = para + 1
                 End If
-                If CompInfo.Comp_CompanyDateType = ServerDateFormatType Then
+                If AppGlobals.Comp_CompanyDateType = ServerDateFormatType Then
                     tstring(para) = ConvServerDateTimeToDisplayDate(RS.Fields("duedated").Value) : para = para + 1
                 Else
                     tstring(para) = Format(RS.Fields("duedated").Value, "dd-MM-yyyy") : para = para + 1
@@ -547,12 +547,12 @@ Partial Public Class MixReport2
                 ' Adjustment row: the ordered cell is blank, the adjusted quantity is shown
                 ' unsigned, and the pending cell holds the running balance.
                 tstring(para) = RS.Fields("jobid").Value : para = para + 1
-                If CompInfo.Comp_CompanyDateType = ServerDateFormatType Then
+                If AppGlobals.Comp_CompanyDateType = ServerDateFormatType Then
                     tstring(para) = ConvServerDateTimeToDisplayDate(RS.Fields("dated").Value) : para = para + 1
                 Else
                     tstring(para) = Format(RS.Fields("dated").Value, "dd-MM-yyyy") : para = para + 1
                 End If
-                If CompInfo.Comp_CompanyDateType = ServerDateFormatType Then
+                If AppGlobals.Comp_CompanyDateType = ServerDateFormatType Then
                     tstring(para) = ConvServerDateTimeToDisplayDate(RS.Fields("duedated").Value) : para = para + 1
                 Else
                     tstring(para) = Format(RS.Fields("duedated").Value, "dd-MM-yyyy") : para = para + 1
@@ -747,7 +747,7 @@ Partial Public Class MixReport2
 
         ' Runs after every call, whether or not a build happened. It leaves both flags True, and
         ' DoEvents lets the hidden progress bar repaint.
-        CompInfo.tmpentercnt = True : CompInfo.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
 
     End Sub
 

@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' progress and flag state is reset.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             ' DoEvents lets the form repaint after the progress bar is hidden.
             PrgressBar.Visible = False
             Application.DoEvents()
@@ -78,7 +78,7 @@ Partial Public Class MixReport2
 
             Lbl_Header3.Text = "Para 1 : " + objMasterService.MasterParameterCode2Name(ReportFilters(8)) + ",Para 2 : " + objMasterService.MasterParameterCode2Name(ReportFilters(9)) + ",Para 3 : " + objMasterService.MasterParameterCode2Name(ReportFilters(10)) + ",Para 4 : " + objMasterService.MasterParameterCode2Name(ReportFilters(11)) + ",Para 5 : " + objMasterService.MasterParameterCode2Name(ReportFilters(12))
 
-            If GlobalSettings.Comp_CompanyDateType = FinancialDateType Then
+            If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                 ' The financial date type uses the company format. Otherwise dates are shown
                 ' as dd-MM-yyyy, and rows use the same rule.
                 Lbl_Header2.Text = "From : " + FormatCompanyDate(CDate(ReportFilters(3))) + " To : " + FormatCompanyDate(CDate(ReportFilters(4)))
@@ -567,7 +567,7 @@ Partial Public Class MixReport2
                 ' reportAbort is set True at the end of every run and on the refresh path. It
                 ' must be cleared before this method is entered, otherwise the loop stops
                 ' before the first row is read and the list stays empty.
-                If GlobalSettings.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' The progress value is the share of rows reached so far. For example, the 3rd
                 ' of 12 rows gives 3 / 12 * 100 = 25.
                 PrgressBar.Value = ReportRowIndex / rsSaleVch.RecordCount * 100
@@ -591,14 +591,14 @@ Partial Public Class MixReport2
 
                     MList(i1) = rsSaleVch.Fields("jobid").Value
                     i1 = i1 + 1
-                    If GlobalSettings.Comp_CompanyDateType = FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                         MList(i1) = FormatCompanyDate(CDate(rsSaleVch.Fields("dated").Value))
                     Else
                         MList(i1) = Format(rsSaleVch.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
                     i1 = i1 + 1
-                    If GlobalSettings.Comp_CompanyDateType = FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                         MList(i1) = FormatCompanyDate(CDate(rsSaleVch.Fields("duedated").Value))
                     Else
                         MList(i1) = Format(rsSaleVch.Fields("duedated").Value, "dd-MM-yyyy")
@@ -687,14 +687,14 @@ Partial Public Class MixReport2
                     MList(i1) = rsSaleVch.Fields("jobid").Value
 
                     i1 = i1 + 1
-                    If GlobalSettings.Comp_CompanyDateType = FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                         MList(i1) = FormatCompanyDate(CDate(rsSaleVch.Fields("dated").Value))
                     Else
                         MList(i1) = Format(rsSaleVch.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
                     i1 = i1 + 1
-                    If GlobalSettings.Comp_CompanyDateType = FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                         MList(i1) = FormatCompanyDate(CDate(rsSaleVch.Fields("duedated").Value))
                     Else
                         MList(i1) = Format(rsSaleVch.Fields("duedated").Value, "dd-MM-yyyy")
@@ -918,8 +918,8 @@ Partial Public Class MixReport2
 
         ' This end state is the same on both paths: the progress bar is hidden and both flags
         ' are set True.
-        GlobalSettings.tmpentercnt = True
-        GlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -23,8 +23,8 @@ Partial Public Class MixReport2
         ' raises the abort flags and hides the bar. The else branch sets ReportReload so the next
         ' ticked call takes this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -84,7 +84,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "Para 1 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSvc.MasterParameterCode2Name(ReportFilters(14))
             ' Header dates go through BsToEn when the company date type is CompanyDateTypeBS, and
             ' use dd-MM-yyyy otherwise, the same as the row dates.
-            If GlobalVars.Comp_CompanyDateType = CompanyDateTypeBS Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                 Lbl_Header2.Text = "From : " & BsToEn(CDate(ReportFilters(3))) & " To : " & BsToEn(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -421,7 +421,7 @@ Partial Public Class MixReport2
                 ' The loop stops as soon as reportAbort is True. Both the abort branch and the end
                 ' of this method set it True, and this branch does not clear it, so it has to be
                 ' False when the load starts.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' reccnt starts at 1, so with 4 rows the bar shows 25, 50, 75, 100. The value
                 ' stays in 1..100 only when RecordCount is the real row count.
                 PrgressBar.Value = CInt((reccnt / rst.RecordCount) * 100)
@@ -487,13 +487,13 @@ Partial Public Class MixReport2
 
                         strMaster(k2) = rst.Fields("jobid").Value
                         k2 = k2 + 1
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeBS Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                             strMaster(k2) = BsToEn(CDate(rst.Fields("dated").Value))
                         Else
                             strMaster(k2) = Format(rst.Fields("dated").Value, "dd-MM-yyyy")
                         End If
                         k2 = k2 + 1
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeBS Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                             strMaster(k2) = BsToEn(CDate(rst.Fields("duedated").Value))
                         Else
                             strMaster(k2) = Format(rst.Fields("duedated").Value, "dd-MM-yyyy")
@@ -613,13 +613,13 @@ Partial Public Class MixReport2
 
                     strMaster(k2) = rst.Fields("jobid").Value
                     k2 = k2 + 1
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateTypeBS Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                         strMaster(k2) = BsToEn(CDate(rst.Fields("dated").Value))
                     Else
                         strMaster(k2) = Format(rst.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     k2 = k2 + 1
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateTypeBS Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeBS Then
                         strMaster(k2) = BsToEn(CDate(rst.Fields("duedated").Value))
                     Else
                         strMaster(k2) = Format(rst.Fields("duedated").Value, "dd-MM-yyyy")
@@ -853,8 +853,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

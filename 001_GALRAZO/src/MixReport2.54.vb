@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' only raises the abort flags and hides the progress bar. Otherwise ReportReload is set,
         ' so the next checked call takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -73,7 +73,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            If objGlobal.Comp_CompanyDateType = adCompDateBS Then
+            If AppGlobals.Comp_CompanyDateType = adCompDateBS Then
                 Lbl_Header2.Text = "From : " & ADDateToBSDate(ReportFilters.Item(3)) & " To : " & ADDateToBSDate(ReportFilters.Item(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -361,10 +361,10 @@ Partial Public Class MixReport2
             rsmix = New ADODB.Recordset
             rsmix = cn.RunSqlQueryReturn(rsMain, 1)
             ReportRowNo = 1
-            ' The loop ends early once objGlobal.reportAbort is set, and rows already added stay
+            ' The loop ends early once AppGlobals.reportAbort is set, and rows already added stay
             ' in the list.
             While (Not rsmix.EOF)
-                If objGlobal.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit While
                 Else
                     ' Progress is rows read over RecordCount as a percentage, so row 5 of 20 shows
@@ -435,13 +435,13 @@ Partial Public Class MixReport2
                     ListArray(lc) = rsmix.Fields("jobid").Value
                     lc = lc + 1
 
-                    If objGlobal.Comp_CompanyDateType = adCompDateBS Then
+                    If AppGlobals.Comp_CompanyDateType = adCompDateBS Then
                         ListArray(lc) = ADDateToBSDate(rsmix.Fields("dated").Value)
                     Else
                         ListArray(lc) = Format(rsmix.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     lc = lc + 1
-                    If objGlobal.Comp_CompanyDateType = adCompDateBS Then
+                    If AppGlobals.Comp_CompanyDateType = adCompDateBS Then
                         ListArray(lc) = ADDateToBSDate(rsmix.Fields("duedated").Value)
                     Else
                         ListArray(lc) = Format(rsmix.Fields("duedated").Value, "dd-MM-yyyy")
@@ -578,13 +578,13 @@ Partial Public Class MixReport2
 
                     ListArray(lc) = rsmix.Fields("jobid").Value
                     lc = lc + 1
-                    If objGlobal.Comp_CompanyDateType = adCompDateBS Then
+                    If AppGlobals.Comp_CompanyDateType = adCompDateBS Then
                         ListArray(lc) = ADDateToBSDate(rsmix.Fields("dated").Value)
                     Else
                         ListArray(lc) = Format(rsmix.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     lc = lc + 1
-                    If objGlobal.Comp_CompanyDateType = adCompDateBS Then
+                    If AppGlobals.Comp_CompanyDateType = adCompDateBS Then
                         ListArray(lc) = ADDateToBSDate(rsmix.Fields("duedated").Value)
                     Else
                         ListArray(lc) = Format(rsmix.Fields("duedated").Value, "dd-MM-yyyy")
@@ -851,8 +851,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' This runs on both paths: the flags are raised, the bar is hidden, and DoEvents lets the
         ' list repaint before returning.
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' A call with RefreshReport checked and ReportReload already True builds nothing; it only
         ' runs the shared finish steps at the end.
         If RefreshReport.Checked And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -68,7 +68,7 @@ Partial Public Class MixReport2
                     MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 End If
             End If
-            If objGlobal.Comp_CompanyDateType = CalendarAD Then
+            If AppGlobals.Comp_CompanyDateType = CalendarAD Then
                 Lbl_Header2.Text = "From : " & Format2(CDate(ReportFilters.Item(3))) & " To : " & Format2(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -210,7 +210,7 @@ Partial Public Class MixReport2
             Do While OK1.EOF = False
                 ' The loop stops as soon as reportAbort is True. If the flag is already True on
                 ' entry, no rows are listed.
-                If objGlobal.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' The counter starts at 1, so the last row sets the bar to 100. This needs
@@ -276,14 +276,14 @@ Partial Public Class MixReport2
 
                     Report_Fields(i) = OK1.Fields("jobid").Value
                     i = i + 1
-                    If objGlobal.Comp_CompanyDateType = CalendarAD Then
+                    If AppGlobals.Comp_CompanyDateType = CalendarAD Then
                         Report_Fields(i) = Format2(CDate(OK1.Fields("dated").Value))
                     Else
                         Report_Fields(i) = Format(OK1.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     i = i + 1
 
-                    If objGlobal.Comp_CompanyDateType = CalendarAD Then
+                    If AppGlobals.Comp_CompanyDateType = CalendarAD Then
                         Report_Fields(i) = Format2(CDate(OK1.Fields("duedated").Value))
                     Else
                         Report_Fields(i) = Format(OK1.Fields("duedated").Value, "dd-MM-yyyy")
@@ -382,14 +382,14 @@ Partial Public Class MixReport2
                     End If
                     Report_Fields(i) = OK1.Fields("jobid").Value
                     i = i + 1
-                    If objGlobal.Comp_CompanyDateType = CalendarAD Then
+                    If AppGlobals.Comp_CompanyDateType = CalendarAD Then
                         Report_Fields(i) = Format2(CDate(OK1.Fields("dated").Value))
                     Else
                         Report_Fields(i) = Format(OK1.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     i = i + 1
 
-                    If objGlobal.Comp_CompanyDateType = CalendarAD Then
+                    If AppGlobals.Comp_CompanyDateType = CalendarAD Then
                         Report_Fields(i) = Format2(CDate(OK1.Fields("duedated").Value))
                     Else
                         Report_Fields(i) = Format(OK1.Fields("duedated").Value, "dd-MM-yyyy")
@@ -605,8 +605,8 @@ Partial Public Class MixReport2
 
         ' These finish steps run on every call, including after an abort: both flags are set True
         ' and the progress bar is hidden. DoEvents lets the form repaint before returning.
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

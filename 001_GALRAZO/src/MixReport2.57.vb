@@ -24,8 +24,8 @@ Partial Public Class MixReport2
         ' With Refresh ticked and a load already done, this call only stops the running report. It
         ' raises the abort flags and hides the progress bar without rebuilding the list.
         If RefreshReport.Checked And ReportReload = True Then
-            CurrentCompany.tmpentercnt = True
-            CurrentCompany.reportAbort = True
+            CompanyInfo.tmpentercnt = True
+            CompanyInfo.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -86,7 +86,7 @@ Partial Public Class MixReport2
 
             ' The header dates follow the company's date type, the same as the date cells in each
             ' row.
-            If CurrentCompany.Comp_CompanyDateType = AltDateTypeName Then
+            If CompanyInfo.Comp_CompanyDateType = AltDateTypeName Then
                 Lbl_Header2.Text = "From : " + ToAltDateText(CDate(ReportFilters(3))) + " To : " + ToAltDateText(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -359,7 +359,7 @@ Partial Public Class MixReport2
             While rs2.EOF <> True
                 ' Checked before each row so a stop request ends the load between rows. Rows
                 ' already added stay in the list.
-                If CurrentCompany.reportAbort = True Then
+                If CompanyInfo.reportAbort = True Then
                     Exit While
                 End If
                 ' Percentage of rows read. For example, row 5 of 20 shows 25.
@@ -423,14 +423,14 @@ Partial Public Class MixReport2
                     Master(Cnt2) = rs2.Fields("jobid").Value
                     Cnt2 = Cnt2 + 1
 
-                    If CurrentCompany.Comp_CompanyDateType = AltDateTypeName Then
+                    If CompanyInfo.Comp_CompanyDateType = AltDateTypeName Then
                         Master(Cnt2) = ToAltDateText(CDate(rs2.Fields("dated").Value))
                     Else
                         Master(Cnt2) = Format(rs2.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
                     Cnt2 = Cnt2 + 1
-                    If CurrentCompany.Comp_CompanyDateType = AltDateTypeName Then
+                    If CompanyInfo.Comp_CompanyDateType = AltDateTypeName Then
                         Master(Cnt2) = ToAltDateText(CDate(rs2.Fields("duedated").Value))
                     Else
                         Master(Cnt2) = Format(rs2.Fields("duedated").Value, "dd-MM-yyyy")
@@ -548,13 +548,13 @@ Partial Public Class MixReport2
                     Master(Cnt2) = rs2.Fields("jobid").Value
                     Cnt2 = Cnt2 + 1
 
-                    If CurrentCompany.Comp_CompanyDateType = AltDateTypeName Then
+                    If CompanyInfo.Comp_CompanyDateType = AltDateTypeName Then
                         Master(Cnt2) = ToAltDateText(CDate(rs2.Fields("dated").Value))
                     Else
                         Master(Cnt2) = Format(rs2.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     Cnt2 = Cnt2 + 1
-                    If CurrentCompany.Comp_CompanyDateType = AltDateTypeName Then
+                    If CompanyInfo.Comp_CompanyDateType = AltDateTypeName Then
                         Master(Cnt2) = ToAltDateText(CDate(rs2.Fields("duedated").Value))
                     Else
                         Master(Cnt2) = Format(rs2.Fields("duedated").Value, "dd-MM-yyyy")
@@ -785,8 +785,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        CurrentCompany.tmpentercnt = True
-        CurrentCompany.reportAbort = True
+        CompanyInfo.tmpentercnt = True
+        CompanyInfo.reportAbort = True
         PrgressBar.Visible = False
         ' Lets the form repaint the list and the hidden progress bar before returning.
         Application.DoEvents()

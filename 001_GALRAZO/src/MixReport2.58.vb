@@ -27,8 +27,8 @@ Partial Public Class MixReport2
         ' When the refresh box is checked and a report was already loaded, this call only stops
         ' the running load and hides the progress bar. No query is run.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -105,7 +105,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "Para 1 : " & AppMasterService.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & AppMasterService.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & AppMasterService.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & AppMasterService.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & AppMasterService.MasterParameterCode2Name(ReportFilters(14))
             ' The date range header follows the company date setting. Otherwise it falls back to
             ' dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
+            If AppGlobals.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
                 Lbl_Header2.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(3))) & " To : " & FormatCompanyDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -428,12 +428,12 @@ Partial Public Class MixReport2
             Rs = AppExecuteQuery.RunSqlQueryReturn(SQLquery, 1)
             nocnt = 1
             Err.Clear()
-            ' The loop exits as soon as GlobalVars.reportAbort is True. This method only ever sets
+            ' The loop exits as soon as AppGlobals.reportAbort is True. This method only ever sets
             ' it to True, so the caller must clear it before calling, or no rows are listed.
             ' It also exits when evaluating the loop condition raised an error.
             Do While Not Rs.EOF
                 If Err.Number <> 0 Then Exit Do
-                If GlobalVars.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' The progress value is this row's position over RecordCount, scaled to 100. nocnt
                 ' starts at 1, so the first row already reports progress.
                 PrgressBar.Value = nocnt / Rs.RecordCount * 100
@@ -496,14 +496,14 @@ Partial Public Class MixReport2
 
                     ColoumArray(pos) = Rs.fields("jobid").value
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
                         ColoumArray(pos) = FormatCompanyDate(CDate(Rs.fields("dated").value))
                     Else
                         ColoumArray(pos) = Format(Rs.fields("dated").value, "dd-MM-yyyy")
                     End If
 
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
                         ColoumArray(pos) = FormatCompanyDate(CDate(Rs.fields("duedated").value))
                     Else
                         ColoumArray(pos) = Format(Rs.fields("duedated").value, "dd-MM-yyyy")
@@ -637,14 +637,14 @@ Partial Public Class MixReport2
                     End If
                     ColoumArray(pos) = Rs.fields("jobid").value
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
                         ColoumArray(pos) = FormatCompanyDate(CDate(Rs.fields("dated").value))
                     Else
                         ColoumArray(pos) = Format(Rs.fields("dated").value, "dd-MM-yyyy")
                     End If
 
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
+                    If AppGlobals.Comp_CompanyDateType = DateTypedd_MM_yyyy Then
                         ColoumArray(pos) = FormatCompanyDate(CDate(Rs.fields("duedated").value))
                     Else
                         ColoumArray(pos) = Format(Rs.fields("duedated").value, "dd-MM-yyyy")
@@ -937,8 +937,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

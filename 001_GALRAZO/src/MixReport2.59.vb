@@ -6,8 +6,8 @@ Partial Public Class MixReport2
         ' When the refresh box is checked and a report has already been loaded (ReportReload
         ' True), this call only stops loading and hides the progress bar; it does not rebuild.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gobjGlobalVars.tmpentercnt = True
-            gobjGlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         Else
@@ -77,7 +77,7 @@ Partial Public Class MixReport2
       ",Para 3 : " & gobjMasterService.MasterParameterCode2Name(ReportFilters(11)) & _
       ",Para 4 : " & gobjMasterService.MasterParameterCode2Name(ReportFilters(12)) & _
       ",Para 5 : " & gobjMasterService.MasterParameterCode2Name(ReportFilters(13))
-            If gobjGlobalVars.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
+            If AppGlobals.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
                 Lbl_Header2.Text = "From : " & gobjInitMain(CDate(ReportFilters(3))) & _
                                     " To : " & gobjInitMain(CDate(ReportFilters(4)))
             Else
@@ -98,9 +98,9 @@ Partial Public Class MixReport2
                 ' each subquery to rows in the same date range and with the same five parameter
                 ' values as the outer trackfinishgoods row. "Due" filters on the due date; any
                 ' other value filters on the voucher date.
-                dttypedecesion = " and ip.duedated>=" & MainClass.SaveDate(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & MainClass.SaveDate(CDate(ReportFilters(4)), 0, False) & " and ip.par1=trackfinishgoods.par1 and ip.par2=trackfinishgoods.par2 and ip.par3=trackfinishgoods.par3 and ip.par4=trackfinishgoods.par4 and ip.par5=trackfinishgoods.par5"
+                dttypedecesion = " and ip.duedated>=" & AppGlobals.SaveDate(CDate(ReportFilters(3)), 0, False) & " and ip.duedated<=" & AppGlobals.SaveDate(CDate(ReportFilters(4)), 0, False) & " and ip.par1=trackfinishgoods.par1 and ip.par2=trackfinishgoods.par2 and ip.par3=trackfinishgoods.par3 and ip.par4=trackfinishgoods.par4 and ip.par5=trackfinishgoods.par5"
             Else
-                dttypedecesion = " and ip.dated>=" & MainClass.SaveDate(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & MainClass.SaveDate(CDate(ReportFilters(4)), 0, False) & " and ip.par1=trackfinishgoods.par1 and ip.par2=trackfinishgoods.par2 and ip.par3=trackfinishgoods.par3 and ip.par4=trackfinishgoods.par4 and ip.par5=trackfinishgoods.par5"
+                dttypedecesion = " and ip.dated>=" & AppGlobals.SaveDate(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & AppGlobals.SaveDate(CDate(ReportFilters(4)), 0, False) & " and ip.par1=trackfinishgoods.par1 and ip.par2=trackfinishgoods.par2 and ip.par3=trackfinishgoods.par3 and ip.par4=trackfinishgoods.par4 and ip.par5=trackfinishgoods.par5"
             End If
             Dim OpeningStockQuery1 As String = "select dated,jobid,duedated,itemcode,method,partycode,vchcode,par1,par2,par3,par4,par5,vchtype,(select seriescode from tran1 as t where t.vchcode=trackfinishgoods.vchcode) as series,(select name from master1 as m where m.code=trackfinishgoods.itemcode)as Iname,"
             OpeningStockQuery1 = OpeningStockQuery1 & "(select name from master1 as m where m.code=trackfinishgoods.partycode)as pname,"
@@ -127,9 +127,9 @@ Partial Public Class MixReport2
             If ReportFilters(5) = "Due" Then
                 ' Order rows come only from the voucher types in Vch_Jobbing and use the same date
                 ' basis as the subqueries.
-                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(8) & "  and vchtype in(" & Vch_Jobbing & ")  and duedated>=" & MainClass.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & MainClass.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
+                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(8) & "  and vchtype in(" & Vch_Jobbing & ")  and duedated>=" & AppGlobals.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & AppGlobals.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(8) & "  and vchtype in(" & Vch_Jobbing & ")  and dated>=" & MainClass.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & MainClass.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
+                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where  method=1 and rectype = " & ReportFilters(8) & "  and vchtype in(" & Vch_Jobbing & ")  and dated>=" & AppGlobals.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & AppGlobals.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
             End If
             OpeningStockQuery1 = OpeningStockQuery1 & " and itemcode = " & gobjMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
             OpeningStockQuery1 = OpeningStockQuery1 & " and partycode = " & gobjMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
@@ -274,9 +274,9 @@ Partial Public Class MixReport2
             If ReportFilters(5) = "Due" Then
                 ' Adjustment rows are not limited to the Vch_Jobbing voucher types. Any voucher
                 ' type for this item, party and job counts.
-                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(8) & "  and duedated>=" & MainClass.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & MainClass.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
+                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(8) & "  and duedated>=" & AppGlobals.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and duedated<=" & AppGlobals.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(8) & " and dated>=" & MainClass.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & MainClass.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
+                OpeningStockQuery1 = OpeningStockQuery1 & "  from trackfinishgoods where method=2 and rectype = " & ReportFilters(8) & " and dated>=" & AppGlobals.SaveDate(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & AppGlobals.SaveDate(CDate(ReportFilters(4)), 0, False) & ""
             End If
             OpeningStockQuery1 = OpeningStockQuery1 & " and itemcode = " & gobjMasterService.MasterName2Code(ReportFilters(2), 6, 0) & "  "
             OpeningStockQuery1 = OpeningStockQuery1 & " and partycode = " & gobjMasterService.MasterName2Code(ReportFilters(0), 2, 0) & ""
@@ -401,7 +401,7 @@ Partial Public Class MixReport2
                 ' The loop stops as soon as reportAbort is True. This method sets it True both in
                 ' the stop branch and after loading, so it must be False on entry for any rows to
                 ' be read.
-                If gobjGlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' Progress is the share of rows reached so far: row 5 of 20 gives 25, and the last
@@ -469,13 +469,13 @@ Partial Public Class MixReport2
                     End If
                     Throw_Values(cntc) = gobjRsAdo.Fields("jobid").Value
                     cntc = cntc + 1
-                    If gobjGlobalVars.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
+                    If AppGlobals.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
                         Throw_Values(cntc) = gobjInitMain(CDate(gobjRsAdo.Fields("dated").Value))
                     Else
                         Throw_Values(cntc) = Format(gobjRsAdo.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     cntc = cntc + 1
-                    If gobjGlobalVars.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
+                    If AppGlobals.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
                         Throw_Values(cntc) = gobjInitMain(CDate(gobjRsAdo.Fields("duedated").Value))
                     Else
                         Throw_Values(cntc) = Format(gobjRsAdo.Fields("duedated").Value, "dd-MM-yyyy")
@@ -604,13 +604,13 @@ Partial Public Class MixReport2
                     End If
                     Throw_Values(cntc) = gobjRsAdo.Fields("jobid").Value
                     cntc = cntc + 1
-                    If gobjGlobalVars.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
+                    If AppGlobals.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
                         Throw_Values(cntc) = gobjInitMain(CDate(gobjRsAdo.Fields("dated").Value))
                     Else
                         Throw_Values(cntc) = Format(gobjRsAdo.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     cntc = cntc + 1
-                    If gobjGlobalVars.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
+                    If AppGlobals.Comp_CompanyDateType = gCnst_CompanyDateType_FY Then
                         Throw_Values(cntc) = gobjInitMain(CDate(gobjRsAdo.Fields("duedated").Value))
                     Else
                         Throw_Values(cntc) = Format(gobjRsAdo.Fields("duedated").Value, "dd-MM-yyyy")
@@ -872,8 +872,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        gobjGlobalVars.tmpentercnt = True
-        gobjGlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
 

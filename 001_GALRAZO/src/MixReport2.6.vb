@@ -20,8 +20,8 @@ Partial Public Class MixReport2
         ' left as it is. Only the flags and the progress bar are reset. The other path sets
         ' ReportReload first, so the next call with the box ticked takes this path.
         If (RefreshReport.Checked And ReportReload) Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -83,7 +83,7 @@ Partial Public Class MixReport2
 
             ' Header dates follow the company date setting: GetAdDate when it is AdDateType,
             ' otherwise dd-MM-yyyy.
-            If (GlobalVars.Comp_CompanyDateType = AdDateType) Then
+            If (AppGlobals.Comp_CompanyDateType = AdDateType) Then
                 Lbl_Header2.Text = "From : " + GetAdDate(CDate(ReportFilters(3))) + " To : " + GetAdDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -244,7 +244,7 @@ Partial Public Class MixReport2
                 ' The loop stops as soon as reportAbort is True. This method sets it to True at
                 ' the end and never back to False, so it has to be cleared before the next run, or
                 ' the grid gets no rows.
-                If GlobalVars.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
 
                 ' Progress is the share of rows reached so far: row 3 of 12 gives 25, and the last
                 ' row gives 100.
@@ -298,13 +298,13 @@ Partial Public Class MixReport2
 
                     Total_Footer(Fld_Cnt) = rsreport.Fields("refno").Value
                     Fld_Cnt += 1
-                    If (GlobalVars.Comp_CompanyDateType = AdDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AdDateType) Then
                         Total_Footer(Fld_Cnt) = GetAdDate(rsreport.Fields("dated").Value)
                     Else
                         Total_Footer(Fld_Cnt) = Format(rsreport.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     Fld_Cnt += 1
-                    If (GlobalVars.Comp_CompanyDateType = AdDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AdDateType) Then
                         Total_Footer(Fld_Cnt) = GetAdDate(rsreport.Fields("duedate").Value)
                     Else
                         Total_Footer(Fld_Cnt) = Format(rsreport.Fields("duedate").Value, "dd-MM-yyyy")
@@ -426,13 +426,13 @@ Partial Public Class MixReport2
 
                     Total_Footer(Fld_Cnt) = rsreport.Fields("refno").Value
                     Fld_Cnt += 1
-                    If (GlobalVars.Comp_CompanyDateType = AdDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AdDateType) Then
                         Total_Footer(Fld_Cnt) = GetAdDate(rsreport.Fields("dated").Value)
                     Else
                         Total_Footer(Fld_Cnt) = Format(rsreport.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     Fld_Cnt += 1
-                    If (GlobalVars.Comp_CompanyDateType = AdDateType) Then
+                    If (AppGlobals.Comp_CompanyDateType = AdDateType) Then
                         Total_Footer(Fld_Cnt) = GetAdDate(rsreport.Fields("duedate").Value)
                     Else
                         Total_Footer(Fld_Cnt) = Format(rsreport.Fields("duedate").Value, "dd-MM-yyyy")
@@ -677,8 +677,8 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()

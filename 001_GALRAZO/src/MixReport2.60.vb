@@ -44,8 +44,8 @@ Partial Public Class MixReport2
         ' raises the abort flag and hides the progress bar, which stops a load that is still
         ' looping.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -405,7 +405,7 @@ Partial Public Class MixReport2
             While RecSet.EOF = False
                 ' This flag is checked on every row, so raising it from the refresh path stops the
                 ' load between rows.
-                If GlobalVars.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 ' Progress is the share of rows read so far. For example, the 3rd row of 12 gives
                 ' 25, and the last row gives 100.
                 PrgressBar.Value = (reccount / RecSet.RecordCount) * 100
@@ -882,8 +882,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Both paths end here. The abort flag is left raised after a load completes, and the
         ' progress bar is hidden.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub
@@ -893,7 +893,7 @@ Partial Public Class MixReport2
     ''' over the fixed dd-MM-yyyy format for every date in the header and rows.
     ''' </summary>
     Private Function Comp_CompanyDateTypeMatches() As Boolean
-        Return GlobalVars.Comp_CompanyDateType = viewdatetype
+        Return AppGlobals.Comp_CompanyDateType = viewdatetype
     End Function
 
 End Class

@@ -13,8 +13,8 @@ Partial Public Class MixReport2
         ' ---- If refresh reports is checked then abort this function
         '
         If RefreshReport.Checked And ReportReload = True Then
-            cEnv.tmpentercnt = True
-            cEnv.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint with the progress bar hidden before control returns.
             Application.DoEvents()
@@ -84,7 +84,7 @@ Partial Public Class MixReport2
             '
             ' ---- Show Date range and Create Queries
             '
-            If cEnv.Comp_CompanyDateType = CompanyWiseDateType Then
+            If AppGlobals.Comp_CompanyDateType = CompanyWiseDateType Then
                 ' The same date-type switch formats the row dates, so the header and the rows use
                 ' one style.
                 Lbl_Header2.Text = "From : " & FormatDate(CDate(ReportFilters(3))) & " To : " & FormatDate(CDate(ReportFilters(4)))
@@ -454,9 +454,9 @@ Partial Public Class MixReport2
             Dim ReportRowCounter As Integer
             ReportRowCounter = 1
             Do While rs.EOF = False
-                ' Setting cEnv.reportAbort elsewhere stops the loop at the next row. Rows already
+                ' Setting AppGlobals.reportAbort elsewhere stops the loop at the next row. Rows already
                 ' added stay in the list.
-                If cEnv.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' ReportRowCounter starts at 1 and is bumped after use, so row 25 of 200 gives
                 ' 12.5, which becomes 12 on assignment to the Integer Value under banker's
                 ' rounding. The last row gives exactly 100. This relies on RecordCount returning
@@ -522,13 +522,13 @@ Partial Public Class MixReport2
                     ' Columns 0–5 are filled the same way on order and adjustment rows.
                     ArrStrata(sno) = rs.Fields("jobid").Value
                     sno = sno + 1
-                    If cEnv.Comp_CompanyDateType = CompanyWiseDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyWiseDateType Then
                         ArrStrata(sno) = FormatDate(CDate(rs.Fields("dated").Value))
                     Else
                         ArrStrata(sno) = Format((rs.Fields("dated").Value), "dd-MM-yyyy")
                     End If
                     sno = sno + 1
-                    If cEnv.Comp_CompanyDateType = CompanyWiseDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyWiseDateType Then
                         ArrStrata(sno) = FormatDate(CDate(rs.Fields("duedated").Value))
                     Else
                         ArrStrata(sno) = Format((rs.Fields("duedated").Value), "dd-MM-yyyy")
@@ -653,13 +653,13 @@ Partial Public Class MixReport2
                     ' rows.
                     ArrStrata(sno) = rs.Fields("jobid").Value
                     sno = sno + 1
-                    If cEnv.Comp_CompanyDateType = CompanyWiseDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyWiseDateType Then
                         ArrStrata(sno) = FormatDate(CDate(rs.Fields("dated").Value))
                     Else
                         ArrStrata(sno) = Format((rs.Fields("dated").Value), "dd-MM-yyyy")
                     End If
                     sno = sno + 1
-                    If cEnv.Comp_CompanyDateType = CompanyWiseDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyWiseDateType Then
                         ArrStrata(sno) = FormatDate(CDate(rs.Fields("duedated").Value))
                     Else
                         ArrStrata(sno) = Format((rs.Fields("duedated").Value), "dd-MM-yyyy")
@@ -903,8 +903,8 @@ Partial Public Class MixReport2
 
         ' Both the abort path and the normal path end here with reportAbort left True. Because the
         ' loop exits at once while it is True, it must be cleared before the next run.
-        cEnv.tmpentercnt = True
-        cEnv.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -26,8 +26,8 @@ Partial Public Class MixReport2
         If RefreshReport.Checked = True And ReportReload = True Then
             ' This mirrors the closing steps, so the skip path leaves the same flag state as a
             ' completed build.
-            CommonVars.tmpentercnt = True
-            CommonVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -109,7 +109,7 @@ Partial Public Class MixReport2
 
             ' The company date type picks the display form. The same test is repeated for every
             ' date cell, so headers and rows agree.
-            If CommonVars.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
+            If AppGlobals.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
                 Lbl_Header2.Text = "From : " & ConvDatecToM(CDate(ReportFilters(3))) & " To : " & ConvDatecToM(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -1110,7 +1110,7 @@ Partial Public Class MixReport2
                 ' and leaves the rows already added in place. The flag is set True again at the
                 ' end of this method. It must therefore be False before another run, or the loop
                 ' stops at the first record.
-                If CommonVars.reportAbort Then
+                If AppGlobals.reportAbort Then
                     Exit While
                 End If
                 PrgressBar.Value = tmpcnt / rsitem.RecordCount * 100
@@ -1181,7 +1181,7 @@ Partial Public Class MixReport2
                     ThroughtQty(tmpsel) = rsitem!jobid
                     tmpsel = tmpsel + 1
 
-                    If CommonVars.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
+                    If AppGlobals.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
                         ThroughtQty(tmpsel) = ConvDatecToM(rsitem!dated)
                     Else
                         ThroughtQty(tmpsel) = Format(rsitem!dated, "dd-MM-yyyy")
@@ -1189,7 +1189,7 @@ Partial Public Class MixReport2
 
                     tmpsel = tmpsel + 1
 
-                    If CommonVars.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
+                    If AppGlobals.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
                         ThroughtQty(tmpsel) = ConvDatecToM(rsitem!duedated)
                     Else
                         ThroughtQty(tmpsel) = Format(rsitem!duedated, "dd-MM-yyyy")
@@ -1324,14 +1324,14 @@ Partial Public Class MixReport2
                     ThroughtQty(tmpsel) = rsitem!jobid
                     tmpsel = tmpsel + 1
 
-                    If CommonVars.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
+                    If AppGlobals.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
                         ThroughtQty(tmpsel) = ConvDatecToM(rsitem!dated)
                     Else
                         ThroughtQty(tmpsel) = Format(rsitem!dated, "dd-MM-yyyy")
                     End If
 
                     tmpsel = tmpsel + 1
-                    If CommonVars.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
+                    If AppGlobals.Comp_CompanyDateType = cs_Company_Date_Type_AD Then
                         ThroughtQty(tmpsel) = ConvDatecToM(rsitem!duedated)
                     Else
                         ThroughtQty(tmpsel) = Format(rsitem!duedated, "dd-MM-yyyy")
@@ -1599,8 +1599,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Both flags end True and the bar is hidden whether the report was built, stopped early or
         ' skipped. DoEvents lets the screen repaint before the method returns.
-        CommonVars.tmpentercnt = True
-        CommonVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

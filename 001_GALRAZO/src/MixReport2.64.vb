@@ -5,7 +5,7 @@ Partial Public Class MixReport2
         ' rebuilds nothing. It sets the abort flag, hides the progress bar and lets pending window
         ' messages run. The list settings and flags at the end are applied on both paths.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True : AppState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else : ReportReload = True
             ' ReportReload is ByRef, so setting it to true means a later call with the refresh box
             ' ticked takes the first branch and only stops the report. Throw_Vch_Type is spliced
@@ -60,7 +60,7 @@ Partial Public Class MixReport2
                     MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 End If
             End If
-            If AppState.Comp_CompanyDateType = DateTypeLocal Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                 Lbl_Header2.Text = ("From : " & (ToLocalDateText(CDate(ReportFilters.Item(3)))) & " To : " & (ToLocalDateText(CDate(ReportFilters.Item(4)))))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -588,7 +588,7 @@ Partial Public Class MixReport2
                 Do While Not RsTemp.EOF
                     ' The abort flag is checked before each row, so rows already added stay in the
                     ' list when the loop stops.
-                    If AppState.reportAbort = True Then Exit Do
+                    If AppGlobals.reportAbort = True Then Exit Do
                     ' rowcolor counts rows starting at 1, so the bar shows the share of rows
                     ' handled; for example, row 3 of 12 gives 25. The Double result is rounded
                     ' when it is stored in the Integer Value property.
@@ -608,12 +608,12 @@ Partial Public Class MixReport2
                         ' to give the price, e.g. 500 over 20 gives 25.
                         If (IsDBNull(.Fields("amt").Value)) Then Mjobwork_formday11 = 0 Else If (.Fields("amt").Value) < 0 Then Mjobwork_formday11 = (.Fields("amt").Value * -1) Else Mjobwork_formday11 = (.Fields("amt").Value)
                         Throw_Str_Vch(Throw_Cnt) = .Fields("jobid").Value : Throw_Cnt += 1
-                        If AppState.Comp_CompanyDateType = DateTypeLocal Then
+                        If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                             Throw_Str_Vch(Throw_Cnt) = ToLocalDateText(CDate(.Fields("dated").Value))
                         Else
                             Throw_Str_Vch(Throw_Cnt) = Format(.Fields("dated").Value, "dd-MM-yyyy")
                         End If : Throw_Cnt += 1
-                        If AppState.Comp_CompanyDateType = DateTypeLocal Then
+                        If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                             Throw_Str_Vch(Throw_Cnt) = ToLocalDateText(CDate(.Fields("duedated").Value))
                         Else
                             Throw_Str_Vch(Throw_Cnt) = Format(.Fields("duedated").Value, "dd-MM-yyyy")
@@ -678,12 +678,12 @@ Partial Public Class MixReport2
                         ' this voucher's adjustment.
                         If (IsDBNull(.Fields("tlamt").Value)) Then Mjobwork_form14no = 0 Else If (.Fields("tlamt").Value) < 0 Then Mjobwork_form14no = (.Fields("tlamt").Value * -1) Else Mjobwork_form14no = (.Fields("tlamt").Value)
                         Throw_Str_Vch(Throw_Cnt) = .Fields("jobid").Value : Throw_Cnt += 1
-                        If AppState.Comp_CompanyDateType = DateTypeLocal Then
+                        If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                             Throw_Str_Vch(Throw_Cnt) = ToLocalDateText(CDate(.Fields("dated").Value))
                         Else
                             Throw_Str_Vch(Throw_Cnt) = Format(.Fields("dated").Value, "dd-MM-yyyy")
                         End If : Throw_Cnt += 1
-                        If AppState.Comp_CompanyDateType = DateTypeLocal Then
+                        If AppGlobals.Comp_CompanyDateType = DateTypeLocal Then
                             Throw_Str_Vch(Throw_Cnt) = ToLocalDateText(CDate(.Fields("duedated").Value))
                         Else
                             Throw_Str_Vch(Throw_Cnt) = Format(.Fields("duedated").Value, "dd-MM-yyyy")
@@ -831,7 +831,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Runs on both paths: it sets the abort flag and tmpentercnt, hides the bar and processes
         ' pending window messages before returning.
-        AppState.tmpentercnt = True : AppState.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Exit Sub
     End Sub
 End Class

@@ -36,8 +36,8 @@ Partial Public Class MixReport2
         ' queried. The call only raises the abort flag and hides the progress bar, leaving the
         ' list as it is.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalData.tmpentercnt = True
-            GlobalData.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -108,7 +108,7 @@ Partial Public Class MixReport2
             ' The header lists the five para filters in order, taking Para 1 to Para 5 from
             ' ReportFilters(10) to ReportFilters(14).
             Lbl_Header3.Text = "Para 1 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & MasterSrv.MasterParameterCode2Name(ReportFilters(14))
-            If GlobalData.Comp_CompanyDateType = DatedDateType Then
+            If AppGlobals.Comp_CompanyDateType = DatedDateType Then
                 Lbl_Header2.Text = "From : " & ConvertDate2Str(ReportFilters(3)) & " To : " & ConvertDate2Str(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -710,7 +710,7 @@ Partial Public Class MixReport2
                 ' reportAbort is checked before each row so a long load can be stopped between
                 ' rows. This method sets it True on exit, so it has to be False again when the
                 ' next load starts, or the loop stops before the first row.
-                If GlobalData.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' tmprow starts at 1 and rises after the update. With 4 rows, the bar reads 25,
@@ -781,14 +781,14 @@ Partial Public Class MixReport2
 
                     ' Dates follow the company date type, as in the header; otherwise they are
                     ' shown as dd-MM-yyyy.
-                    If GlobalData.Comp_CompanyDateType = DatedDateType Then
+                    If AppGlobals.Comp_CompanyDateType = DatedDateType Then
                         Itemvat(Colcnt) = ConvertDate2Str(rs1.Fields("dated").Value)
                     Else
                         Itemvat(Colcnt) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
 
                     End If
                     Colcnt = Colcnt + 1
-                    If GlobalData.Comp_CompanyDateType = DatedDateType Then
+                    If AppGlobals.Comp_CompanyDateType = DatedDateType Then
                         Itemvat(Colcnt) = ConvertDate2Str(rs1.Fields("duedated").Value)
                     Else
                         Itemvat(Colcnt) = Format(rs1.Fields("duedated").Value, "dd-MM-yyyy")
@@ -922,14 +922,14 @@ Partial Public Class MixReport2
                     Itemvat(Colcnt) = rs1.Fields("jobid").Value
                     Colcnt = Colcnt + 1
 
-                    If GlobalData.Comp_CompanyDateType = DatedDateType Then
+                    If AppGlobals.Comp_CompanyDateType = DatedDateType Then
                         Itemvat(Colcnt) = ConvertDate2Str(rs1.Fields("dated").Value)
                     Else
                         Itemvat(Colcnt) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
 
                     End If
                     Colcnt = Colcnt + 1
-                    If GlobalData.Comp_CompanyDateType = DatedDateType Then
+                    If AppGlobals.Comp_CompanyDateType = DatedDateType Then
                         Itemvat(Colcnt) = ConvertDate2Str(rs1.Fields("duedated").Value)
                     Else
                         Itemvat(Colcnt) = Format(rs1.Fields("duedated").Value, "dd-MM-yyyy")
@@ -1214,8 +1214,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' Both flags end True whichever branch ran. DoEvents lets the form repaint after the
         ' progress bar is hidden.
-        GlobalData.tmpentercnt = True
-        GlobalData.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -37,8 +37,8 @@ Partial Public Class MixReport2
         ' A second call while Refresh is ticked and a report is already loaded only resets the
         ' flags and hides the progress bar. It does not rebuild the list.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Pending messages are processed so the hidden progress bar repaints before control
             ' returns.
@@ -103,7 +103,7 @@ Partial Public Class MixReport2
 
             ' The company date setting picks between BSDate and dd-MM-yyyy. Row dates below follow
             ' the same rule.
-            If GlobalVar.Comp_CompanyDateType = BSDateType Then
+            If AppGlobals.Comp_CompanyDateType = BSDateType Then
                 Lbl_Header2.Text = "From : " & BSDate(CDate(ReportFilters.Item(3))) & " To : " & BSDate(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -342,10 +342,10 @@ Partial Public Class MixReport2
             Dim ReportProgressCnt As Integer
             ReportProgressCnt = 1
             Do While Not mrsTemp.EOF
-                ' The loop stops as soon as GlobalVar.reportAbort is True. This method sets it to
+                ' The loop stops as soon as AppGlobals.reportAbort is True. This method sets it to
                 ' True on exit and never back to False, so the caller must clear it before each
                 ' load or no rows are added. Rows added before an abort stay in the list.
-                If GlobalVar.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' The progress counter starts at 1, so the first row shows 1/N of the bar and the
                 ' last row shows 100.
                 PrgressBar.Value = CInt(ReportProgressCnt / mrsTemp.RecordCount * 100)
@@ -386,13 +386,13 @@ Partial Public Class MixReport2
 
                     Rowdata(mArrPos) = mrsTemp!Jobid
                     mArrPos = mArrPos + 1
-                    If GlobalVar.Comp_CompanyDateType = BSDateType Then
+                    If AppGlobals.Comp_CompanyDateType = BSDateType Then
                         Rowdata(mArrPos) = BSDate(CDate(mrsTemp!dated))
                     Else
                         Rowdata(mArrPos) = Format(mrsTemp!dated, "dd-MM-yyyy")
                     End If
                     mArrPos = mArrPos + 1
-                    If GlobalVar.Comp_CompanyDateType = BSDateType Then
+                    If AppGlobals.Comp_CompanyDateType = BSDateType Then
                         Rowdata(mArrPos) = BSDate(CDate(mrsTemp!DuedateD))
                     Else
                         Rowdata(mArrPos) = Format(mrsTemp!DuedateD, "dd-MM-yyyy")
@@ -514,13 +514,13 @@ Partial Public Class MixReport2
 
                     Rowdata(mArrPos) = mrsTemp!Jobid
                     mArrPos = mArrPos + 1
-                    If GlobalVar.Comp_CompanyDateType = BSDateType Then
+                    If AppGlobals.Comp_CompanyDateType = BSDateType Then
                         Rowdata(mArrPos) = BSDate(CDate(mrsTemp!dated))
                     Else
                         Rowdata(mArrPos) = Format(mrsTemp!dated, "dd-MM-yyyy")
                     End If
                     mArrPos = mArrPos + 1
-                    If GlobalVar.Comp_CompanyDateType = BSDateType Then
+                    If AppGlobals.Comp_CompanyDateType = BSDateType Then
                         Rowdata(mArrPos) = BSDate(CDate(mrsTemp!DuedateD))
                     Else
                         Rowdata(mArrPos) = Format(mrsTemp!DuedateD, "dd-MM-yyyy")
@@ -753,8 +753,8 @@ Partial Public Class MixReport2
 
 
         ' Both paths end here, leaving reportAbort set and the progress bar hidden.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' True. It is ByRef, so the caller keeps that value and the next refreshed call takes the
         ' abort path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -72,7 +72,7 @@ Partial Public Class MixReport2
 
             End If
             ' Header dates follow the company date type and otherwise use dd-MM-yyyy.
-            If AppVars.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header2.Text = "From : " & ToAltDateString(CDate(ReportFilters.Item(3))) & " To : " & ToAltDateString(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format$(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format$(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -383,7 +383,7 @@ Partial Public Class MixReport2
             While Not Rsmf.EOF
 
                 ' Reading stops when reportAbort is set. Rows already added stay in the list.
-                If AppVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
 
                 ' Progress is the share of rows read so far. Example: row 3 of 8 gives 37.5, which
                 ' the Integer property stores as 38.
@@ -454,7 +454,7 @@ Partial Public Class MixReport2
                     a(ColCount) = Rsmf.Fields("jobid").Value
 
                     ColCount = ColCount + 1
-                    If AppVars.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
 
                         a(ColCount) = ToAltDateString(CDate(Rsmf.Fields("dated").Value))
                     Else
@@ -463,7 +463,7 @@ Partial Public Class MixReport2
                     End If
                     ColCount = ColCount + 1
 
-                    If AppVars.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         a(ColCount) = ToAltDateString(CDate(Rsmf.Fields("duedated").Value))
                     Else
                         a(ColCount) = Format$(Rsmf.Fields("duedated").Value, "dd-MM-yyyy")
@@ -600,7 +600,7 @@ Partial Public Class MixReport2
                     a(ColCount) = Rsmf.Fields("jobid").Value
 
                     ColCount = ColCount + 1
-                    If AppVars.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
 
                         a(ColCount) = ToAltDateString(CDate(Rsmf.Fields("dated").Value))
                     Else
@@ -609,7 +609,7 @@ Partial Public Class MixReport2
                     End If
                     ColCount = ColCount + 1
 
-                    If AppVars.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         a(ColCount) = ToAltDateString(CDate(Rsmf.Fields("duedated").Value))
                     Else
                         a(ColCount) = Format$(Rsmf.Fields("duedated").Value, "dd-MM-yyyy")
@@ -874,8 +874,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

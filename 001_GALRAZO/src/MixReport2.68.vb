@@ -32,8 +32,8 @@ Partial Public Class MixReport2
         ' anything. It only raises the abort flag, which the row loop checks once per record, and
         ' hides the progress bar.
         If RefreshReport.Checked And ReportReload Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -104,7 +104,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "Para 1 : " & objMaster.MasterParameterCode2Name(ReportFilters(10)) & ",Para 2 : " & objMaster.MasterParameterCode2Name(ReportFilters(11)) & ",Para 3 : " & objMaster.MasterParameterCode2Name(ReportFilters(12)) & ",Para 4 : " & objMaster.MasterParameterCode2Name(ReportFilters(13)) & ",Para 5 : " & objMaster.MasterParameterCode2Name(ReportFilters(14))
             ' For the ADbasic date type, dates are shown through AD2BS; otherwise they are shown
             ' as dd-MM-yyyy. The same choice is repeated for every row below.
-            If objGlobal.Comp_CompanyDateType = ADbasic Then
+            If AppGlobals.Comp_CompanyDateType = ADbasic Then
                 Lbl_Header2.Text = "From : " & AD2BS(ReportFilters(3)) & " To : " & AD2BS(ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -701,7 +701,7 @@ Partial Public Class MixReport2
             Do While (Runsql.EOF = False)
                 ' The abort flag is raised by the refresh path at the top of this method, and the
                 ' loop stops at the next record.
-                If objGlobal.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 ' The bar shows the share of records reached. For example, the 3rd of 12 records
                 ' sets 25. This assumes RecordCount gives the real row count.
                 PrgressBar.Value = (tmpabsloopcnt / Runsql.RecordCount) * 100
@@ -765,13 +765,13 @@ Partial Public Class MixReport2
                     ' voucher number, type short name and party name.
                     RowData(i) = Runsql!jobid
                     i = i + 1
-                    If objGlobal.Comp_CompanyDateType = ADbasic Then
+                    If AppGlobals.Comp_CompanyDateType = ADbasic Then
                         RowData(i) = AD2BS(Runsql!dated)
                     Else
                         RowData(i) = Format(Runsql!dated, "dd-MM-yyyy")
                     End If
                     i = i + 1
-                    If objGlobal.Comp_CompanyDateType = ADbasic Then
+                    If AppGlobals.Comp_CompanyDateType = ADbasic Then
                         RowData(i) = AD2BS(Runsql!duedated)
                     Else
                         RowData(i) = Format(Runsql!duedated, "dd-MM-yyyy")
@@ -894,13 +894,13 @@ Partial Public Class MixReport2
                     End If
                     RowData(i) = Runsql!jobid
                     i = i + 1
-                    If objGlobal.Comp_CompanyDateType = ADbasic Then
+                    If AppGlobals.Comp_CompanyDateType = ADbasic Then
                         RowData(i) = AD2BS(Runsql!dated)
                     Else
                         RowData(i) = Format(Runsql!dated, "dd-MM-yyyy")
                     End If
                     i = i + 1
-                    If objGlobal.Comp_CompanyDateType = ADbasic Then
+                    If AppGlobals.Comp_CompanyDateType = ADbasic Then
                         RowData(i) = AD2BS(Runsql!duedated)
                     Else
                         RowData(i) = Format(Runsql!duedated, "dd-MM-yyyy")
@@ -1132,8 +1132,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        objGlobal.tmpentercnt = True
-        objGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

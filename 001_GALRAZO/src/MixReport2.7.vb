@@ -19,8 +19,8 @@ Partial Public Class MixReport2
         ' report. Later calls jump to ReportEnd and leave the list as it is. ReportReload is
         ' ByRef, so the True set below persists in the caller.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppSession.tmpentercnt = True
-            AppSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents processes pending window messages, so the hidden progress bar is repainted
             ' before the early exit.
@@ -126,7 +126,7 @@ Partial Public Class MixReport2
                 End If
             End If
 
-            If AppSession.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 ' With AltDateType, dates go through fd, otherwise dd-MM-yyyy; the row dates below
                 ' follow the same rule. ReportFilters(3) and ReportFilters(4) must convert with
                 ' CDate.
@@ -344,7 +344,7 @@ Partial Public Class MixReport2
                 ' reportAbort is set True at ReportEnd and never cleared in this method. The
                 ' caller has to set it False before each run, or the first row ends the report.
                 ' Rows already added stay in the list.
-                If AppSession.reportAbort Then GoTo ReportEnd
+                If AppGlobals.reportAbort Then GoTo ReportEnd
                 PrgressBar.Value = (ReportRowIndex / NComponentItem.RecordCount) * 100
                 ReportRowIndex += 1
                 ' Clearing slots 0 to 37 blanks every cell the widest layout can use. A shorter
@@ -401,14 +401,14 @@ Partial Public Class MixReport2
 
                     ReportData(Nval) = NComponentItem.Fields("refno").Value
                     Nval = Nval + 1
-                    If AppSession.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         ReportData(Nval) = fd(NComponentItem.Fields("dated").Value)
                     Else
                         ReportData(Nval) = Format(NComponentItem.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     Nval = Nval + 1
 
-                    If AppSession.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         ReportData(Nval) = fd(NComponentItem.Fields("duedate").Value)
                     Else
                         ReportData(Nval) = Format(NComponentItem.Fields("duedate").Value, "dd-MM-yyyy")
@@ -585,7 +585,7 @@ Partial Public Class MixReport2
                 Else
                     ReportData(Nval) = NComponentItem.Fields("refno").Value
                     Nval = Nval + 1
-                    If AppSession.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         ReportData(Nval) = fd(NComponentItem.Fields("dated").Value)
                     Else
                         ReportData(Nval) = Format(NComponentItem.Fields("dated").Value, "dd-MM-yyyy")
@@ -593,7 +593,7 @@ Partial Public Class MixReport2
                     Nval = Nval + 1
 
 
-                    If AppSession.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         ReportData(Nval) = fd(NComponentItem.Fields("duedate").Value)
                     Else
                         ReportData(Nval) = Format(NComponentItem.Fields("duedate").Value, "dd-MM-yyyy")
@@ -858,8 +858,8 @@ ReportEnd:
         MastList.View = System.Windows.Forms.View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        AppSession.tmpentercnt = True
-        AppSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -7,8 +7,8 @@ Partial Public Class MixReport2
         ' With Refresh ticked and a load already done, nothing is queried or rebuilt. Only the
         ' flags are reset and the progress bar hidden, and the current rows stay in the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Cmn.tmpentercnt = True
-            Cmn.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -96,7 +96,7 @@ Partial Public Class MixReport2
 
             ' For an AD company the header dates go through AD2BS, otherwise they are shown as
             ' dd-MM-yyyy. The row dates in the loop follow the same rule.
-            If Cmn.Comp_CompanyDateType = DateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                 Lbl_Header2.Text = "From : " & AD2BS(ReportFilters.Item(3)) & " To : " & AD2BS(ReportFilters.Item(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -250,10 +250,10 @@ Partial Public Class MixReport2
             While Mastrec.EOF = False
 
 
-                ' Cmn.reportAbort is set True again at the end of this method, so it has to be
+                ' AppGlobals.reportAbort is set True again at the end of this method, so it has to be
                 ' cleared before the next load. Otherwise this check ends the loop on the
                 ' first row and the list shows only its headers.
-                If Cmn.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' The counter starts at 1, so the bar reaches 100 on the last row; with 4 rows
                 ' it shows 25, 50, 75 and 100. This relies on Mastrec.RecordCount giving the
                 ' real row count.
@@ -312,13 +312,13 @@ Partial Public Class MixReport2
                     CFeedColumn(ColumnCount) = Mastrec.Fields("refno").Value
                     ColumnCount += 1
 
-                    If Cmn.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         CFeedColumn(ColumnCount) = AD2BS(Mastrec.Fields("dated").Value)
                     Else
                         CFeedColumn(ColumnCount) = Format(Mastrec.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     ColumnCount += 1
-                    If Cmn.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         CFeedColumn(ColumnCount) = AD2BS(Mastrec.Fields("duedate").Value)
                     Else
                         CFeedColumn(ColumnCount) = Format(Mastrec.Fields("duedate").Value, "dd-MM-yyyy")
@@ -424,13 +424,13 @@ Partial Public Class MixReport2
 
                     CFeedColumn(ColumnCount) = Mastrec.Fields("refno").Value
                     ColumnCount += 1
-                    If Cmn.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         CFeedColumn(ColumnCount) = AD2BS(Mastrec.Fields("dated").Value)
                     Else
                         CFeedColumn(ColumnCount) = Format(Mastrec.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     ColumnCount += 1
-                    If Cmn.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         CFeedColumn(ColumnCount) = AD2BS(Mastrec.Fields("duedate").Value)
                     Else
                         CFeedColumn(ColumnCount) = Format(Mastrec.Fields("duedate").Value, "dd-MM-yyyy")
@@ -660,8 +660,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
 
         ' Both flags are left True on every exit, including the refresh path.
-        Cmn.tmpentercnt = True
-        Cmn.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

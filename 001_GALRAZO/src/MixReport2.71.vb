@@ -143,7 +143,7 @@ Partial Public Class MixReport2
             ' "Due" applies the date range to duedate; any other value applies it to the voucher
             ' date. The receipt half makes the same choice.
             If ReportFilters(5) = "Due" Then
-                tmp = tmp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(13)  and duedate>=" & FB.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and duedate<=" & FB.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
+                tmp = tmp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(13)  and duedate>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and duedate<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
                 tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
                 ' Only the reference number goes in as a string literal, so its single quotes are
                 ' doubled. Party, item, MC and bin names are turned into codes with master types
@@ -151,7 +151,7 @@ Partial Public Class MixReport2
                 tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
 
             Else
-                tmp = tmp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(13)  and dated>=" & FB.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & FB.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
+                tmp = tmp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(13)  and dated>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
                 tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
                 tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             End If
@@ -247,11 +247,11 @@ Partial Public Class MixReport2
             If ReportFilters(5) = "Due" Then
                 ' The outer filter has no vchtype condition here, so method 2 rows of every
                 ' voucher type are listed against the reference.
-                tmp = tmp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  and duedate>=" & FB.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and duedate<=" & FB.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
+                tmp = tmp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  and duedate>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and duedate<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
                 tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
                 tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             Else
-                tmp = tmp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & FB.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & FB.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
+                tmp = tmp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & SqlFormatter.ConvDateValue(CType(ReportFilters(3), Date), 0, False) & "  and dated<=" & SqlFormatter.ConvDateValue(CType(ReportFilters(4), Date), 0, False) & ""
                 tmp = tmp & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & " and mccode = " & MasterSvc.MasterName2Code(ReportFilters(10), 11, 0) & " and bincode=" & MasterSvc.MasterName2Code(ReportFilters(11), 130, 0) & " "
                 tmp = tmp & " and partycode = " & MasterSvc.MasterName2Code(ReportFilters(0), 2, 0) & "" & " and refno = '" & Replace(CStr(ReportFilters(1)), "'", "''") & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
             End If

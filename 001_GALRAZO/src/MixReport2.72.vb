@@ -11,7 +11,7 @@ Partial Public Class MixReport2
         ' raises the abort flag and hides the progress bar. A loop still running sees the flag and
         ' stops adding rows.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True : AppState.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
         Else
             ' ReportReload is set before loading, so a later call with refresh checked takes the
             ' cancel branch above.
@@ -34,7 +34,7 @@ Partial Public Class MixReport2
                 If ReportFilters(7) = "Y" Then MastList.Columns.Add("Price", 80, HorizontalAlignment.Right) : MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             End If
             ' Header dates follow the company date type, otherwise dd-MM-yyyy.
-            If AppState.Comp_CompanyDateType = VATDateType Then
+            If AppGlobals.Comp_CompanyDateType = VATDateType Then
                 Lbl_Header2.Text = "From : " & FormatDateVAT(CDate(ReportFilters(3))) & " To : " & FormatDateVAT(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -159,7 +159,7 @@ Partial Public Class MixReport2
             Do While MasterRes.EOF = False
                 ' An abort raised from another call stops the load here and leaves the rows added
                 ' so far in the list.
-                If AppState.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' The progress value is a percentage of rows read. For example, row 5 of 20 gives
                 ' 25, and the last row gives 100.
                 PrgressBar.Value = tmpSrNo / MasterRes.RecordCount * 100
@@ -175,9 +175,9 @@ Partial Public Class MixReport2
                         MasterRes.Fields("amt").Value = MasterRes.Fields("amt").Value * -1
                     End If
                     tmparr(I) = MasterRes.Fields("refno").Value : I = I + 1
-                    If AppState.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("dated").Value)) Else tmparr(I) = Format(MasterRes.Fields("dated").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("dated").Value)) Else tmparr(I) = Format(MasterRes.Fields("dated").Value, "dd-MM-yyyy")
                     I = I + 1
-                    If AppState.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("duedate").Value)) Else tmparr(I) = Format(MasterRes.Fields("duedate").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("duedate").Value)) Else tmparr(I) = Format(MasterRes.Fields("duedate").Value, "dd-MM-yyyy")
                     I = I + 1
                     ' Rows with a negative vchcode show the reference number in the voucher number
                     ' column.
@@ -248,9 +248,9 @@ Partial Public Class MixReport2
                         MasterRes.Fields("tlamt").Value = MasterRes.Fields("tlamt").Value * -1
                     End If
                     tmparr(I) = MasterRes.Fields("refno").Value : I = I + 1
-                    If AppState.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("dated").Value)) Else tmparr(I) = Format(MasterRes.Fields("dated").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("dated").Value)) Else tmparr(I) = Format(MasterRes.Fields("dated").Value, "dd-MM-yyyy")
                     I = I + 1
-                    If AppState.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("duedate").Value)) Else tmparr(I) = Format(MasterRes.Fields("duedate").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = VATDateType Then tmparr(I) = FormatDateVAT(CDate(MasterRes.Fields("duedate").Value)) Else tmparr(I) = Format(MasterRes.Fields("duedate").Value, "dd-MM-yyyy")
                     I = I + 1
                     If MasterRes.Fields("vchcode").Value < 0 Then
                         tmparr(I) = Trim(MasterRes.Fields("refno").Value) : I = I + 1
@@ -406,6 +406,6 @@ Partial Public Class MixReport2
         ' This runs on both paths. A cancel, a completed load and an aborted load all leave the
         ' same flags set and the progress bar hidden. DoEvents lets the form repaint before
         ' returning.
-        AppState.tmpentercnt = True : AppState.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
     End Sub
 End Class

@@ -14,8 +14,8 @@ Partial Public Class MixReport2
         ' the load in progress. It sets reportAbort, which the row loop checks, and hides the bar
         ' without rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -86,7 +86,7 @@ Partial Public Class MixReport2
 
             ' Header dates follow the company's date type: AD companies see them through AD2MD,
             ' others as dd-MM-yyyy. Row dates below use the same rule.
-            If GlobalVars.Comp_CompanyDateType = AD Then
+            If AppGlobals.Comp_CompanyDateType = AD Then
                 Lbl_Header2.Text = "From : " & [AD2MD](ReportFilters(3)) & " To : " & [AD2MD](ReportFilters(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -144,9 +144,9 @@ Partial Public Class MixReport2
             ' ReportFilters(5) picks the date the range applies to: "Due" filters on duedate,
             ' anything else on the voucher date.
             If ReportFilters(5) = "Due" Then
-                sql = sql & "  from vchitemref where  method=1 and rectype = " & recTypeValue & " " & " and vchtype in(13) " & " and duedate>=" & DateUtils.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and duedate<=" & DateUtils.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
+                sql = sql & "  from vchitemref where  method=1 and rectype = " & recTypeValue & " " & " and vchtype in(13) " & " and duedate>=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and duedate<=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                sql = sql & "  from vchitemref where  method=1 and rectype = " & recTypeValue & " " & " and vchtype in(13) " & " and dated>=" & DateUtils.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and dated<=" & DateUtils.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
+                sql = sql & "  from vchitemref where  method=1 and rectype = " & recTypeValue & " " & " and vchtype in(13) " & " and dated>=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and dated<=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
             End If
             ' Item, MC, bin and party arrive as names and are turned into codes here. The same MC
             ' and bin codes appear inside every sub-select, so the totals cover the same store and
@@ -208,9 +208,9 @@ Partial Public Class MixReport2
 
 
             If ReportFilters(5) = "Due" Then
-                sql = sql & "  from vchitemref where method=2 and rectype = " & recTypeValue & " " & " and duedate>=" & DateUtils.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and duedate<=" & DateUtils.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
+                sql = sql & "  from vchitemref where method=2 and rectype = " & recTypeValue & " " & " and duedate>=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and duedate<=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
             Else
-                sql = sql & "  from vchitemref where method=2 and rectype = " & recTypeValue & "" & " and dated>=" & DateUtils.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and dated<=" & DateUtils.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
+                sql = sql & "  from vchitemref where method=2 and rectype = " & recTypeValue & "" & " and dated>=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(3)), 0, False) & " " & " and dated<=" & SqlFormatter.FormatDateQid(CDate(ReportFilters(4)), 0, False) & ""
             End If
             sql = sql & " and itemcode = " & MasterNo2.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & MasterNo2.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & MasterNo2.MasterName2Code(ReportFilters(11), 130) & " "
             sql = sql & " and partycode = " & MasterNo2.MasterName2Code(ReportFilters(0), 2) & ""
@@ -251,7 +251,7 @@ Partial Public Class MixReport2
             While rs.EOF = False
                 ' The loop stops between rows once reportAbort is True. Rows already added stay in
                 ' the list.
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = (Rcnt / rs.RecordCount) * 100
                 Rcnt = Rcnt + 1
                 ' Cells 0 to 37 are cleared every row so text from the previous row cannot show in
@@ -301,13 +301,13 @@ Partial Public Class MixReport2
                 If rs.Fields("method").Value = 1 Then
                     MstName(pos) = rs.Fields("refno").Value
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = AD Then
+                    If AppGlobals.Comp_CompanyDateType = AD Then
                         MstName(pos) = [AD2MD](rs.Fields("dated").Value)
                     Else
                         MstName(pos) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = AD Then
+                    If AppGlobals.Comp_CompanyDateType = AD Then
                         MstName(pos) = [AD2MD](rs.Fields("duedate").Value)
                     Else
                         MstName(pos) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -322,14 +322,14 @@ Partial Public Class MixReport2
                     If ReportFilters(6) = "All" Then
                         MstName(pos) = rs.Fields("munit").Value
                         pos = pos + 1
-                        MstName(pos) = NumberUtils.FormatNum(rs.Fields("mqty1").Value, 2)
+                        MstName(pos) = NumberToWords.FormatNum(rs.Fields("mqty1").Value, 2)
                         ' A footer cell that is empty or blank is seeded with 0 so CDbl on the
                         ' next line has a number to read.
                         If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
                         ' Footer totals are kept as text and reparsed with CDbl on every row, each
                         ' step rounded to two decimals by FormatNum. The total is therefore a sum
                         ' of rounded values, and FormatNum's output must stay readable by CDbl.
-                        Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("mqty1").Value), 2)
+                        Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("mqty1").Value), 2)
                         pos = pos + 1
                         ' Ordered rows leave the adjusted and pending cells blank; only adjustment
                         ' rows fill them.
@@ -342,69 +342,69 @@ Partial Public Class MixReport2
                             ' mode one amount appears in all three groups and is added to three
                             ' footer cells. With amt 5000, mqty1 100 and aqty1 10, the main price
                             ' is 50.00 and the alt price 500.00.
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value / rs.Fields("mqty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value / rs.Fields("mqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
                             pos = pos + 1
                         End If
 
                         MstName(pos) = rs.Fields("aunit").Value
                         pos = pos + 1
-                        MstName(pos) = NumberUtils.FormatNum(rs.Fields("aqty1").Value, 2)
+                        MstName(pos) = NumberToWords.FormatNum(rs.Fields("aqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                        Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("aqty1").Value), 2)
+                        Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("aqty1").Value), 2)
                         pos = pos + 1
                         MstName(pos) = ""
                         pos = pos + 1
                         MstName(pos) = ""
                         pos = pos + 1
                         If ReportFilters(7) = "Y" Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value / rs.Fields("aqty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value / rs.Fields("aqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
                             pos = pos + 1
                         End If
 
                         MstName(pos) = rs.Fields("sunit").Value
                         pos = pos + 1
-                        MstName(pos) = NumberUtils.FormatNum(rs.Fields("sqty1").Value, 2)
+                        MstName(pos) = NumberToWords.FormatNum(rs.Fields("sqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                        Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("sqty1").Value), 2)
+                        Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("sqty1").Value), 2)
                         pos = pos + 1
                         MstName(pos) = ""
                         pos = pos + 1
                         MstName(pos) = ""
                         pos = pos + 1
                         If ReportFilters(7) = "Y" Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value / rs.Fields("sqty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value / rs.Fields("sqty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
                             pos = pos + 1
                         End If
 
                     Else
                         MstName(pos) = rs.Fields("unit").Value
                         pos = pos + 1
-                        MstName(pos) = NumberUtils.FormatNum(rs.Fields("qty1").Value, 2)
+                        MstName(pos) = NumberToWords.FormatNum(rs.Fields("qty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                        Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("qty1").Value), 2)
+                        Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("qty1").Value), 2)
                         pos = pos + 1
                         MstName(pos) = ""
                         pos = pos + 1
                         MstName(pos) = ""
                         pos = pos + 1
                         If ReportFilters(7) = "Y" Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value / rs.Fields("qty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value / rs.Fields("qty1").Value, 2)
                             pos = pos + 1
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("amt").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("amt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("amt").Value), 2)
                             pos = pos + 1
                         End If
                     End If
@@ -416,14 +416,14 @@ Partial Public Class MixReport2
                 Else
                     MstName(pos) = rs.Fields("refno").Value
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = AD Then
+                    If AppGlobals.Comp_CompanyDateType = AD Then
                         MstName(pos) = [AD2MD](rs.Fields("dated").Value)
                     Else
                         MstName(pos) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
                     pos = pos + 1
-                    If GlobalVars.Comp_CompanyDateType = AD Then
+                    If AppGlobals.Comp_CompanyDateType = AD Then
                         MstName(pos) = [AD2MD](rs.Fields("duedate").Value)
                     Else
                         MstName(pos) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -446,14 +446,14 @@ Partial Public Class MixReport2
                         ' column's footer adds the absolute value too, whatever sign the query
                         ' returned.
                         If rs.Fields("mqty1").Value < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("mqty1").Value * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("mqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("mqty1").Value * -1), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("mqty1").Value * -1), 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("mqty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("mqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("mqty1").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("mqty1").Value), 2)
                             pos = pos + 1
                         End If
 
@@ -486,10 +486,10 @@ Partial Public Class MixReport2
                         End If
                         ' Pending is shown without sign, so a balance of -15 appears as 15.00.
                         If totalordqty < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(totalordqty * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqty * -1, 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(totalordqty, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqty, 2)
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
@@ -499,11 +499,11 @@ Partial Public Class MixReport2
                             ' multiplying by -1 restores the value the query returned. With tlamt
                             ' = 5000, tlmqty1 = 100 and a returned mqty1 of 30, the price is 50.00
                             ' and the amount 1500.00.
-                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then MstName(pos) = NumberToWords.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value, 2)
                             pos = pos + 1
-                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then MstName(pos) = NumberToWords.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlmqty1").Value) Then Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value) * (rs.Fields("mqty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
 
@@ -512,14 +512,14 @@ Partial Public Class MixReport2
                         MstName(pos) = ""
                         pos = pos + 1
                         If rs.Fields("aqty1").Value < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("aqty1").Value * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("aqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("aqty1").Value * -1), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("aqty1").Value * -1), 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("aqty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("aqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("aqty1").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("aqty1").Value), 2)
                             pos = pos + 1
                         End If
 
@@ -541,18 +541,18 @@ Partial Public Class MixReport2
                             totalordqtya = querytotaladjqtya
                         End If
                         If totalordqtya < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(totalordqtya * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqtya * -1, 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(totalordqtya, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqtya, 2)
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then MstName(pos) = NumberToWords.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value, 2)
                             pos = pos + 1
-                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then MstName(pos) = NumberToWords.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlaqty1").Value) Then Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value) * (rs.Fields("aqty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
 
@@ -561,14 +561,14 @@ Partial Public Class MixReport2
                         MstName(pos) = ""
                         pos = pos + 1
                         If rs.Fields("sqty1").Value < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("sqty1").Value * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("sqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("sqty1").Value * -1), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("sqty1").Value * -1), 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("sqty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("sqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("sqty1").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("sqty1").Value), 2)
                             pos = pos + 1
                         End If
 
@@ -590,18 +590,18 @@ Partial Public Class MixReport2
                             totalordqtys = querytotaladjqtys
                         End If
                         If totalordqtys < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(totalordqtys * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqtys * -1, 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(totalordqtys, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqtys, 2)
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then MstName(pos) = NumberToWords.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value, 2)
                             pos = pos + 1
-                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then MstName(pos) = NumberToWords.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlsqty1").Value) Then Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value) * (rs.Fields("sqty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
 
@@ -611,14 +611,14 @@ Partial Public Class MixReport2
                         MstName(pos) = ""
                         pos = pos + 1
                         If rs.Fields("qty1").Value < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("qty1").Value * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("qty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("qty1").Value * -1), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("qty1").Value * -1), 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(rs.Fields("qty1").Value, 2)
+                            MstName(pos) = NumberToWords.FormatNum(rs.Fields("qty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("qty1").Value), 2)
+                            Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl(rs.Fields("qty1").Value), 2)
                             pos = pos + 1
                         End If
 
@@ -638,18 +638,18 @@ Partial Public Class MixReport2
                             totalordqtyu = querytotaladjqtyu
                         End If
                         If totalordqtyu < 0 Then
-                            MstName(pos) = NumberUtils.FormatNum(totalordqtyu * -1, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqtyu * -1, 2)
                             pos = pos + 1
                         Else
-                            MstName(pos) = NumberUtils.FormatNum(totalordqtyu, 2)
+                            MstName(pos) = NumberToWords.FormatNum(totalordqtyu, 2)
                             pos = pos + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then MstName(pos) = NumberUtils.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value, 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then MstName(pos) = NumberToWords.FormatNum(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value, 2)
                             pos = pos + 1
-                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then MstName(pos) = NumberUtils.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then MstName(pos) = NumberToWords.FormatNum((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(pos))) = 0 Then Throw_Total_Footer(pos) = 0
-                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(pos) = NumberUtils.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1)), 2)
+                            If Not IsDBNull(rs.Fields("tlqty1").Value) Then Throw_Total_Footer(pos) = NumberToWords.FormatNum(CDbl(Throw_Total_Footer(pos)) + CDbl((rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value) * (rs.Fields("qty1").Value * -1)), 2)
                             pos = pos + 1
                         End If
                     End If
@@ -668,8 +668,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -6,8 +6,8 @@ Partial Public Class MixReport2
         ' With Refresh ticked and a report already loaded, the list is left as it is. Only the
         ' abort flags and progress bar are reset.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -71,7 +71,7 @@ Partial Public Class MixReport2
 
             ' The header date range follows the company date setting, using the same formatting as
             ' the row dates below.
-            If GlobalVar.Comp_CompanyDateType = EngDate Then
+            If AppGlobals.Comp_CompanyDateType = EngDate Then
                 Lbl_Header2.Text = "From : " & getDateVal(ReportFilters.Item(3)) & " To : " & getDateVal(ReportFilters.Item(4))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -235,7 +235,7 @@ Partial Public Class MixReport2
                     ' Rows are read only while reportAbort is False. The flag must therefore be
                     ' cleared before this method runs, and it is set back to True when the method
                     ' exits.
-                    If GlobalVar.reportAbort = True Then Exit While
+                    If AppGlobals.reportAbort = True Then Exit While
                     ' The progress bar reaches 100 on the last row, because pcnt starts at 1 and
                     ' rises by one per row.
                     PrgressBar.Value = pcnt / RSet.RecordCount * 100
@@ -294,13 +294,13 @@ Partial Public Class MixReport2
                         End If
                         tmpArr(irow) = RSet.Fields("refno").Value
                         irow = irow + 1
-                        If GlobalVar.Comp_CompanyDateType = EngDate Then
+                        If AppGlobals.Comp_CompanyDateType = EngDate Then
                             tmpArr(irow) = getDateVal(RSet.Fields("dated").Value)
                         Else
                             tmpArr(irow) = Format(CDate(RSet.Fields("dated").Value), "dd-MM-yyyy")
                         End If
                         irow = irow + 1
-                        If GlobalVar.Comp_CompanyDateType = EngDate Then
+                        If AppGlobals.Comp_CompanyDateType = EngDate Then
                             tmpArr(irow) = getDateVal(RSet.Fields("duedate").Value)
                         Else
                             tmpArr(irow) = Format(CDate(RSet.Fields("duedate").Value), "dd-MM-yyyy")
@@ -422,13 +422,13 @@ Partial Public Class MixReport2
                         End If
                         tmpArr(irow) = RSet.Fields("refno").Value
                         irow = irow + 1
-                        If GlobalVar.Comp_CompanyDateType = EngDate Then
+                        If AppGlobals.Comp_CompanyDateType = EngDate Then
                             tmpArr(irow) = getDateVal(RSet.Fields("dated").Value)
                         Else
                             tmpArr(irow) = Format(CDate(RSet.Fields("dated").Value), "dd-MM-yyyy")
                         End If
                         irow = irow + 1
-                        If GlobalVar.Comp_CompanyDateType = EngDate Then
+                        If AppGlobals.Comp_CompanyDateType = EngDate Then
                             tmpArr(irow) = getDateVal(RSet.Fields("duedate").Value)
                         Else
                             tmpArr(irow) = Format(CDate(RSet.Fields("duedate").Value), "dd-MM-yyyy")
@@ -680,8 +680,8 @@ Partial Public Class MixReport2
 
         ' Resetting reportAbort here makes any further pass of a running load stop at its next
         ' row.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

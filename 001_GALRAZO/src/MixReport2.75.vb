@@ -13,8 +13,8 @@ Partial Public Class MixReport2
         ' When a load has already happened and RefreshReport is checked, this only raises the
         ' abort flags and hides the progress bar. The list is left as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -71,7 +71,7 @@ Partial Public Class MixReport2
             End If
             ' The header date format follows the company date type, the same choice used for the
             ' Date cells in the loop.
-            If GlobalVars.Comp_CompanyDateType = ADCompDateType Then
+            If AppGlobals.Comp_CompanyDateType = ADCompDateType Then
                 Lbl_Header2.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(3))) & " To : " & FormatCompanyDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -227,7 +227,7 @@ Partial Public Class MixReport2
             Do While tmprs.EOF = False
                 ' The loop stops before the next row once reportAbort is True. Rows already added
                 ' stay in the list.
-                If GlobalVars.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' tmpcntr starts at 1, so the bar advances on the first row and reaches 100 on the
                 ' last. With 4 rows it shows 25, 50, 75, 100.
                 PrgressBar.Value = tmpcntr / tmprs.RecordCount * 100
@@ -243,7 +243,7 @@ Partial Public Class MixReport2
                     ' without a sign.
                     If tmprs.Fields("amt").Value < 0 Then tmprs.Fields("amt").Value = tmprs.Fields("amt").Value * (-1)
                     tmpStrArr(j) = tmprs.Fields("refno").Value : j = j + 1
-                    If GlobalVars.Comp_CompanyDateType = ADCompDateType Then
+                    If AppGlobals.Comp_CompanyDateType = ADCompDateType Then
                         tmpStrArr(j) = FormatCompanyDate(CDate(tmprs.Fields("dated").Value))
                     Else
                         tmpStrArr(j) = Format(tmprs.Fields("dated").Value, "dd-MM-yyyy")
@@ -314,7 +314,7 @@ Partial Public Class MixReport2
                     ' tlamt is made positive before it is used for the price on adjustment rows.
                     If IsDBNull(tmprs.Fields("tlamt").Value) = False AndAlso tmprs.Fields("tlamt").Value < 0 Then tmprs.Fields("tlamt").Value = tmprs.Fields("tlamt").Value * (-1)
                     tmpStrArr(j) = tmprs.Fields("refno").Value : j = j + 1
-                    If GlobalVars.Comp_CompanyDateType = ADCompDateType Then
+                    If AppGlobals.Comp_CompanyDateType = ADCompDateType Then
                         tmpStrArr(j) = FormatCompanyDate(CDate(tmprs.Fields("dated").Value))
                     Else
                         tmpStrArr(j) = Format(tmprs.Fields("dated").Value, "dd-MM-yyyy")
@@ -515,8 +515,8 @@ Partial Public Class MixReport2
         FixColumns("PurcOrdersPartyParaWisedet", MastList)
         ' Both flags are left True when the method returns, whether the report was built or
         ' aborted.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

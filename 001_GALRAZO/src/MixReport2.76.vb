@@ -19,8 +19,8 @@ Partial Public Class MixReport2
         ' raises the abort flags and hides the progress bar, leaving the list as it is. Any other
         ' call sets ReportReload and rebuilds the list from scratch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -78,7 +78,7 @@ Partial Public Class MixReport2
             End If
 
             '------------------------------Start Get Header Date Filter Type----------------------------------
-            If AppState.Comp_CompanyDateType = DateType_AccountingYear Then
+            If AppGlobals.Comp_CompanyDateType = DateType_AccountingYear Then
                 Lbl_Header2.Text = "From : " & Ch_Year((ReportFilters(3))) & " To : " & Ch_Year((ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -257,7 +257,7 @@ Partial Public Class MixReport2
             While RS.EOF = False
                 ' The loop ends at once if reportAbort is already True when it starts. Every
                 ' completed call leaves it True, so it must be cleared before the next load.
-                If AppState.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' RecCnt starts at 1 and counts up to RS.RecordCount, so with 4 rows the bar shows
                 ' 25, 50, 75 and 100. This needs a recordset that reports its row count.
                 PrgressBar.Value = RecCnt / RS.RecordCount * 100
@@ -319,7 +319,7 @@ Partial Public Class MixReport2
                     ListArr(ColCntr) = RS.Fields("refno").Value
                     ColCntr = ColCntr + 1
 
-                    If AppState.Comp_CompanyDateType = DateType_AccountingYear Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AccountingYear Then
                         ListArr(ColCntr) = Ch_Year(RS.Fields("dated").Value)
                     Else
                         ListArr(ColCntr) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
@@ -437,7 +437,7 @@ Partial Public Class MixReport2
                     End If
                     ListArr(ColCntr) = RS.Fields("refno").Value
                     ColCntr = ColCntr + 1
-                    If AppState.Comp_CompanyDateType = DateType_AccountingYear Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AccountingYear Then
                         ListArr(ColCntr) = Ch_Year(RS.Fields("dated").Value)
                     Else
                         ListArr(ColCntr) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
@@ -667,8 +667,8 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         Call SaveSeqNo("SaleOrdersPartyParaWisedet", MastList)
 
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

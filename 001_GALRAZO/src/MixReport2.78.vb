@@ -1,7 +1,7 @@
 Partial Public Class MixReport2
     Public Sub loadPurcQuotationdet(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload = True Then
-            gobjAppStatus.tmpentercnt = True : gobjAppStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -38,7 +38,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-            If gobjAppStatus.Comp_CompanyDateType = CompDate1 Then
+            If AppGlobals.Comp_CompanyDateType = CompDate1 Then
                 Lbl_Header5.Text = "From : " & Mydate(ReportFilters.Item(5)) & " To : " & Mydate(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -72,11 +72,11 @@ Partial Public Class MixReport2
             gintCtr = 1
             gdQuoQty = 0 : gdMainQuoQty = 0 : gdAltQuoQty = 0 : gdSubQuoQty = 0 : dblRate = 0 : dblAdjQty = 0 : dblPenQty = 0 : TotEditAltQty = 0 : TotEditQty = 0
             Do While adotemp.EOF = False
-                If gobjAppStatus.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = (gintCtr / adotemp.RecordCount) * 100 : gintCtr = gintCtr + 1
                 ArrColHdrs(0) = "" : ArrColHdrs(1) = "" : ArrColHdrs(2) = "" : ArrColHdrs(3) = "" : ArrColHdrs(4) = "" : ArrColHdrs(5) = "" : ArrColHdrs(6) = "" : ArrColHdrs(7) = "" : ArrColHdrs(8) = "" : ArrColHdrs(9) = "" : ArrColHdrs(10) = "" : ArrColHdrs(11) = "" : ArrColHdrs(12) = "" : ArrColHdrs(13) = "" : ArrColHdrs(14) = "" : ArrColHdrs(15) = ""
                 ItmIndx = 0 : gdQuoQty = 0 : gdMainQuoQty = 0 : gdAltQuoQty = 0 : gdSubQuoQty = 0 : dblRate = 0
-                If gobjAppStatus.Comp_CompanyDateType = CompDate1 Then ArrColHdrs(ItmIndx) = Mydate(adotemp.Fields("dated").Value) Else ArrColHdrs(ItmIndx) = Format(adotemp.Fields("dated").Value, "dd-MM-yyyy")
+                If AppGlobals.Comp_CompanyDateType = CompDate1 Then ArrColHdrs(ItmIndx) = Mydate(adotemp.Fields("dated").Value) Else ArrColHdrs(ItmIndx) = Format(adotemp.Fields("dated").Value, "dd-MM-yyyy")
                 ItmIndx = ItmIndx + 1
                 ArrColHdrs(ItmIndx) = Trim(adotemp.Fields("refno").Value)
                 ItmIndx = ItmIndx + 1
@@ -161,7 +161,7 @@ Partial Public Class MixReport2
                 Do While adoQuery.EOF = False
                     ArrColHdrs(0) = "" : ArrColHdrs(1) = "" : ArrColHdrs(2) = "" : ArrColHdrs(3) = "" : ArrColHdrs(4) = "" : ArrColHdrs(5) = "" : ArrColHdrs(6) = "" : ArrColHdrs(7) = "" : ArrColHdrs(8) = "" : ArrColHdrs(9) = "" : ArrColHdrs(10) = "" : ArrColHdrs(11) = "" : ArrColHdrs(12) = "" : ArrColHdrs(13) = "" : ArrColHdrs(14) = "" : ArrColHdrs(15) = ""
                     ItmIndx = 0
-                    If gobjAppStatus.Comp_CompanyDateType = CompDate1 Then ArrColHdrs(ItmIndx) = Mydate(adoQuery.Fields("dated").Value) Else ArrColHdrs(ItmIndx) = Format(adoQuery.Fields("dated").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = CompDate1 Then ArrColHdrs(ItmIndx) = Mydate(adoQuery.Fields("dated").Value) Else ArrColHdrs(ItmIndx) = Format(adoQuery.Fields("dated").Value, "dd-MM-yyyy")
                     ItmIndx = ItmIndx + 1
                     ArrColHdrs(ItmIndx) = Trim(adoQuery.Fields("refno").Value)
                     ItmIndx = ItmIndx + 1
@@ -239,6 +239,6 @@ Partial Public Class MixReport2
             Loop
             adotemp.Close()
         End If
-        MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : ApplyListSettings("PurcQuotationdet", MastList) : gobjAppStatus.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : ApplyListSettings("PurcQuotationdet", MastList) : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 End Class

@@ -7,8 +7,8 @@ Partial Public Class MixReport2
     Public Sub loadPurcChallanPartywiseParadet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr1 As Integer
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -97,7 +97,7 @@ Partial Public Class MixReport2
                         MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                     End If
                 End If
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                     Lbl_Header2.Text = "From : " & DateToCompanyFormat(ReportFilters.Item(3)) & " To : " & DateToCompanyFormat(ReportFilters.Item(4))
                 Else
                     Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -378,7 +378,7 @@ Partial Public Class MixReport2
                 ADS_tranx_Report1 = objExecuteQuery.RunSqlQueryReturn(ParaMastName, 1)
                 tmpcntr1 = 1
                 While ADS_tranx_Report1.EOF = False
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         GoTo FooterReached
                     End If
                     PrgressBar.Value = (tmpcntr1 / ADS_tranx_Report1.RecordCount) * 100
@@ -427,13 +427,13 @@ Partial Public Class MixReport2
 
                         rowarr(para) = ADS_tranx_Report1.Fields.Item("refno").Value
                         para = para + 1
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                             rowarr(para) = DateToCompanyFormat(ADS_tranx_Report1.Fields.Item("dated").Value)
                         Else
                             rowarr(para) = Format(ADS_tranx_Report1.Fields.Item("dated").Value, "dd-MM-yyyy")
                         End If
                         para = para + 1
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                             rowarr(para) = DateToCompanyFormat(ADS_tranx_Report1.Fields.Item("duedate").Value)
                         Else
                             rowarr(para) = Format(ADS_tranx_Report1.Fields.Item("duedate").Value, "dd-MM-yyyy")
@@ -536,13 +536,13 @@ Partial Public Class MixReport2
                     Else
                         rowarr(para) = ADS_tranx_Report1.Fields.Item("refno").Value
                         para = para + 1
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                             rowarr(para) = DateToCompanyFormat(ADS_tranx_Report1.Fields.Item("dated").Value)
                         Else
                             rowarr(para) = Format(ADS_tranx_Report1.Fields.Item("dated").Value, "dd-MM-yyyy")
                         End If
                         para = para + 1
-                        If GlobalVars.Comp_CompanyDateType = CompanyDateType_AD Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                             rowarr(para) = DateToCompanyFormat(ADS_tranx_Report1.Fields.Item("duedate").Value)
                         Else
                             rowarr(para) = Format(ADS_tranx_Report1.Fields.Item("duedate").Value, "dd-MM-yyyy")
@@ -758,8 +758,8 @@ FooterReached:
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -4,8 +4,8 @@ Partial Public Class MixReport2
 
     Public Sub loadOpenPurcQuotationdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -40,7 +40,7 @@ Partial Public Class MixReport2
             MastList.Columns.Add("Remarks", 100, HorizontalAlignment.Right)
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-            If GlobalVars.Comp_CompanyDateType = CompanyDateType_Accounting Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_Accounting Then
                 Lbl_Header5.Text = "From : " + CompDate(ReportFilters.Item(5)) + " To : " + CompDate(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -115,7 +115,7 @@ Partial Public Class MixReport2
             While Not Mrs.EOF
 
 
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = sb / Mrs.RecordCount * 100
                 sb = sb + 1
 
@@ -125,7 +125,7 @@ Partial Public Class MixReport2
                 LItem(9) = "" : LItem(10) = "" : LItem(11) = ""
                 LItem(12) = "" : LItem(13) = "" : LItem(14) = "" : LItem(15) = ""
                 LineItems = 0
-                If GlobalVars.Comp_CompanyDateType = CompanyDateType_Accounting Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_Accounting Then
                     LItem(LineItems) = CompDate(Mrs.Fields!dated.Value)
                 Else
                     LItem(LineItems) = Format(Mrs.Fields!dated.Value, "dd-MM-yyyy")
@@ -265,7 +265,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

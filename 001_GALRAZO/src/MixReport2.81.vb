@@ -22,8 +22,8 @@ Partial Public Class MixReport2
         ' reportAbort so a load polling the flag stops, and hides the progress bar. ReportReload
         ' is set True on every load, so only the first call with Refresh ticked reloads.
         If RefreshReport.Checked = True And ReportReload = True Then
-            common.tmpentercnt = True
-            common.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint and pending UI events run before
             ' returning.
@@ -39,8 +39,8 @@ Partial Public Class MixReport2
             MastList.Columns.Clear()
             MastList.Refresh()
 
-            common.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-            common.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             paragrp = -1
             paragrp = master_s.MasterCode2ParGrpCode(master_s.MasterName2Code(ReportFilters(2), 6, 0))
             paramast = mGrpMaster_S.LoadItemGrpMaster(paragrp)
@@ -49,7 +49,7 @@ Partial Public Class MixReport2
             If paramast.ParameterConfigType = 0 Then
                 paragrp = -1
             End If
-            common.parameter_BL = ConfigPara_S.LoadConfigParameter(paragrp)
+            AppGlobals.parameter_BL = ConfigPara_S.LoadConfigParameter(paragrp)
 
             Dim Par1 As Boolean
             Dim Par2 As Boolean
@@ -58,21 +58,21 @@ Partial Public Class MixReport2
             Dim Par5 As Boolean
             ' SrNo sets how many parameter columns exist, enabling Par1 up to ParN cumulatively.
             ' Any value outside 1 to 5 enables none.
-            If common.parameter_BL.SrNo = 1 Then
+            If AppGlobals.parameter_BL.SrNo = 1 Then
                 Par1 = True
-            ElseIf common.parameter_BL.SrNo = 2 Then
+            ElseIf AppGlobals.parameter_BL.SrNo = 2 Then
                 Par1 = True
                 Par2 = True
-            ElseIf common.parameter_BL.SrNo = 3 Then
+            ElseIf AppGlobals.parameter_BL.SrNo = 3 Then
                 Par1 = True
                 Par2 = True
                 Par3 = True
-            ElseIf common.parameter_BL.SrNo = 4 Then
+            ElseIf AppGlobals.parameter_BL.SrNo = 4 Then
                 Par1 = True
                 Par2 = True
                 Par3 = True
                 Par4 = True
-            ElseIf common.parameter_BL.SrNo = 5 Then
+            ElseIf AppGlobals.parameter_BL.SrNo = 5 Then
                 Par1 = True
                 Par2 = True
                 Par3 = True
@@ -87,19 +87,19 @@ Partial Public Class MixReport2
 
             If ReportFilters(11) = "Y" Then
                 If Par1 = True Then
-                    MastList.Columns.Add("P1(" & common.parameter_BL.ParaCaption1 & ")", 100, HorizontalAlignment.Left)
+                    MastList.Columns.Add("P1(" & AppGlobals.parameter_BL.ParaCaption1 & ")", 100, HorizontalAlignment.Left)
                 End If
                 If Par2 = True Then
-                    MastList.Columns.Add("P2(" & common.parameter_BL.ParaCaption2 & ")", 100, HorizontalAlignment.Left)
+                    MastList.Columns.Add("P2(" & AppGlobals.parameter_BL.ParaCaption2 & ")", 100, HorizontalAlignment.Left)
                 End If
                 If Par3 = True Then
-                    MastList.Columns.Add("P3(" & common.parameter_BL.ParaCaption3 & ")", 100, HorizontalAlignment.Left)
+                    MastList.Columns.Add("P3(" & AppGlobals.parameter_BL.ParaCaption3 & ")", 100, HorizontalAlignment.Left)
                 End If
                 If Par4 = True Then
-                    MastList.Columns.Add("P4(" & common.parameter_BL.ParaCaption4 & ")", 100, HorizontalAlignment.Left)
+                    MastList.Columns.Add("P4(" & AppGlobals.parameter_BL.ParaCaption4 & ")", 100, HorizontalAlignment.Left)
                 End If
                 If Par5 = True Then
-                    MastList.Columns.Add("P5(" & common.parameter_BL.ParaCaption5 & ")", 100, HorizontalAlignment.Left)
+                    MastList.Columns.Add("P5(" & AppGlobals.parameter_BL.ParaCaption5 & ")", 100, HorizontalAlignment.Left)
                 End If
             End If
 
@@ -140,7 +140,7 @@ Partial Public Class MixReport2
 
             Lbl_Header2.Text = "Unit : " & ReportFilters(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If common.Comp_CompanyDateType = common.CompanyDateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = AppGlobals.CompanyDateTypeAD Then
                 Lbl_Header5.Text = "From : " & FormatCompanyDate(ReportFilters(5)) & " " & "To : " & FormatCompanyDate(ReportFilters(6))
             Else
                 Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " " & "To : " & VB.Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -171,7 +171,7 @@ Partial Public Class MixReport2
             Dim par5val As String = ""
             Dim t1 As Long = -1
 
-            Dim Export_WhereCondition As String = " and ip.dated>=" & DateFunc.FromDateStore(CDate(ReportFilters(5)), 0, False) & "  and ip.dated<=" & DateFunc.FromDateStore(CDate(ReportFilters(6)), 0, False) & ""
+            Dim Export_WhereCondition As String = " and ip.dated>=" & SqlFormatter.FromDateStore(CDate(ReportFilters(5)), 0, False) & "  and ip.dated<=" & SqlFormatter.FromDateStore(CDate(ReportFilters(6)), 0, False) & ""
 
             Dim srno1 As Long = -1
 
@@ -198,7 +198,7 @@ Partial Public Class MixReport2
             ' with method=2, linked through refcode.
             SqlQuery = SqlQuery & "  from vchitemref where rectype=" & ReportFilters(10) & " and method=1 and vchcode=" & ReportFilters(4) & ""
 
-            SqlQuery = SqlQuery & "  and dated>=" & DateFunc.FromDateStore(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & DateFunc.FromDateStore(CDate(ReportFilters(6)), 0, False) & ""
+            SqlQuery = SqlQuery & "  and dated>=" & SqlFormatter.FromDateStore(CDate(ReportFilters(5)), 0, False) & "  and dated<=" & SqlFormatter.FromDateStore(CDate(ReportFilters(6)), 0, False) & ""
             SqlQuery = SqlQuery & "  and itemcode=" & master_s.MasterName2Code(ReportFilters(1), 6, 0) _
                                 & " and partycode=" & master_s.MasterName2Code(ReportFilters(0), 2, 0) _
                                 & " and mccode=" & master_s.MasterName2Code(ReportFilters(2), 11, 0) _
@@ -217,18 +217,18 @@ Partial Public Class MixReport2
             Dim PenAmt As Double = 0
 
 
-            common.ProgressCounter = 1
+            AppGlobals.ProgressCounter = 1
 
             Do While rsItemMaster.EOF = False
                 ' The abort flag is polled once per quotation row. The inner adjustment loop does
                 ' not check it, so the current quotation's adjustments always finish first.
-                If common.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' RowCounter starts at 1 and is read before being increased, so the first row
                 ' already shows progress. For example, row 3 of 12 gives 25.
-                PrgressBar.Value = common.ProgressCounter / rsItemMaster.RecordCount * 100
-                common.ProgressCounter = common.ProgressCounter + 1
+                PrgressBar.Value = AppGlobals.ProgressCounter / rsItemMaster.RecordCount * 100
+                AppGlobals.ProgressCounter = AppGlobals.ProgressCounter + 1
 
                 ' Only slots 0 to 15 are blanked. Higher slots hold stale text until overwritten,
                 ' which holds only because every column position up to the last one is assigned,
@@ -263,7 +263,7 @@ Partial Public Class MixReport2
                 par4val = ""
                 par5val = ""
 
-                If common.Comp_CompanyDateType = common.CompanyDateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = AppGlobals.CompanyDateTypeAD Then
                     Myitem(isql) = FormatCompanyDate(rsItemMaster.Fields("dated").Value)
                 Else
                     Myitem(isql) = VB.Format(rsItemMaster.Fields("dated").Value, "dd-MM-yyyy")
@@ -466,8 +466,8 @@ Partial Public Class MixReport2
                 ' balance.
                 SqlQuery1 = SqlQuery1 & "  from vchitemref where rectype=" & ReportFilters(10) & " and method=2 and refcode=" & _
                             rsItemMaster.Fields("refcode").Value & " "
-                SqlQuery1 = SqlQuery1 & "  and dated>=" & DateFunc.FromDateStore(CDate(ReportFilters(5)), 0, False) & "" & _
-                            "  and dated<=" & DateFunc.FromDateStore(CDate(ReportFilters(6)), 0, False) & ""
+                SqlQuery1 = SqlQuery1 & "  and dated>=" & SqlFormatter.FromDateStore(CDate(ReportFilters(5)), 0, False) & "" & _
+                            "  and dated<=" & SqlFormatter.FromDateStore(CDate(ReportFilters(6)), 0, False) & ""
                 ' Unlike the quotation query, amount is part of the grouping here. Adjustment
                 ' lines of one voucher with different amounts therefore stay as separate rows.
                 SqlQuery1 = SqlQuery1 & " group by itemcode,refcode,amount,refno,vchcode,vchno,vchtype,duedate,dated,para1,para2,para3,para4,para5,bincode,mccode,method,partycode"
@@ -494,7 +494,7 @@ Partial Public Class MixReport2
                     Myitem(15) = ""
 
                     Dim isql_j As Integer = 0
-                    If common.Comp_CompanyDateType = common.CompanyDateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = AppGlobals.CompanyDateTypeAD Then
                         Myitem(isql_j) = FormatCompanyDate(rsItemMaster1.Fields("dated").Value)
                     Else
                         Myitem(isql_j) = VB.Format(rsItemMaster1.Fields("dated").Value, "dd-MM-yyyy")
@@ -661,7 +661,7 @@ Partial Public Class MixReport2
         ' Both paths leave reportAbort True, and this method never sets it False. The row loop
         ' stops at its first check while the flag is True, so a caller must clear it before a load
         ' or the grid stays empty.
-        common.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -4,8 +4,8 @@ Partial Public Class MixReport2
     Public Sub loadPurchaseQuotationdet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
 
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -101,7 +101,7 @@ Partial Public Class MixReport2
             End If
             Lbl_Header2.Text = "Unit : " & ReportFilters(8)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If GlobalVars.Comp_CompanyDateType = CDTAF Then
+            If AppGlobals.Comp_CompanyDateType = CDTAF Then
                 Lbl_Header5.Text = "From : " & ToCompanyDate(ReportFilters(5)) & " To : " & ToCompanyDate(ReportFilters(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -161,7 +161,7 @@ Partial Public Class MixReport2
             Dim amt1 As Double = 0.0
             While rs.EOF = False
 
-                If GlobalVars.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = tmpcounter / rs.RecordCount * 100
                 tmpcounter = tmpcounter + 1
                 masterrec(0) = ""
@@ -191,7 +191,7 @@ Partial Public Class MixReport2
                 para3 = ""
                 para4 = ""
                 para5 = ""
-                If GlobalVars.Comp_CompanyDateType = CDTAF Then
+                If AppGlobals.Comp_CompanyDateType = CDTAF Then
                     masterrec(selqty) = ToCompanyDate(rs.Fields("dated").Value)
                 Else
                     masterrec(selqty) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -367,7 +367,7 @@ Partial Public Class MixReport2
                     masterrec(14) = ""
                     masterrec(15) = ""
                     selqty = 0
-                    If GlobalVars.Comp_CompanyDateType = CDTAF Then
+                    If AppGlobals.Comp_CompanyDateType = CDTAF Then
                         masterrec(selqty) = ToCompanyDate(rs2.Fields("dated").Value)
                     Else
                         masterrec(selqty) = Format(rs2.Fields("dated").Value, "dd-MM-yyyy")
@@ -513,7 +513,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

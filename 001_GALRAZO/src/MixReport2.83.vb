@@ -32,8 +32,8 @@ Partial Public Class MixReport2
         Dim ParaConfig As MasterConfig.udtMasterItemGrp
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -85,7 +85,7 @@ Partial Public Class MixReport2
             'Load Filters
             Lbl_Header2.Text = "Unit : " & ReportFilters(8) & ", Para1:" & MasterServices.MasterParameterCode2Name(ReportFilters(10)) & ", Para2:" & MasterServices.MasterParameterCode2Name(ReportFilters(11)) & ", Para3:" & MasterServices.MasterParameterCode2Name(ReportFilters(12)) & ", Para4:" & MasterServices.MasterParameterCode2Name(ReportFilters(13)) & ", Para5:" & MasterServices.MasterParameterCode2Name(ReportFilters(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-            If GlobalVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                 Lbl_Header5.Text = "From : " & AD2BS(ReportFilters(5)) & " To : " & AD2BS(ReportFilters(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -224,7 +224,7 @@ Partial Public Class MixReport2
             SubAdjSum = 0
             MainAdjRate = 0
             Do While mastset.EOF = 0
-                If GlobalVars.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 PrgressBar.Value = (ProgressCount / mastset.RecordCount) * 100
                 ProgressCount = ProgressCount + 1
 
@@ -258,7 +258,7 @@ Partial Public Class MixReport2
 
 
                 'Date
-                If GlobalVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                     FOData(p) = CStr(AD2BS(mastset!dated.Value))
                 Else
                     FOData(p) = Format(mastset!dated.Value, "dd-MM-yyyy")
@@ -411,7 +411,7 @@ Partial Public Class MixReport2
                     'Trandate, RefNo, Document No, Name, Unit Type/Adj to new order heading
                     'option type = Party ( Ref ) , Vch Type = code of document no type
                     'Date
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                         FOData(p) = CStr(AD2BS(mastset2!dated.Value))
                     Else
                         FOData(p) = Format(mastset2!dated.Value, "dd-MM-yyyy")
@@ -519,7 +519,7 @@ Partial Public Class MixReport2
         MastList.GridLines = True
         MastList.FullRowSelect = True
         LoadListViewLayout("SalesQuotationParadet", MastList)
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

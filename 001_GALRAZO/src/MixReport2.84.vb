@@ -7,8 +7,8 @@ Partial Public Class MixReport2
         Dim paracnt As Integer
         Dim udtMasterIG As MasterConfig.udtMasterItemGrp
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -52,7 +52,7 @@ Partial Public Class MixReport2
                            MasterSrv.MasterParameterCode2Name(ReportFilters.Item(13)) & ", Para5:" & _
                              MasterSrv.MasterParameterCode2Name(ReportFilters.Item(14)) & ""
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-            If CompInfo.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "From : " & ToAltDate(ReportFilters.Item(5)) & " To : " & ToAltDate(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -146,7 +146,7 @@ Partial Public Class MixReport2
             Dim balamt As Double
 
             While Reco.EOF = False
-                If CompInfo.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = ReportRowNo / Reco.RecordCount * 100
                 ReportRowNo = ReportRowNo + 1
                 RecArr(0) = ""
@@ -168,7 +168,7 @@ Partial Public Class MixReport2
 
                 Dim Z As Integer = 0
                 Qty = 0 : tq1 = 0 : tq = 0 : taq = 0 : btau = 0
-                If CompInfo.Comp_CompanyDateType = AltDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     RecArr(Z) = ToAltDate(Reco.Fields("dated").Value)
                 Else
                     RecArr(Z) = Format(Reco.Fields("dated").Value, "dd-MM-yyyy")
@@ -286,7 +286,7 @@ Partial Public Class MixReport2
 
                     Dim P As Integer = 0
 
-                    If CompInfo.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         RecArr(P) = ToAltDate(Reco1.Fields("dated").Value)
                     Else
                         RecArr(P) = Format(Reco1.Fields("dated").Value, "dd-MM-yyyy")
@@ -381,7 +381,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ApplyListSettings("PurcQuotationParadet", MastList)
 
-        CompInfo.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

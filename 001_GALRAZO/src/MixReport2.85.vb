@@ -11,8 +11,8 @@ Partial Public Class MixReport2
         ' With refresh checked and a load already flagged, this call only raises the abort flag,
         ' so a running row loop stops at its next row.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            GlobalInfo.tmpentercnt = True
-            GlobalInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 
@@ -111,7 +111,7 @@ Partial Public Class MixReport2
             ReportRowCounter = 1
 
             Do While (Not MRs.EOF)
-                If (GlobalInfo.reportAbort = True) Then
+                If (AppGlobals.reportAbort = True) Then
                     Exit Do
                 End If
                 ' ReportRowCounter starts at 1, so row 3 of 12 shows 25 and the last row shows
@@ -141,7 +141,7 @@ Partial Public Class MixReport2
                 ' and refcode are both -1. Later rows that repeat the previous voucher and
                 ' reference get four blank cells.
                 If (Vchcode <> MRs.Fields("vchcode").Value) Or (refcode <> MRs.Fields("refcode").Value) Then
-                    If GlobalInfo.Comp_CompanyDateType = SpecialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                         Arr(I) = DiplayDate(CDate(MRs.Fields("dated").Value))
                     Else
                         Arr(I) = Format(MRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -149,7 +149,7 @@ Partial Public Class MixReport2
                     I = I + 1
 
 
-                    If GlobalInfo.Comp_CompanyDateType = SpecialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                         Arr(I) = DiplayDate(CDate(MRs.Fields("duedate").Value))
                     Else
                         Arr(I) = Format(MRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -256,7 +256,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
 
         ' The abort flag is left raised after a full load too.
-        GlobalInfo.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

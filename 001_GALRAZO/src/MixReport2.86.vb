@@ -16,8 +16,8 @@ Partial Public Class MixReport2
         Dim LastRefcode As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 
@@ -73,7 +73,7 @@ Partial Public Class MixReport2
                     Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
                     Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
 
-                    If GlobalVar.Comp_CompanyDateType = DBEngDate Then
+                    If AppGlobals.Comp_CompanyDateType = DBEngDate Then
                         Lbl_Header5.Text = "From : " & DateToString(CDate(ReportFilters(5))) & " To : " & DateToString(CDate(ReportFilters(6)))
                     Else
                         Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -93,7 +93,7 @@ Partial Public Class MixReport2
                         SqlStr = SqlStr & ",(select sum(amount) from vchitemref as ip where ip.vchtype in(11) and ip.rectype = 6 and ip.itemcode=" & MasterService.MasterName2Code(ReportFilters(1), 6) & " and ip.partycode=" & MasterService.MasterName2Code(ReportFilters(0), 2) & " and ip.mccode=" & MasterService.MasterName2Code(ReportFilters(4), 11) & "  and ip.vchtype<>0   and ip.refcode=" & Val(ReportFilters(8)) & " and ip.method=1 and ip.para1=vchitemref.para1 and ip.para2=vchitemref.para2 and ip.para3=vchitemref.para3 and ip.para4=vchitemref.para4 and ip.para5=vchitemref.para5) as amt"
                     End If
                     SqlStr = SqlStr & "  from vchitemref where vchtype in(11) and method=1 and refcode=" & Val(ReportFilters(8)) & " and itemcode=" & MasterService.MasterName2Code(ReportFilters(1), 6) & " and partycode=" & MasterService.MasterName2Code(ReportFilters(0), 2) & "  "
-                    If GlobalVar.Comp_CompanyDateType = DBEngDate Then
+                    If AppGlobals.Comp_CompanyDateType = DBEngDate Then
                         SqlStr = SqlStr & "  and dated>=" & AmtStrDBFormat(AmtStrMDY(ReportFilters(5)), 0, False) + "  and dated<=" & AmtStrDBFormat(AmtStrMDY(ReportFilters(6)), 0, False) + ""
                     Else
                         SqlStr = SqlStr & "  and dated>=" & AmtStrDBFormat(CDate(ReportFilters(5)), 0, False) + "  and dated<=" & AmtStrDBFormat(CDate(ReportFilters(6)), 0, False) + ""
@@ -306,7 +306,7 @@ Partial Public Class MixReport2
                     Dim RCnt As Integer
                     RCnt = 1
                     While QryRec.EOF = False
-                        If GlobalVar.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             Exit Do
                         End If
                         PrgressBar.Value = CInt(RCnt / QryRec.RecordCount * 100)
@@ -332,13 +332,13 @@ Partial Public Class MixReport2
                         PCnt = 0
 
                         If LastVch <> QryRec.Fields("vchcode").Value Or LastRefcode <> QryRec.Fields("refcode").Value Then
-                            If GlobalVar.Comp_CompanyDateType = DBEngDate Then
+                            If AppGlobals.Comp_CompanyDateType = DBEngDate Then
                                 SList(PCnt) = DateToString(CDate(QryRec.Fields("dated").Value))
                             Else
                                 SList(PCnt) = Format(QryRec.Fields("dated").Value, "dd-MM-yyyy")
                             End If
                             PCnt = PCnt + 1
-                            If GlobalVar.Comp_CompanyDateType = DBEngDate Then
+                            If AppGlobals.Comp_CompanyDateType = DBEngDate Then
                                 SList(PCnt) = DateToString(CDate(QryRec.Fields("duedate").Value))
                             Else
                                 SList(PCnt) = Format(QryRec.Fields("duedate").Value, "dd-MM-yyyy")
@@ -441,7 +441,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        GlobalVar.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

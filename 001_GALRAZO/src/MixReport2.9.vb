@@ -17,8 +17,8 @@ Partial Public Class MixReport2
         ' Only the abort flags and the hidden progress bar are applied here and in the finishing
         ' lines after End If.
         If RefreshReport.Checked And ReportReload = True Then
-            CompVars.tmpentercnt = True
-            CompVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -87,7 +87,7 @@ Partial Public Class MixReport2
             End If
         End If
 
-        If CompVars.Comp_CompanyDateType = Cas Then
+        If AppGlobals.Comp_CompanyDateType = Cas Then
             ' Dates follow the company date style when it is Cas, and dd-MM-yyyy otherwise. The
             ' loop formats row dates the same way.
             Lbl_Header2.Text = "From : " & FormatCompanyDate(CType(ReportFilters(3), Date)) & " To : " & FormatCompanyDate(CType(ReportFilters(4), Date))
@@ -253,7 +253,7 @@ Partial Public Class MixReport2
         Do While Not (rs.EOF)
             ' The loop stops at once while reportAbort is True. This method never sets it to
             ' False, so rows load only if it is False on entry.
-            If CompVars.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             '================ PROGRESS BAR MVALUE =========================
             PrgressBar.Value = ReportRowNo / rs.RecordCount * 100
             ReportRowNo = ReportRowNo + 1
@@ -302,7 +302,7 @@ Partial Public Class MixReport2
             If rs.Fields("method").Value = 1 Then
                 str(i1) = rs.Fields("refno").Value
                 i1 = i1 + 1
-                If CompVars.Comp_CompanyDateType = Cas Then
+                If AppGlobals.Comp_CompanyDateType = Cas Then
                     str(i1) = FormatCompanyDate(rs.Fields("dated").Value)
                 Else
                     str(i1) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -310,7 +310,7 @@ Partial Public Class MixReport2
 
 
                 i1 = i1 + 1
-                If CompVars.Comp_CompanyDateType = Cas Then
+                If AppGlobals.Comp_CompanyDateType = Cas Then
                     str(i1) = FormatCompanyDate(rs.Fields("duedate").Value)
                 Else
                     str(i1) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -451,14 +451,14 @@ Partial Public Class MixReport2
             Else
                 str(i1) = rs.Fields("refno").Value
                 i1 = i1 + 1
-                If CompVars.Comp_CompanyDateType = Cas Then
+                If AppGlobals.Comp_CompanyDateType = Cas Then
                     str(i1) = FormatCompanyDate(rs.Fields("dated").Value)
                 Else
                     str(i1) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
 
                 End If
                 i1 = i1 + 1
-                If CompVars.Comp_CompanyDateType = Cas Then
+                If AppGlobals.Comp_CompanyDateType = Cas Then
                     str(i1) = FormatCompanyDate(rs.Fields("duedate").Value)
                 Else
                     str(i1) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -732,9 +732,9 @@ Partial Public Class MixReport2
         End If
         ' This runs after both the rebuild path and the refresh-skip path.
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
-        CompVars.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' reportAbort is left True after every run, which ends any loop still checking it.
-        CompVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets pending UI messages run so that the hidden progress bar repaints before
         ' the method returns.

@@ -24,8 +24,8 @@ Partial Public Class MixReport2
         ' reportAbort, which both row loops test on every row, instead of building the report
         ' again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            SelMonthReport.tmpentercnt = True
-            SelMonthReport.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the method continues.
             Application.DoEvents()
@@ -169,7 +169,7 @@ Partial Public Class MixReport2
                         If ReportFilters.Item(7) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                         Lbl_Header2.Text = "Party Name : " & ReportFilters.Item(0)
                         Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-                        If SelMonthReport.Comp_CompanyDateType = EnglishDateType Then
+                        If AppGlobals.Comp_CompanyDateType = EnglishDateType Then
                             Lbl_Header5.Text = "From : " & EngDate((ReportFilters.Item(5))) & " To : " & EngDate((ReportFilters.Item(6)))
                         Else : Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
                         End If
@@ -377,7 +377,7 @@ Partial Public Class MixReport2
                             ' Stopping jumps to exitprog. Rows already added stay in the list, and
                             ' any remaining parameterconfig rows are not processed. The view
                             ' settings after the label still apply.
-                            If SelMonthReport.reportAbort Then
+                            If AppGlobals.reportAbort Then
                                 GoTo exitprog
                             End If
                             PrgressBar.Value = tmpentercnt / rsRecd.RecordCount * 100
@@ -821,7 +821,7 @@ Partial Public Class MixReport2
                 If ReportFilters.Item(7) = "Y" Then MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 Lbl_Header2.Text = "Party Name : " & ReportFilters.Item(0)
                 Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
-                If SelMonthReport.Comp_CompanyDateType = EnglishDateType Then
+                If AppGlobals.Comp_CompanyDateType = EnglishDateType Then
                     Lbl_Header5.Text = "From : " & EngDate((ReportFilters.Item(5))) & " To : " & EngDate((ReportFilters.Item(6)))
                 Else : Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
                 End If
@@ -861,7 +861,7 @@ Partial Public Class MixReport2
                 tmpentercnt = 1
 
                 Do While rsRecd1.EOF = False
-                    If SelMonthReport.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         ' Exit Do ends the loop with the rows listed so far. Execution then
                         ' reaches the same closing steps as the GoTo in the parameter path.
                         Exit Do
@@ -966,7 +966,7 @@ exitprog:
         MastList.FullRowSelect = True
         ' reportAbort is left True when the method ends, and nothing in this method sets it back
         ' to False. The row loops list rows only while it is False.
-        SelMonthReport.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

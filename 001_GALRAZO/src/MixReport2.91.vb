@@ -3,8 +3,8 @@ Partial Public Class MixReport2
         ' When Refresh is checked and a load has already run, this call only raises the abort flag
         ' and hides the progress bar instead of reloading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -44,7 +44,7 @@ Partial Public Class MixReport2
             Lbl_Header2.Text = "Party Name : " & ReportFilters.Item(0)
             Lbl_Header4.Text = "Item Name : " & ReportFilters.Item(1)
 
-            If AppState.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "From : " & AltDateString(ReportFilters.Item(5)) & " To : " & AltDateString(ReportFilters.Item(6))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -114,7 +114,7 @@ Partial Public Class MixReport2
             ProgressCounter = 1
             Do While Not rs.EOF
                 ' Leaving here keeps the rows already added.
-                If AppState.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' ProgressCounter starts at 1, so with 4 records the bar shows 25, 50, 75 and then
                 ' 100.
                 PrgressBar.Value = CInt((CDbl(ProgressCounter) / CDbl(rs.RecordCount)) * 100)
@@ -146,13 +146,13 @@ Partial Public Class MixReport2
                 ' these four cells blank.
                 If vchcode <> rs.Fields("vchcode").Value Or refcode <> rs.Fields("refcode").Value Then
 
-                    If AppState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         md(j) = AltDateString(rs.Fields("dated").Value)
                     Else
                         md(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
                     End If
                     j = j + 1
-                    If AppState.Comp_CompanyDateType = AltDateType Then
+                    If AppGlobals.Comp_CompanyDateType = AltDateType Then
                         md(j) = AltDateString(rs.Fields("duedate").Value)
                     Else
                         md(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -259,7 +259,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
 
         ' Both paths end here, leaving the abort flag set and the progress bar hidden.
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class MixReport2
         If RefreshReport.Checked = True And ReportReload = True Then
             ' DoEvents lets pending window messages run, so the hidden progress bar repaints
             ' before returning.
-            clsFinanceReport.tmpentercnt = True : clsFinanceReport.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ReportReload = True
             LableHading.Text = "Pending Indent Report(In-house) - Details"
@@ -184,7 +184,7 @@ Partial Public Class MixReport2
                 Do While Not .EOF
                     ' The flag is checked once per row. Rows already added stay in the list when
                     ' the build stops.
-                    If clsFinanceReport.reportAbort = True Then Exit Do
+                    If AppGlobals.reportAbort = True Then Exit Do
                     PrgressBar.Value = CInt(fgBal / .RecordCount * 100)
                     fgBal = fgBal + 1
                     DcItemName(0) = "" : DcItemName(1) = "" : DcItemName(2) = "" : DcItemName(3) = "" : DcItemName(4) = "" : DcItemName(5) = "" : DcItemName(6) = "" : DcItemName(7) = "" : DcItemName(8) = "" : DcItemName(9) = "" : DcItemName(10) = "" : DcItemName(11) = "" : DcItemName(12) = "" : DcItemName(13) = "" : DcItemName(14) = "" : DcItemName(15) = ""
@@ -210,7 +210,7 @@ Partial Public Class MixReport2
                         If VchId <> .Fields("vchcode").Value Then
                             ' The date cell follows the company date type. SQL_Financial goes
                             ' through DatetoString, and any other type is formatted as dd-MM-yyyy.
-                            If clsFinanceReport.Comp_CompanyDateType = SQL_Financial Then
+                            If AppGlobals.Comp_CompanyDateType = SQL_Financial Then
                                 DcItemName(VchCnt) = DatetoString(.Fields("dated").Value)
                             Else
                                 DcItemName(VchCnt) = Format(.Fields("dated").Value, "dd-MM-yyyy")
@@ -758,7 +758,7 @@ Partial Public Class MixReport2
         End If
         ' This runs after both the stop path and a full build. It leaves reportAbort True, so a
         ' later build's row loop exits at once unless the flag is cleared before the loop starts.
-        MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : clsFinanceReport.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
     ''' <summary>

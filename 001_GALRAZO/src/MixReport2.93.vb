@@ -5,8 +5,8 @@ Partial Public Class MixReport2
         Dim colX As Integer
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -312,7 +312,7 @@ Partial Public Class MixReport2
             Dim QAMT2 As Double
 
             Do While rs1.EOF = False
-                If AppState.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = (ReportRowCnt / rs1.RecordCount) * 100
                 ReportRowCnt = ReportRowCnt + 1
 
@@ -349,7 +349,7 @@ Partial Public Class MixReport2
                 If REQQTY1 <> 0 Then
                     If myvchcode <> rs1.Fields("vchcode").Value Then
 
-                        If AppState.Comp_CompanyDateType = CDT_DE Then
+                        If AppGlobals.Comp_CompanyDateType = CDT_DE Then
                             objgroup(colX) = BritishDate(CDate(rs1.Fields("dated").Value))
                         Else
                             objgroup(colX) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -911,7 +911,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

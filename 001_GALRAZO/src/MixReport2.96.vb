@@ -11,8 +11,8 @@ Partial Public Class MixReport2
         ' cancels. It raises reportAbort so a running loop stops at its next row, and it leaves
         ' the list untouched.
         If RefreshReport.Checked And ReportReload = True Then
-            CurrentSession.tmpentercnt = True
-            CurrentSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -66,7 +66,7 @@ Partial Public Class MixReport2
             Lbl_Header3.Text = "MC Name : " & ReportFilters(1)
 
             ' The header dates use the same format switch as the Date column, so both read alike.
-            If CurrentSession.Comp_CompanyDateType = MixDateType Then
+            If AppGlobals.Comp_CompanyDateType = MixDateType Then
                 Lbl_Header5.Text = "From : " & DateString2FormatedMixDateString(CDate(ReportFilters(3))) & " To : " & DateString2FormatedMixDateString(CDate(ReportFilters(4)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -102,43 +102,43 @@ Partial Public Class MixReport2
                 ' totals within the item, cost centre, refcode and date filter. Unlike the
                 ' outer WHERE, they also leave out vchtype 0.
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
                 ' The item's own master row supplies the unit codes: v1 for the main unit, v4 for
                 ' the alternate and v8 for the sub unit.
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
 
             ElseIf ReportFilters(5) = "Alternate" Then
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
 
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
             SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-            SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+            SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
             SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=1  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
             SqlStr += "  from vchitemref where method=1 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
-            SqlStr += "  and dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+            SqlStr += "  and dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
             SqlStr += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ""
             ' Any column referenced as vchitemref.x in the select-list subqueries (mccode,
             ' bincode, vchcode, partycode) must stay in this GROUP BY. The derived table needs its
@@ -150,41 +150,41 @@ Partial Public Class MixReport2
 
             If ReportFilters(5) = "All" Then
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recmqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as munit, "
 
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recaqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as aunit, "
 
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recsqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as sunit "
             ElseIf ReportFilters(5) = "Main" Then
                 SqlStr += " (select sum(Mainqty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Alternate" Then
                 SqlStr += " (select sum(AltQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
                 SqlStr += "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             ElseIf ReportFilters(5) = "Sub" Then
                 SqlStr += " (select sum(SubQty) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & " "
-                SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+                SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
                 SqlStr += "  and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recqty1,"
 
                 SqlStr += "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and m.mastertype=6))as unit "
             End If
             SqlStr += ",(select sum(amount) from vchitemref as ip where ip.itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and ip.rectype = " & 38 & ""
-            SqlStr += "  and ip.dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+            SqlStr += "  and ip.dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and ip.dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
             SqlStr += "   and ip.mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and ip.vchtype<>0   and ip.method=2  and ip.refcode=" & RefCodeValue & " and ip.vchcode=vchitemref.vchcode)as recamt"
             SqlStr += "  from vchitemref where method=2 and rectype = " & 38 & " and itemcode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & " and mccode=" & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(1), 11, 0) & " and refcode=" & RefCodeValue & " "
-            SqlStr += "  and dated>=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & DateFunctions.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
+            SqlStr += "  and dated>=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(3)), 0, False) & " and dated<=" & SqlFormatter.DateString2FullAccessDateString(CDate(ReportFilters(4)), 0, False) & "  "
             SqlStr += " and itemcode = " & AppGlobals.MasterSvc.MasterName2Code(ReportFilters(0), 6, 0) & ""
             SqlStr += " group by itemcode,refcode,refno,vchcode,vchno,vchtype,duedate,dated,bincode,mccode,partycode) as v"
             Dim rs As ADODB.Recordset
@@ -196,12 +196,12 @@ Partial Public Class MixReport2
             ReportRowNo = 1
             t1 = -1
             t2 = -1
-            ' The loop checks CurrentSession.reportAbort before each row, so the flag must be
+            ' The loop checks AppGlobals.reportAbort before each row, so the flag must be
             ' False on entry or no rows are added. This method only ever sets it to True, both at
             ' the end and on the cancel path.
             While rs.EOF = False
                 Application.DoEvents()
-                If CurrentSession.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' The percentage relies on RecordCount being the real row count. ReportRowNo
                 ' starts at 1, so with 12 rows the bar shows 8, 17 and so on up to 100.
                 PrgressBar.Value = (ReportRowNo / rs.RecordCount) * 100
@@ -226,7 +226,7 @@ Partial Public Class MixReport2
                 MyStr(14) = ""
                 MyStr(15) = ""
                 i = 0
-                If CurrentSession.Comp_CompanyDateType = MixDateType Then
+                If AppGlobals.Comp_CompanyDateType = MixDateType Then
                     MyStr(i) = DateString2FormatedMixDateString(CDate(rs.Fields("dated").Value))
                 Else
                     MyStr(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -247,21 +247,21 @@ Partial Public Class MixReport2
                     ' heading. Example: -5 gives "" and "5.00".
                     If rs.Fields("recmqty1").Value >= 0 Then
                         If rs.Fields("recmqty1").Value <> 0 Then RecvRate = rs.Fields("recamt").Value / rs.Fields("recmqty1").Value
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recmqty1").Value, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recmqty1").Value, 2)
                         ' Footer totals use the same column position i as the cell. An empty slot
                         ' is set to 0 first because CDbl on an empty string throws. The running
                         ' total is re-rounded to 2 decimals by DecimalPoint after each addition.
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recmqty1").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recmqty1").Value), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
                         i = i + 1
                     End If
                     If rs.Fields("recmqty1").Value < 0 Then
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recmqty1").Value * -1, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recmqty1").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recmqty1").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recmqty1").Value * -1), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
@@ -271,9 +271,9 @@ Partial Public Class MixReport2
                     i = i + 1
                     If rs.Fields("recaqty1").Value >= 0 Then
                         If rs.Fields("recaqty1").Value <> 0 Then UsageRate = rs.Fields("recamt").Value / rs.Fields("recaqty1").Value
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recaqty1").Value, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recaqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recaqty1").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recaqty1").Value), 2)
                         i = i + 1
                     Else
 
@@ -281,9 +281,9 @@ Partial Public Class MixReport2
                         i = i + 1
                     End If
                     If rs.Fields("recaqty1").Value < 0 Then
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recaqty1").Value * -1, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recaqty1").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recaqty1").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recaqty1").Value * -1), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
@@ -293,18 +293,18 @@ Partial Public Class MixReport2
                     i = i + 1
                     If rs.Fields("recsqty1").Value >= 0 Then
                         If rs.Fields("recsqty1").Value <> 0 Then AvgRate = rs.Fields("recamt").Value / rs.Fields("recsqty1").Value
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recsqty1").Value, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recsqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recsqty1").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recsqty1").Value), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
                         i = i + 1
                     End If
                     If rs.Fields("recsqty1").Value < 0 Then
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recsqty1").Value * -1, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recsqty1").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recsqty1").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recsqty1").Value * -1), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
@@ -320,16 +320,16 @@ Partial Public Class MixReport2
                         ' earlier row with amount 1000 over quantity 10 gives 100, so a following
                         ' row with -4 shows 400.00.
                         If rs.Fields("recmqty1").Value < 0 Then
-                            MyStr(i) = NumberFunctions.DecimalPoint((RecvRate * (rs.Fields("recmqty1").Value * -1)), 2)
+                            MyStr(i) = NumberToWords.DecimalPoint((RecvRate * (rs.Fields("recmqty1").Value * -1)), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(RecvRate * (rs.Fields("recmqty1").Value * -1)), 2)
+                            Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(RecvRate * (rs.Fields("recmqty1").Value * -1)), 2)
                             i = i + 1
                         Else
                             ' For a zero or positive quantity the Amount column shows the recamt
                             ' sum as returned.
-                            MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recamt").Value, 2)
+                            MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recamt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recamt").Value), 2)
+                            Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recamt").Value), 2)
                             i = i + 1
                         End If
                     End If
@@ -339,18 +339,18 @@ Partial Public Class MixReport2
                     i = i + 1
                     If rs.Fields("recqty1").Value >= 0 Then
                         If rs.Fields("recqty1").Value <> 0 Then RecvRate = rs.Fields("recamt").Value / rs.Fields("recqty1").Value
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recqty1").Value, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recqty1").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recqty1").Value), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
                         i = i + 1
                     End If
                     If rs.Fields("recqty1").Value < 0 Then
-                        MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recqty1").Value * -1, 2)
+                        MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recqty1").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recqty1").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recqty1").Value * -1), 2)
                         i = i + 1
                     Else
                         MyStr(i) = ""
@@ -361,14 +361,14 @@ Partial Public Class MixReport2
                         ' Same rule as in All mode: RecvRate here comes from the latest earlier
                         ' row with a zero or positive quantity, or is 0.
                         If rs.Fields("recqty1").Value < 0 Then
-                            MyStr(i) = NumberFunctions.DecimalPoint((RecvRate * (rs.Fields("recqty1").Value * -1)), 2)
+                            MyStr(i) = NumberToWords.DecimalPoint((RecvRate * (rs.Fields("recqty1").Value * -1)), 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(RecvRate * (rs.Fields("recqty1").Value * -1)), 2)
+                            Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(RecvRate * (rs.Fields("recqty1").Value * -1)), 2)
                             i = i + 1
                         Else
-                            MyStr(i) = NumberFunctions.DecimalPoint(rs.Fields("recamt").Value, 2)
+                            MyStr(i) = NumberToWords.DecimalPoint(rs.Fields("recamt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = NumberFunctions.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recamt").Value), 2)
+                            Throw_Total_Footer(i) = NumberToWords.DecimalPoint(CDbl(Throw_Total_Footer(i)) + CDbl(rs.Fields("recamt").Value), 2)
                             i = i + 1
                         End If
                     End If
@@ -390,7 +390,7 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        CurrentSession.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

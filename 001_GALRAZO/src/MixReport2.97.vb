@@ -7,8 +7,8 @@ Partial Public Class MixReport2
         ' rebuilds nothing. It only raises the abort flags and hides the progress bar, and the
         ' list keeps whatever rows it already has.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar and other pending UI messages be processed
             ' before returning.
@@ -86,7 +86,7 @@ Partial Public Class MixReport2
             ' Dates are shown in AD through ConvDateDMY_AD only when the company date type is
             ' DateTypeAD. Otherwise CDate parses the filter text and Format prints it as
             ' dd-MM-yyyy. The row loop uses the same rule for the Date column.
-            If AppState.Comp_CompanyDateType = DateTypeAD Then
+            If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                 Lbl_Header5.Text = "From : " & ConvDateDMY_AD(ReportFilters(6)) & " To : " & ConvDateDMY_AD(ReportFilters(7))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -401,7 +401,7 @@ Partial Public Class MixReport2
             While Not Rsmast.EOF
                 ' The flag is checked before each row so a fill can be stopped part way. Rows
                 ' already added stay in the list.
-                If AppState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 End If
                 ' rowno is used before it is incremented, so the first row reports 1 of
@@ -429,7 +429,7 @@ Partial Public Class MixReport2
                 MastItems(14) = ""
                 MastItems(15) = ""
                 Rowcnt = 0
-                If AppState.Comp_CompanyDateType = DateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = DateTypeAD Then
                     MastItems(Rowcnt) = ConvDateDMY_AD(Rsmast.Fields("dated").Value)
                 Else
                     MastItems(Rowcnt) = Format(Rsmast.Fields("dated").Value, "dd-MM-yyyy")
@@ -582,7 +582,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' This method never clears reportAbort and leaves it True after every run. The row loop
         ' stops at once when the flag is True, so the caller must clear it before the next load.
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

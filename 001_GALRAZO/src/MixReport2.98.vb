@@ -7,8 +7,8 @@ Partial Public Class MixReport2
         ' loading. Raising reportAbort makes a load still running in an earlier call leave its row
         ' loop at the next row.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form handle pending messages, so the hidden progress bar is redrawn and a
             ' running load can see the abort flag.
@@ -64,7 +64,7 @@ Partial Public Class MixReport2
 
             ' Both the header dates and the row dates follow the company's date type, so the two
             ' always use the same format.
-            If GlobalVars.Comp_CompanyDateType = AltDateType Then
+            If AppGlobals.Comp_CompanyDateType = AltDateType Then
                 Lbl_Header5.Text = "From : " & ToAltDateString(ReportFilters(6)) & " To : " & ToAltDateString(ReportFilters(7))
             Else
                 ' The filter dates are strings, so CDate must be able to parse them. The query
@@ -207,7 +207,7 @@ Partial Public Class MixReport2
             While rsTemp.EOF = False
                 ' The abort flag is checked once per row, so a cancel stops the load part way
                 ' through. Rows already added stay in the list.
-                If GlobalVars.reportAbort Then Exit While
+                If AppGlobals.reportAbort Then Exit While
                 PrgressBar.Value = (ReportRowNo / rsTemp.RecordCount) * 100
                 ReportRowNo = ReportRowNo + 1
                 ' The widest layout ("All" plus amount) fills 14 entries, so clearing the first 16
@@ -231,7 +231,7 @@ Partial Public Class MixReport2
                 ' i walks the columns in the order they were added, starting at the date. Every
                 ' branch moves it on by one per column, even when the cell is left blank.
                 Dim i As Integer = 0
-                If GlobalVars.Comp_CompanyDateType = AltDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltDateType Then
                     Tstr(i) = ToAltDateString(rsTemp.Fields("dated").Value)
                 Else
                     Tstr(i) = Format(rsTemp.Fields("dated").Value, "dd-MM-yyyy")
@@ -375,7 +375,7 @@ Partial Public Class MixReport2
         MastList.FullRowSelect = True
         ' The abort flag is raised at the end of both branches, so after a normal finish it stays
         ' set just as it does after a cancel.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

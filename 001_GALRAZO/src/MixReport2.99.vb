@@ -18,8 +18,8 @@ Partial Public Class MixReport2
         ' row, and hides the progress bar. Every load sets ReportReload to True, so while the box
         ' stays checked the next call takes this path.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            f1.tmpentercnt = True
-            f1.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -112,7 +112,7 @@ Partial Public Class MixReport2
 
         ' The range in ReportFilters 3 and 4 appears only in the header. The query selects by
         ' voucher code, not by date.
-        If f1.Comp_CompanyDateType = dd_MM_YYYY Then
+        If AppGlobals.Comp_CompanyDateType = dd_MM_YYYY Then
             Lbl_Header3.Text = "From : " & CTODATE(CDate(ReportFilters(3))) & " To : " & CTODATE(CDate(ReportFilters(4)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -164,7 +164,7 @@ Partial Public Class MixReport2
         Dim i As Integer = 0
         While (ReportTable.EOF = False)
 
-            If f1.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
 
                 Exit While
             Else
@@ -191,7 +191,7 @@ Partial Public Class MixReport2
             SubP = 0
 
             If IsDBNull(ReportTable.Fields("dated").Value) = False Then
-                If f1.Comp_CompanyDateType = dd_MM_YYYY Then
+                If AppGlobals.Comp_CompanyDateType = dd_MM_YYYY Then
                     Details(i) = CTODATE(ReportTable.Fields("dated").Value)
                 Else
                     Details(i) = Format(ReportTable.Fields("dated").Value, "dd-MM-yyyy")
@@ -222,11 +222,11 @@ Partial Public Class MixReport2
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("MainQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("MainQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("MainQty").Value, 2)
                     ' A blank footer cell counts as 0 before adding, and the sum is rounded to two
                     ' places on every row. A null quantity adds nothing to this ordered column.
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("MainQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("MainQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -236,9 +236,9 @@ Partial Public Class MixReport2
                 End If
                 ' An order line has nothing adjusted yet, so its pending equals the ordered
                 ' quantity. A null quantity shows as 0 here.
-                Details(i) = General_Project.Rounding(MainP, 2)
+                Details(i) = NumberToWords.Rounding(MainP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + MainP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + MainP, 2)
                 i = i + 1
 
                 If IsDBNull(ReportTable.Fields("AUnitName").Value) = False Then
@@ -246,9 +246,9 @@ Partial Public Class MixReport2
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("AltQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("AltQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("AltQty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("AltQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("AltQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -256,18 +256,18 @@ Partial Public Class MixReport2
                 If IsDBNull(ReportTable.Fields("AltQty").Value) = False Then
                     AltP = ReportTable.Fields("AltQty").Value
                 End If
-                Details(i) = General_Project.Rounding(AltP, 2)
+                Details(i) = NumberToWords.Rounding(AltP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + AltP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + AltP, 2)
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("SUnitName").Value) = False Then
                     Details(i) = ReportTable.Fields("SUnitName").Value
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("SubQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("SubQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("SubQty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("SubQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("SubQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -275,9 +275,9 @@ Partial Public Class MixReport2
                 If IsDBNull(ReportTable.Fields("SubQty").Value) = False Then
                     SubP = ReportTable.Fields("SubQty").Value
                 End If
-                Details(i) = General_Project.Rounding(SubP, 2)
+                Details(i) = NumberToWords.Rounding(SubP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + SubP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + SubP, 2)
                 i = i + 1
             ElseIf ReportFilters.Item(6) = "Both" Then
                 If IsDBNull(ReportTable.Fields("MUnitName").Value) = False Then
@@ -285,9 +285,9 @@ Partial Public Class MixReport2
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("MainQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("MainQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("MainQty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("MainQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("MainQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -295,9 +295,9 @@ Partial Public Class MixReport2
                 If IsDBNull(ReportTable.Fields("MainQty").Value) = False Then
                     MainP = ReportTable.Fields("MainQty").Value
                 End If
-                Details(i) = General_Project.Rounding(MainP, 2)
+                Details(i) = NumberToWords.Rounding(MainP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + MainP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + MainP, 2)
                 i = i + 1
                 If InventorySettings.AltUnit = True Then
                     If IsDBNull(ReportTable.Fields("AUnitName").Value) = False Then
@@ -305,9 +305,9 @@ Partial Public Class MixReport2
                     End If
                     i = i + 1
                     If IsDBNull(ReportTable.Fields("AltQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(ReportTable.Fields("AltQty").Value, 2)
+                        Details(i) = NumberToWords.Rounding(ReportTable.Fields("AltQty").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("AltQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("AltQty").Value), 2)
                     End If
                     i = i + 1
                     Details(i) = ""
@@ -315,9 +315,9 @@ Partial Public Class MixReport2
                     If IsDBNull(ReportTable.Fields("AltQty").Value) = False Then
                         AltP = ReportTable.Fields("AltQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(AltP, 2)
+                    Details(i) = NumberToWords.Rounding(AltP, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + AltP, 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + AltP, 2)
                     i = i + 1
                 End If
                 If InventorySettings.SubUnit = True Then
@@ -326,9 +326,9 @@ Partial Public Class MixReport2
                     End If
                     i = i + 1
                     If IsDBNull(ReportTable.Fields("SubQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(ReportTable.Fields("SubQty").Value, 2)
+                        Details(i) = NumberToWords.Rounding(ReportTable.Fields("SubQty").Value, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("SubQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("SubQty").Value), 2)
                     End If
                     i = i + 1
                     Details(i) = ""
@@ -336,9 +336,9 @@ Partial Public Class MixReport2
                     If IsDBNull(ReportTable.Fields("SubQty").Value) = False Then
                         SubP = ReportTable.Fields("SubQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(SubP, 2)
+                    Details(i) = NumberToWords.Rounding(SubP, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + SubP, 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + SubP, 2)
                     i = i + 1
                 End If
             ElseIf ReportFilters.Item(6) = "Main" Then
@@ -347,9 +347,9 @@ Partial Public Class MixReport2
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("MainQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("MainQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("MainQty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("MainQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("MainQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -357,9 +357,9 @@ Partial Public Class MixReport2
                 If IsDBNull(ReportTable.Fields("MainQty").Value) = False Then
                     MainP = ReportTable.Fields("MainQty").Value
                 End If
-                Details(i) = General_Project.Rounding(MainP, 2)
+                Details(i) = NumberToWords.Rounding(MainP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + MainP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + MainP, 2)
                 i = i + 1
             ElseIf ReportFilters.Item(6) = "Alternate" Then
                 If IsDBNull(ReportTable.Fields("AUnitName").Value) = False Then
@@ -367,9 +367,9 @@ Partial Public Class MixReport2
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("AltQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("AltQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("AltQty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("AltQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("AltQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -377,9 +377,9 @@ Partial Public Class MixReport2
                 If IsDBNull(ReportTable.Fields("AltQty").Value) = False Then
                     AltP = ReportTable.Fields("AltQty").Value
                 End If
-                Details(i) = General_Project.Rounding(AltP, 2)
+                Details(i) = NumberToWords.Rounding(AltP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + AltP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + AltP, 2)
                 i = i + 1
             ElseIf ReportFilters.Item(6) = "Sub" Then
                 If IsDBNull(ReportTable.Fields("SUnitName").Value) = False Then
@@ -387,9 +387,9 @@ Partial Public Class MixReport2
                 End If
                 i = i + 1
                 If IsDBNull(ReportTable.Fields("SubQty").Value) = False Then
-                    Details(i) = General_Project.Rounding(ReportTable.Fields("SubQty").Value, 2)
+                    Details(i) = NumberToWords.Rounding(ReportTable.Fields("SubQty").Value, 2)
                     If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                    Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("SubQty").Value), 2)
+                    Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(ReportTable.Fields("SubQty").Value), 2)
                 End If
                 i = i + 1
                 Details(i) = ""
@@ -397,9 +397,9 @@ Partial Public Class MixReport2
                 If IsDBNull(ReportTable.Fields("SubQty").Value) = False Then
                     SubP = ReportTable.Fields("SubQty").Value
                 End If
-                Details(i) = General_Project.Rounding(SubP, 2)
+                Details(i) = NumberToWords.Rounding(SubP, 2)
                 If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + SubP, 2)
+                Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + SubP, 2)
                 i = i + 1
             End If
 
@@ -435,7 +435,7 @@ Partial Public Class MixReport2
                 i = 0
 
                 If IsDBNull(AllDetails1.Fields("dated").Value) = False Then
-                    If f1.Comp_CompanyDateType = dd_MM_YYYY Then
+                    If AppGlobals.Comp_CompanyDateType = dd_MM_YYYY Then
                         Details(i) = CTODATE(AllDetails1.Fields("dated").Value)
                     Else
                         Details(i) = Format(AllDetails1.Fields("dated").Value, "dd-MM-yyyy")
@@ -467,22 +467,22 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("MainQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("MainQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
                         MainP = MainP + AllDetails1.Fields("MainQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(MainP, 2)
+                    Details(i) = NumberToWords.Rounding(MainP, 2)
                     ' Each adjustment is added to the pending footer on top of the ordered
                     ' quantity already added on the order line, so that footer ends equal to the
                     ' sum of the final pending balances. Example: orders of 100 and 50 with
                     ' adjustments of -30 and -50 give 150 - 80 = 70, the same as 70 + 0.
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
                     End If
                     i = i + 1
 
@@ -493,18 +493,18 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("AltQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("AltQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
                         AltP = AltP + AllDetails1.Fields("AltQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(AltP, 2)
+                    Details(i) = NumberToWords.Rounding(AltP, 2)
                     If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("SUnitName").Value) = False Then
@@ -514,18 +514,18 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("SubQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("SubQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
                         SubP = SubP + AllDetails1.Fields("SubQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(SubP, 2)
+                    Details(i) = NumberToWords.Rounding(SubP, 2)
                     If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value), 2)
                     End If
                     i = i + 1
                 ElseIf ReportFilters.Item(6) = "Both" Then
@@ -536,18 +536,18 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("MainQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("MainQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
                         MainP = MainP + AllDetails1.Fields("MainQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(MainP, 2)
+                    Details(i) = NumberToWords.Rounding(MainP, 2)
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
                     End If
                     i = i + 1
                     If InventorySettings.AltUnit = True Then
@@ -558,18 +558,18 @@ Partial Public Class MixReport2
                         Details(i) = ""
                         i = i + 1
                         If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
-                            Details(i) = General_Project.Rounding(AllDetails1.Fields("AltQty").Value * -1, 2)
+                            Details(i) = NumberToWords.Rounding(AllDetails1.Fields("AltQty").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value * -1), 2)
+                            Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value * -1), 2)
                         End If
                         i = i + 1
                         If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
                             AltP = AltP + AllDetails1.Fields("AltQty").Value
                         End If
-                        Details(i) = General_Project.Rounding(AltP, 2)
+                        Details(i) = NumberToWords.Rounding(AltP, 2)
                         If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value), 2)
+                            Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value), 2)
                         End If
                         i = i + 1
                     End If
@@ -581,18 +581,18 @@ Partial Public Class MixReport2
                         Details(i) = ""
                         i = i + 1
                         If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
-                            Details(i) = General_Project.Rounding(AllDetails1.Fields("SubQty").Value * -1, 2)
+                            Details(i) = NumberToWords.Rounding(AllDetails1.Fields("SubQty").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value * -1), 2)
+                            Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value * -1), 2)
                         End If
                         i = i + 1
                         If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
                             SubP = SubP + AllDetails1.Fields("SubQty").Value
                         End If
-                        Details(i) = General_Project.Rounding(SubP, 2)
+                        Details(i) = NumberToWords.Rounding(SubP, 2)
                         If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
                             If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                            Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value), 2)
+                            Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value), 2)
                         End If
                         i = i + 1
                     End If
@@ -604,18 +604,18 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("MainQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("MainQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
                         MainP = MainP + AllDetails1.Fields("MainQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(MainP, 2)
+                    Details(i) = NumberToWords.Rounding(MainP, 2)
                     If IsDBNull(AllDetails1.Fields("MainQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("MainQty").Value), 2)
                     End If
                     i = i + 1
                 ElseIf ReportFilters.Item(6) = "Alternate" Then
@@ -626,18 +626,18 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("AltQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("AltQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
                         AltP = AltP + AllDetails1.Fields("AltQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(AltP, 2)
+                    Details(i) = NumberToWords.Rounding(AltP, 2)
                     If IsDBNull(AllDetails1.Fields("AltQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("AltQty").Value), 2)
                     End If
                     i = i + 1
                 ElseIf ReportFilters.Item(6) = "Sub" Then
@@ -648,18 +648,18 @@ Partial Public Class MixReport2
                     Details(i) = ""
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
-                        Details(i) = General_Project.Rounding(AllDetails1.Fields("SubQty").Value * -1, 2)
+                        Details(i) = NumberToWords.Rounding(AllDetails1.Fields("SubQty").Value * -1, 2)
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value * -1), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value * -1), 2)
                     End If
                     i = i + 1
                     If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
                         SubP = SubP + AllDetails1.Fields("SubQty").Value
                     End If
-                    Details(i) = General_Project.Rounding(SubP, 2)
+                    Details(i) = NumberToWords.Rounding(SubP, 2)
                     If IsDBNull(AllDetails1.Fields("SubQty").Value) = False Then
                         If Len(Trim(Throw_Total_Footer(i))) = 0 Then Throw_Total_Footer(i) = 0
-                        Throw_Total_Footer(i) = General_Project.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value), 2)
+                        Throw_Total_Footer(i) = NumberToWords.Rounding(Throw_Total_Footer(i) + CDbl(AllDetails1.Fields("SubQty").Value), 2)
                     End If
                     i = i + 1
                 End If
@@ -678,7 +678,7 @@ Partial Public Class MixReport2
 
         ' The flag is raised on every exit, including a completed run. A later load shows no rows
         ' unless reportAbort is cleared before its loop starts.
-        f1.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

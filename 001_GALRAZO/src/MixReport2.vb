@@ -19,8 +19,8 @@ Partial Public Class MixReport2
         ' load sets it True, later calls only stop a running load and hide the bar, and the list
         ' is left as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Common.Session.tmpentercnt = True
-            Common.Session.reportAbort = True
+            AppGlobals.Session.tmpentercnt = True
+            AppGlobals.Session.reportAbort = True
             PrgressBar.Visible = False
             ' Lets pending UI messages run so the hidden bar disappears before returning.
             Application.DoEvents()
@@ -36,15 +36,15 @@ Partial Public Class MixReport2
             ' other rectype leaves the heading as it was and both Old_VchType and PartyCode at 0,
             ' and the query then filters on those zeros.
             If ReportFilters(9) = 10 Then : LableHading.Text = "Pending Indent Details"
-                Old_VchType = 31 : PartyCode = AppServices.Master.MasterName2Code(ReportFilters(0), 11, 0)
+                Old_VchType = 31 : PartyCode = AppGlobals.Master.MasterName2Code(ReportFilters(0), 11, 0)
             ElseIf ReportFilters(9) = 3 Then : LableHading.Text = "Pending Sale Open Orders - Item Wise Details"
-                Old_VchType = 12 : PartyCode = AppServices.Master.MasterName2Code(ReportFilters(0), 2, 0)
+                Old_VchType = 12 : PartyCode = AppGlobals.Master.MasterName2Code(ReportFilters(0), 2, 0)
             End If
             MastList.Items.Clear()
             MastList.Columns.Clear()
             ' Repaints the emptied list before the query runs.
             MastList.Refresh()
-            Common.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+            AppGlobals.ClearReportLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' This column order is the contract for the loop below. j is the column index and
             ' advances once per column in exactly this order, and Throw_Total_Footer(j) totals
             ' that same column. Adding or moving a column needs the matching j step changed in
@@ -96,7 +96,7 @@ Partial Public Class MixReport2
             End If
             ' Header dates follow the company date type, the same rule the rows use for dated and
             ' duedate.
-            If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Lbl_Header2.Text = "From : " + FormatCompanyDate(ReportFilters(3)) + " To : " + FormatCompanyDate(ReportFilters(4))
+            If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Lbl_Header2.Text = "From : " + FormatCompanyDate(ReportFilters(3)) + " To : " + FormatCompanyDate(ReportFilters(4))
             Else : Lbl_Header2.Text = "From : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(4)), "dd-MM-yyyy") : End If
             Lbl_Header3.Text = "Bin Name : " & ReportFilters(11)
             Lbl_Header4.Text = "Item Name : " & ReportFilters(2)
@@ -117,8 +117,8 @@ Partial Public Class MixReport2
                 ' therefore shows the reference's full ordered quantity.
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
@@ -128,8 +128,8 @@ Partial Public Class MixReport2
                     & " and m.mastertype=6))as munit, "
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
@@ -138,8 +138,8 @@ Partial Public Class MixReport2
                     & " and m.mastertype=6))as aunit, "
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
@@ -148,8 +148,8 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -159,8 +159,8 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Alternate" Then
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -169,8 +169,8 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
@@ -181,8 +181,8 @@ Partial Public Class MixReport2
             ' amt / quantity gives the average order rate.
             Qry = Qry & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                 & "  and ip.itemcode=vchitemref.itemcode " _
-                & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                 & "  and ip.vchtype<>0 " _
                 & "    and ip.refcode=" & ReportFilters(8) & " " _
                 & " and ip.method=1) as amt,0 as tlamt"
@@ -190,18 +190,18 @@ Partial Public Class MixReport2
             ' date. Both bounds are inclusive.
             If ReportFilters(5) = "Due" Then
                 Qry = Qry & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "" _
-                    & "  and vchtype in(" & Old_VchType & ")  and duedate>=" & DateUtil.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
-                    & "  and duedate<=" & DateUtil.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
+                    & "  and vchtype in(" & Old_VchType & ")  and duedate>=" & SqlFormatter.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
+                    & "  and duedate<=" & SqlFormatter.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
             Else
                 Qry = Qry & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "" _
-                    & "  and vchtype in(" & Old_VchType & ")  and dated>=" & DateUtil.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
-                    & "  and dated<=" & DateUtil.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
+                    & "  and vchtype in(" & Old_VchType & ")  and dated>=" & SqlFormatter.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
+                    & "  and dated<=" & SqlFormatter.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
             End If
             ' Item, MC and bin are resolved from names to codes with the same master types used in
             ' the subqueries, so the outer filter and the sums see the same rows.
-            Qry = Qry & " and itemcode = " & AppServices.Master.MasterName2Code(ReportFilters(2), 6, 0) & "" _
-                    & " and mccode = " & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & " " _
+            Qry = Qry & " and itemcode = " & AppGlobals.Master.MasterName2Code(ReportFilters(2), 6, 0) & "" _
+                    & " and mccode = " & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & " " _
                     & ""
             Qry = Qry & " and partycode = " & PartyCode & ""
             ' A quote in the reference number is doubled so that it stays inside the string
@@ -224,8 +224,8 @@ Partial Public Class MixReport2
                 ' figure.
                 Qry = Qry & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as mqty1,"
@@ -234,37 +234,37 @@ Partial Public Class MixReport2
                 ' order rate.
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlmqty1,"
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pmqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode " _
                     & " and m.mastertype=6))as munit, "
                 Qry = Qry & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as aqty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlaqty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as paqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" _
@@ -272,22 +272,22 @@ Partial Public Class MixReport2
                     & " and m.mastertype=6))as aunit, "
                 Qry = Qry & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as sqty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlsqty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as psqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=" _
@@ -296,22 +296,22 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Main" Then
                 Qry = Qry & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as qty1,"
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlqty1,"
                 Qry = Qry & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=" _
@@ -320,22 +320,22 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Alternate" Then
                 Qry = Qry & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as qty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlqty1,"
                 Qry = Qry & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=" _
@@ -344,22 +344,22 @@ Partial Public Class MixReport2
             ElseIf ReportFilters(6) = "Sub" Then
                 Qry = Qry & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=2) as qty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & " " _
                     & " and ip.method=1) as tlqty1,"
                 Qry = Qry & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                     & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                    & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                    & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                     & "  and ip.vchtype<>0 " _
                     & "    and ip.refcode=" & ReportFilters(8) & ") as pqty1,"
                 Qry = Qry & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode " _
@@ -367,32 +367,32 @@ Partial Public Class MixReport2
             End If
             Qry = Qry & " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "" _
                 & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode " _
-                & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                 & "  and ip.vchtype<>0 " _
                 & "    and ip.refcode=" & ReportFilters(8) & " " _
                 & " and ip.method=2) as amt,"
             ' tlamt together with tlmqty1 gives the order rate used to value adjustment rows.
             Qry = Qry & " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & Old_VchType & ")  and ip.rectype = " & ReportFilters(9) & "" _
                 & "  and ip.itemcode=vchitemref.itemcode " _
-                & " and ip.mccode=" & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                & " and ip.bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
+                & " and ip.mccode=" & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                & " and ip.bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & "" _
                 & "  and ip.vchtype<>0 " _
                 & "    and ip.refcode=" & ReportFilters(8) & " " _
                 & " and ip.method=1) as tlamt"
             ' Same date rule as the order select.
             If ReportFilters(5) = "Due" Then
                 Qry = Qry & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & "  " _
-                    & " and duedate>=" & DateUtil.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
-                    & "  and duedate<=" & DateUtil.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
+                    & " and duedate>=" & SqlFormatter.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
+                    & "  and duedate<=" & SqlFormatter.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
             Else
                 Qry = Qry & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " " _
-                    & "  and dated>=" & DateUtil.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
-                    & "  and dated<=" & DateUtil.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
+                    & "  and dated>=" & SqlFormatter.DateSeperator(CDate(ReportFilters(3)), 0, False) & "" _
+                    & "  and dated<=" & SqlFormatter.DateSeperator(CDate(ReportFilters(4)), 0, False) & ""
             End If
-            Qry = Qry & " and itemcode = " & AppServices.Master.MasterName2Code(ReportFilters(2), 6, 0) & "" _
-                    & " and mccode = " & AppServices.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
-                    & " and bincode=" & AppServices.Master.MasterName2Code(ReportFilters(11), 130, 0) & " " _
+            Qry = Qry & " and itemcode = " & AppGlobals.Master.MasterName2Code(ReportFilters(2), 6, 0) & "" _
+                    & " and mccode = " & AppGlobals.Master.MasterName2Code(ReportFilters(10), 11, 0) & "" _
+                    & " and bincode=" & AppGlobals.Master.MasterName2Code(ReportFilters(11), 130, 0) & " " _
                     & ""
             Qry = Qry & " and partycode = " & PartyCode & ""
             Qry = Qry & " and refno = '" & Replace(ReportFilters(1), "'", "''") & "' and refcode =" & ReportFilters(8) & " " _
@@ -416,13 +416,13 @@ Partial Public Class MixReport2
             Dim parsubtotals As Double = 0.0
             Dim SubMainOrderQty As Double = 0.0
             Dim rs As New ADODB.Recordset
-            rs = AppServices.Query.RunSqlQueryReturn(Qry, 1)
+            rs = AppGlobals.Query.RunSqlQueryReturn(Qry, 1)
             rowno = 1
             Do While Not rs.EOF
                 Application.DoEvents()
                 ' Stops between rows when reportAbort is set, leaving the rows added so far in the
                 ' list.
-                If Common.Session.reportAbort = True Then Exit Do
+                If AppGlobals.Session.reportAbort = True Then Exit Do
                 ' ProgressBar.Value is an Integer, so the percentage is rounded: with 3 records
                 ' the bar reads 33, 67 and 100. An empty result never enters the loop.
                 PrgressBar.Value = rowno / rs.RecordCount * 100
@@ -439,20 +439,20 @@ Partial Public Class MixReport2
                 ' running pending quantities.
                 If rs.Fields("method").Value = 1 Then
                     Str(j) = rs.Fields("refno").Value : j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
+                    If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
                     j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
+                    If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
                     j = j + 1
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
-                    Str(j) = AppServices.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
+                    Str(j) = AppGlobals.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
                     Str(j) = rs.Fields("pname").Value : j = j + 1
                     If ReportFilters(6) = "All" Then
                         Str(j) = rs.Fields("munit").Value : j = j + 1
-                        Str(j) = NumberUtil.FormatDecimal(rs.Fields("mqty1").Value, 2)
+                        Str(j) = NumberToWords.FormatDecimal(rs.Fields("mqty1").Value, 2)
                         ' An empty footer cell starts at 0. The total is kept as the string
                         ' FormatDecimal returns, and it is parsed back with CDbl on the next row.
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                        Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("mqty1").Value), 2) : j = j + 1
+                        Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("mqty1").Value), 2) : j = j + 1
                         'Adj. qty
                         Str(j) = "" : j = j + 1
                         'Pend. qty
@@ -460,15 +460,15 @@ Partial Public Class MixReport2
                         If ReportFilters(7) = "Y" Then
                             ' Average order rate in this unit; for example, amt 1500 over mqty1 12
                             ' gives 125.00.
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value / rs.Fields("mqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value / rs.Fields("mqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
                         End If
                         Str(j) = rs.Fields("aunit").Value : j = j + 1
-                        Str(j) = NumberUtil.FormatDecimal(rs.Fields("aqty1").Value, 2)
+                        Str(j) = NumberToWords.FormatDecimal(rs.Fields("aqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                        Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("aqty1").Value), 2) : j = j + 1
+                        Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("aqty1").Value), 2) : j = j + 1
                         'Adj. qty
                         Str(j) = "" : j = j + 1
                         'Pend. qty
@@ -478,41 +478,41 @@ Partial Public Class MixReport2
                             ' block has its own rate but the same amount. For example, amt 1200 is
                             ' 100.00 per main unit over 12 and 300.00 per alternate unit over 4.
                             ' Each block's Amount footer therefore totals the same amounts.
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value / rs.Fields("aqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value / rs.Fields("aqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
                         End If
                         Str(j) = rs.Fields("sunit").Value : j = j + 1
-                        Str(j) = NumberUtil.FormatDecimal(rs.Fields("sqty1").Value, 2)
+                        Str(j) = NumberToWords.FormatDecimal(rs.Fields("sqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                        Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("sqty1").Value), 2) : j = j + 1
+                        Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("sqty1").Value), 2) : j = j + 1
                         'Adj. qty
                         Str(j) = "" : j = j + 1
                         'Pend. qty
                         Str(j) = "" : j = j + 1
                         If ReportFilters(7) = "Y" Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value / rs.Fields("sqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value / rs.Fields("sqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value, 2)
 
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
                         End If
                     Else
                         Str(j) = rs.Fields("unit").Value : j = j + 1
-                        Str(j) = NumberUtil.FormatDecimal(rs.Fields("qty1").Value, 2)
+                        Str(j) = NumberToWords.FormatDecimal(rs.Fields("qty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                        Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("qty1").Value), 2) : j = j + 1
+                        Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("qty1").Value), 2) : j = j + 1
                         'Adj. qty
                         Str(j) = "" : j = j + 1
                         'Pend. qty
                         Str(j) = "" : j = j + 1
                         If ReportFilters(7) = "Y" Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value / rs.Fields("qty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("amt").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value / rs.Fields("qty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("amt").Value, 2)
 
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("amt").Value), 2) : j = j + 1
                         End If
                     End If
 
@@ -524,12 +524,12 @@ Partial Public Class MixReport2
                     MastList.Items.Add(Itm)
                 Else
                     Str(j) = rs.Fields("refno").Value : j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
+                    If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("dated").Value) : Else : Str(j) = Format(rs.Fields("dated").Value, "dd-MM-yyyy") : End If
                     j = j + 1
-                    If Common.Session.Comp_CompanyDateType = Common.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
+                    If AppGlobals.Session.Comp_CompanyDateType = AppGlobals.RealDateType Then : Str(j) = FormatCompanyDate(rs.Fields("duedate").Value) : Else : Str(j) = Format(rs.Fields("duedate").Value, "dd-MM-yyyy") : End If
                     j = j + 1
                     Str(j) = Trim(rs.Fields("vchno").Value) : j = j + 1
-                    Str(j) = AppServices.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
+                    Str(j) = AppGlobals.Master.Vchtype2ShortName(rs.Fields("vchtype").Value) : j = j + 1
                     Str(j) = rs.Fields("pname").Value : j = j + 1
                     If ReportFilters(6) = "All" Then
                         Str(j) = rs.Fields("munit").Value : j = j + 1
@@ -539,13 +539,13 @@ Partial Public Class MixReport2
                         ' Both branches show the size of the adjustment, and the footer adds that
                         ' size, whatever sign the query returned.
                         If rs.Fields("mqty1").Value < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("mqty1").Value * -1, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("mqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("mqty1").Value * -1), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("mqty1").Value * -1), 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("mqty1").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("mqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("mqty1").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("mqty1").Value), 2) : j = j + 1
                         End If
                         'Adj. Qty
 
@@ -574,19 +574,19 @@ Partial Public Class MixReport2
                         If MainAdjQty < 0 Then
                             ' The pending column shows the running figure without its sign;
                             ' MainAdjQty itself keeps the sign for the next row.
-                            Str(j) = NumberUtil.FormatDecimal(MainAdjQty * -1, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(MainAdjQty * -1, 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(MainAdjQty, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(MainAdjQty, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
                             ' Price and amount use the order rate tlamt / tlmqty1 times the
                             ' adjusted size; mqty1 * -1 undoes the flip above. With tlamt 1000 and
                             ' tlmqty1 100 the rate is 10.00, and an adjustment of 30 is worth
                             ' 300.00.
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value * (rs.Fields("mqty1").Value * -1), 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value * (rs.Fields("mqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value * (rs.Fields("mqty1").Value * -1)), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlmqty1").Value * (rs.Fields("mqty1").Value * -1)), 2) : j = j + 1
                         End If
                         ' The alternate block repeats the main block's steps with aqty1, tlaqty1
                         ' and its own running figure AltAdjQty, seeded once through
@@ -596,13 +596,13 @@ Partial Public Class MixReport2
                         j = j + 1
 
                         If rs.Fields("aqty1").Value < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("aqty1").Value * -1, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("aqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("aqty1").Value * -1), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("aqty1").Value * -1), 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("aqty1").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("aqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("aqty1").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("aqty1").Value), 2) : j = j + 1
                         End If
                         'Adj. qty
                         If IsDBNull(rs.Fields("tlaqty1").Value) = True Then AltMainOrderQty = 0 Else AltMainOrderQty = rs.Fields("tlaqty1").Value
@@ -617,15 +617,15 @@ Partial Public Class MixReport2
                         End If
                         'Pend. qty
                         If AltAdjQty < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(AltAdjQty * -1, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(AltAdjQty * -1, 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(AltAdjQty, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(AltAdjQty, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value * (rs.Fields("aqty1").Value * -1), 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value * (rs.Fields("aqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value * (rs.Fields("aqty1").Value * -1)), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlaqty1").Value * (rs.Fields("aqty1").Value * -1)), 2) : j = j + 1
                         End If
                         ' The sub block repeats the same steps with sqty1, tlsqty1 and SubAdjQty,
                         ' seeded once through SQty_TotalOutstanding.
@@ -634,13 +634,13 @@ Partial Public Class MixReport2
                         j = j + 1
 
                         If rs.Fields("sqty1").Value < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("sqty1").Value * -1, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("sqty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("sqty1").Value * -1), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("sqty1").Value * -1), 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("sqty1").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("sqty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("sqty1").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("sqty1").Value), 2) : j = j + 1
                         End If
                         'Adj. qty
                         If IsDBNull(rs.Fields("tlsqty1").Value) = True Then SubMainOrderQty = 0 Else SubMainOrderQty = rs.Fields("tlsqty1").Value
@@ -655,15 +655,15 @@ Partial Public Class MixReport2
                         End If
                         'Pend. qty
                         If SubAdjQty < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(SubAdjQty * -1, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(SubAdjQty * -1, 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(SubAdjQty, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(SubAdjQty, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value * (rs.Fields("sqty1").Value * -1), 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value * (rs.Fields("sqty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value * (rs.Fields("sqty1").Value * -1)), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlsqty1").Value * (rs.Fields("sqty1").Value * -1)), 2) : j = j + 1
                         End If
                     Else
                         ' The single-unit block follows the same steps as the main block. QtyTotal
@@ -674,13 +674,13 @@ Partial Public Class MixReport2
                         j = j + 1
 
                         If rs.Fields("qty1").Value < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("qty1").Value * -1, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("qty1").Value * -1, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("qty1").Value * -1), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("qty1").Value * -1), 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("qty1").Value, 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("qty1").Value, 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("qty1").Value), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("qty1").Value), 2) : j = j + 1
                         End If
                         'Adj. qty
                         If IsDBNull(rs.Fields("tlqty1").Value) = True Then QtyTotal = 0 Else QtyTotal = rs.Fields("tlqty1").Value
@@ -696,15 +696,15 @@ Partial Public Class MixReport2
                         'Pend. qty
 
                         If OrderTotal < 0 Then
-                            Str(j) = NumberUtil.FormatDecimal(OrderTotal * -1, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(OrderTotal * -1, 2) : j = j + 1
                         Else
-                            Str(j) = NumberUtil.FormatDecimal(OrderTotal, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(OrderTotal, 2) : j = j + 1
                         End If
                         If ReportFilters(7) = "Y" Then
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value, 2) : j = j + 1
-                            Str(j) = NumberUtil.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value * (rs.Fields("qty1").Value * -1), 2)
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value, 2) : j = j + 1
+                            Str(j) = NumberToWords.FormatDecimal(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value * (rs.Fields("qty1").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-                            Throw_Total_Footer(j) = NumberUtil.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value * (rs.Fields("qty1").Value * -1)), 2) : j = j + 1
+                            Throw_Total_Footer(j) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("tlamt").Value / rs.Fields("tlqty1").Value * (rs.Fields("qty1").Value * -1)), 2) : j = j + 1
                         End If
                     End If
 
@@ -721,10 +721,10 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        Common.Session.tmpentercnt = True
+        AppGlobals.Session.tmpentercnt = True
         ' reportAbort is left True on exit. The caller therefore has to set it False before the
         ' next load, or the loop stops at its first row.
-        Common.Session.reportAbort = True
+        AppGlobals.Session.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -42,8 +42,8 @@ Partial Public Class MixReport2
         ' the progress state is closed. Every build sets ReportReload True, so with refresh ticked
         ' a later call does not rebuild.
         If RefreshReport.Checked And ReportReload = True Then
-            objGlobals.tmpentercnt = True
-            objGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -115,7 +115,7 @@ Partial Public Class MixReport2
 
             ' Header dates use getDateString for the AD company date type and dd-MM-yyyy
             ' otherwise, the same rule as the Date cells in the loop.
-            If objGlobals.Comp_CompanyDateType = ADCompDate_AD Then
+            If AppGlobals.Comp_CompanyDateType = ADCompDate_AD Then
                 Lbl_Header2.Text = "Date From : " + getDateString(CDate(ReportFilters.Item(3))) + " To : " + getDateString(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "Date From : " + Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -365,7 +365,7 @@ Partial Public Class MixReport2
                 ' Rows stop being added as soon as reportAbort is True. This method sets it True
                 ' on every exit and never clears it, so it must be False when the loop starts or
                 ' the list stays empty.
-                If objGlobals.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = (tmp_enter_cnt / AdoRs.RecordCount) * 100
@@ -417,7 +417,7 @@ Partial Public Class MixReport2
                 If AdoRs.Fields("method").Value = 1 Then
                     MST(colno) = AdoRs.Fields("refno").Value
                     colno = colno + 1
-                    If objGlobals.Comp_CompanyDateType = ADCompDate_AD Then
+                    If AppGlobals.Comp_CompanyDateType = ADCompDate_AD Then
                         MST(colno) = getDateString(CDate(AdoRs.Fields("dated").Value))
                     Else
                         MST(colno) = Format((AdoRs.Fields("dated").Value), "dd-MM-yyyy")
@@ -518,7 +518,7 @@ Partial Public Class MixReport2
                     ' colno is 0 here as well, so both row kinds fill the same columns.
                     MST(colno) = AdoRs.Fields("refno").Value
                     colno = colno + 1
-                    If objGlobals.Comp_CompanyDateType = ADCompDate_AD Then
+                    If AppGlobals.Comp_CompanyDateType = ADCompDate_AD Then
                         MST(colno) = getDateString(CDate(AdoRs.Fields("dated").Value))
                     Else
                         MST(colno) = Format((AdoRs.Fields("dated").Value), "dd-MM-yyyy")
@@ -763,8 +763,8 @@ Partial Public Class MixReport2
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        objGlobals.tmpentercnt = True
-        objGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

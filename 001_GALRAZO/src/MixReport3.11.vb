@@ -17,8 +17,8 @@ Partial Public Class MixReport3
         ' it is.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
 
@@ -266,7 +266,7 @@ Partial Public Class MixReport3
             ssql = ssql & " ,v5 as amt,para1,para2,para3,para4,para5"
             ssql = ssql & " from itemparameterdetails "
 
-            If ReportFilters(9) = Format(GlobalSettings.Comp_FYBegin, "dd-MM-yyyy") Then
+            If ReportFilters(9) = Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
                 ' Vouchers with a tran2 line matching the listed adjustment and voucher types, or
                 ' carrying one of the listed series codes, are dropped as a whole. Doubling single
                 ' quotes keeps an apostrophe in the barcode inside the SQL literal.
@@ -291,7 +291,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem is inserted as it stands and must hold a non-empty,
                 ' comma-separated list of item codes.
-                ssql = ssql & " and itemcode in ( " & GlobalSettings.TempSelectedItem & ") "
+                ssql = ssql & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
 
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 ssql = ssql & " and itemcode in(select mastercode from mastercategory where catecode in (" & MasterServ.MasterName2Code(ReportFilters(2), 121) & "))"
@@ -319,7 +319,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(3) = "SELECTED" Then
                 ' TempSelectedMC is inserted as it stands and must hold a non-empty,
                 ' comma-separated list of codes.
-                ssql = ssql & " and mastercode1 in (" & GlobalSettings.TempSelectedMC & ")"
+                ssql = ssql & " and mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
             ' The running balances depend on this date order; vchcode as the second key keeps the
@@ -347,7 +347,7 @@ Partial Public Class MixReport3
 
                     ' This routine only ever sets reportAbort to True, so it must be cleared
                     ' before a load starts or the loop stops on its first row.
-                    If GlobalSettings.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit While
                     End If
 
@@ -429,7 +429,7 @@ Partial Public Class MixReport3
                     ' has not yet been seeded.
                     If pmrs("vchtype").Value <> 0 Then
 
-                        If GlobalSettings.Comp_CompanyDateType = CompanyDateFormatType Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateFormatType Then
                             AllListData(SrNo) = FormatCompanyDate(pmrs("vchdate").Value) 'vchdate
                         Else
                             AllListData(SrNo) = Format((pmrs("vchdate").Value), "dd-MM-yyyy") 'vchdate
@@ -896,8 +896,8 @@ Partial Public Class MixReport3
 
             ' A finished load and an aborted one both end in the same state as the stop branch at
             ' the top.
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
 
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()

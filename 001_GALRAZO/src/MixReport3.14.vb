@@ -2,8 +2,8 @@ Partial Public Class MixReport3
     Public Sub loadPurcQuotationsPartyParaWiseDet(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim RowCounter As Integer
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -61,7 +61,7 @@ Partial Public Class MixReport3
                     MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
                 End If
             End If
-            If GlobalVars.Comp_CompanyDateType = CompDateTypeAd Then
+            If AppGlobals.Comp_CompanyDateType = CompDateTypeAd Then
                 Lbl_Header2.Text = "From : " & ConvertDate(CDate(ReportFilters(3))) & " To : " & ConvertDate(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -215,7 +215,7 @@ Partial Public Class MixReport3
             RowCounter = 1
             Try
             Do While RsTemp.EOF = False
-                If GlobalVars.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
                 PrgressBar.Value = CInt(RowCounter / RsTemp.RecordCount * 100)
                 RowCounter = RowCounter + 1
 
@@ -597,8 +597,8 @@ Partial Public Class MixReport3
             MastList.View = View.Details
             MastList.GridLines = True
             MastList.FullRowSelect = True
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

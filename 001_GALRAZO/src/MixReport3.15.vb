@@ -34,8 +34,8 @@ Partial Public Class MixReport3
         ' ReportReload is set True below and is never cleared here, so the caller has to reset it
         ' to force a rebuild.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -95,17 +95,17 @@ Partial Public Class MixReport3
         End If
         ' The range is shown through ConvertDate only when the company uses DateTypeDBS. Otherwise
         ' it is shown as dd-MM-yyyy.
-        If GlobalVar.Comp_CompanyDateType = DateTypeDBS Then
+        If AppGlobals.Comp_CompanyDateType = DateTypeDBS Then
             Lbl_Header2.Text = "From : " & ConvertDate(ReportFilters(3)) & " To : " & ConvertDate(ReportFilters(4))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
         End If
         ' The bin name appears in the header only when BOM.EnableBin is set. The parameter codes
-        ' are shown through AgL.MasterParameterCode2Name.
+        ' are shown through AppGlobals.MasterParameterCode2Name.
         If BOM.EnableBin = True Then
-            Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & AgL.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AgL.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AgL.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AgL.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AgL.MasterParameterCode2Name(ReportFilters(16)) & ""
+            Lbl_Header3.Text = "Bin Name : " & ReportFilters(11) & ", Para1:" & AppGlobals.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.MasterParameterCode2Name(ReportFilters(16)) & ""
         Else
-            Lbl_Header3.Text = "Para1:" & AgL.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AgL.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AgL.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AgL.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AgL.MasterParameterCode2Name(ReportFilters(16)) & ""
+            Lbl_Header3.Text = "Para1:" & AppGlobals.MasterParameterCode2Name(ReportFilters(12)) & ", Para2:" & AppGlobals.MasterParameterCode2Name(ReportFilters(13)) & ", Para3:" & AppGlobals.MasterParameterCode2Name(ReportFilters(14)) & ", Para4:" & AppGlobals.MasterParameterCode2Name(ReportFilters(15)) & ", Para5:" & AppGlobals.MasterParameterCode2Name(ReportFilters(16)) & ""
         End If
         Lbl_Header4.Text = "Party Name : " & ReportFilters(0)
         Lbl_Header5.Text = "MC Name : " & ReportFilters(10)
@@ -141,40 +141,40 @@ Partial Public Class MixReport3
         ' query. Every branch here must stay in step with the matching branch in the second half,
         ' because UNION ALL pairs columns by position.
         If ReportFilters(6) = "ALL" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
             sp = sp & "0 as tlmqty1,0 as pmqty1,"
             ' The main unit name is read through v1 of the item's master1 row (mastertype 6), then
             ' looked up again in master1 by that code. The alternate unit uses v4 and the sub unit
             ' uses v8 in the same way.
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            sp = sp & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
+            sp = sp & " (select sum(AltQty)from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
             sp = sp & "0 as tlaqty1,0 as paqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
             sp = sp & "0 as tlsqty1,0 as psqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & "0 as tlqty1,0 as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Alternate" Then
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & "0 as tlqty1,0 as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Sub" Then
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
             sp = sp & "0 as tlqty1,0 as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
 
-        sp = sp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as amt,0 as tlamt"
+        sp = sp & " (select sum(amount) from vchitemref as ip where ip.vchtype in(27)  and ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & " and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as amt,0 as tlamt"
         If ReportFilters(5) = "Due" Then
             sp = sp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(27)  and duedate>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
         Else
             sp = sp & "  from vchitemref where  method=1 and rectype = " & ReportFilters(9) & "  and vchtype in(27)  and dated>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
         End If
-        sp = sp & " and itemcode = " & AgL.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & AgL.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & " "
-        sp = sp & " and partycode = " & AgL.MasterName2Code(ReportFilters(0), 2) & " and para1='" & Para1Sql & "' and para2='" & Para2Sql & "' and para3='" & Para3Sql & "' and para4='" & Para4Sql & "' and para5='" & Para5Sql & "'"
+        sp = sp & " and itemcode = " & AppGlobals.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & " "
+        sp = sp & " and partycode = " & AppGlobals.MasterName2Code(ReportFilters(0), 2) & " and para1='" & Para1Sql & "' and para2='" & Para2Sql & "' and para3='" & Para3Sql & "' and para4='" & Para4Sql & "' and para5='" & Para5Sql & "'"
         sp = sp & " and refno = '" & RefNoSql & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
         ' Each half is grouped on all its key columns, so vchitemref rows that share every key
         ' become one report row. Rows are ordered by date, voucher and serial numbers, and the
@@ -191,44 +191,44 @@ Partial Public Class MixReport3
         sp = sp & "(select name from master1 as m where m.code=vchitemref.partycode)as pname,"
 
         If ReportFilters(6) = "ALL" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as tlmqty1,"
-            sp = sp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pmqty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as mqty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as tlmqty1,"
+            sp = sp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pmqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlaqty1,"
-            sp = sp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as paqty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as aqty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlaqty1,"
+            sp = sp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as paqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as tlsqty1,"
-            sp = sp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as psqty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as sqty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.method=1 " & whereshtcode & ") as tlsqty1,"
+            sp = sp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as psqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters(6) = "Main" Then
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
-            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
-            sp = sp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
+            sp = sp & " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
+            sp = sp & " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Alternate" Then
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
-            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
-            sp = sp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
+            sp = sp & " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
+            sp = sp & " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & " and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "'  and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters(6) = "Sub" Then
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
-            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
-            sp = sp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as qty1,"
+            sp = sp & " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlqty1,"
+            sp = sp & " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & ReportFilters(9) & " and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.vchcode=vchitemref.vchcode" & whereshtcode & ") as pqty1,"
             sp = sp & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
-        sp = sp & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as amt,"
-        sp = sp & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AgL.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlamt"
+        sp = sp & " (select sum(amount)*-1  from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=2 " & whereshtcode & "  and ip.vchcode=vchitemref.vchcode and ip.itemsrno=vchitemref.itemsrno and ip.srno=vchitemref.srno) as amt,"
+        sp = sp & " (select sum(amount) from vchitemref as ip where ip.rectype = " & ReportFilters(9) & "  and ip.itemcode=vchitemref.itemcode and ip.mccode=" & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and ip.bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & "  and ip.vchtype<>0     and ip.refcode=" & ReportFilters(8) & "  and ip.para1='" & Para1Sql & "' and ip.para2='" & Para2Sql & "' and ip.para3='" & Para3Sql & "' and ip.para4='" & Para4Sql & "' and ip.para5='" & Para5Sql & "' and ip.method=1 " & whereshtcode & ") as tlamt"
         If ReportFilters(5) = "Due" Then
             sp = sp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and duedate>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and duedate<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
         Else
             sp = sp & "  from vchitemref where method=2 and rectype = " & ReportFilters(9) & " and dated>=" & Chk_Date(CDate(ReportFilters(3)), 0, False) & "  and dated<=" & Chk_Date(CDate(ReportFilters(4)), 0, False) & ""
         End If
 
-        sp = sp & " and itemcode = " & AgL.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & AgL.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & AgL.MasterName2Code(ReportFilters(11), 130) & " "
-        sp = sp & " and partycode = " & AgL.MasterName2Code(ReportFilters(0), 2) & " and para1='" & Para1Sql & "' and para2='" & Para2Sql & "' and para3='" & Para3Sql & "' and para4='" & Para4Sql & "' and para5='" & Para5Sql & "'"
+        sp = sp & " and itemcode = " & AppGlobals.MasterName2Code(ReportFilters(2), 6) & " and mccode = " & AppGlobals.MasterName2Code(ReportFilters(10), 11) & " and bincode=" & AppGlobals.MasterName2Code(ReportFilters(11), 130) & " "
+        sp = sp & " and partycode = " & AppGlobals.MasterName2Code(ReportFilters(0), 2) & " and para1='" & Para1Sql & "' and para2='" & Para2Sql & "' and para3='" & Para3Sql & "' and para4='" & Para4Sql & "' and para5='" & Para5Sql & "'"
         sp = sp & " and refno = '" & RefNoSql & "' and refcode =" & ReportFilters(8) & "  and rectype = " & ReportFilters(9) & ""
         sp = sp & " group by dated,itemsrno,srno,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,para1,para2,para3,para4,para5,vchtype order by dated,vchcode,itemsrno,srno,refcode"
         ' All running totals and first-row flags start at zero. A flag value of 0 is what tells
@@ -249,7 +249,7 @@ Partial Public Class MixReport3
         dbrnew = New ADODB.Recordset
         ' The progress bar divides by RecordCount, so the recordset returned here has to report
         ' its row count.
-        dbrnew = CR1.RunSqlQueryReturn(sp, 1)
+        dbrnew = AppGlobals.RunSqlQueryReturn(sp, 1)
         ' rsrncnt counts rows as they are shown, so the bar reaches 100 on the last row. With 4
         ' rows it reads 25, 50, 75, 100.
         rsrncnt = 1
@@ -257,7 +257,7 @@ Partial Public Class MixReport3
             ' reportAbort is set True by this method on every exit and is never set False here.
             ' The caller must clear it before each run, or the loop stops before the first row and
             ' the list stays empty.
-            If GlobalVar.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             PrgressBar.Value = ((rsrncnt / dbrnew.RecordCount) * 100)
             rsrncnt = rsrncnt + 1
             ' DispString is reused for every row. Blanking it first stops a row that fills fewer
@@ -315,14 +315,14 @@ Partial Public Class MixReport3
                 DispCol = DispCol + 1
                 DispString(DispCol) = Trim(dbrnew.Fields("vchno").Value)
                 DispCol = DispCol + 1
-                DispString(DispCol) = AgL.Vchtype2ShortName(dbrnew.Fields("vchtype").Value)
+                DispString(DispCol) = AppGlobals.Vchtype2ShortName(dbrnew.Fields("vchtype").Value)
                 DispCol = DispCol + 1
                 DispString(DispCol) = dbrnew.Fields("Iname").Value
                 DispCol = DispCol + 1
                 If ReportFilters(6) = "ALL" Then
                     DispString(DispCol) = dbrnew.Fields("munit").Value
                     DispCol = DispCol + 1
-                    DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("mqty1").Value, 2)
+                    DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("mqty1").Value, 2)
                     ' Throw_Total_Footer is indexed by display column, so each total lands under
                     ' its own column. An empty slot is seeded with 0 before the first addition.
                     ' The total is stored as a two-decimal formatted string and converted back to
@@ -330,7 +330,7 @@ Partial Public Class MixReport3
                     If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                         Throw_Total_Footer(DispCol) = 0
                     End If
-                    Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("mqty1").Value), 2)
+                    Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("mqty1").Value), 2)
                     DispCol = DispCol + 1
                     DispString(DispCol) = ""
                     DispCol = DispCol + 1
@@ -341,22 +341,22 @@ Partial Public Class MixReport3
                         ' Price on a method 1 row is the line's quoted amount divided by its
                         ' quoted quantity in this unit, e.g. 5000 / 100 = 50.00. Adj. Qty and
                         ' Pending Qty stay blank on these rows.
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("mqty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("mqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
                         DispCol = DispCol + 1
                     End If
                     DispString(DispCol) = dbrnew.Fields("aunit").Value
                     DispCol = DispCol + 1
-                    DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("aqty1").Value, 2)
+                    DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("aqty1").Value, 2)
                     If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                         Throw_Total_Footer(DispCol) = 0
                     End If
-                    Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("aqty1").Value), 2)
+                    Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("aqty1").Value), 2)
                     DispCol = DispCol + 1
                     DispString(DispCol) = ""
                     DispCol = DispCol + 1
@@ -364,22 +364,22 @@ Partial Public Class MixReport3
                     DispCol = DispCol + 1
 
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("aqty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("aqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
                         DispCol = DispCol + 1
                     End If
                     DispString(DispCol) = dbrnew.Fields("sunit").Value
                     DispCol = DispCol + 1
-                    DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("sqty1").Value, 2)
+                    DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("sqty1").Value, 2)
                     If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                         Throw_Total_Footer(DispCol) = 0
                     End If
-                    Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("sqty1").Value), 2)
+                    Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("sqty1").Value), 2)
                     DispCol = DispCol + 1
                     DispString(DispCol) = ""
                     DispCol = DispCol + 1
@@ -387,24 +387,24 @@ Partial Public Class MixReport3
                     DispCol = DispCol + 1
 
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("sqty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("sqty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
                         DispCol = DispCol + 1
                     End If
                 Else
 
                     DispString(DispCol) = dbrnew.Fields("unit").Value
                     DispCol = DispCol + 1
-                    DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("qty1").Value, 2)
+                    DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("qty1").Value, 2)
                     If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                         Throw_Total_Footer(DispCol) = 0
                     End If
-                    Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("qty1").Value), 2)
+                    Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("qty1").Value), 2)
                     DispCol = DispCol + 1
                     DispString(DispCol) = ""
                     DispCol = DispCol + 1
@@ -413,13 +413,13 @@ Partial Public Class MixReport3
 
 
                     If ReportFilters(7) = "Y" Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("qty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value / dbrnew.Fields("qty1").Value, 2)
                         DispCol = DispCol + 1
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("amt").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("amt").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("amt").Value), 2)
                         DispCol = DispCol + 1
                     End If
                 End If
@@ -439,7 +439,7 @@ Partial Public Class MixReport3
                 DispCol = DispCol + 1
                 DispString(DispCol) = Trim(dbrnew.Fields("vchno").Value)
                 DispCol = DispCol + 1
-                DispString(DispCol) = AgL.Vchtype2ShortName(dbrnew.Fields("vchtype").Value)
+                DispString(DispCol) = AppGlobals.Vchtype2ShortName(dbrnew.Fields("vchtype").Value)
                 DispCol = DispCol + 1
                 DispString(DispCol) = dbrnew.Fields("Iname").Value
                 DispCol = DispCol + 1
@@ -452,19 +452,19 @@ Partial Public Class MixReport3
                     ' The adjustment quantity is displayed and totalled as an absolute value. The
                     ' signed mqty1 is still what changes the running balance below.
                     If dbrnew.Fields("mqty1").Value < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("mqty1").Value * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("mqty1").Value * (-1), 2)
 
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("mqty1").Value * (-1)), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("mqty1").Value * (-1)), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("mqty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("mqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("mqty1").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("mqty1").Value), 2)
                         DispCol = DispCol + 1
                     End If
                     ' A null tlmqty1, meaning no method 1 lines in range, is treated as a quoted
@@ -493,10 +493,10 @@ Partial Public Class MixReport3
                     ' -5 shows as 5.00. The signed balance is kept for the next row and for the
                     ' amount.
                     If runtot3 < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(runtot3 * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(runtot3 * (-1), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(runtot3, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(runtot3, 2)
                         DispCol = DispCol + 1
                     End If
 
@@ -506,13 +506,13 @@ Partial Public Class MixReport3
                     ' tlmqty1 100 and a balance of 70 give a price of 50.00 and an amount of
                     ' 3500.00. Method 1 rows add their quoted amount to the same footer slot.
                     If ReportFilters(7) = "Y" Then
-                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value, 2)
                         DispCol = DispCol + 1
-                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlmqty1").Value) Then Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlmqty1").Value * runtot3), 2)
                         DispCol = DispCol + 1
                     End If
                     DispString(DispCol) = dbrnew.Fields("aunit").Value
@@ -521,19 +521,19 @@ Partial Public Class MixReport3
                     DispCol = DispCol + 1
 
                     If dbrnew.Fields("aqty1").Value < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("aqty1").Value * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("aqty1").Value * (-1), 2)
 
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("aqty1").Value * (-1)), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("aqty1").Value * (-1)), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("aqty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("aqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("aqty1").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("aqty1").Value), 2)
                         DispCol = DispCol + 1
                     End If
                     If IsDBNull(dbrnew.Fields("tlaqty1").Value) Then
@@ -552,21 +552,21 @@ Partial Public Class MixReport3
                     End If
 
                     If Pp1 < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(Pp1 * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(Pp1 * (-1), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(Pp1, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(Pp1, 2)
                         DispCol = DispCol + 1
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value, 2)
                         DispCol = DispCol + 1
-                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlaqty1").Value) Then Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlaqty1").Value * Pp1), 2)
                         DispCol = DispCol + 1
                     End If
                     DispString(DispCol) = dbrnew.Fields("sunit").Value
@@ -575,19 +575,19 @@ Partial Public Class MixReport3
                     DispCol = DispCol + 1
 
                     If dbrnew.Fields("sqty1").Value < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("sqty1").Value * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("sqty1").Value * (-1), 2)
 
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("sqty1").Value * (-1)), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("sqty1").Value * (-1)), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("sqty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("sqty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("sqty1").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("sqty1").Value), 2)
                         DispCol = DispCol + 1
                     End If
 
@@ -607,21 +607,21 @@ Partial Public Class MixReport3
                     End If
 
                     If Qt3 < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(Qt3 * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(Qt3 * (-1), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(Qt3, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(Qt3, 2)
                         DispCol = DispCol + 1
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value, 2)
                         DispCol = DispCol + 1
-                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlsqty1").Value) Then Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlsqty1").Value * Qt3), 2)
                         DispCol = DispCol + 1
                     End If
                 Else
@@ -632,20 +632,20 @@ Partial Public Class MixReport3
 
                     If dbrnew.Fields("qty1").Value < 0 Then
 
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("qty1").Value * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("qty1").Value * (-1), 2)
 
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
 
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("qty1").Value * (-1)), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("qty1").Value * (-1)), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("qty1").Value, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("qty1").Value, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("qty1").Value), 2)
+                        Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("qty1").Value), 2)
                         DispCol = DispCol + 1
                     End If
 
@@ -667,21 +667,21 @@ Partial Public Class MixReport3
                     End If
 
                     If runtot2 < 0 Then
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(runtot2 * (-1), 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(runtot2 * (-1), 2)
                         DispCol = DispCol + 1
                     Else
-                        DispString(DispCol) = ModNumericFunction.FormatNumeric(runtot2, 2)
+                        DispString(DispCol) = NumberToWords.FormatNumeric(runtot2, 2)
                         DispCol = DispCol + 1
                     End If
 
                     If ReportFilters(7) = "Y" Then
-                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value, 2)
                         DispCol = DispCol + 1
-                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then DispString(DispCol) = ModNumericFunction.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2, 2)
+                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then DispString(DispCol) = NumberToWords.FormatNumeric(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2, 2)
                         If Len(Trim(Throw_Total_Footer(DispCol))) = 0 Then
                             Throw_Total_Footer(DispCol) = 0
                         End If
-                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then Throw_Total_Footer(DispCol) = ModNumericFunction.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2), 2)
+                        If Not IsDBNull(dbrnew.Fields("tlqty1").Value) Then Throw_Total_Footer(DispCol) = NumberToWords.FormatNumeric(Throw_Total_Footer(DispCol) + CDbl(dbrnew.Fields("tlamt").Value / dbrnew.Fields("tlqty1").Value * runtot2), 2)
                         DispCol = DispCol + 1
                     End If
                 End If
@@ -698,8 +698,8 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         ' These are the same flag settings as the early exit, so after a finished or aborted run
         ' reportAbort is left True.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -10,8 +10,8 @@ Partial Public Class MixReport3
         ' With the checkbox ticked and a load already done, this call only stops the report: it
         ' raises the abort flag and hides the bar without loading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
 
             System.Windows.Forms.Application.DoEvents()
@@ -97,7 +97,7 @@ Partial Public Class MixReport3
 
             ' Date_English headers go through ConvDateE2V; otherwise both dates show as
             ' dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = Date_English Then
+            If AppGlobals.Comp_CompanyDateType = Date_English Then
                 Lbl_Header2.Text = "From : " & ConvDateE2V(CDate(ReportFilters.Item(3))) & " To : " + ConvDateE2V(CDate(ReportFilters.Item(4)))
             Else
                 Lbl_Header2.Text = "From : " & VB.Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " + VB.Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -330,7 +330,7 @@ Partial Public Class MixReport3
             ' added before an abort stay in the list.
             Do While rsdis.EOF = False
 
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
 
@@ -892,8 +892,8 @@ Partial Public Class MixReport3
 
             ' Both exits leave the flags in the same state and hide the bar. DoEvents lets pending
             ' window messages run so the finished list and hidden bar paint.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
 
             System.Windows.Forms.Application.DoEvents()

@@ -13,8 +13,8 @@ Partial Public Class MixReport3
         If RefreshReport.Checked And ReportReload Then
             ' This early exit leaves the same flags as a finished run, so the caller sees the
             ' report as done.
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -92,7 +92,7 @@ Partial Public Class MixReport3
         End If
         ' Only the header text follows the company date type. The SQL bounds below always go
         ' through DateToSql.
-        If AppState.Comp_CompanyDateType = CompDateBS Then
+        If AppGlobals.Comp_CompanyDateType = CompDateBS Then
             Lbl_Header2.Text = "From : " & DateToBS(CDate(ReportFilters(3))) & " To : " & DateToBS(CDate(ReportFilters(4)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -252,7 +252,7 @@ Partial Public Class MixReport3
         Do While Not mrsdb.EOF
             ' reportAbort is not cleared at the start of this method and is left True at the end.
             ' The caller must reset it before a run, or the loop stops on the first row.
-            If AppState.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             PrgressBar.Value = CInt(tmpcnt / mrsdb.RecordCount * 100)
             tmpcnt = tmpcnt + 1
             ' Every row is built in the same array. Slots are blanked so a row that fills fewer
@@ -650,8 +650,8 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         ' Both flags are left True when the run ends. Combined with the check at the top of the
         ' loop, a new run needs reportAbort cleared first.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

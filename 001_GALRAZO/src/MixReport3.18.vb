@@ -25,8 +25,8 @@ Partial Public Class MixReport3
         ' reload. It only raises the done flags and hides the progress bar. A call that gets past
         ' this point sets ReportReload to True, so the next checked call takes this branch.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -95,7 +95,7 @@ Partial Public Class MixReport3
         End If
 
 
-        If GlobalVars.Comp_CompanyDateType = EngOnlyString Then
+        If AppGlobals.Comp_CompanyDateType = EngOnlyString Then
             Lbl_Header2.Text = "From : " & ChangeGregorian2Format(CDate(ReportFilters(3))) & " To : " & ChangeGregorian2Format(CDate(ReportFilters(4)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -231,7 +231,7 @@ Partial Public Class MixReport3
         While Refrs.EOF = False
             ' This method sets reportAbort to True on both of its exits and never clears it. If it
             ' is still True when the loop starts, no rows are added.
-            If GlobalVars.reportAbort Then Exit While
+            If AppGlobals.reportAbort Then Exit While
             ' Example: with 200 records, the 50th row sets the bar to 25.
             PrgressBar.Value = (recCount / Refrs.RecordCount) * 100
             recCount = recCount + 1
@@ -704,8 +704,8 @@ Partial Public Class MixReport3
 
         ' This is the same end state as the early exit: the flags are raised, the progress bar is
         ' hidden, and the UI gets a chance to repaint.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -19,8 +19,8 @@ Partial Public Class MixReport3
         ' report and hides the progress bar. The Else branch sets ReportReload to True, and
         ' the caller sees it because it is passed ByRef.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -80,7 +80,7 @@ Partial Public Class MixReport3
             End If
             ' The header date format follows the company's date type. Both branches read the
             ' same two filter dates.
-            If GlobalVars.Comp_CompanyDateType = compDateEng Then
+            If AppGlobals.Comp_CompanyDateType = compDateEng Then
                 Lbl_Header2.Text = "From : " & DateToText(CDate(ReportFilters(3))) & " To : " & DateToText(CDate(ReportFilters(4)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -203,16 +203,16 @@ Partial Public Class MixReport3
             PendingQty3 = 0 : PendingFlag3 = 0 : MixedPendQty3 = 0 : TotalMixedPendQty3 = 0
             PendingQty4 = 0 : PendingFlag4 = 0 : MixedPendQty4 = 0 : TotalMixedPendQty4 = 0
             ResultSet = New ADODB.Recordset
-            ResultSet = RsGlb.RunSqlQueryReturn(Query1, 1)
+            ResultSet = AppGlobals.RunSqlQueryReturn(Query1, 1)
             reccnt = 1
             ' The pending columns are running figures, so what each row shows depends on the
             ' order in which rows arrive.
             Do While Not ResultSet.EOF
                 Application.DoEvents()
-                ' Rows are processed only while GlobalVars.reportAbort is False. This method
+                ' Rows are processed only while AppGlobals.reportAbort is False. This method
                 ' only ever sets it True, at the end and in the stop branch, so it has to be
                 ' False before a build starts.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' reccnt is 1 for the first row, so the last of N rows sets N/N*100 = 100.
@@ -441,8 +441,8 @@ Partial Public Class MixReport3
             MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
             ' Leaves the done and abort flags True and hides the progress bar, the same end
             ' state as the stop branch.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -22,8 +22,8 @@ Partial Public Class MixReport3
         ' end-of-report flags as a finished run, hides the progress bar and returns. Any other
         ' call marks ReportReload so the caller, through ByRef, sees that a load has started.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before returning.
             System.Windows.Forms.Application.DoEvents()
@@ -313,7 +313,7 @@ Partial Public Class MixReport3
         End If
 
         ' The company setting decides whether the range is shown through ad_date or as dd-MM-yyyy.
-        If AppVars.Comp_CompanyDateType = ADDatePos Then
+        If AppGlobals.Comp_CompanyDateType = ADDatePos Then
             Lbl_Header3.Text = "From : " & ad_date(CDate(ReportFilters(9))) & " To : " & ad_date(CDate(ReportFilters(10)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
@@ -661,7 +661,7 @@ Partial Public Class MixReport3
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is placed into the SQL as it stands. It must already be a
             ' comma-separated list of item codes.
-            Adsql = Adsql & "  and itemcode in (" & AppVars.TempSelectedItem & ") "
+            Adsql = Adsql & "  and itemcode in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' The category name is turned into its code with master type 121, then items are taken
             ' from mastercategory.
@@ -694,7 +694,7 @@ Partial Public Class MixReport3
         ElseIf ReportFilters(3) = "SELECTED" Then
             ' TempSelectedMC is placed into the SQL as it stands. It must already be a
             ' comma-separated list of material centre codes.
-            Adsql = Adsql & "  and mastercode1 in (" & AppVars.TempSelectedMC & ") "
+            Adsql = Adsql & "  and mastercode1 in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         ' The outer date range matches the subqueries. A key appears only if it has at least one
@@ -726,7 +726,7 @@ Partial Public Class MixReport3
         While Not rs.EOF
             ' The user can stop the report between rows. Rows already added stay in the list and
             ' the footer totals stay as accumulated so far.
-            If AppVars.reportAbort = True Then Exit While
+            If AppGlobals.reportAbort = True Then Exit While
             ' Progress is the share of rows read so far. For example, row 25 of 200 gives 12.5,
             ' which ProgressBar.Value takes as 12.
             PrgressBar.Value = ((rptCnt / rs.RecordCount) * 100)
@@ -1234,8 +1234,8 @@ Partial Public Class MixReport3
         ' These are the same end-of-report settings as the early exit above. A later run reads
         ' rows only if reportAbort has been set back to False before its loop starts, because the
         ' loop stops as soon as it is True.
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -35,8 +35,8 @@ Partial Public Class MixReport3
         ' report. That call sets the flag to True, so a repeat call takes this branch, raises the
         ' same finish flags as the normal end and returns with the list untouched.
         If RefreshReport.Checked And ReportReload Then
-            systemSetting.tmpentercnt = True
-            systemSetting.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -96,7 +96,7 @@ Partial Public Class MixReport3
                 MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
             End If
         End If
-        If systemSetting.Comp_CompanyDateType = DMY Then
+        If AppGlobals.Comp_CompanyDateType = DMY Then
             Lbl_Header2.Text = "From : " & dateconversion(CDate(ReportFilters(3))) & " To : " & dateconversion(CDate(ReportFilters(4)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -233,7 +233,7 @@ Partial Public Class MixReport3
 
         Do While Not Rsrpt.EOF
             ' Abort is checked once per row; rows already added stay in the list.
-            If systemSetting.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             ' tRec starts at 1, so the bar reaches 100 on the last row.
             PrgressBar.Value = tRec / Rsrpt.RecordCount * 100
             tRec = tRec + 1
@@ -577,8 +577,8 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         ' These flags and the hidden progress bar match the early exit above, so both exits leave
         ' the same state.
-        systemSetting.tmpentercnt = True
-        systemSetting.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

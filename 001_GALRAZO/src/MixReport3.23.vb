@@ -24,8 +24,8 @@ Partial Public Class MixReport3
         ' it is. Only the completion flags are set and the progress bar hidden before returning.
         ' ReportReload is set just below, so the next such call takes this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobalSettings.tmpentercnt = True
-            objGlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -98,7 +98,7 @@ Partial Public Class MixReport3
             End If
         End If
         ' The header dates follow the company's date type and otherwise use dd-MM-yyyy.
-        If objGlobalSettings.Comp_CompanyDateType = AltDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltDateType Then
             Lbl_Header2.Text = "From : " & ShowDateAsperDateType(CDate(ReportFilters(3))) & " To : " & ShowDateAsperDateType(CDate(ReportFilters(4)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -270,7 +270,7 @@ Partial Public Class MixReport3
         Refqty = 0
 
         Dim aprec As New ADODB.Recordset
-        aprec = objGPreFixService.RunSqlQueryReturn(ReportSettingsFilter, 1)
+        aprec = AppGlobals.RunSqlQueryReturn(ReportSettingsFilter, 1)
         reccnt_I = 1
         Do While aprec.EOF = False
             ' Progress is this row's position out of RecordCount, counting from 1: with 4 rows the
@@ -701,8 +701,8 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         ' The same global flags are set on the early-return path. DoEvents lets the form repaint
         ' before control returns.
-        objGlobalSettings.tmpentercnt = True
-        objGlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -39,8 +39,8 @@ Partial Public Class MixReport3
         ' abort flags are raised and the method returns. Otherwise ReportReload is set to True, so
         ' the next call made with Refresh checked returns early.
         If RefreshReport.Checked And ReportReload = True Then
-            gblVars.tmpentercnt = True
-            gblVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden bar repaint before the early return.
             System.Windows.Forms.Application.DoEvents()
@@ -52,7 +52,7 @@ Partial Public Class MixReport3
         Dim buyerschallan As Long
         buyerschallan = 27
         ' The party code from ReportFilters(0) limits both halves of the query.
-        acno = objMastR.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0)
+        acno = AppGlobals.MasterName2Code(CStr(ReportFilters.Item(0)), 2, 0)
         MastList.Items.Clear()
         MastList.Columns.Clear()
         MastList.Refresh()
@@ -103,7 +103,7 @@ Partial Public Class MixReport3
         End If
         ' For DBFY companies the period is formatted through GetDBCrDate. Other companies see
         ' dd-MM-yyyy.
-        If gblVars.Comp_CompanyDateType = DBFY Then
+        If AppGlobals.Comp_CompanyDateType = DBFY Then
             Lbl_Header2.Text = "From : " & GetDBCrDate(CDate(ReportFilters.Item(3))) & " To : " & GetDBCrDate(CDate(ReportFilters.Item(4)))
         Else
             Lbl_Header2.Text = "From : " & VB.Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -128,25 +128,25 @@ Partial Public Class MixReport3
             ' bin, not only the current voucher, so every quotation row carries the same total.
             ' The tl and p columns are fixed at 0 in this half so that both halves of the UNION
             ' ALL have the same columns in the same order.
-            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
+            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as mqty1,0 as tlmqty1,0 as pmqty1,"
             ' Unit names come from the item master: v1 holds the main unit code, v4 the alt and v8
             ' the sub, each looked up by code in master1.
             qry = qry + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
+            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as aqty1,0 as tlaqty1,0 as paqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
+            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as sqty1,0 as tlsqty1,0 as psqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters.Item(6) = "Main" Then
-            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters.Item(6) = "Alternate" Then
-            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters.Item(6) = "Sub" Then
-            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
+            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as qty1,0 as tlqty1,0 as pqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
-        qry = qry + " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as amt,0 as tlamt"
+        qry = qry + " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as amt,0 as tlamt"
         ' "Due" filters the period on duedate and anything else filters on dated. The adjustment
         ' half makes the same choice.
         If ReportFilters.Item(5) = "Due" Then
@@ -156,7 +156,7 @@ Partial Public Class MixReport3
         End If
         ' Item, MC and bin names are turned into codes here and in every subquery, so the listed
         ' rows and the sums use the same filters.
-        qry = qry & " and itemcode = " & objMastR.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " and mccode = " & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & " "
+        qry = qry & " and itemcode = " & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " and mccode = " & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & " "
         qry = qry & " and partycode = " & acno & "" & ""
         ' Single quotes in the reference number are doubled before it goes into the SQL string
         ' literal, so a value such as A'1 stays one string.
@@ -176,41 +176,41 @@ Partial Public Class MixReport3
             ' This is the adjusted quantity of the current voucher only, since ip.vchcode must
             ' match. It sums the method 2 lines and negates them. The row loop flips it back
             ' before using it in the pending balance.
-            qry = qry + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as mqty1,"
+            qry = qry + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as mqty1,"
             ' The total quoted quantity of the whole reference is repeated on every adjustment
             ' row. It is the starting point of the pending balance and the divisor for the quoted
             ' rate.
-            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlmqty1,"
-            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pmqty1,"
+            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlmqty1,"
+            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pmqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as munit, "
-            qry = qry + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as aqty1,"
-            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlaqty1,"
-            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as paqty1,"
+            qry = qry + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as aqty1,"
+            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlaqty1,"
+            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as paqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as aunit, "
-            qry = qry + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as sqty1,"
-            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlsqty1,"
-            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as psqty1,"
+            qry = qry + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as sqty1,"
+            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlsqty1,"
+            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as psqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as sunit, "
         ElseIf ReportFilters.Item(6) = "Main" Then
-            qry = qry + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as qty1,"
-            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlqty1,"
-            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pqty1,"
+            qry = qry + " (select sum(Mainqty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as qty1,"
+            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlqty1,"
+            qry = qry + " (select sum(Mainqty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters.Item(6) = "Alternate" Then
-            qry = qry + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as qty1,"
-            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlqty1,"
-            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pqty1,"
+            qry = qry + " (select sum(AltQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as qty1,"
+            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlqty1,"
+            qry = qry + " (select sum(AltQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         ElseIf ReportFilters.Item(6) = "Sub" Then
-            qry = qry + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as qty1,"
-            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlqty1,"
-            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pqty1,"
+            qry = qry + " (select sum(SubQty)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as qty1,"
+            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlqty1,"
+            qry = qry + " (select sum(SubQty) from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & ") as pqty1,"
             qry = qry + "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=vchitemref.itemcode  and m.mastertype=6))as unit, "
         End If
-        qry = qry + " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as amt,"
+        qry = qry + " (select sum(amount)*-1 from vchitemref as ip where ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=2) as amt,"
         ' The total quoted amount of the reference pairs with the quoted quantity to give the rate
         ' applied to adjustment rows.
-        qry = qry + " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlamt"
+        qry = qry + " (select sum(amount) from vchitemref as ip where ip.vchtype in(" & buyerschallan & ")  and ip.rectype = " & recType & "  and ip.itemcode=vchitemref.itemcode  and ip.mccode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and ip.bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & "  and ip.vchtype<>0     and ip.refcode=" & refCode & "  and ip.method=1) as tlamt"
         If ReportFilters.Item(5) = "Due" Then
             ' The adjustment half has no vchtype condition. Any voucher with method 2 lines for
             ' this reference, item, party, MC and bin is listed.
@@ -218,7 +218,7 @@ Partial Public Class MixReport3
         Else
             qry = qry & "  from vchitemref where method=2 and rectype = " & recType & " and dated>=" & GetDBDate(CDate(ReportFilters.Item(3)), 0, False) & "  and dated<=" & GetDBDate(CDate(ReportFilters.Item(4)), 0, False) & ""
         End If
-        qry = qry & " and itemcode = " & objMastR.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " and mccode = " & objMastR.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and bincode=" & objMastR.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & " "
+        qry = qry & " and itemcode = " & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(2)), 6, 0) & " and mccode = " & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(10)), 11, 0) & " and bincode=" & AppGlobals.MasterName2Code(CStr(ReportFilters.Item(11)), 130, 0) & " "
         qry = qry & " and partycode = " & acno & "" & ""
         qry = qry & " and refno = '" & Replace(ReportFilters.Item(1) & "", "'", "''") & "' and refcode =" & refCode & "  and rectype = " & recType & ""
         qry = qry & " group by dated,refcode,refno,duedate,itemcode,bincode,mccode,method,partycode,vchcode,vchno,vchtype order by dated,refno,method"
@@ -240,13 +240,13 @@ Partial Public Class MixReport3
         sbalqty = 0
         tlsbalamt = 0
         rsMemoreport = New ADODB.Recordset
-        rsMemoreport = gblQueryResult.RunSqlQueryReturn(qry, 1)
+        rsMemoreport = AppGlobals.RunSqlQueryReturn(qry, 1)
         Dim tmpentercnt As Long = 1
         While rsMemoreport.EOF = False
             ' gblVars.reportAbort must be False on entry. This method sets it True before it
             ' returns, so it has to be cleared again before the next run, or the loop ends before
             ' the first row.
-            If gblVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
             ' The counter starts at 1, so with 4 rows the bar shows 25, 50, 75 and 100.
@@ -300,7 +300,7 @@ Partial Public Class MixReport3
                 cnt = cnt + 1
                 t_v(cnt) = Trim(rsMemoreport.Fields("vchno").Value)
                 cnt = cnt + 1
-                t_v(cnt) = objMastR.Vchtype2ShortName(rsMemoreport.Fields("vchtype").Value)
+                t_v(cnt) = AppGlobals.Vchtype2ShortName(rsMemoreport.Fields("vchtype").Value)
                 cnt = cnt + 1
                 t_v(cnt) = rsMemoreport.Fields("pname").Value
                 cnt = cnt + 1
@@ -406,7 +406,7 @@ Partial Public Class MixReport3
                 cnt = cnt + 1
                 t_v(cnt) = Trim(rsMemoreport.Fields("vchno").Value)
                 cnt = cnt + 1
-                t_v(cnt) = objMastR.Vchtype2ShortName(rsMemoreport.Fields("vchtype").Value)
+                t_v(cnt) = AppGlobals.Vchtype2ShortName(rsMemoreport.Fields("vchtype").Value)
                 cnt = cnt + 1
                 t_v(cnt) = rsMemoreport.Fields("pname").Value
                 cnt = cnt + 1
@@ -636,8 +636,8 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         ' Leaves both global flags True and hides the bar. DoEvents lets the form repaint before
         ' the method returns.
-        gblVars.tmpentercnt = True
-        gblVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -26,8 +26,8 @@ Partial Public Class MixReport3
         ' leaves the current list on screen. The flags and the hidden progress bar match the state
         ' the end of a full run leaves.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobVar.tmpentercnt = True
-            GlobVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -98,7 +98,7 @@ Partial Public Class MixReport3
 
 
         ''Details....
-        If GlobVar.Comp_CompanyDateType = Company_DateType_ID Then
+        If AppGlobals.Comp_CompanyDateType = Company_DateType_ID Then
             ' Header dates follow the company date type, with ToForma used only for
             ' Company_DateType_ID.
             Lbl_Header2.Text = "From : " & ToForma(CDate(ReportFilters.Item(3))) & " To : " & ToForma(CDate(ReportFilters.Item(4)))
@@ -278,7 +278,7 @@ Partial Public Class MixReport3
             Do While Not .EOF
                 ' A true reportAbort ends the fill early. Rows already added stay in the list, and
                 ' the closing steps below still run.
-                If GlobVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' Progress is the share of rows read so far: row 3 of 12 gives 25.
@@ -666,8 +666,8 @@ Partial Public Class MixReport3
             MastList.GridLines = True
             MastList.FullRowSelect = True
             UpgradePosition("SaleQuotationsPartyWisedet", MastList)
-            GlobVar.tmpentercnt = True
-            GlobVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End With

@@ -34,8 +34,8 @@ Partial Public Class MixReport3
         ' a second call only raises the abort flags, hides the progress bar and returns without
         ' rebuilding the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentCompany.tmpentercnt = True
-            CurrentCompany.reportAbort = True
+            CompanyInfo.tmpentercnt = True
+            CompanyInfo.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -101,7 +101,7 @@ Partial Public Class MixReport3
         End If
         ' Dates are shown through FormatCompanyDate when the company uses that date type.
         ' Otherwise filters 3 and 4 must parse with CDate and are shown as dd-MM-yyyy.
-        If CurrentCompany.Comp_CompanyDateType = CompanyDateTypeCode Then
+        If CompanyInfo.Comp_CompanyDateType = CompanyDateTypeCode Then
             Lbl_Header2.Text = "From : " & FormatCompanyDate(ReportFilters(3)) & " To : " & FormatCompanyDate(ReportFilters(4))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -250,7 +250,7 @@ Partial Public Class MixReport3
             ' Each row checks reportAbort so another handler can stop the fill. The method never
             ' clears it on entry and sets it True on exit, so the caller must reset it to False
             ' before calling. Otherwise the loop stops at the first row and the list stays empty.
-            If CurrentCompany.reportAbort = True Then Exit While
+            If CompanyInfo.reportAbort = True Then Exit While
             ' Progress uses the row index before it is incremented, so the first row shows 1 of N.
             ' Value takes the result as an integer, e.g. 1 of 3 gives 33. This relies on
             ' RecordCount being known. With no rows the loop is skipped.
@@ -616,8 +616,8 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         SortingList("SaleQuotationsPartyParaWisedet", MastList)
         ' Ends with the same flag state as the early exit above.
-        CurrentCompany.tmpentercnt = True
-        CurrentCompany.reportAbort = True
+        CompanyInfo.tmpentercnt = True
+        CompanyInfo.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

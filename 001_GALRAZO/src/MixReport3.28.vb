@@ -8,7 +8,7 @@ Partial Public Class MixReport3
         ' When Refresh is ticked and the report is already loaded, the list is not rebuilt. The
         ' flags are reset the same way as at the end.
         If RefreshReport.Checked And (ReportReload = True) Then
-            rpt.tmpentercnt = True : rpt.reportAbort = True : PrgressBar.Visible = False
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
             Application.DoEvents() : Exit Sub
         End If
         ' The report is marked as loaded before filling, so the next call with Refresh ticked
@@ -42,12 +42,12 @@ Partial Public Class MixReport3
         tmpQry = tmpQry & " where t2.trantype = 1 and t2.vchtype in (2 ,5) and T2.SRNO <=1000 and vt.GRNo = " & SqlSafe(Trim(ReportFilters(0))) & " order by t2.vchtype"
 
         Dim rsVchData As New Recordset
-        rsVchData = gDenDb.RunSqlQueryReturn(tmpQry, 1)
+        rsVchData = AppGlobals.RunSqlQueryReturn(tmpQry, 1)
         Lbl_Header2.Text = "LR No. : " & ReportFilters(0)
 
         SrNo = 1 : MastList.BeginUpdate()
         Do While rsVchData.EOF = False
-            If rpt.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             ' This gives a percentage of rows done, for example row 10 of 50 gives 20.
             PrgressBar.Value = ((SrNo) / rsVchData.RecordCount) * 100 : SrNo += 1
             ' Cells are cleared on every row because only one of the quantity columns 10 and 11
@@ -60,7 +60,7 @@ Partial Public Class MixReport3
             ' party.
             If rsVchData.Fields("vchtype").Value = 2 Then tmpItem = "" : tmpItem = rsVchData.Fields("pname").Value & ""
             Items(0) = Format(rsVchData.Fields("ndate").Value, "dd-MM-yyyy")
-            Items(1) = gStock.Vchtype2ShortName(rsVchData.Fields("vchtype").Value)
+            Items(1) = AppGlobals.Vchtype2ShortName(rsVchData.Fields("vchtype").Value)
             Items(2) = Format(rsVchData.Fields("edate").Value, "dd-MM-yyyy")
             Items(3) = Trim(rsVchData.Fields("vchnum").Value & "")
             Items(4) = rsVchData.Fields("tname").Value & ""
@@ -93,7 +93,7 @@ Partial Public Class MixReport3
         Loop
         MastList.EndUpdate()
         rsVchData.Close()
-        rpt.tmpentercnt = True : rpt.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
 

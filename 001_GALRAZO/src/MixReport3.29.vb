@@ -4,8 +4,8 @@ Partial Public Class MixReport3
     Public Sub LoadQuickSearchAccountingVch(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         'CheckBox => RefreshReport (flag this report is active) -> RefreshReport_CheckedChanged function
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportFlags.tmpentercnt = True
-            ReportFlags.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -20,12 +20,12 @@ Partial Public Class MixReport3
         MastList.FullRowSelect = True
         Lbl_Header4.Text = "Date : " & Format(CDate(ReportFilters(40)), "dd-MM-yyyy") & " To " & Format(CDate(ReportFilters(41)), "dd-MM-yyyy")
         Lbl_Header2.Text = "Search On Account : "
-        If ReportFilters(26) = True Then Lbl_Header2.Text = Lbl_Header2.Text & cspc.Vchtype2ShortName(19) & " ,"
-        If ReportFilters(27) = True Then Lbl_Header2.Text = Lbl_Header2.Text & cspc.Vchtype2ShortName(15) & " ,"
-        If ReportFilters(28) = True Then Lbl_Header2.Text = Lbl_Header2.Text & cspc.Vchtype2ShortName(18) & " ,"
-        If ReportFilters(29) = True Then Lbl_Header2.Text = Lbl_Header2.Text & cspc.Vchtype2ShortName(14) & " ,"
-        If ReportFilters(30) = True Then Lbl_Header2.Text = Lbl_Header2.Text & cspc.Vchtype2ShortName(16) & " ,"
-        If ReportFilters(31) = True Then Lbl_Header2.Text = Lbl_Header2.Text & cspc.Vchtype2ShortName(17) & " ,"
+        If ReportFilters(26) = True Then Lbl_Header2.Text = Lbl_Header2.Text & AppGlobals.Vchtype2ShortName(19) & " ,"
+        If ReportFilters(27) = True Then Lbl_Header2.Text = Lbl_Header2.Text & AppGlobals.Vchtype2ShortName(15) & " ,"
+        If ReportFilters(28) = True Then Lbl_Header2.Text = Lbl_Header2.Text & AppGlobals.Vchtype2ShortName(18) & " ,"
+        If ReportFilters(29) = True Then Lbl_Header2.Text = Lbl_Header2.Text & AppGlobals.Vchtype2ShortName(14) & " ,"
+        If ReportFilters(30) = True Then Lbl_Header2.Text = Lbl_Header2.Text & AppGlobals.Vchtype2ShortName(16) & " ,"
+        If ReportFilters(31) = True Then Lbl_Header2.Text = Lbl_Header2.Text & AppGlobals.Vchtype2ShortName(17) & " ,"
         Lbl_Header2.Text = Lbl_Header2.Text.Substring(0, Lbl_Header2.Text.Length - 1)
 
         MastList.Columns.Add("Date", 100)
@@ -103,11 +103,11 @@ Partial Public Class MixReport3
 
 
         If ReportFilters(39) = "Single Account" Then
-            If ReportFilters(0) = "Y" Then Sql = Sql & "and t1.Mastercode1 =" & cspc.MasterName2Code(ReportFilters(10), 2, 0)
-            If ReportFilters(2) = "Y" Then Sql = Sql & " and t1.mastercode1 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & cspc.MasterName2Code(ReportFilters(12), 101, 0) & ") "
+            If ReportFilters(0) = "Y" Then Sql = Sql & "and t1.Mastercode1 =" & AppGlobals.MasterName2Code(ReportFilters(10), 2, 0)
+            If ReportFilters(2) = "Y" Then Sql = Sql & " and t1.mastercode1 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & AppGlobals.MasterName2Code(ReportFilters(12), 101, 0) & ") "
         Else
-            If ReportFilters(0) = "Y" Then Sql = Sql & "and t3.Mastercode1 =" & cspc.MasterName2Code(ReportFilters(10), 2, 0)
-            If ReportFilters(2) = "Y" Then Sql = Sql & " and t3.mastercode1 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & cspc.MasterName2Code(ReportFilters(12), 101, 0) & ") "
+            If ReportFilters(0) = "Y" Then Sql = Sql & "and t3.Mastercode1 =" & AppGlobals.MasterName2Code(ReportFilters(10), 2, 0)
+            If ReportFilters(2) = "Y" Then Sql = Sql & " and t3.mastercode1 in ( SELECT MasterCode FROM MasterCategory as mc WHERE catecode = " & AppGlobals.MasterName2Code(ReportFilters(12), 101, 0) & ") "
         End If
 
         If ReportFilters(1) = "Y" Then Sql = Sql & "and m.ParentGrp in(" & Get_Group_SubGroup_List(ReportFilters(11), False) & " -1)"
@@ -196,7 +196,7 @@ Partial Public Class MixReport3
         tmpentercnt = 1
         MastList.BeginUpdate()
         Do While Not rs.EOF
-            If ReportFlags.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             PrgressBar.Value = (tmpentercnt / rs.RecordCount) * 100
             tmpentercnt = tmpentercnt + 1
 
@@ -212,7 +212,7 @@ Partial Public Class MixReport3
             If InitialVal <> rs.Fields("vchcode").Value Then
                 Colwid(colCnt) = Format(rs.Fields("Dated").Value, "dd-MM-yyyy")
                 colCnt = colCnt + 1
-                Colwid(colCnt) = cspc.Vchtype2ShortName(rs.Fields("VchType").Value)
+                Colwid(colCnt) = AppGlobals.Vchtype2ShortName(rs.Fields("VchType").Value)
                 colCnt = colCnt + 1
                 Colwid(colCnt) = Trim(rs.Fields("VchNo").Value)
                 colCnt = colCnt + 1
@@ -251,8 +251,8 @@ Partial Public Class MixReport3
         Loop
         MastList.EndUpdate()
         rs.Close()
-        ReportFlags.tmpentercnt = True
-        ReportFlags.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -32,8 +32,8 @@ Partial Public Class MixReport3
         ' progress. It raises the abort flag and hides the progress bar without querying again.
         ' Any other call sets ReportReload and builds the report.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -250,7 +250,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(1) = "SELECTED" Then
                 ' TempSelectedMC is pasted in as it stands, so it must already hold a
                 ' comma-separated list of codes.
-                Str = Str & "  and mastercode1 in (" & GlobalVars.TempSelectedMC & ") "
+                Str = Str & "  and mastercode1 in (" & AppGlobals.TempSelectedMC & ") "
             End If
 
             ' GROUP BY merges voucher lines that match on every listed column into one row. In All
@@ -297,7 +297,7 @@ Partial Public Class MixReport3
                 Do While Not oRs.EOF
                     ' Jumping to ReportEnd keeps the rows already added and runs the same cleanup
                     ' as a normal finish.
-                    If GlobalVars.reportAbort = True Then GoTo ReportEnd
+                    If AppGlobals.reportAbort = True Then GoTo ReportEnd
                     ' reccnt starts at 1, so the first row already moves the bar. The 3rd of 12
                     ' rows gives 3 / 12 * 100 = 25.
                     PrgressBar.Value = reccnt / oRs.RecordCount * 100
@@ -319,7 +319,7 @@ Partial Public Class MixReport3
                         ' The date cell follows the company date setting: VDate for the default
                         ' type, dd-MM-yyyy otherwise. The From and To header applies the same
                         ' rule.
-                        If GlobalVars.Comp_CompanyDateType = DatetypeDefault Then ItemList(srno) = VDate(oRs.Fields("dated").Value) Else ItemList(srno) = Format(oRs.Fields("dated").Value, "dd-MM-yyyy")
+                        If AppGlobals.Comp_CompanyDateType = DatetypeDefault Then ItemList(srno) = VDate(oRs.Fields("dated").Value) Else ItemList(srno) = Format(oRs.Fields("dated").Value, "dd-MM-yyyy")
                         srno = srno + 1
                         ItemList(srno) = objMasterService.Vchtype2ShortName(oRs.Fields("vchtype").Value)
                         srno = srno + 1
@@ -989,7 +989,7 @@ Partial Public Class MixReport3
             ' ResetHeaders left in it.
             If ReportFilters(1) = "ONE" Then Lbl_Header4.Text = "Material Center : " & ReportFilters(3) Else If ReportFilters(1) = "GROUP" Then Lbl_Header4.Text = "Material Center Group : " & ReportFilters(2) Else If ReportFilters(1) = "ALL" Then Lbl_Header4.Text = "Material Center : ALL"
 
-            If GlobalVars.Comp_CompanyDateType = DatetypeDefault Then
+            If AppGlobals.Comp_CompanyDateType = DatetypeDefault Then
                 Lbl_Header3.Text = "From : " & VDate(ReportFilters(7)) & " To : " & VDate(ReportFilters(8))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -1040,8 +1040,8 @@ Partial Public Class MixReport3
 ' Both the abort jump and a normal finish land here. Both leave reportAbort and tmpentercnt True
 ' and the progress bar hidden.
 ReportEnd:
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

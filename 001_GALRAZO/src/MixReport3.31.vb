@@ -17,7 +17,7 @@ Partial Public Class MixReport3
         ' "--All Series--" drops the name filter, so every code of the given v1 is returned.
         ' Single quotes are doubled so the name stays one SQL literal.
         If mast_name.Trim <> "--All Series--" Then sql &= " and ([Name] = '" & Replace(mast_name, "'", "''") & "' )"
-        mastrs = cn21.RunSqlQueryReturn(sql, 1)
+        mastrs = AppGlobals.RunSqlQueryReturn(sql, 1)
         If mastrs.RecordCount > 0 Then
             While mastrs.EOF = False
                 ' Appending to Nothing gives an empty string, so the first code starts the list.
@@ -115,7 +115,7 @@ Partial Public Class MixReport3
             End If
         End If
 
-        mastrs = cn21.RunSqlQueryReturn(sq, 1)
+        mastrs = AppGlobals.RunSqlQueryReturn(sq, 1)
 
         MastList.BeginUpdate()
         rec = 1
@@ -254,7 +254,7 @@ Partial Public Class MixReport3
             End If
         End If
 
-        mastrs = cn21.RunSqlQueryReturn(sq, 1)
+        mastrs = AppGlobals.RunSqlQueryReturn(sq, 1)
         rec = 1
         If mastrs.RecordCount > 0 Then
             While mastrs.EOF = False
@@ -365,7 +365,7 @@ Partial Public Class MixReport3
             sq &= " and v19 = " & MasterService.MasterName2Code(ReportFilters(9), 56, 0)
         End If
 
-        mastrs = cn21.RunSqlQueryReturn(sq, 1)
+        mastrs = AppGlobals.RunSqlQueryReturn(sq, 1)
         rec = 1
         If mastrs.RecordCount > 0 Then
             While mastrs.EOF = False

@@ -19,8 +19,8 @@ Partial Public Class MixReport3
         ' A refresh request on a report that is already loaded does not reload. It sets both
         ' flags, hides the progress bar and returns, leaving the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -65,7 +65,7 @@ Partial Public Class MixReport3
         Lbl_Header2.Text = "Item Name : " & ReportFilters.Item(2)
         Lbl_Header3.Text = "MC Name : " & ReportFilters.Item(4)
         Lbl_Header4.Text = ""
-        If GlobalVars.Comp_CompanyDateType = cApril Then
+        If AppGlobals.Comp_CompanyDateType = cApril Then
             Lbl_Header5.Text = "Date From : " & GetDateString(ReportFilters.Item(0)) & " To : " & GetDateString(ReportFilters.Item(1))
         Else
             Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -132,7 +132,7 @@ Partial Public Class MixReport3
         Do While Not RS.EOF
             ' The flag is checked before each row, so setting it stops the fill and keeps the rows
             ' already added.
-            If GlobalVars.reportAbort Then
+            If AppGlobals.reportAbort Then
                 Exit Do
             End If
             PrgressBar.Value = (RecordCounter / RS.RecordCount) * 100
@@ -158,7 +158,7 @@ Partial Public Class MixReport3
             ' repeats the previous row's mastercode2 shows only batch number and batch quantity,
             ' so its item quantity is neither shown nor added to the footer.
             If lastentercode <> RS.Fields("mastercode2").Value Then
-                If GlobalVars.Comp_CompanyDateType = cApril Then
+                If AppGlobals.Comp_CompanyDateType = cApril Then
                     LvItems(0) = GetDateString(RS.Fields("dated").Value)
                 Else
                     LvItems(0) = Format(CDate(RS.Fields("dated").Value), "dd-MM-yyyy")
@@ -301,8 +301,8 @@ Partial Public Class MixReport3
 
         ' This runs whether the loop finished or was aborted. It leaves both flags set and hides
         ' the progress bar.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

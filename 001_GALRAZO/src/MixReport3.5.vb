@@ -17,8 +17,8 @@ Partial Public Class MixReport3
         ' A second call with RefreshReport ticked after a load does not reload. It only resets the
         ' flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtEntryGr1.tmpentercnt = True
-            udtEntryGr1.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -66,7 +66,7 @@ Partial Public Class MixReport3
         slno = 1
         Do While RsPrint.EOF <> True
             ' Aborting stops the fill early, but rows already added stay in the list.
-            If udtEntryGr1.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             ' slno starts at 1, so the bar reaches 100 on the last row. For example, row 3 of 12
             ' gives 3 / 12 * 100 = 25.
             PrgressBar.Value = slno / RsPrint.RecordCount * 100
@@ -82,7 +82,7 @@ Partial Public Class MixReport3
 
             ColIndex = 0
 
-            If udtEntryGr1.Comp_CompanyDateType = NepaliCompStr Then
+            If AppGlobals.Comp_CompanyDateType = NepaliCompStr Then
                 AryIndex(ColIndex) = as_Nepali(RsPrint.Fields("vchdate").Value)
             Else
                 AryIndex(ColIndex) = Format(RsPrint.Fields("vchdate").Value, "")
@@ -92,10 +92,10 @@ Partial Public Class MixReport3
             ColIndex = ColIndex + 1
             AryIndex(ColIndex) = RsPrint.Fields("vchno").Value
             ColIndex = ColIndex + 1
-            AryIndex(ColIndex) = as_.Vchtype2ShortName(RsPrint.Fields("vchtype").Value)
+            AryIndex(ColIndex) = AppGlobals.Vchtype2ShortName(RsPrint.Fields("vchtype").Value)
 
             ColIndex = ColIndex + 1
-            AryIndex(ColIndex) = as_.MasterCode2Name(RsPrint.Fields("itemcode").Value)
+            AryIndex(ColIndex) = AppGlobals.MasterCode2Name(RsPrint.Fields("itemcode").Value)
 
             ColIndex = ColIndex + 1
             AryIndex(ColIndex) = RsPrint.Fields("bcn").Value
@@ -112,8 +112,8 @@ Partial Public Class MixReport3
         RsPrint.Close()
 
         ' Both flags are set on every exit, whether the loop finished or was aborted.
-        udtEntryGr1.tmpentercnt = True
-        udtEntryGr1.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -136,8 +136,8 @@ Partial Public Class MixReport3
         Dim WhereClause As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtEntryGr1.tmpentercnt = True
-            udtEntryGr1.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -224,17 +224,17 @@ Partial Public Class MixReport3
         End If
 
         If ReportFilters(0) = "ONE" Then
-            Query = Query & " and mastercode1 = " & as_.MasterName2Code(ReportFilters(2), 6, 0) & ""
+            Query = Query & " and mastercode1 = " & AppGlobals.MasterName2Code(ReportFilters(2), 6, 0) & ""
         End If
 
         If ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is placed into the IN list as it stands, so it must already be a
             ' comma-separated list of codes.
-            Query = Query & " and mastercode1 in ( " & (udtEntryGr1.TempSelectedItem) & ") "
+            Query = Query & " and mastercode1 in ( " & (AppGlobals.TempSelectedItem) & ") "
         End If
 
         If ReportFilters(0) = "CATEGORY" Then
-            Query = Query & " and mastercode1 in (select mastercode from mastercategory where catecode in (" & as_.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+            Query = Query & " and mastercode1 in (select mastercode from mastercategory where catecode in (" & AppGlobals.MasterName2Code(ReportFilters(2), 121, 0) & "))"
         End If
 
         Query += " group by vchno,dated,seriescode,vchtype,vchcode,mastercode1 "
@@ -259,15 +259,15 @@ Partial Public Class MixReport3
         End If
 
         If ReportFilters(0) = "ONE" Then
-            Query = Query & " where mastercode1 = " & as_.MasterName2Code(ReportFilters(2), 6, 0) & ""
+            Query = Query & " where mastercode1 = " & AppGlobals.MasterName2Code(ReportFilters(2), 6, 0) & ""
         End If
 
         If ReportFilters(0) = "SELECTED" Then
-            Query = Query & " where mastercode1 in ( " & (udtEntryGr1.TempSelectedItem) & ") "
+            Query = Query & " where mastercode1 in ( " & (AppGlobals.TempSelectedItem) & ") "
         End If
 
         If ReportFilters(0) = "CATEGORY" Then
-            Query = Query & " where mastercode1 in (select mastercode from mastercategory where catecode in (" & as_.MasterName2Code(ReportFilters(2), 121, 0) & "))"
+            Query = Query & " where mastercode1 in (select mastercode from mastercategory where catecode in (" & AppGlobals.MasterName2Code(ReportFilters(2), 121, 0) & "))"
         End If
 
         Query += " group by mastercode1 "
@@ -290,7 +290,7 @@ Partial Public Class MixReport3
         ' No rows means nothing is added, and the closing steps still run.
         If RsPrint.RecordCount > 0 Then
             Do While RsPrint.EOF <> True
-                If udtEntryGr1.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = slno / RsPrint.RecordCount * 100
                 slno = slno + 1
                 Itmqty = 0
@@ -359,7 +359,7 @@ Partial Public Class MixReport3
                 ' Only rows that disagree are added. Matching rows still advance the progress bar.
                 If IsCellOpen = True Then
                     If IsDBNull(RsPrint.Fields("dated").Value) = False Then
-                        If udtEntryGr1.Comp_CompanyDateType = NepaliCompStr Then
+                        If AppGlobals.Comp_CompanyDateType = NepaliCompStr Then
                             AryIndex(ColIndex) = as_Nepali(RsPrint.Fields("dated").Value)
                         Else
                             AryIndex(ColIndex) = Format(RsPrint.Fields("dated").Value, "dd-MM-yyyy")
@@ -409,8 +409,8 @@ Partial Public Class MixReport3
         End If
         RsPrint.Close()
 
-        udtEntryGr1.tmpentercnt = True
-        udtEntryGr1.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -16,8 +16,8 @@ Partial Public Class MixReport3
         If RefreshReport.Checked = True And ReportReload = True Then
             ' The same flags are set on the normal exit at the end, so callers see the same state
             ' either way.
-            MixMain.tmpentercnt = True
-            MixMain.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -118,7 +118,7 @@ Partial Public Class MixReport3
 
         ' The date text depends on the company date type. clsbook dates go through cInd, the
         ' others print as dd-MM-yyyy.
-        If MixMain.Comp_CompanyDateType = clsbook Then
+        If AppGlobals.Comp_CompanyDateType = clsbook Then
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(7) & ", Report Date As On : " & cInd(ReportFilters.Item(6))
         Else
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(7) & ", Report Date As On : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -270,7 +270,7 @@ Partial Public Class MixReport3
         If ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedItem is inserted as written and must be a comma-separated list of codes.
             ' An empty value leaves "in ( )".
-            tQuery = tQuery & " and itemcode in ( " & MixMain.TempSelectedItem & ") "
+            tQuery = tQuery & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         End If
         If ReportFilters.Item(0) = "CATEGORY" Then
             tQuery = tQuery & " and itemcode in(select mastercode from mastercategory where catecode in (" & ms.MasterName2Code(ReportFilters.Item(2), 121, 0) & "))"
@@ -286,7 +286,7 @@ Partial Public Class MixReport3
 
         If ReportFilters.Item(3) = "SELECTED" Then
             ' TempSelectedMC has the same requirement as TempSelectedItem.
-            tQuery = tQuery & " and mastercode1 in (" & MixMain.TempSelectedMC & ")"
+            tQuery = tQuery & " and mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
         End If
         ' Sorting by item name, then MC name, fixes the row order of the report.
         tQuery = tQuery & " group by itemcode,mastercode1) as v  order by IName,MCName"
@@ -294,7 +294,7 @@ Partial Public Class MixReport3
         'Make Recordset
         Dim lRs As New ADODB.Recordset
 
-        lRs = dbExec.RunSqlQueryReturn(tQuery, 1)
+        lRs = AppGlobals.RunSqlQueryReturn(tQuery, 1)
 
         ' regcnt starts at 1 and is advanced after the progress update. With 4 rows the bar shows
         ' 25, 50, 75 and 100.
@@ -308,7 +308,7 @@ Partial Public Class MixReport3
             While Not lRs.EOF
                 ' This method never clears reportAbort. It must be False on entry, or the loop
                 ' stops before the first row. Rows already added stay in the list.
-                If MixMain.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 PrgressBar.Value = (regcnt / lRs.RecordCount) * 100
 
                 regcnt = regcnt + 1
@@ -370,7 +370,7 @@ Partial Public Class MixReport3
 
                 Dim lRs1 As New ADODB.Recordset
 
-                lRs1 = dbExec.RunSqlQueryReturn(jquery01, 1)
+                lRs1 = AppGlobals.RunSqlQueryReturn(jquery01, 1)
 
                 If lRs1.RecordCount > 0 Then
                     While Not lRs1.EOF
@@ -611,7 +611,7 @@ Partial Public Class MixReport3
                     Lvw.Tag = Lvw.Tag & "ONE;" & ";" & lRs.Fields("IName").Value & ";"
                     Lvw.Tag = Lvw.Tag & "ONE;" & ";" & lRs.Fields("MCName").Value & ";"
                     Lvw.Tag = Lvw.Tag & "All;" & ";" & ";"
-                    Lvw.Tag = Lvw.Tag & MixMain.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(6) & ";"
+                    Lvw.Tag = Lvw.Tag & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(6) & ";"
                     Lvw.Tag = Lvw.Tag & "Name;Main;Y;N;N;N;;N;;N;;N;;N;;All;"
                     MastList.Items.Add(Lvw)
                 End If
@@ -622,8 +622,8 @@ Partial Public Class MixReport3
 
         ' Both flags are left True and the progress bar hidden whether the loop finished or was
         ' aborted.
-        MixMain.tmpentercnt = True
-        MixMain.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -7,8 +7,8 @@ Partial Public Class MixReport3
         Dim tmpmixercnt As Integer
         Dim gsqlMatchVchTypeInGodwnOS As String
         If RefreshReport.Checked = True And ReportReload = True Then
-            gGlobalVars.tmpentercnt = True
-            gGlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -227,7 +227,7 @@ Partial Public Class MixReport3
             End If
 
 
-            If gGlobalVars.Comp_CompanyDateType = Company_AccountingDateType Then
+            If AppGlobals.Comp_CompanyDateType = Company_AccountingDateType Then
                 Lbl_Header2.Text = "Unit : " & ReportFilters(12) & ", Report Date As On : " & GetDisplayDate(CDate(ReportFilters(9)))
             Else
                 Lbl_Header2.Text = "Unit : " & ReportFilters(12) & ", Report Date As On : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
@@ -328,7 +328,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(0) = "ONE" Then
                 Str = Str & " and code = " & gMaster.MasterName2Code(CStr(ReportFilters(2)), 6, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                Str = Str & " and code in ( " & gGlobalVars.TempSelectedItem & ") "
+                Str = Str & " and code in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 Str = Str & " and code in(select mastercode from mastercategory where catecode in (" & gMaster.MasterName2Code(CStr(ReportFilters(2)), 121, 0) & "))"
             End If
@@ -359,7 +359,7 @@ Partial Public Class MixReport3
                         ElseIf ReportFilters(3) = "ONE" Then
                             Str = Str & " and mastercode1 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )"
                         ElseIf ReportFilters(3) = "SELECTED" Then
-                            Str = Str & " and mastercode1 in (" & gGlobalVars.TempSelectedMC & ")"
+                            Str = Str & " and mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
                         End If
                         Str = Str & " group by para1,para2,para3,para4,para5,mrp" & MCQuery & ""
                     Else
@@ -383,7 +383,7 @@ Partial Public Class MixReport3
                         ElseIf ReportFilters(3) = "ONE" Then
                             Str = Str & " and mastercode1 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )"
                         ElseIf ReportFilters(3) = "SELECTED" Then
-                            Str = Str & " and mastercode1 in (" & gGlobalVars.TempSelectedMC & ")"
+                            Str = Str & " and mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
                         End If
                         Str = Str & " group by para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice1,saleprice2,saleprice3) as v group by para1,para2,para3,para4,para5,mrp" & MCQuery & ",saleprice11,saleprice21,saleprice31"
                     End If
@@ -393,7 +393,7 @@ Partial Public Class MixReport3
                     rsP = gExecQuery.RunSqlQueryReturn(Str, 1)
                     tmpmixercnt = 1
                     Do While rsP.EOF = False
-                        If gGlobalVars.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             GoTo SkipFormPrint
                         End If
                         PrgressBar.Value = (tmpmixercnt / rsP.RecordCount) * 100
@@ -1383,8 +1383,8 @@ SkipFormPrint:
         MastList.GridLines = True
         MastList.FullRowSelect = True
         SetListViewProperty("ClDetailed", MastList)
-        gGlobalVars.tmpentercnt = True
-        gGlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -9,7 +9,7 @@ Partial Public Class MixReport3
         ' is set True through ByRef, so the caller sees it. The next call made with the box
         ' checked then returns without rebuilding.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         Else
             ReportReload = True
         End If
@@ -82,7 +82,7 @@ Partial Public Class MixReport3
         End If
 
         Dim Rs = New Recordset
-        Rs = expDef.RunSqlQueryReturn(tmpParamConfig, 1)
+        Rs = AppGlobals.RunSqlQueryReturn(tmpParamConfig, 1)
         ' Each parameterconfig row returned adds its own set of header columns and a full pass of
         ' detail rows. If no row is found, nothing is added and the list is left empty.
         While Rs.EOF = False
@@ -109,7 +109,7 @@ Partial Public Class MixReport3
             If CompConfig.udtInvParameterDet.NumberofParameter = 1 And (ReportFilters(7) = 0 Or ReportFilters(7) = 1 Or ReportFilters(7) = 2 Or ReportFilters(7) = 3 Or ReportFilters(7) = 4 Or ReportFilters(7) = 5) Then
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 ' The initial value only has to differ from the first code read, so that the first
                 ' value always gets a column. Only a repeat directly after the same value is
                 ' skipped. A value therefore gets a single column only when its rows come back
@@ -131,7 +131,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
@@ -147,7 +147,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
@@ -162,7 +162,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
@@ -179,7 +179,7 @@ Partial Public Class MixReport3
                 ' Grouping on the spread parameter alone already returns each value once.
                 Dim PE1 As String = "select para2 from itemparameterdetails group by para2"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
@@ -194,7 +194,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para3 from itemparameterdetails group by para3"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para3").Value Then
@@ -210,7 +210,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
@@ -227,7 +227,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para2 from itemparameterdetails group by para2"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
@@ -243,7 +243,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para3 from itemparameterdetails group by para3"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para3").Value Then
@@ -259,7 +259,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para4 from itemparameterdetails group by para4"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para4").Value Then
@@ -276,7 +276,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para1,para2,para3,para4,para5 from itemparameterdetails group by para1,para2,para3,para4,para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para1").Value Then
@@ -293,7 +293,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para2 from itemparameterdetails group by para2"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para2").Value Then
@@ -310,7 +310,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para3 from itemparameterdetails group by para3"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para3").Value Then
@@ -327,7 +327,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para4 from itemparameterdetails group by para4"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para4").Value Then
@@ -344,7 +344,7 @@ Partial Public Class MixReport3
 
                 Dim PE1 As String = "select para5 from itemparameterdetails group by para5"
                 Dim PE1R As New Recordset
-                PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                 Dim PE1C As String = "9999999999999999999999"
                 While PE1R.EOF = False
                     If PE1C <> PE1R.Fields("para5").Value Then
@@ -378,7 +378,7 @@ Partial Public Class MixReport3
 
             ' The as-on date label is produced by EngToNepDate only when the company date type is
             ' English. Otherwise the date is formatted as dd-MM-yyyy.
-            If GlobalVar.Comp_CompanyDateType = dtFormat_English Then
+            If AppGlobals.Comp_CompanyDateType = dtFormat_English Then
                 Lbl_Header2.Text = "Report Date As On : " & EngToNepDate(ReportFilters(6))
             Else
                 Lbl_Header2.Text = "Report Date As On : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -402,7 +402,7 @@ Partial Public Class MixReport3
 
             ' Both branches build the same query text. An edit to one has to be copied to the
             ' other, or the financial-year-start case and the other dates will report differently.
-            If ReportFilters(6) = Format(GlobalVar.Comp_FYBegin, "dd-MM-yyyy") Then
+            If ReportFilters(6) = Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
 
                 ' Each result row is one item and parameter combination, split further by
                 ' mastercode1 when eqn is set. clqty and amt total the whole item across all
@@ -442,9 +442,9 @@ Partial Public Class MixReport3
                 ElseIf ReportFilters(0) = "ONE" Then
                     Qry &= " and itemcode = " & MastService.MasterName2Code(ReportFilters(2), 6, 0) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    ' GlobalVar.TempSelectedItem goes into the IN list as it stands. It must hold
+                    ' AppGlobals.TempSelectedItem goes into the IN list as it stands. It must hold
                     ' at least one code, separated by commas.
-                    Qry &= " and itemcode in ( " & GlobalVar.TempSelectedItem & ") "
+                    Qry &= " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     Qry &= " and itemcode in(select mastercode from mastercategory where catecode in (" & MastService.MasterName2Code(ReportFilters(2), 121, 0) & "))"
                 End If
@@ -459,9 +459,9 @@ Partial Public Class MixReport3
                     ' forms a valid literal. The match may be on either name or alias.
                     Qry &= " and mastercode1 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )"
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    ' GlobalVar.TempSelectedMC goes into the IN list as it stands, and must hold
+                    ' AppGlobals.TempSelectedMC goes into the IN list as it stands, and must hold
                     ' at least one code separated by commas.
-                    Qry &= " and  mastercode1 in (" & GlobalVar.TempSelectedMC & ")"
+                    Qry &= " and  mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
                 End If
 
                 ' Grouping includes eqn, so mastercode1 may appear in the select list when the MC
@@ -495,7 +495,7 @@ Partial Public Class MixReport3
                 ElseIf ReportFilters(0) = "ONE" Then
                     Qry &= " and itemcode = " & MastService.MasterName2Code(ReportFilters(2), 6, 0) & ""
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    Qry &= " and itemcode in ( " & GlobalVar.TempSelectedItem & ") "
+                    Qry &= " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     Qry &= " and itemcode in(select mastercode from mastercategory where catecode in (" & MastService.MasterName2Code(ReportFilters(2), 121, 0) & "))"
                 End If
@@ -506,14 +506,14 @@ Partial Public Class MixReport3
                 ElseIf ReportFilters(3) = "ONE" Then
                     Qry &= " and mastercode1 in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )"
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    Qry &= " and  mastercode1 in (" & GlobalVar.TempSelectedMC & ")"
+                    Qry &= " and  mastercode1 in (" & AppGlobals.TempSelectedMC & ")"
                 End If
 
                 Qry &= " group by itemcode,para1,para2,para3,para4," & eqn & "para5"
             End If
 
             Dim Rs1 = New Recordset
-            Rs1 = expDef.RunSqlQueryReturn(Qry, 1)
+            Rs1 = AppGlobals.RunSqlQueryReturn(Qry, 1)
             ' -1 differs from any item code compared here, so the first row always opens a new
             ' item block.
             Dim tempItemcode As Long = -1
@@ -537,7 +537,7 @@ Partial Public Class MixReport3
                     ' This is a plain string comparison. ReportFilters(9) must be in the same
                     ' dd-MM-yyyy form as the formatted Comp_FYBegin, or the previous-day date is
                     ' always used.
-                    If ReportFilters(9) = Format(GlobalVar.Comp_FYBegin, "dd-MM-yyyy") Then
+                    If ReportFilters(9) = Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
                         ' Both calls take the as-on date because ReportFilters(9) matched the
                         ' financial-year start.
                         tmpItemCostingValue = MastService.ItemCostingValue(Rs1.Fields("itemcode").Value, Rs1.Fields("mastercode1").Value, ReportFilters(6))
@@ -548,7 +548,7 @@ Partial Public Class MixReport3
                     End If
                 Else
 
-                    If ReportFilters(9) = Format(GlobalVar.Comp_FYBegin, "dd-MM-yyyy") Then
+                    If ReportFilters(9) = Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") Then
                         tmpItemCostingValue = MastService.ItemCostingValueWithoutMC(Rs1.Fields("itemcode").Value, ReportFilters(6))
                         TotAmt = MastService.ItemParamCostingValueWithoutMC(Rs1.Fields("itemcode").Value, ReportFilters(6), 0, Rs1.Fields("para1").Value, Rs1.Fields("para2").Value, Rs1.Fields("para3").Value, Rs1.Fields("para4").Value, Rs1.Fields("para5").Value, 0, "", "", "", "", "", "", "", "", "", "")
                     Else
@@ -629,7 +629,7 @@ Partial Public Class MixReport3
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para1"
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para1").Value = PE1R.Fields("para1").Value Then
@@ -658,7 +658,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para1"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para1").Value = PE1R.Fields("para1").Value Then
@@ -686,7 +686,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para2"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para2").Value = PE1R.Fields("para2").Value Then
@@ -714,7 +714,7 @@ Partial Public Class MixReport3
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para1"
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para1").Value = PE1R.Fields("para1").Value Then
@@ -742,7 +742,7 @@ Partial Public Class MixReport3
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para2"
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para2").Value = PE1R.Fields("para2").Value Then
@@ -769,7 +769,7 @@ Partial Public Class MixReport3
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para3"
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para3").Value = PE1R.Fields("para3").Value Then
@@ -800,7 +800,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para1"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para1").Value = PE1R.Fields("para1").Value Then
@@ -831,7 +831,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para2"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para2").Value = PE1R.Fields("para2").Value Then
@@ -862,7 +862,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para3"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para3").Value = PE1R.Fields("para3").Value Then
@@ -891,7 +891,7 @@ Partial Public Class MixReport3
                     PE1 &= "and vchdate<=" & toSelStore(CDate(ReportFilters(6)), 0, False) & ""
                     PE1 &= " group by para4"
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para4").Value = PE1R.Fields("para4").Value Then
@@ -924,7 +924,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para1"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para1").Value = PE1R.Fields("para1").Value Then
@@ -956,7 +956,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para2"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para2").Value = PE1R.Fields("para2").Value Then
@@ -988,7 +988,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para3"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para3").Value = PE1R.Fields("para3").Value Then
@@ -1020,7 +1020,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para4"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para4").Value = PE1R.Fields("para4").Value Then
@@ -1052,7 +1052,7 @@ Partial Public Class MixReport3
                     PE1 &= " group by para5"
 
                     Dim PE1R As New Recordset
-                    PE1R = expDef.RunSqlQueryReturn(PE1, 1)
+                    PE1R = AppGlobals.RunSqlQueryReturn(PE1, 1)
                     Dim tmppara1 = ""
                     While PE1R.EOF = False
                         If Rs1.Fields("para5").Value = PE1R.Fields("para5").Value Then
@@ -1111,7 +1111,7 @@ Partial Public Class MixReport3
 
         ' Both exits leave tmpentercnt and reportAbort True and the progress bar hidden. DoEvents
         ' lets pending window messages, including the repaint, run before control returns.
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
 End Class

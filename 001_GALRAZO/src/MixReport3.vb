@@ -11,8 +11,8 @@ Partial Public Class MixReport3
         Dim bkstkcond As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalInfo.tmpentercnt = True
-            GlobalInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -183,7 +183,7 @@ Partial Public Class MixReport3
             End If
 
 
-            If GlobalInfo.Comp_CompanyDateType = SpecialDateType Then
+            If AppGlobals.Comp_CompanyDateType = SpecialDateType Then
                 Lbl_Header3.Text = "Report As On : " & FormatSpecialDate(CDate(ReportFilters(9)))
             Else
                 Lbl_Header3.Text = "Report As On : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy")
@@ -321,7 +321,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(0) = "GROUP" Then
                 strsql += "  and itemcode in (select code from master1 where mastertype=6 and parentgrp in (" & getGrpCodeForRep(ReportFilters(1)) & "-1 )) "
             ElseIf ReportFilters(0) = "SELECTED" Then
-                strsql += "  and itemcode in (" & GlobalInfo.TempSelectedItem & ") "
+                strsql += "  and itemcode in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 strsql += " and itemcode in (select mastercode from mastercategory where  catecode = " & _
                 MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -342,7 +342,7 @@ Partial Public Class MixReport3
             ElseIf ReportFilters(3) = "GROUP" Then
                 strsql += "  and mastercode1 in (select code from master1 where mastertype=11 and parentgrp in (" & GetMCGrpCode(ReportFilters(4)) & "-1 )) "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                strsql += "  and mastercode1 in (" & GlobalInfo.TempSelectedMC & ") "
+                strsql += "  and mastercode1 in (" & AppGlobals.TempSelectedMC & ") "
             End If
 
             strsql += " group by rectype,itemcode,mrp ,mastercode1,bincode  "
@@ -424,7 +424,7 @@ Partial Public Class MixReport3
                 ElseIf ReportFilters(0) = "GROUP" Then
                     strsql += "  and  parentgrp in (" & getGrpCodeForRep(ReportFilters(1)) & "-1 ) "
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    strsql += "  and code in (" & GlobalInfo.TempSelectedItem & ") "
+                    strsql += "  and code in (" & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     strsql += " and code in (select mastercode from mastercategory where  catecode = " & _
                     MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
@@ -486,7 +486,7 @@ Partial Public Class MixReport3
                 ElseIf ReportFilters(0) = "GROUP" Then
                     strsql += "  and  parentgrp in (" & getGrpCodeForRep(ReportFilters(1)) & "-1 ) "
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    strsql += "  and code in (" & GlobalInfo.TempSelectedItem & ") "
+                    strsql += "  and code in (" & AppGlobals.TempSelectedItem & ") "
 
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     strsql += " and code in (select mastercode from mastercategory where  catecode = " & _
@@ -526,7 +526,7 @@ Partial Public Class MixReport3
             UFPB = 1
             Do While Not rs.EOF
                 Application.DoEvents()
-                If GlobalInfo.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = CInt((UFPB / rs.RecordCount) * 100)
 
                 UFPB = UFPB + 1
@@ -728,7 +728,7 @@ Partial Public Class MixReport3
 
                     itm.Tag = "MRPWiseStockLedger;" & rs.Fields("Iname").Value & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" _
                     & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" _
-                    & ReportFilters(8) & ";" & Format(GlobalInfo.Comp_FYBegin, "dd-MM-yyyy") & ";" & ReportFilters(9) & ";" & "Y" & ";" _
+                    & ReportFilters(8) & ";" & Format(AppGlobals.Comp_FYBegin, "dd-MM-yyyy") & ";" & ReportFilters(9) & ";" & "Y" & ";" _
                     & rs.Fields("mrp").Value & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & ReportFilters(13) & "; F4 - ;" _
                     & rs.Fields("itemcode").Value & ";" & rs.Fields("mastercode1").Value & ";" & rs.Fields("bincode").Value & ";" _
                     & MainQty & ";" & AltQty & ";" & SubQty & ";" & ReportFilters(16)
@@ -742,8 +742,8 @@ Partial Public Class MixReport3
             Loop
             rs.Close()
 
-            GlobalInfo.tmpentercnt = True
-            GlobalInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

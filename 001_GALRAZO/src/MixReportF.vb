@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' rebuild anything. It only raises the abort flag, so a load that is still running stops
         ' at its next row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -33,7 +33,7 @@ Partial Public Class MixReport
             ' under the wrong headers.
             If Val(ReportFilters.Item(3)) = 0 Then
                 MastList.Columns.Add("CGST ", 150, HorizontalAlignment.Right)
-                If CompInfo.Comp_UTState = True Then
+                If AppGlobals.Comp_UTState = True Then
                     MastList.Columns.Add("UTSGST", 150, HorizontalAlignment.Right)
                 Else
                     MastList.Columns.Add("SGST", 150, HorizontalAlignment.Right)
@@ -41,10 +41,10 @@ Partial Public Class MixReport
             Else
                 MastList.Columns.Add("IGST ", 150, HorizontalAlignment.Right)
             End If
-            If CompInfo.Comp_EnableCess = True Or GstSettings.EnableCess = True Then
+            If AppGlobals.Comp_EnableCess = True Or GstSettings.EnableCess = True Then
                 MastList.Columns.Add("Cess ", 150, HorizontalAlignment.Right)
             End If
-            If CompInfo.Comp_EnableACess = True Or GstSettings.EnableAddCess = True Then
+            If AppGlobals.Comp_EnableACess = True Or GstSettings.EnableAddCess = True Then
                 MastList.Columns.Add("Acess ", 150, HorizontalAlignment.Right)
             End If
             MastList.View = View.Details
@@ -56,7 +56,7 @@ Partial Public Class MixReport
             Dim StrArr(10) As String
             ' The saved layout is applied only after all columns exist.
             LoadGridLayoutMaster("OutPutRCM2", MastList) 'Call Master Layout Settings
-            If CompInfo.Comp_CompanyDateType = Comp_DDMMMYYYY Then
+            If AppGlobals.Comp_CompanyDateType = Comp_DDMMMYYYY Then
                 Lbl_Header2.Text = "Date From : " & Merge_Date(CDate(ReportFilters.Item(0))) & " To : " & Merge_Date(CDate(ReportFilters.Item(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -111,7 +111,7 @@ Partial Public Class MixReport
                 ' The flag is checked on every row, so rows already added stay in the list when a
                 ' load stops partway.
                 Application.DoEvents()
-                If CompInfo.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 ' The counter starts at 1, so the last row reaches 100. For example, row 50 of 200
                 ' shows 25.
                 PrgressBar.Value = CInt((MainPrgresCounter / RSData.RecordCount) * 100)
@@ -129,7 +129,7 @@ Partial Public Class MixReport
                 StrArr(9) = ""
 
                 ColumnNo = 0
-                If CompInfo.Comp_CompanyDateType = Comp_DDMMMYYYY Then
+                If AppGlobals.Comp_CompanyDateType = Comp_DDMMMYYYY Then
                     StrArr(ColumnNo) = Merge_Date(CDate(RSData.Fields("dated").Value))
                 Else
                     StrArr(ColumnNo) = Format(RSData.Fields("dated").Value, "dd-MM-yyyy")
@@ -177,7 +177,7 @@ Partial Public Class MixReport
                 End If
                 ' This must match the cess column test above, or the cells shift out of line with
                 ' the headers.
-                If CompInfo.Comp_EnableCess = True Or GstSettings.EnableCess = True Then
+                If AppGlobals.Comp_EnableCess = True Or GstSettings.EnableCess = True Then
                     StrArr(ColumnNo) = CalcFormat(CDbl(RSData.Fields("cessamt").Value), 2)
                     If Len(Trim(Throw_Total_Footer(ColumnNo))) = 0 Then
                         Throw_Total_Footer(ColumnNo) = CStr(0)
@@ -185,7 +185,7 @@ Partial Public Class MixReport
                     Throw_Total_Footer(ColumnNo) = CalcFormat(CDbl(Throw_Total_Footer(ColumnNo)) + CDbl(RSData.Fields("cessamt").Value), 2)
                     ColumnNo = ColumnNo + 1
                 End If
-                If CompInfo.Comp_EnableACess = True Or GstSettings.EnableAddCess = True Then
+                If AppGlobals.Comp_EnableACess = True Or GstSettings.EnableAddCess = True Then
                     StrArr(ColumnNo) = CalcFormat(CDbl(RSData.Fields("acamt").Value), 2)
                     If Len(Trim(Throw_Total_Footer(ColumnNo))) = 0 Then
                         Throw_Total_Footer(ColumnNo) = CStr(0)
@@ -207,8 +207,8 @@ Partial Public Class MixReport
         End If
 
         ' Both branches end here, so reportAbort is always left True when this method returns.
-        CompInfo.tmpentercnt = True
-        CompInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

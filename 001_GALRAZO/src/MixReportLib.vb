@@ -22,8 +22,8 @@ Partial Public Class MixReport
         ' abort flag that the running loops test, hides the progress bar and returns without
         ' reloading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            bkj.tmpentercnt = True
-            bkj.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 
@@ -40,7 +40,7 @@ Partial Public Class MixReport
         Dim Month1(12) As Object
         Dim MonthNo(12) As Object
         Dim BookStartsFrom As DateTime
-        BookStartsFrom = bkj.Comp_BooksFrom
+        BookStartsFrom = AppGlobals.Comp_BooksFrom
         ' MonthNo(i) is the calendar month of the i-th month of the books year, and each run of
         ' three entries is one quarter. For books starting in April: MonthNo(0)=4, MonthNo(8)=12,
         ' MonthNo(9)=1, so Q4 is months 1, 2 and 3.
@@ -103,7 +103,7 @@ Partial Public Class MixReport
                 ' The abort flag is checked once per party and once per month row, so a cancel
                 ' stops within one row.
                 System.Windows.Forms.Application.DoEvents()
-                If bkj.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     GoTo EndLn
                 End If
 
@@ -177,7 +177,7 @@ Partial Public Class MixReport
                 Dim ChkMName As Object = ""
                 If LedgLed.RecordCount <> 0 Then
                     While Not LedgLed.EOF
-                        If bkj.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             GoTo EndLn
                         End If
 
@@ -348,8 +348,8 @@ Partial Public Class MixReport
 EndLn:
         If LedgLed IsNot Nothing AndAlso LedgLed.State = ADODB.ObjectStateEnum.adStateOpen Then LedgLed.Close()
         If Sourcerecord IsNot Nothing AndAlso Sourcerecord.State = ADODB.ObjectStateEnum.adStateOpen Then Sourcerecord.Close()
-        bkj.tmpentercnt = True
-        bkj.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -13,8 +13,8 @@ Partial Public Class MixReport
         ' The same call acts as a toggle. Once a build has set ReportReload, a later call with
         ' RefreshReport checked only raises the abort flags and returns without rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -32,7 +32,7 @@ Partial Public Class MixReport
             ' starting at Comp_BooksFrom. For books starting in April it holds 4,5,...,12,1,2,3.
             ' Quarter 1 is then Qtrt(0..2) = April to June, and quarter 4 is Qtrt(9..11) = January
             ' to March.
-            Dim mdt As DateTime = AppState.Comp_BooksFrom
+            Dim mdt As DateTime = AppGlobals.Comp_BooksFrom
             For i1 As Integer = 0 To 11
                 Qtrt(i1) = Month(DateAdd(DateInterval.Month, i1, mdt))
             Next
@@ -110,7 +110,7 @@ Partial Public Class MixReport
                 ' Checked once per party, so an abort takes effect only between parties, never
                 ' inside one party's query.
                 Application.DoEvents()
-                If AppState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 PrgressBar.Value = CInt((ReportRowIndex / TmpRecordset.RecordCount) * 100)
@@ -780,8 +780,8 @@ Partial Public Class MixReport
         ' Both paths finish here, and reportAbort is left True. It must be cleared elsewhere
         ' before the next build reaches the party loop, or that loop exits on its first pass and
         ' produces no rows.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

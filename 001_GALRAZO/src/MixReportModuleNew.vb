@@ -23,8 +23,8 @@ Partial Public Class MixReport
         ' of starting a new one. The abort flag is raised and DoEvents lets the running loop see
         ' it.
         If RefreshReport.Checked = True And ReportReload = True Then
-            DenComp.tmpentercnt = True
-            DenComp.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Else
             ' Marks a load as under way, so the next call with Refresh checked takes the abort
             ' branch above.
@@ -101,7 +101,7 @@ Partial Public Class MixReport
 
             ' The company date type decides which conversion is used. The To variants supply the
             ' upper bound of the range.
-            If DenComp.Comp_CompanyDateType = DenDateType Then
+            If AppGlobals.Comp_CompanyDateType = DenDateType Then
                 SQ1 = SQ1 & " and dated >=" & ConvertDateForSearch(GetDateTime(ReportFilters(7)), 0, False) & "and dated <= " & ConvertDateForSearch(GetDateTimeTo(ReportFilters(8)), 0, False)
             Else
                 SQ1 = SQ1 & " and dated >=" & ConvertDateForSearch(GetEnglishDate(ReportFilters(7)), 0, False) & "and dated <= " & ConvertDateForSearch(GetEnglishDateTo(ReportFilters(8)), 0, False)
@@ -117,7 +117,7 @@ Partial Public Class MixReport
             staticint = 1
             While Not rs.EOF
                 Application.DoEvents()
-                If DenComp.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit While
                 Else
                     ' Progress is the share of records read. For example, the 3rd of 12 records
@@ -168,7 +168,7 @@ Partial Public Class MixReport
 
 
         ' This runs on both branches. It leaves the abort flag set and the progress bar hidden.
-        DenComp.tmpentercnt = True : DenComp.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
 
     End Sub
 

@@ -21,8 +21,8 @@ Partial Public Class MixReport
         ' A call with refresh checked after a load has started does not reload. It only raises the
         ' abort flag and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            mdlPublicVars.tmpentercnt = True
-            mdlPublicVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -87,7 +87,7 @@ Partial Public Class MixReport
             rs1 = objExecuteQuery.RunSqlQueryReturn(strquery, 1)
 
             Lbl_Header2.Text = "Item Name : " & ReportFilters(0)
-            If mdlPublicVars.Comp_CompanyDateType = compShortCalender Then
+            If AppGlobals.Comp_CompanyDateType = compShortCalender Then
                 Lbl_Header3.Text = "Date From : " & funONLYDateCurrentFormat(ReportFilters(3)) & " To : " & funONLYDateCurrentFormat(ReportFilters(4))
             Else
                 Lbl_Header3.Text = "Date From : " & VB.Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -102,7 +102,7 @@ Partial Public Class MixReport
             Do While rs1.EOF = False
                 ' Rows already added stay in the list when the load is aborted.
                 System.Windows.Forms.Application.DoEvents()
-                If mdlPublicVars.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = pub_Count_of_Records / rs1.RecordCount * 100
                 pub_Count_of_Records = pub_Count_of_Records + 1
 
@@ -113,7 +113,7 @@ Partial Public Class MixReport
                 Lit(4) = ""
                 Lit(5) = ""
                 Lit(6) = ""
-                If mdlPublicVars.Comp_CompanyDateType = compShortCalender Then
+                If AppGlobals.Comp_CompanyDateType = compShortCalender Then
                     Lit(0) = funONLYDateCurrentFormat(rs1.Fields("dated").Value)
                 Else
                     Lit(0) = VB.Format((rs1.Fields("dated").Value), "dd-MM-yyyy")
@@ -171,8 +171,8 @@ Partial Public Class MixReport
             rs1.Close()
         End If
         ' Runs after both paths, so reportAbort is always left True when this method returns.
-        mdlPublicVars.tmpentercnt = True
-        mdlPublicVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

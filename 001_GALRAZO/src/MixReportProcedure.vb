@@ -10,8 +10,8 @@ Partial Public Class MixReport
         ' instead of building a new one. It raises the abort flag that the loop below checks on
         ' each row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpenterCnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpenterCnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
         Else
@@ -98,7 +98,7 @@ Partial Public Class MixReport
             MastList.GridLines = True
             MastList.FullRowSelect = True
 
-            If GlobalVars.Comp_CompanyDateType = MonthNameType Then
+            If AppGlobals.Comp_CompanyDateType = MonthNameType Then
                 Lbl_Header2.Text = "Date From : " & FormatCompanyDate(CDate(ReportFilters(0))) & " To : " & FormatCompanyDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -142,7 +142,7 @@ Partial Public Class MixReport
 
             i = 1
             Do While UrRec.EOF = False
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' i starts at 1, so the last row reaches 100.
@@ -365,8 +365,8 @@ Partial Public Class MixReport
         End If
         ' Runs on both branches. Whether the load finished, was aborted or this call was a stop,
         ' the flags end up set and the progress bar is hidden.
-        GlobalVars.tmpenterCnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpenterCnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
     End Sub

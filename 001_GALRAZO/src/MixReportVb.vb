@@ -16,8 +16,8 @@ Partial Public Class MixReport
         ' This is the stop path: it sets reportAbort, which the row loop below checks before each
         ' order row. DoEvents lets the hidden progress bar repaint at once.
         If RefreshReport.Checked And ReportReload = True Then
-            oGlobFun.tmpentercnt = True    '12Dec2009
-            oGlobFun.reportAbort = True
+            AppGlobals.tmpentercnt = True    '12Dec2009
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -103,7 +103,7 @@ Partial Public Class MixReport
                     MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                 ElseIf ReportFilters(5) = "Both" Then
-                    If objGlobal.gblPCS.AltUnit = True Then
+                    If AppGlobals.gblPCS.AltUnit = True Then
                         MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                         MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -115,7 +115,7 @@ Partial Public Class MixReport
                         MastList.Columns.Add("Adj. Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Pending Qty", 100, HorizontalAlignment.Right)
                     End If
-                    If objGlobal.gblPCS.SubUnit = True Then
+                    If AppGlobals.gblPCS.SubUnit = True Then
                         MastList.Columns.Add("Main Unit", 80, HorizontalAlignment.Left)
                         MastList.Columns.Add("Generated Qty", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("Consumed Qty", 100, HorizontalAlignment.Right)
@@ -139,7 +139,7 @@ Partial Public Class MixReport
                 ' Dates in the header follow the company date type. Otherwise they are formatted
                 ' dd-MM-yyyy. ReportFilters(2) and (3) must parse with CDate under the current
                 ' culture.
-                If oGlobFun.Comp_CompanyDateType = BS Then
+                If AppGlobals.Comp_CompanyDateType = BS Then
                     Lbl_Header2.Text = "Date From : " + ConvertDateToBS(ReportFilters(2)) + " To : " + ConvertDateToBS(ReportFilters(3))
                 Else
                     Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -157,18 +157,18 @@ Partial Public Class MixReport
                     ' Order lines are Method=1 rows with the given voucher number. The number is
                     ' quoted with embedded apostrophes doubled, so a value like O'Neil stays one
                     ' literal. CLng on ReportFilters(1) and (8) throws if either is not numeric.
-                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.duedate>=" & BGF.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & BGF.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
+                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.duedate<= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
                     ' Entries use the same item, date range, v4, v5 and v6 filters as the order
                     ' lines, but Method=2 and no voucher-number match. An entry outside the range
                     ' therefore never reduces the pending figure.
-                    qty11item = " V2.Method=2 and V2.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.duedate>=" & BGF.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & BGF.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
+                    qty11item = " V2.Method=2 and V2.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.duedate<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
 
-                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.duedate>=" & BGF.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & BGF.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
+                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.duedate>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.duedate<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
                 Else
-                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.dated>=" & BGF.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & BGF.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
-                    qty11item = " V2.Method=2 and V2.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.dated>=" & BGF.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & BGF.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
+                    sqlstr = " V1.Method=1 and V1.vchno='" & Replace(CStr(ReportFilters(7)), "'", "''") & "" & "'" & " and V1.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V1.rectype in (" & VchType.JobOrderCreateMemo & ") and V1.t3<>'1' and V1.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V1.dated<= " & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V1.v4=" & CLng(ReportFilters(1)) & " and V1.v5=" & CLng(ReportFilters(8)) & " and V1.v6 in(1,2) "
+                    qty11item = " V2.Method=2 and V2.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and V2.rectype in (" & VchType.JobOrderCreateMemo & ") and V2.t3<>'1' and V2.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and V2.dated<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and V2.v4=" & CLng(ReportFilters(1)) & " and V2.v5=" & CLng(ReportFilters(8)) & " and V2.v6 in(1,2) "
 
-                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.dated>=" & BGF.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & BGF.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
+                    qty21item = "  and t.refcode=V1.refcode and t.itemcode = " & objMasterService.MasterName2Code(CType(ReportFilters(0), String), 6, 0) & " and t.rectype in (" & VchType.JobOrderCreateMemo & ") and t.t3<>'1' and t.dated>=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(2)), 0, False) & " and t.dated<=" & SqlFormatter.ConvDateValue(CDate(ReportFilters(3)), 0, False) & " and t.v4=" & CLng(ReportFilters(1)) & " and t.v5=" & CLng(ReportFilters(8)) & " and t.v6 in(1,2) "
                 End If
                 Dim SQryfield1 As String
                 Dim SQryfield2 As String
@@ -183,14 +183,14 @@ Partial Public Class MixReport
                 ElseIf ReportFilters(5) = "Both" Then
                     ' With both AltUnit and SubUnit set, the SubUnit block below appends the sub
                     ' quantity to this one, so the query carries main, alternate and sub quantities.
-                    If objGlobal.gblPCS.AltUnit = True Then
+                    If AppGlobals.gblPCS.AltUnit = True Then
                         SQryfield1 = ",V1.MainQty as mqty1,V1.AltQty as aqty1"
                         strbillno = " ,sum(mqty1) as mqty  ,sum(aqty1) as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
-                    If objGlobal.gblPCS.SubUnit = True And objGlobal.gblPCS.AltUnit = True Then
+                    If AppGlobals.gblPCS.SubUnit = True And AppGlobals.gblPCS.AltUnit = True Then
                         SQryfield1 = SQryfield1 & ",V1.SubQty as sqty1"
                         strbillno = strbillno & " ,sum(sqty1) as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                    ElseIf objGlobal.gblPCS.SubUnit = True Then
+                    ElseIf AppGlobals.gblPCS.SubUnit = True Then
                         SQryfield1 = ",V1.MainQty as mqty1,V1.SubQty as sqty1"
                         strbillno = " ,sum(mqty1) as mqty ,sum(sqty1) as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -211,14 +211,14 @@ Partial Public Class MixReport
                     ' and one stored as 30 is returned as -30.
                     qty31item = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty ,sum(sqty1)*-1 as sqty,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                 ElseIf ReportFilters(5) = "Both" Then
-                    If objGlobal.gblPCS.AltUnit = True Then
+                    If AppGlobals.gblPCS.AltUnit = True Then
                         SQryfield2 = ",V2.MainQty as mqty1,V2.AltQty as aqty1"
                         qty31item = " ,sum(mqty1)*-1 as mqty  ,sum(aqty1)*-1 as aqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=v.itemcode and m.mastertype=6))as aunit"
                     End If
-                    If objGlobal.gblPCS.SubUnit = True And objGlobal.gblPCS.AltUnit = True Then
+                    If AppGlobals.gblPCS.SubUnit = True And AppGlobals.gblPCS.AltUnit = True Then
                         SQryfield2 = SQryfield2 & ",V2.SubQty as sqty1"
                         qty31item = qty31item & " ,sum(sqty1)*-1 as sqty ,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
-                    ElseIf objGlobal.gblPCS.SubUnit = True Then
+                    ElseIf AppGlobals.gblPCS.SubUnit = True Then
                         SQryfield2 = ",V2.MainQty as mqty1,V2.SubQty as sqty1"
                         qty31item = " ,sum(mqty1)*-1 as mqty ,sum(sqty1)*-1 as sqty  ,(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=v.itemcode and m.mastertype=6))as munit,(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=v.itemcode and m.mastertype=6))as sunit"
                     End If
@@ -280,7 +280,7 @@ Partial Public Class MixReport
                 While drs.EOF <> True
                     ' Exit Do leaves the enclosing parameterconfig loop as well, so an abort ends
                     ' the whole build and goes straight to the final list settings.
-                    If oGlobFun.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         drs.Close()
                         Exit Do
                     End If
@@ -341,11 +341,11 @@ Partial Public Class MixReport
                             Qty11 = drs.Fields("mqty").Value
                             Qty21 = drs.Fields("aqty").Value
                             Qty31 = drs.Fields("sqty").Value
-                        ElseIf objGlobal.gblPCS.AltUnit = True Then
+                        ElseIf AppGlobals.gblPCS.AltUnit = True Then
                             Qty11 = drs.Fields("mqty").Value
                             Qty21 = drs.Fields("aqty").Value
-                            If objGlobal.gblPCS.SubUnit = True Then Qty31 = drs.Fields("sqty").Value
-                        ElseIf objGlobal.gblPCS.SubUnit = True Then
+                            If AppGlobals.gblPCS.SubUnit = True Then Qty31 = drs.Fields("sqty").Value
+                        ElseIf AppGlobals.gblPCS.SubUnit = True Then
                             Qty11 = drs.Fields("mqty").Value
                             Qty31 = drs.Fields("sqty").Value
                         End If
@@ -354,7 +354,7 @@ Partial Public Class MixReport
                     End If
 
                     ' Cell dates use the same date-type rule as the header.
-                    If oGlobFun.Comp_CompanyDateType = BS Then
+                    If AppGlobals.Comp_CompanyDateType = BS Then
                         strSql(mVctr) = ConvertDateToBS(drs.Fields("dated").Value)
                     Else
                         strSql(mVctr) = Format(drs.Fields("dated").Value, "dd-MM-yyyy")
@@ -591,7 +591,7 @@ Partial Public Class MixReport
                     ElseIf ReportFilters(5) = "Both" Then
                         ' These cells mirror the header blocks for "Both": first main plus
                         ' alternate when AltUnit is set, then main plus sub when SubUnit is set.
-                        If objGlobal.gblPCS.AltUnit = True Then
+                        If AppGlobals.gblPCS.AltUnit = True Then
                             If Not IsDBNull(drs.Fields("mqty").Value) Then
                                 strSql(mVctr) = drs.Fields("munit").Value
                                 mVctr = mVctr + 1
@@ -679,7 +679,7 @@ Partial Public Class MixReport
                                 mVctr = mVctr + 1
                             End If
                         End If
-                        If objGlobal.gblPCS.SubUnit = True Then
+                        If AppGlobals.gblPCS.SubUnit = True Then
                             If Not IsDBNull(drs.Fields("mqty").Value) Then
                                 strSql(mVctr) = drs.Fields("munit").Value
                                 mVctr = mVctr + 1
@@ -885,7 +885,7 @@ Partial Public Class MixReport
 
                         mVctr = 0
 
-                        If oGlobFun.Comp_CompanyDateType = BS Then
+                        If AppGlobals.Comp_CompanyDateType = BS Then
                             strSql(mVctr) = ConvertDateToBS(vchdrs.Fields("dated").Value)
                         Else
                             strSql(mVctr) = Format(vchdrs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1078,7 +1078,7 @@ Partial Public Class MixReport
                                 mVctr = mVctr + 1
                             End If
                         ElseIf ReportFilters(5) = "Both" Then
-                            If objGlobal.gblPCS.AltUnit = True Then
+                            If AppGlobals.gblPCS.AltUnit = True Then
                                 If Not IsDBNull(vchdrs.Fields("mqty").Value) Then
                                     strSql(mVctr) = vchdrs.Fields("munit").Value
                                     mVctr = mVctr + 1
@@ -1148,7 +1148,7 @@ Partial Public Class MixReport
                                     mVctr = mVctr + 1
                                 End If
                             End If
-                            If objGlobal.gblPCS.SubUnit = True Then
+                            If AppGlobals.gblPCS.SubUnit = True Then
                                 If Not IsDBNull(vchdrs.Fields("mqty").Value) Then
                                     strSql(mVctr) = vchdrs.Fields("munit").Value
                                     mVctr = mVctr + 1
@@ -1280,8 +1280,8 @@ Partial Public Class MixReport
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        oGlobFun.tmpentercnt = True
-        oGlobFun.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -22,9 +22,9 @@ Partial Public Class MixReport
         ' The short path needs both conditions; an unticked box or a first call with ReportReload
         ' False always rebuilds. The block after End If still runs in either path.
         If RefreshReport.Checked And ReportReload = True Then
-            Comp_Master.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' The row loop stops at its next check whenever this flag is True.
-            Comp_Master.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -270,7 +270,7 @@ Partial Public Class MixReport
             TmpCmd1 = TmpCmd1 & "  from vchitemref where method=1 and rectype in (" & 41 & ")" & Frdatestr1 & " and v6=1 and v4=" & FilterV4 & " and v5=" & FilterV5 & " and refcode in(select refcode from vchitemref as v where v.vchno=" & "'" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "'" & " and v.rectype in (" & 41 & ") and v.v6=1 and v.v4=" & FilterV4 & " and v.v5=" & FilterV5 & " )"
             ' The item code goes in unquoted, so MasterName2Code must return a number. The same
             ' lookup is repeated in all four parts.
-            TmpCmd1 = TmpCmd1 & " and itemcode = " & MasterServiceObject.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            TmpCmd1 = TmpCmd1 & " and itemcode = " & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ""
             ' One row comes out per voucher line (itemsrno) of each reference. The correlated sums
             ' do not filter on itemsrno, so each row carries the total for its whole vchcode and
             ' refcode. Two lines of 30 and 20 under one voucher and reference give two rows, each
@@ -360,7 +360,7 @@ Partial Public Class MixReport
             TmpCmd1 = TmpCmd1 & ",(select sum(amount) from vchitemref as ip where ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=1" & tmpdatestr1 & " and ip.v6=2) as amt"
             TmpCmd1 = TmpCmd1 & ",0 as recamt,0 as clamt"
             TmpCmd1 = TmpCmd1 & "  from vchitemref where method=1 and rectype in (" & 41 & ")" & Frdatestr1 & " and v6=2 and v4=" & FilterV4 & " and v5=" & FilterV5 & " and refcode in(select refcode from vchitemref as v where v.vchno=" & "'" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "'" & " and v.rectype in (" & 41 & ") and v.v6=2 and v.v4=" & FilterV4 & " and v.v5=" & FilterV5 & " )"
-            TmpCmd1 = TmpCmd1 & " and itemcode = " & MasterServiceObject.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            TmpCmd1 = TmpCmd1 & " and itemcode = " & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ""
             TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             TmpCmd1 = TmpCmd1 & " union all "
             ' Third part: receipt lines (method 2) with v6 1. The issue positions are zero here
@@ -452,7 +452,7 @@ Partial Public Class MixReport
             ' or method condition.
             TmpCmd1 = TmpCmd1 & ",(select sum(amount)  from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=1) as clamt"
             TmpCmd1 = TmpCmd1 & "  from vchitemref where method=2 and rectype in (" & 41 & ")" & Frdatestr1 & " and v6=1 and v4=" & FilterV4 & " and v5=" & FilterV5 & " and refcode in(select refcode from vchitemref as v where v.vchno=" & "'" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "'" & " and v.rectype in (" & 41 & ") and v.v6=1 and v.v4=" & FilterV4 & " and v.v5=" & FilterV5 & " )"
-            TmpCmd1 = TmpCmd1 & " and itemcode = " & MasterServiceObject.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            TmpCmd1 = TmpCmd1 & " and itemcode = " & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ""
             TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v"
             TmpCmd1 = TmpCmd1 & " union all "
             ' Fourth part: receipt lines with v6 2.
@@ -529,7 +529,7 @@ Partial Public Class MixReport
             TmpCmd1 = TmpCmd1 & ",(select sum(amount) from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.vchcode=vchitemref.vchcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5 and ip.vchtype<>0   and ip.method=2 " & tmpdatestr1 & " and ip.v6=2)as recamt"
             TmpCmd1 = TmpCmd1 & ",(select sum(amount)  from vchitemref as ip where  ip.rectype in (" & 41 & ") and ip.itemcode=vchitemref.itemcode and ip.refcode=vchitemref.refcode and ip.v4=vchitemref.v4 and ip.v5=vchitemref.v5" & tmpdatestr1 & " and ip.v6=2) as clamt"
             TmpCmd1 = TmpCmd1 & "  from vchitemref where method=2 and rectype in (" & 41 & ")" & Frdatestr1 & " and v6=2 and v4=" & FilterV4 & " and v5=" & FilterV5 & " and refcode in(select refcode from vchitemref as v where v.vchno=" & "'" & "" & Replace(CStr(ReportFilters(7)), "'", "''") & "'" & " and v.rectype in (" & 41 & ") and v.v6=2 and v.v4=" & FilterV4 & " and v.v5=" & FilterV5 & " )"
-            TmpCmd1 = TmpCmd1 & " and itemcode = " & MasterServiceObject.MasterName2Code(ReportFilters(0), 6, 0) & ""
+            TmpCmd1 = TmpCmd1 & " and itemcode = " & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ""
             TmpCmd1 = TmpCmd1 & " group by itemcode,vchcode,vchno,refno,refcode,method,vchtype,duedate,v4,v5,t1,v6,dated,bincode,itemsrno,mccode) as v order by dated,refno,refcode,method,vchcode,itemsrno"
             Dim clamt As Double
             clamt = 0 : DblQty = 0
@@ -537,14 +537,14 @@ Partial Public Class MixReport
             rcdtmpstr = New ADODB.Recordset
             ' The whole union runs as one statement, and its RecordCount drives the progress bar
             ' below.
-            rcdtmpstr = RcdSetObject.RunSqlQueryReturn(TmpCmd1, 1)
+            rcdtmpstr = AppGlobals.RunSqlQueryReturn(TmpCmd1, 1)
             ' The count starts at 1 so that the last row sets the bar to 100. When the query
             ' returns no rows the loop body never runs and the bar keeps its value.
             tmpcntrecdNO = 1
             Do While rcdtmpstr.EOF = False
                 ' The flag is checked once per row. A stop keeps the rows already added and still
                 ' runs the closing block.
-                If Comp_Master.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' Row 3 of 12 gives 25. The value assumes a bar range of 0 to 100.
@@ -630,7 +630,7 @@ Partial Public Class MixReport
                 End If
                 ' The date format depends on the company setting; LocalDate is used only when
                 ' Comp_CompanyDateType equals CompStr2.
-                If Comp_Master.Comp_CompanyDateType = CompStr2 Then
+                If AppGlobals.Comp_CompanyDateType = CompStr2 Then
                     tmpMydata(ColCnt) = LocalDate(rcdtmpstr.Fields("dated").Value)
                 Else
                     tmpMydata(ColCnt) = Format(rcdtmpstr.Fields("dated").Value, "dd-MM-yyyy")
@@ -647,7 +647,7 @@ Partial Public Class MixReport
                 ' The vchno cell sits under the W.O. No. header.
                 tmpMydata(ColCnt) = Trim(rcdtmpstr.Fields("vchno").Value)
                 ColCnt = ColCnt + 1
-                tmpMydata(ColCnt) = MasterServiceObject.Vchtype2ShortName(rcdtmpstr.Fields("vchtype").Value)
+                tmpMydata(ColCnt) = AppGlobals.Vchtype2ShortName(rcdtmpstr.Fields("vchtype").Value)
                 ColCnt = ColCnt + 1
                 ' In All mode each of the main, alternate and sub groups writes five cells: the
                 ' unit name, then Generated, Consumed, Adj. and Pending. A group whose qty1 field
@@ -1216,8 +1216,8 @@ Partial Public Class MixReport
         MastList.FullRowSelect = True
         ' Both flags end True after every call, whether rows were built, stopped early or never
         ' started.
-        Comp_Master.tmpentercnt = True
-        Comp_Master.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         ' This lets pending UI messages run, so the hidden progress bar and the new rows repaint

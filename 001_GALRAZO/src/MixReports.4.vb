@@ -17,8 +17,8 @@ Partial Public Class MixReport
         Dim Cond As String
         Dim Val1 As Long
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -128,7 +128,7 @@ Partial Public Class MixReport
                     End If
                 End If
             End If
-            If AppVars.Comp_CompanyDateType = CalFin Then
+            If AppGlobals.Comp_CompanyDateType = CalFin Then
                 Lbl_Header2.Text = "Date From : " & FormatCalFinDate(CDate(ReportFilters(6))) & " To : " & FormatCalFinDate(CDate(ReportFilters(7)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -244,42 +244,42 @@ Partial Public Class MixReport
                 ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (select code from master1 where mastertype=11  and parentgrp in (" & GroupName2Codes(ReportFilters(4)) & "-1))) as pamt "
             ElseIf ReportFilters(3) = "SELECTED" Then
                 If ReportFilters(9) = "All" Then
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as msqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as mstqty1,"
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as mpqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as mptqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as msqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mstqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mpqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as mptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as munit ,"
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as asqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as astqty1,"
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as apqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as aptqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as asqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as astqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as apqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as aptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as aunit, "
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as ssqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as sstqty1,"
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as spqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as sptqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ssqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sstqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as spqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as sunit "
                 ElseIf ReportFilters(9) = "Main" Then
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as sqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as stqty1,"
-                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as pqty1,"
-                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as ptqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as stqty1,"
+                    ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pqty1,"
+                    ReadW = ReadW & " (select sum(v145) from tran2 as ip where ip.v145>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v1 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit "
                 ElseIf ReportFilters(9) = "Alternate" Then
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as sqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as stqty1,"
-                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as pqty1,"
-                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as ptqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146<0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as stqty1,"
+                    ReadW = ReadW & " (select sum(v69) from tran2 as ip where ip.v69>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pqty1,"
+                    ReadW = ReadW & " (select sum(v146) from tran2 as ip where ip.v146>0 and  ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v4 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit "
                 ElseIf ReportFilters(9) = "Sub" Then
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as sqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as stqty1,"
-                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as pqty1,"
-                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as ptqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as sqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as stqty1,"
+                    ReadW = ReadW & " (select sum(v72) from tran2 as ip where ip.v72>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pqty1,"
+                    ReadW = ReadW & " (select sum(v147) from tran2 as ip where ip.v147>0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as ptqty1,"
                     ReadW = ReadW & "(select name from master1 as m where m.code in(select v8 from master1 as m where m.code=tran2.mastercode1  and m.mastertype=6))as unit "
                 End If
-                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145<0 or ip.v146<0 or ip.v147<0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as samt "
-                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppVars.TempSelectedMC & ")) as pamt "
+                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145<0 or ip.v146<0 or ip.v147<0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as samt "
+                ReadW = ReadW & ",(select sum(v151) from tran2 as ip where (ip.v145>0 or ip.v146>0 or ip.v147>0) and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & "  and ip.mastercode2 in (" & AppGlobals.TempSelectedMC & ")) as pamt "
             Else
                 If ReportFilters(9) = "All" Then
                     ReadW = ReadW & " (select sum(v66) from tran2 as ip where ip.v66<0 and ip.trantype=1 " & Condstr & " and ip.mastercode1=tran2.mastercode1" & Add_Fld & ") as msqty1,"
@@ -329,7 +329,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(0) = "ONE" Then
                 ReadW = ReadW + "  and mastercode1 = " & MasterSvc.MasterName2Code(ReportFilters(2), 6, 0) & ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                ReadW = ReadW & "  and mastercode1 in ( " & AppVars.TempSelectedItem & ") "
+                ReadW = ReadW & "  and mastercode1 in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 ReadW = ReadW + "  and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & "))"
             End If
@@ -340,7 +340,7 @@ Partial Public Class MixReport
             ElseIf ReportFilters(3) = "ONE" Then
                 ReadW = ReadW & "  and mastercode2 in (select code from master1 where  mastertype=11   and (name='" & Replace(ReportFilters(5) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(5) & "", "'", "''") & "') )"
             ElseIf ReportFilters(3) = "SELECTED" Then
-                ReadW = ReadW & "  and mastercode2 in (" & AppVars.TempSelectedMC & ")"
+                ReadW = ReadW & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
             If ReportFilters(11) = "Y" Then
@@ -360,7 +360,7 @@ Partial Public Class MixReport
 
 
             Do While rs.EOF = False
-                If AppVars.reportAbort = True Then Exit Do
+                If AppGlobals.reportAbort = True Then Exit Do
                 PrgressBar.Value = ((rptint / rs.RecordCount) * 100)
                 rptint = rptint + 1
                 ArrayHead(0) = ""
@@ -1317,8 +1317,8 @@ Partial Public Class MixReport
         MastList.FullRowSelect = True
         Call Write_Report_Data_Header("FreeQtyDetailsItemWise", MastList)
 
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

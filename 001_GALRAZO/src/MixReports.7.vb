@@ -11,8 +11,8 @@ Partial Public Class MixReport
         ' A second call while a report is loading acts as a stop. It sets reportAbort so the
         ' running loop exits at its next row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True   ''Make this True only for Stop Running Report Purposre
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True   ''Make this True only for Stop Running Report Purposre
 
             PrgressBar.Visible = False
             ' DoEvents lets the form redraw the hidden progress bar before the method returns.
@@ -34,15 +34,15 @@ Partial Public Class MixReport
             MastList.Columns.Add("Taxable Amt ", 150, HorizontalAlignment.Right)
             MastList.Columns.Add("IGST ", 150, HorizontalAlignment.Right)
             MastList.Columns.Add("CGST ", 150, HorizontalAlignment.Right)
-            If GlobalVar.Comp_UTState = True Then
+            If AppGlobals.Comp_UTState = True Then
                 MastList.Columns.Add("UTSGST", 150, HorizontalAlignment.Right)
             Else
                 MastList.Columns.Add("SGST", 150, HorizontalAlignment.Right)
             End If
-            If GlobalVar.Comp_EnableCess = True Or GlobalSetting.EnableCess = True Then
+            If AppGlobals.Comp_EnableCess = True Or GlobalSetting.EnableCess = True Then
                 MastList.Columns.Add("Cess ", 150, HorizontalAlignment.Right)
             End If
-            If GlobalVar.Comp_EnableACess = True Or GlobalSetting.EnableAddCess = True Then
+            If AppGlobals.Comp_EnableACess = True Or GlobalSetting.EnableAddCess = True Then
                 MastList.Columns.Add("Acess ", 150, HorizontalAlignment.Right)
             End If
             MastList.Columns.Add("Total Tax ", 150, HorizontalAlignment.Right)
@@ -55,7 +55,7 @@ Partial Public Class MixReport
             ' taxes, two optional cess columns and the total.
             Dim colItem(10) As String
             ReadReportView("OutPutRCM", MastList)
-            If GlobalVar.Comp_CompanyDateType = FinancialDate Then
+            If AppGlobals.Comp_CompanyDateType = FinancialDate Then
                 Lbl_Header2.Text = "Date From : " & GetFormatedDate(CDate(ReportFilters(0))) & " To : " & GetFormatedDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header2.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -83,7 +83,7 @@ Partial Public Class MixReport
             Do While Not rs.EOF
                 ' This is checked before each row, so a stop request leaves the rows already added
                 ' and their footer totals in place.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 '***** Report Progress Bar Status ******************
@@ -174,7 +174,7 @@ Partial Public Class MixReport
                 End If
 
                 ''ADDED CESS ''
-                If GlobalVar.Comp_EnableCess = True Or GlobalSetting.EnableCess = True Then
+                If AppGlobals.Comp_EnableCess = True Or GlobalSetting.EnableCess = True Then
                     If Not IsDBNull(rs.Fields("cess").Value) Then
                         colItem(first_Counter) = funcFormat(rs.Fields("cess").Value, 2)
                         If Len(Trim(Throw_Total_Footer(first_Counter))) = 0 Then Throw_Total_Footer(first_Counter) = 0
@@ -187,7 +187,7 @@ Partial Public Class MixReport
                 End If
 
                 ''ACESS '
-                If GlobalVar.Comp_EnableACess = True Or GlobalSetting.EnableAddCess = True Then
+                If AppGlobals.Comp_EnableACess = True Or GlobalSetting.EnableAddCess = True Then
                     If Not IsDBNull(rs.Fields("acess").Value) Then
                         colItem(first_Counter) = funcFormat(rs.Fields("acess").Value, 2)
                         If Len(Trim(Throw_Total_Footer(first_Counter))) = 0 Then Throw_Total_Footer(first_Counter) = 0
@@ -225,8 +225,8 @@ Partial Public Class MixReport
         End If
         ' Both the stop path and the normal path end here. Each marks the report as finished,
         ' hides the progress bar and lets the form repaint.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

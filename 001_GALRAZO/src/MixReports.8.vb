@@ -9,12 +9,12 @@ Partial Public Class MixReport
         Dim Srno As Integer
         Dim ConcatKey As Double
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -53,7 +53,7 @@ Partial Public Class MixReport
             MastList.FullRowSelect = True
             RecreateHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-            If AppState.Comp_CompanyDateType = CustomDateType Then
+            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                 Lbl_Header3.Text = "Date From : " & mydate(ReportFilters(1)) & " To : " & mydate(ReportFilters(2))
             Else
                 Lbl_Header3.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -65,7 +65,7 @@ Partial Public Class MixReport
             SqlStr = SqlStr & " and entrydate >= " & SqlDateFormat(CDate(ReportFilters(1)), 0, False) & "  and entrydate <= " & SqlDateFormat(CDate(ReportFilters(2)), 0, False) & ""
             SqlStr = SqlStr + " order by type,srno"
             Dim RsExpr As New ADODB.Recordset
-            RsExpr = mGlobalExecuteQuery.RunSqlQueryReturn(SqlStr, 1)
+            RsExpr = AppGlobals.RunSqlQueryReturn(SqlStr, 1)
             If RsExpr.RecordCount > 0 Then
                 While Not RsExpr.EOF
                     ItmArr(0) = ""
@@ -79,7 +79,7 @@ Partial Public Class MixReport
                     ItmArr(8) = ""
                     ItmArr(9) = ""
                     ItmArr(10) = ""
-                    If AppState.Comp_CompanyDateType = CustomDateType Then
+                    If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                         ItmArr(0) = mydate(RsExpr.Fields("entrydate").Value)
                     Else
                         ItmArr(0) = Format(RsExpr.Fields("entrydate").Value, "dd-MM-yyyy")
@@ -102,7 +102,7 @@ Partial Public Class MixReport
 
                     If Not IsDBNull(RsExpr.Fields("status").Value) Then
                         If RsExpr.Fields("status").Value = -1 Then
-                            If AppState.Comp_CompanyDateType = CustomDateType Then
+                            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                                 ItmArr(6) = mydate(RsExpr.Fields("cleardate").Value)  'Cleardate
                             Else
                                 ItmArr(6) = Format(RsExpr.Fields("cleardate").Value, "dd-MM-yyyy")
@@ -168,14 +168,14 @@ Partial Public Class MixReport
             SqlStr = SqlStr + " order by dated,vchcode,vchno,srno"
 
             Dim Rs As New ADODB.Recordset
-            Rs = mGlobalExecuteQuery.RunSqlQueryReturn(SqlStr, 1)
+            Rs = AppGlobals.RunSqlQueryReturn(SqlStr, 1)
 
             ReportCounter = 1
             ConcatKey = 0
             Srno = 0
             If Rs.RecordCount > 0 Then
                 While Not Rs.EOF
-                    If AppState.reportAbort = True Then Exit While
+                    If AppGlobals.reportAbort = True Then Exit While
                     PrgressBar.Value = (ReportCounter / Rs.RecordCount) * 100
                     ReportCounter = ReportCounter + 1
                     ItmArr(0) = ""
@@ -190,7 +190,7 @@ Partial Public Class MixReport
                     ItmArr(9) = ""
                     ItmArr(10) = ""
                     If ConcatKey <> Rs.Fields("vchcode").Value Then
-                        If AppState.Comp_CompanyDateType = CustomDateType Then
+                        If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                             ItmArr(0) = mydate(Rs.Fields("dated").Value)
                         Else
                             ItmArr(0) = Format(Rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -217,7 +217,7 @@ Partial Public Class MixReport
 
                         If Rs.Fields("clrvch").Value = -1 Then '---checkstatus if -1 then cleared
                             If Not IsDBNull(Rs.Fields("clrdated").Value) Then
-                                If AppState.Comp_CompanyDateType = CustomDateType Then
+                                If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                                     ItmArr(6) = mydate(Rs.Fields("clrdated").Value)  'Cleardate
                                 Else
                                     ItmArr(6) = Format(Rs.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -288,7 +288,7 @@ Partial Public Class MixReport
 
                         If Rs.Fields("clrvch").Value = -1 Then '---checkstatus if -1 then cleared
                             If Not IsDBNull(Rs.Fields("clrdated").Value) Then
-                                If AppState.Comp_CompanyDateType = CustomDateType Then
+                                If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                                     ItmArr(6) = mydate(Rs.Fields("clrdated").Value)  'Cleardate
                                 Else
                                     ItmArr(6) = Format(Rs.Fields("clrdated").Value, "dd-MM-yyyy")
@@ -336,8 +336,8 @@ Partial Public Class MixReport
                     Rs.MoveNext()
                 End While
             End If
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

@@ -6,8 +6,8 @@ Partial Public Class MixReport
         ' A call made while the report is already loaded and Refresh is ticked stops the report
         ' instead of building it again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -55,7 +55,7 @@ Partial Public Class MixReport
             End If
 
             ' The Advance date type formats dates through myformat. All others use day-month-year.
-            If AppState.Comp_CompanyDateType <> Advance Then
+            If AppGlobals.Comp_CompanyDateType <> Advance Then
                 Lbl_Header3.Text = "Date From : " + CDate(ReportFilters(2)).ToString("dd-MM-yyyy") + " To : " + CDate(ReportFilters(3)).ToString("dd-MM-yyyy")
             Else
                 Lbl_Header3.Text = " Date From : " + myformat(CDate(ReportFilters(2))) + "To : " + myformat(CDate(ReportFilters(3)))
@@ -147,7 +147,7 @@ Partial Public Class MixReport
             While rsRowdetail.EOF = False
                 ' The loop stops as soon as reportAbort is True. Because this method never sets it
                 ' to False, it has to be False when a build starts, or no rows are added.
-                If AppState.reportAbort = True Then Exit While
+                If AppGlobals.reportAbort = True Then Exit While
                 ' With 4 rows the bar reads 25, 50, 75, 100. An empty result never enters the
                 ' loop, so RecordCount is never zero here. ADODB reports -1 for RecordCount on
                 ' cursors that cannot count.
@@ -541,8 +541,8 @@ Partial Public Class MixReport
         End If
         ' Both branches end here. The abort flags are left set and the progress bar hidden,
         ' whether the report finished or was stopped.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -18,8 +18,8 @@ Partial Public Class MixReport
         ' checked, is a stop request. It only raises the abort flag the row loop tests and hides
         ' the bar. The grid is left as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Common.tmpentercnt = True
-            Common.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -91,7 +91,7 @@ Partial Public Class MixReport
             ' ReportFilters(3) and (4) pass through CDate here and in every query. They must be
             ' date strings CDate can parse under the current culture, or this throws before any
             ' row is built.
-            If Common.Comp_CompanyDateType = CustomDateType Then
+            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                 Lbl_Header3.Text = "Date From : " & FormatCustomDate(CDate(ReportFilters(3))) & " To : " & FormatCustomDate(CDate(ReportFilters(4)))
             Else
                 ' Companies without the custom date type show both dates as dd-MM-yyyy.
@@ -171,7 +171,7 @@ Partial Public Class MixReport
                     ' The flag is tested once per fetched row. The GoTo skips MoveNext and all
                     ' remaining accounts and lands on the shared cleanup. Rows already added stay
                     ' in the grid, and the footer keeps its partial totals.
-                    If Common.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         rsTranGrp.Close()
                         rsSubgroupMaster.Close()
                         GoTo ReportEnd
@@ -829,11 +829,11 @@ Partial Public Class MixReport
             rsSubgroupMaster.Close()
         End If
 ReportEnd:
-        Common.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' Both normal completion and abort reach this label, so the flag is always True when the
         ' method returns. Nothing here sets it back to False, so a fresh run depends on it being
         ' False on entry. Otherwise the first fetched row ends the report.
-        Common.reportAbort = True
+        AppGlobals.reportAbort = True
         ' The bar is hidden on every exit, including an abort part-way through.
         PrgressBar.Visible = False
         ' Pending window messages are processed before returning, so the grid, labels and hidden

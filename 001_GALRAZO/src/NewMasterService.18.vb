@@ -274,7 +274,7 @@ issuev1:
                     If Not IsDBNull(RsCo2.Fields("BalQtyAlt").Value) Then LedgerQtyAlt = RsCo2.Fields("BalQtyAlt").Value
                     If Not IsDBNull(RsCo2.Fields("BalAmt").Value) Then LedgerAmt = RsCo2.Fields("BalAmt").Value
                     If LedgerQtyAlt <> 0 Then
-                        ItemCost = NumberFormatter.FormatAmount2(LedgerAmt / LedgerQtyAlt, CoRate)
+                        ItemCost = NumberToWords.FormatAmount2(LedgerAmt / LedgerQtyAlt, CoRate)
                     Else
                         If Not IsDBNull(RsCo2.Fields("Price").Value) Then ItemCost = RsCo2.Fields("Price").Value
                     End If
@@ -349,7 +349,7 @@ issuev1:
                                     ' TtlSold > BalStock means the stock before this voucher was
                                     ' below zero. The rate is rounded to 2 decimals here whatever
                                     ' CoRate is set to.
-                                    BalValue = NumberFormatter.FormatAmount2(BalValue / TtlSold, 2) * BalStock
+                                    BalValue = NumberToWords.FormatAmount2(BalValue / TtlSold, 2) * BalStock
                                 Else
                                     BalValue = BalValue + ThisAmount
                                 End If
@@ -395,9 +395,9 @@ issuev1:
         If ItemCost <> 0 Then
             ' FormatAmount2 applies here too, and so does CoRate from v8. Method 3 results may
             ' already have been rounded once.
-            ItemCosting_Alt = NumberFormatter.FormatAmount2(ItemCost, CoRate)
+            ItemCosting_Alt = NumberToWords.FormatAmount2(ItemCost, CoRate)
         Else
-            ItemCosting_Alt = NumberFormatter.FormatAmount2(0, CoRate)
+            ItemCosting_Alt = NumberToWords.FormatAmount2(0, CoRate)
         End If
 
     End Function

@@ -670,7 +670,7 @@ Module NumberToWords
         Return FormatAmount(amount, decimals)
     End Function
     ''' <summary>
-    ''' FormatNumber reached as NumberFormatter.FormatNumber: Visual Basic's own, unchanged (a module
+    ''' FormatNumber reached as NumberToWords.FormatNumber: Visual Basic's own, unchanged (a module
     ''' member stands for every unqualified call too, so it keeps VB's signature and result).
     ''' </summary>
     Public Function FormatNumber(ByVal Expression As Object, Optional ByVal NumDigitsAfterDecimal As Integer = -1, Optional ByVal IncludeLeadingDigit As TriState = TriState.UseDefault, Optional ByVal UseParensForNegativeNumbers As TriState = TriState.UseDefault, Optional ByVal GroupDigits As TriState = TriState.UseDefault) As String
@@ -682,7 +682,7 @@ Module NumberToWords
     Public Function FormatThePaise(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function
-    ''' <summary>FormatAmount as the VAT purchase report reaches it (gf.db2).</summary>
+    ''' <summary>FormatAmount as the VAT purchase report reaches it (NumberToWords.db2).</summary>
     Public Function db2(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function

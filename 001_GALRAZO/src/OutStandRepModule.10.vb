@@ -19,8 +19,8 @@ Partial Public Class OutStandRepModule
         Dim Cur_Item_MasterCode As Double
 
         If RefreshReport.Checked And ReportReload Then
-            CurSession.tmpentercnt = True
-            CurSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -35,13 +35,13 @@ Partial Public Class OutStandRepModule
         Call RevertBackFooterTotal(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Dim CostCentreFilter As String = ""
-        If BusinessModel.BranchConfig.EnableMultiBranch = True Then
+        If AppGlobals.BranchConfig.EnableMultiBranch = True Then
             CostCentreFilter = " and branchcode = 0 "
-            If CurSession.ReportBranchName <> "ALL" Then
-                If CurSession.ReportBranchGroup = "ONE" Then
-                    CostCentreFilter = " and branchcode = " & BusinessModel.MasterSvr.MasterName2Code(CurSession.ReportBranchName, 24)
-                ElseIf CurSession.ReportBranchGroup = "GROUP" Then
-                    CostCentreFilter = " and branchcode = " & BusinessModel.MasterSvr.MasterName2Code(CurSession.ReportBranchName, 23)
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    CostCentreFilter = " and branchcode = " & AppGlobals.MasterSvr.MasterName2Code(AppGlobals.ReportBranchName, 24)
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    CostCentreFilter = " and branchcode = " & AppGlobals.MasterSvr.MasterName2Code(AppGlobals.ReportBranchName, 23)
                 End If
             End If
         End If
@@ -61,7 +61,7 @@ Partial Public Class OutStandRepModule
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        If CurSession.Comp_CompanyDateType = ENGLISH Then
+        If AppGlobals.Comp_CompanyDateType = ENGLISH Then
             Lbl_Header2.Text = "As On : " & Getdate(ReportFilters.Item(3))
         Else
             Lbl_Header2.Text = "As On : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -88,13 +88,13 @@ Partial Public Class OutStandRepModule
         TempStr = TempStr & " and Date <= " & DateToSql(CDate(ReportFilters.Item(3)), 0, False) & CostCentreFilter
 
         If ReportFilters.Item(0) = "ONE" Then
-            TempStr = TempStr & " and t.MasterCode1 in (" & BusinessModel.MasterSvr.MasterName2Code(ReportFilters.Item(2), 2) & ")" 'AccCode for Selection
+            TempStr = TempStr & " and t.MasterCode1 in (" & AppGlobals.MasterSvr.MasterName2Code(ReportFilters.Item(2), 2) & ")" 'AccCode for Selection
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             TempStr = TempStr & " and t.ParentCode   in (" & Add_Quotes_Coma(ReportFilters.Item(1), False) & "-1)  " 'AccCode for Selection
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            TempStr = TempStr & " and  t.MasterCode1 in (" & CurSession.TempSelectedAccount & ") "
+            TempStr = TempStr & " and  t.MasterCode1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            TempStr = TempStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & BusinessModel.MasterSvr.MasterName2Code(ReportFilters.Item(2), 101) & ") " 'AccCode for Selection
+            TempStr = TempStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterSvr.MasterName2Code(ReportFilters.Item(2), 101) & ") " 'AccCode for Selection
         Else
             TempStr = TempStr & " and  t.ParentCode in (" & Add_Quotes_Coma("Sundry Debtors", False) & " " & Add_Quotes_Coma("Sundry Creditors", False) & "  -1)  "
         End If
@@ -107,14 +107,14 @@ Partial Public Class OutStandRepModule
         End If
         TempStr = TempStr & " order by v.accname1 "
         rs = New ADODB.Recordset
-        rs = BusinessModel.QuerySvr.RunSqlQueryReturn(TempStr, 1)
+        rs = AppGlobals.QuerySvr.RunSqlQueryReturn(TempStr, 1)
         tcnt = 1
         j = 0
         Cur_Grp = ""
         Cur_Item_MasterCode = 0
 
         While rs.EOF <> True
-            If CurSession.reportAbort = True Then Exit While
+            If AppGlobals.reportAbort = True Then Exit While
             PrgressBar.Value = (tcnt / rs.RecordCount) * 100
             tcnt = tcnt + 1
 
@@ -128,9 +128,9 @@ Partial Public Class OutStandRepModule
 
             If ReportFilters.Item(6) = "Y" Then ItemArray(j) = rs.Fields("accgrp").Value : j = j + 1
 
-            ItemArray(j) = DisplayNumber(rs.Fields("bal1").Value, BusinessModel.CurrencyInfo.CurrencyDecimalPlace)
+            ItemArray(j) = DisplayNumber(rs.Fields("bal1").Value, AppGlobals.CurrencyInfo.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(j))) = 0 Then Throw_Total_Footer(j) = 0
-            Throw_Total_Footer(j) = DisplayNumber(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("bal1").Value), BusinessModel.CurrencyInfo.CurrencyDecimalPlace)
+            Throw_Total_Footer(j) = DisplayNumber(CDbl(Throw_Total_Footer(j)) + CDbl(rs.Fields("bal1").Value), AppGlobals.CurrencyInfo.CurrencyDecimalPlace)
             j = j + 1
 
             If ReportFilters.Item(5) = "Y" Then '20150127 TKT-0834
@@ -143,7 +143,7 @@ Partial Public Class OutStandRepModule
             Call BSAddReportLine(MastList, ItemArray, 0, 1, 1, 1, rs.Fields("MasterCode1").Value)
 
             ListItmX = New ListViewItem(ItemArray)
-            ListItmX.Tag = "Ledger" & ";" & "ONE" & ";" & ";" & rs.Fields("accname2").Value & ";" & CurSession.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+            ListItmX.Tag = "Ledger" & ";" & "ONE" & ";" & ";" & rs.Fields("accname2").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
             MastList.Items.Add(ListItmX)
             rs.MoveNext()
         End While
@@ -151,15 +151,15 @@ Partial Public Class OutStandRepModule
         Throw_Total_Footer = RePrintFooterTotal(MastList, Throw_Total_Footer)
 
         MastList.EndUpdate()
-        CurSession.tmpentercnt = True
-        CurSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
     Public Sub LoadAgeingPayable(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            CurSession.tmpentercnt = True
-            CurSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

@@ -16,8 +16,8 @@ Partial Public Class OutStandRepModule
         ' rebuild the report. It sets the abort flag, which stops a running loop at its next row,
         ' and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportSettings.tmpentercnt = True
-            ReportSettings.ReportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.ReportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -39,11 +39,11 @@ Partial Public Class OutStandRepModule
 
         Dim ISql As String
         Dim BranchFilter As String = ""
-        If ReportSettings.ReportBranchName <> "ALL" Then
-            If ReportSettings.ReportBranchGroup = "ONE" Then
-                BranchFilter = BranchFilter + " and seriescode in (" & QuoteEnc_In(ReportSettings.ReportBranchName, False) & " ) "
-            ElseIf ReportSettings.ReportBranchGroup = "GROUP" Then
-                BranchFilter = BranchFilter + " and seriescode in (" & QuoteEnc_In(ReportSettings.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                BranchFilter = BranchFilter + " and seriescode in (" & QuoteEnc_In(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                BranchFilter = BranchFilter + " and seriescode in (" & QuoteEnc_In(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -57,16 +57,16 @@ Partial Public Class OutStandRepModule
         ' for k from 0 to 4.
         Dim Slab(10) As Object
         Dim refdate As Date
-        Slab(0) = AgeingSettings.StartSlab1
-        Slab(1) = AgeingSettings.EndSlab1
-        Slab(2) = AgeingSettings.StartSlab2
-        Slab(3) = AgeingSettings.EndSlab2
-        Slab(4) = AgeingSettings.StartSlab3
-        Slab(5) = AgeingSettings.EndSlab3
-        Slab(6) = AgeingSettings.StartSlab4
-        Slab(7) = AgeingSettings.EndSlab4
-        Slab(8) = AgeingSettings.StartSlab5
-        Slab(9) = AgeingSettings.EndSlab5
+        Slab(0) = AppGlobals.StartSlab1
+        Slab(1) = AppGlobals.EndSlab1
+        Slab(2) = AppGlobals.StartSlab2
+        Slab(3) = AppGlobals.EndSlab2
+        Slab(4) = AppGlobals.StartSlab3
+        Slab(5) = AppGlobals.EndSlab3
+        Slab(6) = AppGlobals.StartSlab4
+        Slab(7) = AppGlobals.EndSlab4
+        Slab(8) = AppGlobals.StartSlab5
+        Slab(9) = AppGlobals.EndSlab5
         MastList.Columns.Add("Ref. No.", 150, HorizontalAlignment.Left)
         MastList.Columns.Add("Type", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Date", 100, HorizontalAlignment.Left)
@@ -76,43 +76,43 @@ Partial Public Class OutStandRepModule
         ' The first six columns are fixed. Then come NoOfSlab band columns and one open-ended
         ' column, so band n sits at column 5+n. For example, NoOfSlab = 2 with EndSlab2 = 60 makes
         ' the last column "(>= 61) Days", at index 8.
-        If AgeingSettings.NoOfSlab = 1 Then
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab1 & "-" & AgeingSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & (AgeingSettings.EndSlab1 + 1) & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSettings.NoOfSlab = 2 Then
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab1 & "-" & AgeingSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab2 & "-" & AgeingSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & (AgeingSettings.EndSlab2 + 1) & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSettings.NoOfSlab = 3 Then
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab1 & "-" & AgeingSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab2 & "-" & AgeingSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab3 & "-" & AgeingSettings.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & (AgeingSettings.EndSlab3 + 1) & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSettings.NoOfSlab = 4 Then
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab1 & "-" & AgeingSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab2 & "-" & AgeingSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab3 & "-" & AgeingSettings.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab4 & "-" & AgeingSettings.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & (AgeingSettings.EndSlab4 + 1) & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSettings.NoOfSlab = 5 Then
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab1 & "-" & AgeingSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab2 & "-" & AgeingSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab3 & "-" & AgeingSettings.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab4 & "-" & AgeingSettings.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSettings.StartSlab5 & "-" & AgeingSettings.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & (AgeingSettings.EndSlab5 + 1) & ") Days", 100, HorizontalAlignment.Right)
+        If AppGlobals.NoOfSlab = 1 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & (AppGlobals.EndSlab1 + 1) & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 2 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & (AppGlobals.EndSlab2 + 1) & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 3 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & (AppGlobals.EndSlab3 + 1) & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 4 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & (AppGlobals.EndSlab4 + 1) & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 5 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab5 & "-" & AppGlobals.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & (AppGlobals.EndSlab5 + 1) & ") Days", 100, HorizontalAlignment.Right)
 
         End If
 
         ' ReportFilters positions used: 2 account name, 3 ageing basis, 4 from date, 5 to date, 6
         ' as-on date.
         Lbl_Header2.Text = "AccountName : " & ReportFilters.Item(2)
-        If ReportSettings.Comp_CompanyDateType = AccountingDateType Then
+        If AppGlobals.Comp_CompanyDateType = AccountingDateType Then
             Lbl_Header3.Text = "From : " & DateChanger(ReportFilters.Item(4)) & " To : " & DateChanger(ReportFilters.Item(5))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
         End If
-        If ReportSettings.Comp_CompanyDateType = AccountingDateType Then
+        If AppGlobals.Comp_CompanyDateType = AccountingDateType Then
             Lbl_Header5.Text = "Report as on : " & DateChanger(ReportFilters.Item(6))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy")
@@ -153,7 +153,7 @@ Partial Public Class OutStandRepModule
         DateDiff = 0
         Do While coaRs.EOF = False
             ' Checked once per row, so an abort stops the loop before the next row is added.
-            If ReportSettings.ReportAbort Then Exit Do
+            If AppGlobals.ReportAbort Then Exit Do
             PrgressBar.Value = (ReportProgressCount / coaRs.RecordCount) * 100
             ReportProgressCount = ReportProgressCount + 1
 
@@ -188,12 +188,12 @@ Partial Public Class OutStandRepModule
                 Else
                     Item(1) = cSVR.Vchtype2ShortName(coaRs.Fields("vchtype").Value)
                 End If
-                If ReportSettings.Comp_CompanyDateType = AccountingDateType Then
+                If AppGlobals.Comp_CompanyDateType = AccountingDateType Then
                     Item(2) = DateChanger(coaRs.Fields("dated").Value)
                 Else
                     Item(2) = Format(coaRs.Fields("dated").Value, "dd-MM-yyyy")
                 End If
-                If ReportSettings.Comp_CompanyDateType = AccountingDateType Then
+                If AppGlobals.Comp_CompanyDateType = AccountingDateType Then
                     Item(3) = DateChanger(coaRs.Fields("duedate").Value)
                 Else
                     Item(3) = Format(coaRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -226,7 +226,7 @@ Partial Public Class OutStandRepModule
                 ' column. The row still shows, and its pending amount still adds to the column 5
                 ' total. For example, with bands 0-30 and 31-60, 75 days falls in the ">= 61"
                 ' column, Item(8).
-                If AgeingSettings.NoOfSlab = 1 Then
+                If AppGlobals.NoOfSlab = 1 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
                         Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -236,7 +236,7 @@ Partial Public Class OutStandRepModule
                         If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                         Throw_Total_Footer(7) = RoundDecimal(CDbl(Throw_Total_Footer(7)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
-                ElseIf AgeingSettings.NoOfSlab = 2 Then
+                ElseIf AppGlobals.NoOfSlab = 2 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
                         Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -251,7 +251,7 @@ Partial Public Class OutStandRepModule
                         If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                         Throw_Total_Footer(8) = RoundDecimal(CDbl(Throw_Total_Footer(8)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
-                ElseIf AgeingSettings.NoOfSlab = 3 Then
+                ElseIf AppGlobals.NoOfSlab = 3 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
                         Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -269,7 +269,7 @@ Partial Public Class OutStandRepModule
                         If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                         Throw_Total_Footer(9) = RoundDecimal(CDbl(Throw_Total_Footer(9)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
-                ElseIf AgeingSettings.NoOfSlab = 4 Then
+                ElseIf AppGlobals.NoOfSlab = 4 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
                         Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -291,7 +291,7 @@ Partial Public Class OutStandRepModule
                         If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                         Throw_Total_Footer(10) = RoundDecimal(CDbl(Throw_Total_Footer(10)) + CDbl(coaRs.Fields("Pending").Value), 2)
                     End If
-                ElseIf AgeingSettings.NoOfSlab = 5 Then
+                ElseIf AppGlobals.NoOfSlab = 5 Then
                     If DateDiff >= Slab(0) And DateDiff <= Slab(1) Then
                         Item(6) = RoundDecimal(coaRs.Fields("Pending").Value, CompanySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -339,8 +339,8 @@ Partial Public Class OutStandRepModule
 
         ' ReportAbort is left set when the report finishes. A later run reaches rows only if the
         ' flag is cleared before its loop starts.
-        ReportSettings.tmpentercnt = True
-        ReportSettings.ReportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.ReportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

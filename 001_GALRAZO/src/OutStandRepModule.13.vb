@@ -9,8 +9,8 @@ Partial Public Class OutStandRepModule
         Dim totalrows As Long
         ' The early exit leaves the list, its columns and the footer exactly as they were.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobals.tmpentercnt = True
-            objGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -37,45 +37,45 @@ Partial Public Class OutStandRepModule
         ' Slabval holds range k at index 2(k-1) for its start and 2(k-1)+1 for its end. Slab 3,
         ' for example, uses Slabval(4) to Slabval(5).
         Dim Slabval(10) As Object
-        Slabval(0) = tmpmastslab.StartSlab1
-        Slabval(1) = tmpmastslab.EndSlab1
-        Slabval(2) = tmpmastslab.StartSlab2
-        Slabval(3) = tmpmastslab.EndSlab2
-        Slabval(4) = tmpmastslab.StartSlab3
-        Slabval(5) = tmpmastslab.EndSlab3
-        Slabval(6) = tmpmastslab.StartSlab4
-        Slabval(7) = tmpmastslab.EndSlab4
-        Slabval(8) = tmpmastslab.StartSlab5
-        Slabval(9) = tmpmastslab.EndSlab5
+        Slabval(0) = AppGlobals.StartSlab1
+        Slabval(1) = AppGlobals.EndSlab1
+        Slabval(2) = AppGlobals.StartSlab2
+        Slabval(3) = AppGlobals.EndSlab2
+        Slabval(4) = AppGlobals.StartSlab3
+        Slabval(5) = AppGlobals.EndSlab3
+        Slabval(6) = AppGlobals.StartSlab4
+        Slabval(7) = AppGlobals.EndSlab4
+        Slabval(8) = AppGlobals.StartSlab5
+        Slabval(9) = AppGlobals.EndSlab5
         ' The header count must match the bucket branches below: NoOfSlab ranges plus one overflow
         ' column. For example, slabs 0-30 and 31-60 with NoOfSlab = 2 give "(0-30) Days", "(31-60)
         ' Days" and "(>= 61) Days". A NoOfSlab outside 1 to 5 adds no bucket columns and fills no
         ' bucket.
-        If tmpmastslab.NoOfSlab = 1 Then
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab1 & "-" & tmpmastslab.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & tmpmastslab.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf tmpmastslab.NoOfSlab = 2 Then
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab1 & "-" & tmpmastslab.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab2 & "-" & tmpmastslab.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & tmpmastslab.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf tmpmastslab.NoOfSlab = 3 Then
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab1 & "-" & tmpmastslab.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab2 & "-" & tmpmastslab.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab3 & "-" & tmpmastslab.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & tmpmastslab.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf tmpmastslab.NoOfSlab = 4 Then
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab1 & "-" & tmpmastslab.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab2 & "-" & tmpmastslab.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab3 & "-" & tmpmastslab.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab4 & "-" & tmpmastslab.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & tmpmastslab.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf tmpmastslab.NoOfSlab = 5 Then
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab1 & "-" & tmpmastslab.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab2 & "-" & tmpmastslab.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab3 & "-" & tmpmastslab.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab4 & "-" & tmpmastslab.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & tmpmastslab.StartSlab5 & "-" & tmpmastslab.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & tmpmastslab.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        If AppGlobals.NoOfSlab = 1 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 2 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 3 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 4 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 5 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab5 & "-" & AppGlobals.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
         End If
 
         MastList.View = View.Details
@@ -87,12 +87,12 @@ Partial Public Class OutStandRepModule
         Lbl_Header2.Text = "AccountName : " & ReportFilters(0)
         ' Header dates follow the company date type: convrtforshortdate for the fixed type,
         ' otherwise dd-MM-yyyy.
-        If objGlobals.Comp_CompanyDateType = CompFixeddate Then
+        If AppGlobals.Comp_CompanyDateType = CompFixeddate Then
             Lbl_Header3.Text = "From : " & convrtforshortdate(CDate(ReportFilters(2))) & " To : " & convrtforshortdate(CDate(ReportFilters(3)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
         End If
-        If objGlobals.Comp_CompanyDateType = CompFixeddate Then
+        If AppGlobals.Comp_CompanyDateType = CompFixeddate Then
             Lbl_Header5.Text = "Report as on : " & convrtforshortdate(CDate(ReportFilters(4)))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -115,7 +115,7 @@ Partial Public Class OutStandRepModule
         Do While MastRecordSet1.EOF = False
             ' The abort flag is checked once per row. Leaving here keeps the rows added so far and
             ' leaves the progress bar visible.
-            If objGlobals.reportAbort = True Then MastRecordSet1.Close() : Exit Sub
+            If AppGlobals.reportAbort = True Then MastRecordSet1.Close() : Exit Sub
             PrgressBar.Value = CInt((totalrows / MastRecordSet1.RecordCount * 100))
             totalrows = totalrows + 1
             ' FldArrayitem is reused for every row, so each slot is reset here. Without this, a
@@ -145,12 +145,12 @@ Partial Public Class OutStandRepModule
             End If
 
             ' Row dates use the same company date-type rule as the header.
-            If objGlobals.Comp_CompanyDateType = CompFixeddate Then
+            If AppGlobals.Comp_CompanyDateType = CompFixeddate Then
                 FldArrayitem(2) = convrtforshortdate(MastRecordSet1.Fields("dated").Value)
             Else
                 FldArrayitem(2) = Format(MastRecordSet1.Fields("dated").Value, "dd-MM-yyyy")
             End If
-            If objGlobals.Comp_CompanyDateType = CompFixeddate Then
+            If AppGlobals.Comp_CompanyDateType = CompFixeddate Then
                 FldArrayitem(3) = convrtforshortdate(MastRecordSet1.Fields("duedate").Value)
             Else
                 FldArrayitem(3) = Format(MastRecordSet1.Fields("duedate").Value, "dd-MM-yyyy")
@@ -180,7 +180,7 @@ Partial Public Class OutStandRepModule
             ' overflow column at index 6 + NoOfSlab. A DaysDiff below Slabval(0), or in a gap
             ' between two ranges, lands in no bucket. It still counts in the Pending column and
             ' its footer.
-            If tmpmastslab.NoOfSlab = 1 Then
+            If AppGlobals.NoOfSlab = 1 Then
                 If DaysDiff >= Slabval(0) And DaysDiff <= Slabval(1) Then
                     FldArrayitem(6) = myFormat(MastRecordSet1.Fields("Pending").Value, objCompSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -190,7 +190,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = myFormat(CDbl(Throw_Total_Footer(7)) + CDbl(MastRecordSet1.Fields("Pending").Value), 2)
                 End If
-            ElseIf tmpmastslab.NoOfSlab = 2 Then
+            ElseIf AppGlobals.NoOfSlab = 2 Then
                 If DaysDiff >= Slabval(0) And DaysDiff <= Slabval(1) Then
                     FldArrayitem(6) = myFormat(MastRecordSet1.Fields("Pending").Value, objCompSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -204,7 +204,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = myFormat(CDbl(Throw_Total_Footer(8)) + CDbl(MastRecordSet1.Fields("Pending").Value), 2)
                 End If
-            ElseIf tmpmastslab.NoOfSlab = 3 Then
+            ElseIf AppGlobals.NoOfSlab = 3 Then
                 If DaysDiff >= Slabval(0) And DaysDiff <= Slabval(1) Then
                     FldArrayitem(6) = myFormat(MastRecordSet1.Fields("Pending").Value, objCompSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -222,7 +222,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = myFormat(CDbl(Throw_Total_Footer(9)) + CDbl(MastRecordSet1.Fields("Pending").Value), 2)
                 End If
-            ElseIf tmpmastslab.NoOfSlab = 4 Then
+            ElseIf AppGlobals.NoOfSlab = 4 Then
                 If DaysDiff >= Slabval(0) And DaysDiff <= Slabval(1) Then
                     FldArrayitem(6) = myFormat(MastRecordSet1.Fields("Pending").Value, objCompSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -244,7 +244,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = myFormat(CDbl(Throw_Total_Footer(10)) + CDbl(MastRecordSet1.Fields("Pending").Value), 2)
                 End If
-            ElseIf tmpmastslab.NoOfSlab = 5 Then
+            ElseIf AppGlobals.NoOfSlab = 5 Then
                 If DaysDiff >= Slabval(0) And DaysDiff <= Slabval(1) Then
                     FldArrayitem(6) = myFormat(MastRecordSet1.Fields("Pending").Value, objCompSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -283,8 +283,8 @@ Partial Public Class OutStandRepModule
         MastRecordSet1.Close()
         ' This ends in the same state as the early exit. DoEvents lets the hidden progress bar and
         ' the new rows repaint before control returns.
-        objGlobals.tmpentercnt = True
-        objGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -28,7 +28,7 @@ Partial Public Class OutStandRepModule
 		MastList.Columns.Clear()
 		MastList.Refresh()
 
-		Call ReportMDIMain.ProcessHeadersAndFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+		Call AppGlobals.ProcessHeadersAndFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 		Dim BranchFilter As String = ""
 		If AppGlobals.BranchSettings.EnableMultiBranch Then
 			If ReportState.ReportBranchName <> "ALL" Then
@@ -55,7 +55,7 @@ Partial Public Class OutStandRepModule
 			MastList.Columns.Add("Narration", 200, HorizontalAlignment.Left)
 		End If
 
-		Call ReportMDIMain.RemoveExtraColumns(MastList)
+		Call AppGlobals.RemoveExtraColumns(MastList)
 
 		MastList.View = View.Details
 		MastList.GridLines = True
@@ -91,7 +91,7 @@ Partial Public Class OutStandRepModule
 
 		Dim VchNo As String = ""
 
-		Call ReportMDIMain.ProcessHeadersAndFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
+		Call AppGlobals.ProcessHeadersAndFooters(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
 
 		If ReportFilters(0) = "N" Then
@@ -165,36 +165,36 @@ Partial Public Class OutStandRepModule
 				If RSet.Fields("method").Value = "New Ref." Or RSet.Fields("method").Value = "Append Ref." Then
 
 					If RSet.Fields("amount").Value < 0 Then
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(5) = NumberToWords.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						' The footer total is kept as formatted text. An empty cell is treated as
 						' 0 before it is parsed and added to.
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					Else
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(5) = NumberToWords.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				Else
 					If RSet.Fields("amount").Value < 0 Then
 
-						DumArr(6) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(6) = NumberToWords.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
 
-						Throw_Total_Footer(6) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(6) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
 					Else
-						DumArr(6) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(6) = NumberToWords.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
 
-						Throw_Total_Footer(6) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(6) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(6)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				End If
 
@@ -255,36 +255,36 @@ Partial Public Class OutStandRepModule
 				If RSet.Fields("method").Value = "New Ref." Or RSet.Fields("method").Value = "Append Ref." Then
 
 					If RSet.Fields("amount").Value < 0 Then
-						DumArr(4) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(4) = NumberToWords.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-						Throw_Total_Footer(4) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 					Else
 
-						DumArr(4) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(4) = NumberToWords.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
 
-						Throw_Total_Footer(4) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(4) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(4)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				Else
 					If RSet.Fields("amount").Value < 0 Then
 
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(5) = NumberToWords.FormatAmount(RSet.Fields("amount").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value * -1), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 
 					Else
-						DumArr(5) = FormatHelper.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						DumArr(5) = NumberToWords.FormatAmount(RSet.Fields("amount").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 
 						If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
 
-						Throw_Total_Footer(5) = FormatHelper.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Throw_Total_Footer(5) = NumberToWords.FormatAmount(CDbl(Throw_Total_Footer(5)) + CDbl(RSet.Fields("amount").Value), AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 				End If
 
@@ -323,11 +323,11 @@ Partial Public Class OutStandRepModule
 					Lbl_Footer4.Text = " Closing Balance  :  Rs. "
 				Else
 
-					Lbl_Footer4.Text = " Closing Balance  :  Rs. " & FormatHelper.FormatAmount(RSet2.Fields("closing").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+					Lbl_Footer4.Text = " Closing Balance  :  Rs. " & NumberToWords.FormatAmount(RSet2.Fields("closing").Value, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					' A negative closing is shown without its sign, so the label does not show
 					' which side the balance is on.
 					If RSet2.Fields("closing").Value < 0 Then
-						Lbl_Footer4.Text = " Closing Balance  :  Rs. " & FormatHelper.FormatAmount(RSet2.Fields("closing").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
+						Lbl_Footer4.Text = " Closing Balance  :  Rs. " & NumberToWords.FormatAmount(RSet2.Fields("closing").Value * -1, AppGlobals.DefaultInfoSettings.CurrencyDecimalPlace)
 					End If
 
 				End If

@@ -16,8 +16,8 @@ Partial Public Class OutStandRepModule
         ' rebuild the list. It only raises the stop flags so that a running load leaves its row
         ' loop.
         If RefreshReport.Checked = True And ReportReload = True Then
-            StockReportEntry.tmpentercnt = True
-            StockReportEntry.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form process pending messages so the hidden progress bar is repainted
             ' before returning.
@@ -39,11 +39,11 @@ Partial Public Class OutStandRepModule
         ' the query.
         Dim BranchCon As String = ""
         If InventorySettings.EnableMultiBranch Then
-            If StockReportEntry.ReportBranchName <> "ALL" Then
-                If StockReportEntry.ReportBranchGroup = "ONE" Then
-                    BranchCon = " and MultiBranch = " & AcMaster.MasterName2Code(StockReportEntry.ReportBranchName, 24, 0)
-                ElseIf StockReportEntry.ReportBranchGroup = "GROUP" Then
-                    BranchCon = " and MultiBranch = " & AcMaster.MasterName2Code(StockReportEntry.ReportBranchName, 23, 0)
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    BranchCon = " and MultiBranch = " & AcMaster.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    BranchCon = " and MultiBranch = " & AcMaster.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
                 End If
             End If
         End If
@@ -91,14 +91,14 @@ Partial Public Class OutStandRepModule
         End If
 
 
-        If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+        If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
             Lbl_Header4.Text = "From : " & VchGlb(CDate(ReportFilters(3))) & " To : " & VchGlb(CDate(ReportFilters(4)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
         End If
 
 
-        If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+        If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
             Lbl_Header5.Text = "Bill Status as on : " & VchGlb(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "Bill Status as on : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -150,7 +150,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedAccount is placed into the IN clause as it stands, so it must already be
             ' a comma-separated list of codes.
-            QryStr = QryStr & " and mastercode in (" & StockReportEntry.TempSelectedAccount & ") order by mastercode, refcode,refno"
+            QryStr = QryStr & " and mastercode in (" & AppGlobals.TempSelectedAccount & ") order by mastercode, refcode,refno"
         ElseIf ReportFilters(0) = "CATEGORY" Then
             QryStr = QryStr & " and mastercode in (select mastercode from mastercategory where catecode=" & AcMaster.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & ") order by mastercode, refcode,refno"
         End If
@@ -167,7 +167,7 @@ Partial Public Class OutStandRepModule
 
                 ' Checked once per row. Rows already added stay in the list when the loop is left
                 ' here.
-                If StockReportEntry.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
 
                 ' Example: at the 50th row of 200, the bar shows CInt(0.25 * 100) = 25.
                 PrgressBar.Value = CInt((tmpxcnt / msRs.RecordCount) * 100)
@@ -190,7 +190,7 @@ Partial Public Class OutStandRepModule
                     If msRs.Fields("pending").Value <> 0 Then
                         Itmx(0) = msRs.Fields("refno").Value
                         Itmx(1) = AcMaster.Vchtype2ShortName(msRs.Fields("vchtype").Value)
-                        If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                        If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                             Itmx(2) = VchGlb(msRs.Fields("dated").Value)
                         Else
                             Itmx(2) = Format(msRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -229,7 +229,7 @@ Partial Public Class OutStandRepModule
                             End If
                             Throw_Total_Footer(5) = FRound(CDbl(Throw_Total_Footer(5)) + (msRs.Fields("pending").Value * -1), Ccur.CurrencyDecimalPlace)
                         End If
-                        If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                        If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                             Itmx(6) = VchGlb(msRs.Fields("duedate").Value)
                         Else
                             Itmx(6) = Format(msRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -280,7 +280,7 @@ Partial Public Class OutStandRepModule
                     ' listed whatever its pending value.
                     Itmx(0) = msRs.Fields("refno").Value
                     Itmx(1) = AcMaster.Vchtype2ShortName(msRs.Fields("vchtype").Value)
-                    If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                    If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                         Itmx(2) = VchGlb(msRs.Fields("dated").Value)
                     Else
                         Itmx(2) = Format(msRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -311,7 +311,7 @@ Partial Public Class OutStandRepModule
                         End If
                         Throw_Total_Footer(5) = FRound(CDbl(Throw_Total_Footer(5)) + (msRs.Fields("pending").Value * -1), Ccur.CurrencyDecimalPlace)
                     End If
-                    If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                    If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                         Itmx(6) = VchGlb(msRs.Fields("duedate").Value)
                     Else
                         Itmx(6) = Format(msRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -412,7 +412,7 @@ Partial Public Class OutStandRepModule
             tmpxcnt = 1
             Do While Not msRs.EOF
 
-                If StockReportEntry.reportAbort Then Exit Do
+                If AppGlobals.reportAbort Then Exit Do
 
                 PrgressBar.Value = CInt((tmpxcnt / msRs.RecordCount) * 100)
                 tmpxcnt = tmpxcnt + 1
@@ -458,7 +458,7 @@ Partial Public Class OutStandRepModule
                     If msRs.Fields("pending").Value <> 0 Then
                         Itmx(0) = msRs.Fields("refno").Value
                         Itmx(1) = AcMaster.Vchtype2ShortName(msRs.Fields("vchtype").Value)
-                        If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                        If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                             Itmx(2) = VchGlb(msRs.Fields("dated").Value)
                         Else
                             Itmx(2) = Format(msRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -489,7 +489,7 @@ Partial Public Class OutStandRepModule
                             End If
                             Throw_Total_Footer(5) = FRound(CDbl(Throw_Total_Footer(5)) + (msRs.Fields("pending").Value * -1), Ccur.CurrencyDecimalPlace)
                         End If
-                        If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                        If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                             Itmx(6) = VchGlb(msRs.Fields("duedate").Value)
                         Else
                             Itmx(6) = Format(msRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -528,7 +528,7 @@ Partial Public Class OutStandRepModule
                 Else
                     Itmx(0) = msRs.Fields("refno").Value
                     Itmx(1) = AcMaster.Vchtype2ShortName(msRs.Fields("vchtype").Value)
-                    If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                    If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                         Itmx(2) = VchGlb(msRs.Fields("dated").Value)
                     Else
                         Itmx(2) = Format(msRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -559,7 +559,7 @@ Partial Public Class OutStandRepModule
                         End If
                         Throw_Total_Footer(5) = FRound(CDbl(Throw_Total_Footer(5)) + (msRs.Fields("pending").Value * -1), Ccur.CurrencyDecimalPlace)
                     End If
-                    If StockReportEntry.Comp_CompanyDateType = VchGlbDateType Then
+                    If AppGlobals.Comp_CompanyDateType = VchGlbDateType Then
                         Itmx(6) = VchGlb(msRs.Fields("duedate").Value)
                     Else
                         Itmx(6) = Format(msRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -729,8 +729,8 @@ Partial Public Class OutStandRepModule
         MastList.EndUpdate()
         ' Both flags are raised here just as on the early-return path, so a finished load is
         ' treated the same as a stopped one.
-        StockReportEntry.tmpentercnt = True
-        StockReportEntry.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -32,8 +32,8 @@ Partial Public Class OutStandRepModule
         Dim sqlstr3 As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -52,11 +52,11 @@ Partial Public Class OutStandRepModule
         compcond = ""
         If BranchConfig.EnableMultiBranch Then
 
-            If Not GlobalVars.ReportBranchName = "ALL" Then
-                If GlobalVars.ReportBranchGroup = "ONE" Then
-                    compcond = " and MultiBranch = " + CStr(MasterLookup.MasterName2Code(GlobalVars.ReportBranchName, 24, 0))
-                ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then
-                    compcond = " and MultiBranch = " + CStr(MasterLookup.MasterName2Code(GlobalVars.ReportBranchName, 23, 0))
+            If Not AppGlobals.ReportBranchName = "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    compcond = " and MultiBranch = " + CStr(MasterLookup.MasterName2Code(AppGlobals.ReportBranchName, 24, 0))
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    compcond = " and MultiBranch = " + CStr(MasterLookup.MasterName2Code(AppGlobals.ReportBranchName, 23, 0))
                 End If
             End If
 
@@ -97,7 +97,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header4.Text = CStr("AccountCategory : " & ReportFilters(2))
         End If
-        If GlobalVars.Comp_CompanyDateType = eNepaliDate Then
+        If AppGlobals.Comp_CompanyDateType = eNepaliDate Then
             Lbl_Header5.Text = "Report as on : " & _N(CDate(ReportFilters(3)))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -111,7 +111,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             mastcode = " in (select m1.code from master1 as m1 where m1.mastertype=2) "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            mastcode = " in (" & GlobalVars.TempSelectedAccount & ") "
+            mastcode = " in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             mastcode = " in (select mastercode from mastercategory where catecode=" & CStr(MasterLookup.MasterName2Code(CStr(ReportFilters(2)), 101, 0)) & ") "
         End If
@@ -122,9 +122,9 @@ Partial Public Class OutStandRepModule
         RstObj0101 = QueryRunner.RunSqlQueryReturn(sql, 1)
         tmpint = 1
         While Not RstObj0101.EOF
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
-                GlobalVars.tmpentercnt = True
+                AppGlobals.tmpentercnt = True
                 PrgressBar.Visible = False
                 System.Windows.Forms.Application.DoEvents()
                 Exit Sub
@@ -333,8 +333,8 @@ Partial Public Class OutStandRepModule
         MastList.EndUpdate()
 
 
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -4,8 +4,8 @@ Partial Public Class OutStandRepModule
         Dim hppp As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -21,11 +21,11 @@ Partial Public Class OutStandRepModule
             fillReportHeadings(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim branchcode As String = ""
             If InventorySettings.EnableMultiBranch Then
-                If Not ReportGlobals.ReportBranchName = "ALL" Then
-                    If ReportGlobals.ReportBranchGroup = "ONE" Then
-                        branchcode = " and MultiBranch = " & XMasters.MasterName2Code(ReportGlobals.ReportBranchName, 24, 0)
-                    ElseIf ReportGlobals.ReportBranchGroup = "GROUP" Then
-                        branchcode = " and MultiBranch = " & XMasters.MasterName2Code(ReportGlobals.ReportBranchName, 23, 0)
+                If Not AppGlobals.ReportBranchName = "ALL" Then
+                    If AppGlobals.ReportBranchGroup = "ONE" Then
+                        branchcode = " and MultiBranch = " & XMasters.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
+                    ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                        branchcode = " and MultiBranch = " & XMasters.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
                     End If
                 End If
             End If
@@ -48,14 +48,14 @@ Partial Public Class OutStandRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SubWhere = " in (select m.code from master1 as m where m.mastertype=2) "
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SubWhere = " in (" & ReportGlobals.TempSelectedAccount & ") "
+                SubWhere = " in (" & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SubWhere = " in (select mastercode from mastercategory where catecode=" & XMasters.MasterName2Code(ReportFilters(2), 101, 0) & ") "
             End If
             fillReportHeadings(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim AmtPaid As Double
             Dim AmtRcvd As Double
-            If ReportGlobals.Comp_CompanyDateType = constANDATE Then
+            If AppGlobals.Comp_CompanyDateType = constANDATE Then
                 Lbl_Header3.Text = "From : " & getReportDToC(CDate(ReportFilters(3))) & " To : " & getReportDToC(CDate(ReportFilters(4)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -78,7 +78,7 @@ Partial Public Class OutStandRepModule
             While Not rst.EOF
                 payablebal = 0
                 recvablebal = 0
-                If ReportGlobals.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
                     Exit Sub
@@ -198,8 +198,8 @@ Partial Public Class OutStandRepModule
 
             Throw_Total_Footer = CalculateReportSum(MastList, Throw_Total_Footer)
             MastList.EndUpdate()
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

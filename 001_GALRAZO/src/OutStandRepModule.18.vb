@@ -20,8 +20,8 @@ Partial Public Class OutStandRepModule
         ' When refresh is checked and the report has already loaded, the grid is left as it is and
         ' only the end-of-report state is set.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -63,7 +63,7 @@ Partial Public Class OutStandRepModule
         End If
 
 
-        If GlobalVars.Comp_CompanyDateType = Comp_CompanyDateType_Roman Then
+        If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_Roman Then
             Lbl_Header5.Text = "Report As On : " & DateToRoman(CDate(ReportFilters(3)))
         Else
             Lbl_Header5.Text = "Report As On : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -85,7 +85,7 @@ Partial Public Class OutStandRepModule
             ' TmpStr gives "in (-1)".
             sSql = sSql & " where b11=-1 and code in (select code from master1 where parentgrp in (" & TmpStr & "-1))"
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sSql = sSql & " where b11=-1 and code in (" & GlobalVars.TempSelectedAccount & ")"
+            sSql = sSql & " where b11=-1 and code in (" & AppGlobals.TempSelectedAccount & ")"
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sSql = sSql & " where b11=-1 and code in (select mastercode from mastercategory where catecode=" & ObjMasterService.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         Else
@@ -106,7 +106,7 @@ Partial Public Class OutStandRepModule
             Do While RSMast.EOF = False
                 ' Leaving here skips the closing steps at the end, so the progress bar stays
                 ' visible.
-                If GlobalVars.reportAbort = True Then RSMast.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then RSMast.Close() : Exit Sub
                 ' With 3 records the bar shows 33, 67 and 100.
                 PrgressBar.Value = CInt(cnt / RSMast.RecordCount * 100) : cnt = cnt + 1
                 DSP(0) = "" : DSP(1) = "" : DSP(2) = "" : DSP(3) = ""
@@ -129,7 +129,7 @@ Partial Public Class OutStandRepModule
                         LI = New Windows.Forms.ListViewItem(DSP)
                         ' The Tag is a semicolon-separated positional list; both branches must
                         ' build it with the same field order.
-                        LI.Tag = "Rep5026;" & RSMast.Fields("name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(3) & ";"
+                        LI.Tag = "Rep5026;" & RSMast.Fields("name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(3) & ";"
                         LI.Tag = LI.Tag & "Name" & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                         LI.ForeColor = Drawing.Color.Red
                         MastList.Items.Add(LI)
@@ -143,7 +143,7 @@ Partial Public Class OutStandRepModule
                         DSP(3) = FormatAmount(losvat, 2)
                     End If
                     LI = New Windows.Forms.ListViewItem(DSP)
-                    LI.Tag = "Rep5026;" & RSMast.Fields("name").Value & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & ReportFilters(3) & ";"
+                    LI.Tag = "Rep5026;" & RSMast.Fields("name").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters(3) & ";"
                     LI.Tag = LI.Tag & "Name" & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                     If losvat < 0 Then
                         LI.ForeColor = Drawing.Color.Red
@@ -158,8 +158,8 @@ Partial Public Class OutStandRepModule
         End If
         RSMast.Close()
         ' Same end-of-report state as the early return at the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

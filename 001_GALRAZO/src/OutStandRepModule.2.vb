@@ -24,8 +24,8 @@ Partial Public Class OutStandRepModule
 
             Call CloseCurrentDataReader()
             objCommand = Nothing
-            objGlobalVar.tmpentercnt = True
-            objGlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -46,11 +46,11 @@ Partial Public Class OutStandRepModule
 
         Dim strCashFilter As String = ""
         If objCompanySetting.EnableMultiBranch = True Then
-            If objGlobalVar.ReportBranchName <> "ALL" Then
-                If objGlobalVar.ReportBranchGroup = "ONE" Then
-                    strCashFilter = " and MultiBranch = " & objMasterService.MasterName2Code(objGlobalVar.ReportBranchName, 24, 0)
-                ElseIf objGlobalVar.ReportBranchGroup = "GROUP" Then
-                    strCashFilter = " and MultiBranch = " & objMasterService.MasterName2Code(objGlobalVar.ReportBranchName, 23, 0)
+            If AppGlobals.ReportBranchName <> "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    strCashFilter = " and MultiBranch = " & objMasterService.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    strCashFilter = " and MultiBranch = " & objMasterService.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
                 End If
             End If
         End If
@@ -81,7 +81,7 @@ Partial Public Class OutStandRepModule
             MastList.Columns.Add("Over Due Bal.", 180, HorizontalAlignment.Right)
         End If
 
-        If objGlobalVar.Comp_CompanyDateType = sCOMPANYDATE_AD Then
+        If AppGlobals.Comp_CompanyDateType = sCOMPANYDATE_AD Then
             Lbl_Header5.Text = "From : " & FormatDisplayDate(ReportFilters(3)) & " To : " & FormatDisplayDate(ReportFilters(4))
         Else
             Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -153,7 +153,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "ONE" Then
             sCondition = sCondition & " and master1.code in  (" & objMasterService.MasterName2Code(ReportFilters(2), 2, 0) & " ) "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sCondition = sCondition & " and master1.code in (" & objGlobalVar.TempSelectedAccount & " ) "
+            sCondition = sCondition & " and master1.code in (" & AppGlobals.TempSelectedAccount & " ) "
         End If
 
         If rsOutStand.State = 1 Then rsOutStand.Close()
@@ -169,7 +169,7 @@ Partial Public Class OutStandRepModule
         If rsOutStand.RecordCount > 0 Then
             Do Until rsOutStand.EOF
                 ' Polled once per row so a cancel from a second call stops the load between rows.
-                If objGlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
                     Exit Sub
@@ -350,8 +350,8 @@ Partial Public Class OutStandRepModule
         Call CloseCurrentDataReader()
         Erase SubItemList
         ' Finishing sets the same flags as the cancel branch at the top.
-        objGlobalVar.tmpentercnt = True
-        objGlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

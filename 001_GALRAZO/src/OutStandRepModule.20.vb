@@ -18,8 +18,8 @@ Partial Public Class OutStandRepModule
         ' querying. The list is left as it is, and the flags are put in the same end state as
         ' a finished load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint so the hidden progress bar disappears before returning.
             Windows.Forms.Application.DoEvents()
@@ -53,13 +53,13 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "ONE" Then
             Lbl_Header2.Text = "Salesman Name : " & ReportFilters.Item(1)
         End If
-        If GlobalVar.Comp_CompanyDateType = EnglishDate Then
+        If AppGlobals.Comp_CompanyDateType = EnglishDate Then
             Lbl_Header5.Text = "Report Date As On : " & DateToString(CDate(ReportFilters.Item(4)))
         Else
             Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
         End If
 
-        If GlobalVar.Comp_CompanyDateType = EnglishDate Then
+        If AppGlobals.Comp_CompanyDateType = EnglishDate Then
             Lbl_Header4.Text = "From : " & DateToString(CDate(ReportFilters.Item(2))) & " To : " & DateToString(CDate(ReportFilters.Item(3)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -281,7 +281,7 @@ Partial Public Class OutStandRepModule
             ' This method never sets reportAbort to False and sets it to True when it ends, so
             ' the caller must reset it before each load or the loop leaves on the first row
             ' with the list empty.
-            If GlobalVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 rs.Close()
                 Exit Sub
             End If
@@ -354,8 +354,8 @@ Partial Public Class OutStandRepModule
         Call columnsorting("SalesmanPayable", MastList)
         ' Sets the same end state as the early return. With reportAbort True, any load still
         ' reading rows stops at its next check.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
 

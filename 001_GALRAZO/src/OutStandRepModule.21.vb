@@ -11,8 +11,8 @@ Partial Public Class OutStandRepModule
         ' A call made while ReportReload is already True and Refresh is checked only stops the
         ' report and returns. Only the first such call goes on to build the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gloPubreportCriteria.tmpentercnt = True
-            gloPubreportCriteria.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -42,8 +42,8 @@ Partial Public Class OutStandRepModule
         ' The branch filter is applied only to the bill rows. The opening and closing balance sums
         ' still cover every branch.
         tmpSeriesStr = ""
-        If gloPubreportCriteria.ReportBranchName <> "ALL" Then
-            tmpSeriesStr = tmpSeriesStr & " and seriescode in (" & IDandCodefun(gloPubreportCriteria.ReportBranchName, False) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            tmpSeriesStr = tmpSeriesStr & " and seriescode in (" & IDandCodefun(AppGlobals.ReportBranchName, False) & " ) "
         End If
 
         With MastList
@@ -62,7 +62,7 @@ Partial Public Class OutStandRepModule
             Call adjustcolumn(MastList)
         End With
 
-        If gloPubreportCriteria.Comp_CompanyDateType = ProjectType Then
+        If AppGlobals.Comp_CompanyDateType = ProjectType Then
             Lbl_Header5.Text = "From : " & dateconversion(CDate(ReportFilters.Item(3))) & " To : " & dateconversion(CDate(ReportFilters.Item(4)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -109,7 +109,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             TmpMainPartySql = TmpMainPartySql & " and  parentgrp in (" & groupcodefun(CStr(ReportFilters.Item(1)), False) & "-1) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            TmpMainPartySql = TmpMainPartySql & " and code in (" & gloPubreportCriteria.TempSelectedAccount & ") "
+            TmpMainPartySql = TmpMainPartySql & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         End If
         TmpMainPartySql = TmpMainPartySql & " order by name"
 
@@ -121,7 +121,7 @@ Partial Public Class OutStandRepModule
         ledgDayDiff = 0
         While RsTmpMainParty.EOF = False
 
-            If gloPubreportCriteria.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -158,7 +158,7 @@ Partial Public Class OutStandRepModule
 
             While rstmpsundry.EOF = False
 
-                If gloPubreportCriteria.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
                     Exit Sub
@@ -205,7 +205,7 @@ Partial Public Class OutStandRepModule
 
                     While RsTmpBill.EOF = False
 
-                        If gloPubreportCriteria.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             MastList.EndUpdate()
                             PrgressBar.Visible = False
                             Exit Sub
@@ -263,14 +263,14 @@ Partial Public Class OutStandRepModule
                                 TmpAccountCode = RsTmpMainParty.Fields("code").Value
                                 SelectArr(1) = ""
                                 SelectArr(2) = "Opn"
-                                If gloPubreportCriteria.Comp_CompanyDateType = ProjectType Then
-                                    SelectArr(3) = dateconversion(gloPubreportCriteria.Comp_BooksFrom)
+                                If AppGlobals.Comp_CompanyDateType = ProjectType Then
+                                    SelectArr(3) = dateconversion(AppGlobals.Comp_BooksFrom)
                                     ' Days for the opening row run from the books start date to
                                     ' the To date.
-                                    ledgDayDiff = DateDiff("d", gloPubreportCriteria.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
+                                    ledgDayDiff = DateDiff("d", AppGlobals.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
                                 Else
-                                    SelectArr(3) = Format(gloPubreportCriteria.Comp_BooksFrom, "dd-MM-yyyy")
-                                    ledgDayDiff = DateDiff("d", gloPubreportCriteria.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
+                                    SelectArr(3) = Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy")
+                                    ledgDayDiff = DateDiff("d", AppGlobals.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
                                 End If
                                 SelectArr(4) = FormatAmount(BillEffAmt * -1, gloBankBookProp.CurrencyDecimalPlace)
                                 ' A blank footer cell is treated as 0 before the amount is added.
@@ -323,7 +323,7 @@ Partial Public Class OutStandRepModule
 
                     While RsTmpBill.EOF = False
 
-                        If gloPubreportCriteria.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             MastList.EndUpdate()
                             PrgressBar.Visible = False
                             Exit Sub
@@ -342,7 +342,7 @@ Partial Public Class OutStandRepModule
 
                         ledgDayDiff = 0
 
-                        If gloPubreportCriteria.Comp_CompanyDateType = ProjectType Then
+                        If AppGlobals.Comp_CompanyDateType = ProjectType Then
                             oldTranCode = dateconversion(CDate(RsTmpBill.Fields("dated").Value))
                         Else
                             oldTranCode = Format(RsTmpBill.Fields("dated").Value, "dd-MM-yyyy")
@@ -468,8 +468,8 @@ Partial Public Class OutStandRepModule
 
         ' This leaves the same flags as the early exit at the top, so a later refresh call stops
         ' instead of rebuilding.
-        gloPubreportCriteria.tmpentercnt = True
-        gloPubreportCriteria.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

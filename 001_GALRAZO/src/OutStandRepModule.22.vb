@@ -9,7 +9,7 @@ Partial Public Class OutStandRepModule
         ' running load by setting the abort flag and hiding the progress bar. It does not rebuild
         ' the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         End If
         ' Marks the report as loaded, so the next call with refresh checked takes the early exit
         ' above.
@@ -20,11 +20,11 @@ Partial Public Class OutStandRepModule
         ' The branch filter is added only to the final bill listing query. Closing balance,
         ' opening balance and the FIFO match count entries from every branch.
         Dim SeriesStr As String = ""
-        If GlobalVars.ReportBranchName <> "ALL" Then
-            If GlobalVars.ReportBranchGroup = "ONE" Then
-                SeriesStr = SeriesStr + " and seriescode in (" & Series2Codes(GlobalVars.ReportBranchName, False) + " ) "
-            ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then 'GROUP
-                SeriesStr = SeriesStr + " and seriescode in (" & Series2Codes(GlobalVars.ReportBranchName, True) + " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                SeriesStr = SeriesStr + " and seriescode in (" & Series2Codes(AppGlobals.ReportBranchName, False) + " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then 'GROUP
+                SeriesStr = SeriesStr + " and seriescode in (" & Series2Codes(AppGlobals.ReportBranchName, True) + " ) "
             End If
         End If
         Dim FilterVchtypeStr As String
@@ -40,7 +40,7 @@ Partial Public Class OutStandRepModule
         MastList.Columns.Add("Pending Amt.", 130, HorizontalAlignment.Right)
         MastList.Columns.Add("Days", 80, HorizontalAlignment.Center)
         Call ReportShowListCaption(MastList)
-        If GlobalVars.Comp_CompanyDateType = ForceEng Then
+        If AppGlobals.Comp_CompanyDateType = ForceEng Then
             Lbl_Header5.Text = "From : " & ConvertDateToStatementFormat(ReportFilters.Item(3)) + " To : " & ConvertDateToStatementFormat(ReportFilters.Item(4))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") + " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -83,7 +83,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "GROUP" Then 'GROUP
             DQry = DQry & " and  parentgrp in (" & Group2SubGroupCodes(ReportFilters.Item(1), False) & "-1) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then 'SELECTED
-            DQry = DQry & " and code in (" & GlobalVars.TempSelectedAccount & ") "
+            DQry = DQry & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         End If
         DQry = DQry & " order by name"
         Dim account As Recordset
@@ -92,7 +92,7 @@ Partial Public Class OutStandRepModule
         Dim days As Double = 0
         Dim Qry As String
         While account.EOF = False
-            If GlobalVars.reportAbort = True Then GoTo FinishReport
+            If AppGlobals.reportAbort = True Then GoTo FinishReport
             ' v12 holds the enterprise size: Other=0, MSME=1, SME=2, Large=3. Any other filter
             ' value adds no condition. When no master2 row matches, the inner loop never runs and
             ' the account is skipped.
@@ -112,7 +112,7 @@ Partial Public Class OutStandRepModule
             otherinfo = New ADODB.Recordset
             otherinfo = QryExec.RunSqlQueryReturn(Qry, 1)
             While otherinfo.EOF = False
-                If GlobalVars.reportAbort = True Then GoTo FinishReport
+                If AppGlobals.reportAbort = True Then GoTo FinishReport
                 ' The closing balance is the master opening value (master1.v12) plus every counted
                 ' tran2 amount up to the period end. A NULL sum leaves CloseBal at 0.
                 Qry = "select sum(v12) as Cls from (select v12 from master1 where code=" & account.Fields.Item("code").Value & " union all select v8 from tran2 where mastercode1=" & account.Fields.Item("code").Value & " and " & FilterVchtypeStr & ""
@@ -151,7 +151,7 @@ Partial Public Class OutStandRepModule
                     ' DummyBill 200 and OB -200, so the 400 bill is 200 pending. If the first bill
                     ' alone exceeds CloseBal, DummyBill stays 0.
                     While bill_transaction.EOF = False 'BILL CALCULATION
-                        If GlobalVars.reportAbort = True Then GoTo FinishReport
+                        If AppGlobals.reportAbort = True Then GoTo FinishReport
                         amount = 0
                         If Not IsDBNull(bill_transaction.Fields.Item("amt").Value) Then
                             amount = bill_transaction.Fields.Item("amt").Value
@@ -192,14 +192,14 @@ Partial Public Class OutStandRepModule
                                 lastmastercode = account.Fields.Item("code").Value
                                 SubItems(1) = ""
                                 SubItems(2) = "Opn"
-                                If GlobalVars.Comp_CompanyDateType = ForceEng Then
-                                    SubItems(3) = ConvertDateToStatementFormat(GlobalVars.Comp_BooksFrom)
+                                If AppGlobals.Comp_CompanyDateType = ForceEng Then
+                                    SubItems(3) = ConvertDateToStatementFormat(AppGlobals.Comp_BooksFrom)
                                 Else
-                                    SubItems(3) = Format(GlobalVars.Comp_BooksFrom, "dd-MM-yyyy")
+                                    SubItems(3) = Format(AppGlobals.Comp_BooksFrom, "dd-MM-yyyy")
                                 End If
                                 ' Age of the opening row is counted from the books start date to
                                 ' the period end.
-                                days = DateDiff("d", CType(GlobalVars.Comp_BooksFrom, Date), CType(ReportFilters.Item(4), Date))
+                                days = DateDiff("d", CType(AppGlobals.Comp_BooksFrom, Date), CType(ReportFilters.Item(4), Date))
 
                                 SubItems(4) = ConvDbl2Str(Opn, CompSetup.CurrencyDecimalPlace)
                                 ' An empty footer total is treated as 0 before adding.
@@ -240,7 +240,7 @@ Partial Public Class OutStandRepModule
                     Dim counter As Integer = 0
 
                     While Pendelbill.EOF = False
-                        If GlobalVars.reportAbort = True Then GoTo FinishReport
+                        If AppGlobals.reportAbort = True Then GoTo FinishReport
                         ' Progress counts this account's matched bills only, so the bar restarts
                         ' for each account.
                         PrgressBar.Value = ((tmp_counter / Pendelbill.RecordCount) * 100)
@@ -253,7 +253,7 @@ Partial Public Class OutStandRepModule
                         SubItems(5) = ""
                         SubItems(6) = ""
                         days = 0
-                        If GlobalVars.Comp_CompanyDateType = ForceEng Then
+                        If AppGlobals.Comp_CompanyDateType = ForceEng Then
                             Date_Str = ConvertDateToStatementFormat(Pendelbill.Fields.Item("dated").Value)
                         Else
                             Date_Str = Format(Pendelbill.Fields.Item("dated").Value, "dd-MM-yyyy")
@@ -354,7 +354,7 @@ FinishReport:
         Throw_Total_Footer = ReportDisplayStockFooter(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
         ' The same flags as the early exit are set, so the next refresh sees a finished run.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
 End Class

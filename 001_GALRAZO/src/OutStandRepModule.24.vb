@@ -19,8 +19,8 @@ Partial Public Class OutStandRepModule
         ' With refresh checked and a load already done, the call only marks the report finished,
         ' hides the progress bar and returns. The rows already shown stay in place.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -38,11 +38,11 @@ Partial Public Class OutStandRepModule
         SeriesCondition = ""
         ' SeriesCondition restricts only the bill query further down. Closing and opening balances
         ' are summed over all series.
-        If GlobalVars.ReportBranchName <> "ALL" Then
-            If GlobalVars.ReportBranchGroup = "ONE" Then
-                SeriesCondition = SeriesCondition & " and seriescode in (" & SeriescodeStr(GlobalVars.ReportBranchName, False) & " ) "
-            ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then
-                SeriesCondition = SeriesCondition & " and seriescode in (" & SeriescodeStr(GlobalVars.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                SeriesCondition = SeriesCondition & " and seriescode in (" & SeriescodeStr(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                SeriesCondition = SeriesCondition & " and seriescode in (" & SeriescodeStr(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -55,52 +55,52 @@ Partial Public Class OutStandRepModule
         MastList.Columns.Add("Closing Amt.", 120, HorizontalAlignment.Right)
         ' slabs holds start and end pairs: index 2k is the start and 2k+1 the end of slab k+1.
         ' Only the first 2 × NoOfSlab entries are read.
-        slabs(0) = SlabSettings.StartSlab1
-        slabs(1) = SlabSettings.EndSlab1
-        slabs(2) = SlabSettings.StartSlab2
-        slabs(3) = SlabSettings.EndSlab2
-        slabs(4) = SlabSettings.StartSlab3
-        slabs(5) = SlabSettings.EndSlab3
-        slabs(6) = SlabSettings.StartSlab4
-        slabs(7) = SlabSettings.EndSlab4
-        slabs(8) = SlabSettings.StartSlab5
-        slabs(9) = SlabSettings.EndSlab5
+        slabs(0) = AppGlobals.StartSlab1
+        slabs(1) = AppGlobals.EndSlab1
+        slabs(2) = AppGlobals.StartSlab2
+        slabs(3) = AppGlobals.EndSlab2
+        slabs(4) = AppGlobals.StartSlab3
+        slabs(5) = AppGlobals.EndSlab3
+        slabs(6) = AppGlobals.StartSlab4
+        slabs(7) = AppGlobals.EndSlab4
+        slabs(8) = AppGlobals.StartSlab5
+        slabs(9) = AppGlobals.EndSlab5
 
         ' The columns are Account, Closing Amt., one per slab and one open-ended column. NoOfSlab
         ' from 1 to 5 therefore gives 4 to 8 columns, matching ColArr indexes 0 to 7 below.
         ' Example: slabs 0-30 and 31-60 give "(0-30) Days", "(31-60) Days" and "(>= 61) Days". Any
         ' other NoOfSlab adds no age columns and collects no ages.
-        If SlabSettings.NoOfSlab = 1 Then
-            MastList.Columns.Add("(" & SlabSettings.StartSlab1 & "-" & SlabSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSettings.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSettings.NoOfSlab = 2 Then
-            MastList.Columns.Add("(" & SlabSettings.StartSlab1 & "-" & SlabSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab2 & "-" & SlabSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSettings.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSettings.NoOfSlab = 3 Then
-            MastList.Columns.Add("(" & SlabSettings.StartSlab1 & "-" & SlabSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab2 & "-" & SlabSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab3 & "-" & SlabSettings.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSettings.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSettings.NoOfSlab = 4 Then
-            MastList.Columns.Add("(" & SlabSettings.StartSlab1 & "-" & SlabSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab2 & "-" & SlabSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab3 & "-" & SlabSettings.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab4 & "-" & SlabSettings.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSettings.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSettings.NoOfSlab = 5 Then
-            MastList.Columns.Add("(" & SlabSettings.StartSlab1 & "-" & SlabSettings.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab2 & "-" & SlabSettings.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab3 & "-" & SlabSettings.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab4 & "-" & SlabSettings.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSettings.StartSlab5 & "-" & SlabSettings.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSettings.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        If AppGlobals.NoOfSlab = 1 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 2 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 3 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 4 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 5 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab5 & "-" & AppGlobals.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
         End If
         AdjustListViewColumn(MastList)
 
         ' ReportFilters is read by position: 0 is the selection mode, 1 the group name, 2 the
         ' account name, 3 the From date, 4 the To date and 5 the category.
-        If GlobalVars.Comp_CompanyDateType = AltDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltDateType Then
             Lbl_Header5.Text = "From : " & CDate1(CDate(ReportFilters.Item(3))) & " To : " & CDate1(CDate(ReportFilters.Item(4)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -152,7 +152,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             FromString = FromString & " and  parentgrp in (" & GroupString(ReportFilters.Item(1), False) & "-1) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            FromString = FromString & " and code in (" & GlobalVars.TempSelectedAccount & ") "
+            FromString = FromString & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         End If
 
         ' Rows appear in account name order because each account adds its row as it is processed.
@@ -168,11 +168,11 @@ Partial Public Class OutStandRepModule
         ' The abort flag is checked for each account and inside the inner loops. When set, loading
         ' ends mid-way with only the rows added so far.
         While rs.EOF = False
-            If GlobalVars.reportAbort Then
+            If AppGlobals.reportAbort Then
                 GoTo LoadFinished
             End If
 
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 GoTo LoadFinished
             End If
             PrgressBar.Value = CInt((ReportRowCounter / rs.RecordCount) * 100)
@@ -208,7 +208,7 @@ Partial Public Class OutStandRepModule
             Dim record3 As New ADODB.Recordset
             record3 = QueryExecutor.RunSqlQueryReturn(condstr, 1)
             While record3.EOF = False
-                If GlobalVars.reportAbort Then
+                If AppGlobals.reportAbort Then
                     GoTo LoadFinished
                 End If
 
@@ -257,7 +257,7 @@ Partial Public Class OutStandRepModule
                     ' closedInvAmt keeps 300, the part of the oldest matched bill still unpaid,
                     ' because it is set only after a bill that leaves InvAmt positive.
                     While RecordAdvAmt.EOF = False
-                        If GlobalVars.reportAbort Then
+                        If AppGlobals.reportAbort Then
                             GoTo LoadFinished
                         End If
                         TRVchAmt = 0
@@ -295,20 +295,20 @@ Partial Public Class OutStandRepModule
                             ' books start date to the To date. With books from 1 Apr and a To date
                             ' of 30 Jun, that is 90 days.
                             If InvAmt > 0 Then
-                                DateDiffCalc = DateDiff(DateInterval.Day, GlobalVars.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
+                                DateDiffCalc = DateDiff(DateInterval.Day, AppGlobals.Comp_BooksFrom, CDate(ReportFilters.Item(4)))
                                 ' Slabs are tested in order and only the first match adds. A day
                                 ' count below StartSlab1, or in a gap between one slab's end and
                                 ' the next slab's start, adds nothing, so the slab columns then
                                 ' sum to less than the closing balance. The open-ended bucket
                                 ' takes everything from the last configured end plus one.
-                                If SlabSettings.NoOfSlab = 1 Then
+                                If AppGlobals.NoOfSlab = 1 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(1) + 1) Then
                                         Age2 = Age2 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     End If
 
-                                ElseIf SlabSettings.NoOfSlab = 2 Then
+                                ElseIf AppGlobals.NoOfSlab = 2 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -316,7 +316,7 @@ Partial Public Class OutStandRepModule
                                     ElseIf DateDiffCalc >= (slabs(3) + 1) Then
                                         Age3 = Age3 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 3 Then
+                                ElseIf AppGlobals.NoOfSlab = 3 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -326,7 +326,7 @@ Partial Public Class OutStandRepModule
                                     ElseIf DateDiffCalc >= (slabs(5) + 1) Then
                                         Age4 = Age4 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 4 Then
+                                ElseIf AppGlobals.NoOfSlab = 4 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -338,7 +338,7 @@ Partial Public Class OutStandRepModule
                                     ElseIf DateDiffCalc >= (slabs(7) + 1) Then
                                         Age5 = Age5 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 5 Then
+                                ElseIf AppGlobals.NoOfSlab = 5 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = (Age1 + ShowNumericValue(InvAmt, CurrencySettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -391,13 +391,13 @@ Partial Public Class OutStandRepModule
                                 ' closing balance of 250 against a newest bill of 400 ages 250 at
                                 ' that bill's date.
                                 If closedInvAmt = 0 Then
-                                    If SlabSettings.NoOfSlab = 1 Then
+                                    If AppGlobals.NoOfSlab = 1 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(1) + 1) Then
                                             Age2 = Age2 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 2 Then
+                                    ElseIf AppGlobals.NoOfSlab = 2 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -405,7 +405,7 @@ Partial Public Class OutStandRepModule
                                         ElseIf DateDiffCalc >= (slabs(3) + 1) Then
                                             Age3 = Age3 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 3 Then
+                                    ElseIf AppGlobals.NoOfSlab = 3 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -415,7 +415,7 @@ Partial Public Class OutStandRepModule
                                         ElseIf DateDiffCalc >= (slabs(5) + 1) Then
                                             Age4 = Age4 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 4 Then
+                                    ElseIf AppGlobals.NoOfSlab = 4 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -427,7 +427,7 @@ Partial Public Class OutStandRepModule
                                         ElseIf DateDiffCalc >= (slabs(7) + 1) Then
                                             Age5 = Age5 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 5 Then
+                                    ElseIf AppGlobals.NoOfSlab = 5 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = (Age1 + ShowNumericValue(Closingbal, CurrencySettings.CurrencyDecimalPlace))
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -447,13 +447,13 @@ Partial Public Class OutStandRepModule
                                     ' In the 1000 example, 300 of the 500 bill is aged here and
                                     ' the 400 and 300 bills are aged in full below, giving 1000
                                     ' across the slabs.
-                                    If SlabSettings.NoOfSlab = 1 Then
+                                    If AppGlobals.NoOfSlab = 1 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= (slabs(1) + 1) Then
                                             Age2 = Age2 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 2 Then
+                                    ElseIf AppGlobals.NoOfSlab = 2 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -461,7 +461,7 @@ Partial Public Class OutStandRepModule
                                         ElseIf DateDiffCalc >= (slabs(3) + 1) Then
                                             Age3 = Age3 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 3 Then
+                                    ElseIf AppGlobals.NoOfSlab = 3 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -471,7 +471,7 @@ Partial Public Class OutStandRepModule
                                         ElseIf DateDiffCalc >= (slabs(5) + 1) Then
                                             Age4 = Age4 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 4 Then
+                                    ElseIf AppGlobals.NoOfSlab = 4 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -483,7 +483,7 @@ Partial Public Class OutStandRepModule
                                         ElseIf DateDiffCalc >= (slabs(7) + 1) Then
                                             Age5 = Age5 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         End If
-                                    ElseIf SlabSettings.NoOfSlab = 5 Then
+                                    ElseIf AppGlobals.NoOfSlab = 5 Then
                                         If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                             Age1 = Age1 + ShowNumericValue(closedInvAmt, CurrencySettings.CurrencyDecimalPlace)
                                         ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -500,13 +500,13 @@ Partial Public Class OutStandRepModule
                                     End If
                                 End If
                             Else
-                                If SlabSettings.NoOfSlab = 1 Then
+                                If AppGlobals.NoOfSlab = 1 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= (slabs(1) + 1) Then
                                         Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 2 Then
+                                ElseIf AppGlobals.NoOfSlab = 2 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -514,7 +514,7 @@ Partial Public Class OutStandRepModule
                                     ElseIf DateDiffCalc >= (slabs(3) + 1) Then
                                         Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 3 Then
+                                ElseIf AppGlobals.NoOfSlab = 3 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -524,7 +524,7 @@ Partial Public Class OutStandRepModule
                                     ElseIf DateDiffCalc >= (slabs(5) + 1) Then
                                         Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 4 Then
+                                ElseIf AppGlobals.NoOfSlab = 4 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -536,7 +536,7 @@ Partial Public Class OutStandRepModule
                                     ElseIf DateDiffCalc >= (slabs(7) + 1) Then
                                         Age5 = Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                     End If
-                                ElseIf SlabSettings.NoOfSlab = 5 Then
+                                ElseIf AppGlobals.NoOfSlab = 5 Then
                                     If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                         Age1 = (Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
                                     ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -554,13 +554,13 @@ Partial Public Class OutStandRepModule
                             End If
 
                         Else
-                            If SlabSettings.NoOfSlab = 1 Then
+                            If AppGlobals.NoOfSlab = 1 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                     Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= (slabs(1) + 1) Then
                                     Age2 = Age2 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 End If
-                            ElseIf SlabSettings.NoOfSlab = 2 Then
+                            ElseIf AppGlobals.NoOfSlab = 2 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                     Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -568,7 +568,7 @@ Partial Public Class OutStandRepModule
                                 ElseIf DateDiffCalc >= (slabs(3) + 1) Then
                                     Age3 = Age3 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 End If
-                            ElseIf SlabSettings.NoOfSlab = 3 Then
+                            ElseIf AppGlobals.NoOfSlab = 3 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                     Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -578,7 +578,7 @@ Partial Public Class OutStandRepModule
                                 ElseIf DateDiffCalc >= (slabs(5) + 1) Then
                                     Age4 = Age4 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 End If
-                            ElseIf SlabSettings.NoOfSlab = 4 Then
+                            ElseIf AppGlobals.NoOfSlab = 4 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                     Age1 = Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -590,7 +590,7 @@ Partial Public Class OutStandRepModule
                                 ElseIf DateDiffCalc >= (slabs(7) + 1) Then
                                     Age5 = Age5 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace)
                                 End If
-                            ElseIf SlabSettings.NoOfSlab = 5 Then
+                            ElseIf AppGlobals.NoOfSlab = 5 Then
                                 If DateDiffCalc >= slabs(0) And DateDiffCalc <= slabs(1) Then
                                     Age1 = (Age1 + ShowNumericValue(record6.Fields("Vchamt").Value, CurrencySettings.CurrencyDecimalPlace))
                                 ElseIf DateDiffCalc >= slabs(2) And DateDiffCalc <= slabs(3) Then
@@ -631,7 +631,7 @@ Partial Public Class OutStandRepModule
                     Throw_Total_Footer(1) = ShowNumericValue(CDbl(Throw_Total_Footer(1)) + CDbl(Closingbal), CurrencySettings.CurrencyDecimalPlace)
                     ' The last column adds every Age above the configured slab count. Those are
                     ' always 0 here, so it equals the open-ended bucket.
-                    If SlabSettings.NoOfSlab = 1 Then
+                    If AppGlobals.NoOfSlab = 1 Then
                         ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
@@ -642,7 +642,7 @@ Partial Public Class OutStandRepModule
                             Throw_Total_Footer(3) = 0
                         End If
                         Throw_Total_Footer(3) = ShowNumericValue(CDbl(Throw_Total_Footer(3)) + CDbl(Age2 + Age3 + Age4 + Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
-                    ElseIf SlabSettings.NoOfSlab = 2 Then
+                    ElseIf AppGlobals.NoOfSlab = 2 Then
                         ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
@@ -658,7 +658,7 @@ Partial Public Class OutStandRepModule
                             Throw_Total_Footer(4) = 0
                         End If
                         Throw_Total_Footer(4) = ShowNumericValue(CDbl(Throw_Total_Footer(4)) + CDbl(Age3 + Age4 + Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
-                    ElseIf SlabSettings.NoOfSlab = 3 Then
+                    ElseIf AppGlobals.NoOfSlab = 3 Then
                         ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
@@ -679,7 +679,7 @@ Partial Public Class OutStandRepModule
                             Throw_Total_Footer(5) = 0
                         End If
                         Throw_Total_Footer(5) = ShowNumericValue(CDbl(Throw_Total_Footer(5)) + CDbl(Age4 + Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
-                    ElseIf SlabSettings.NoOfSlab = 4 Then
+                    ElseIf AppGlobals.NoOfSlab = 4 Then
                         ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
@@ -705,7 +705,7 @@ Partial Public Class OutStandRepModule
                             Throw_Total_Footer(6) = 0
                         End If
                         Throw_Total_Footer(6) = ShowNumericValue(CDbl(Throw_Total_Footer(6)) + CDbl(Age5 + Age6), CurrencySettings.CurrencyDecimalPlace)
-                    ElseIf SlabSettings.NoOfSlab = 5 Then
+                    ElseIf AppGlobals.NoOfSlab = 5 Then
                         ColArr(2) = ShowNumericValue(Age1, CurrencySettings.CurrencyDecimalPlace)
                         If Len(Trim(Throw_Total_Footer(2))) = 0 Then
                             Throw_Total_Footer(2) = 0
@@ -756,8 +756,8 @@ LoadFinished:
         MastList.EndUpdate()
 
         ' Finishing sets the same flags as the early return at the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -33,8 +33,8 @@ Partial Public Class OutStandRepModule
         ' running load instead of starting another. Otherwise the flag is set, so the next such
         ' call stops this one.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gRptVar.tmpentercnt = True
-            gRptVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -53,8 +53,8 @@ Partial Public Class OutStandRepModule
         Dim SQLQuery As String = ""
         ' This branch condition is appended to both the account list and the per-account query, so
         ' both see the same branches.
-        If gRptVar.ReportBranchName <> "ALL" Then
-            SQLQuery = SQLQuery & " and seriescode in (" & Branch2Code(gRptVar.ReportBranchName, False) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            SQLQuery = SQLQuery & " and seriescode in (" & Branch2Code(AppGlobals.ReportBranchName, False) & " ) "
         End If
         'Party
         MastList.Columns.Add("Party", 300, HorizontalAlignment.Left)
@@ -100,14 +100,14 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header2.Text = "Category Name : " & ReportFilters(2)
         End If
-        If gRptVar.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header5.Text = "Report Date As On : " & as_(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "Report Date As On : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
         End If
 
 
-        If gRptVar.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header4.Text = "From : " & as_(CDate(ReportFilters(3))) & " To : " & as_(CDate(ReportFilters(4)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -156,7 +156,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "ONE" Then
             qry = qry & " where code = " & ServiceM.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            qry = qry & " where code in (" & gRptVar.TempSelectedAccount & ")   "
+            qry = qry & " where code in (" & AppGlobals.TempSelectedAccount & ")   "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             qry = qry & " where code in (select mastercode from mastercategory where catecode in (" & ServiceM.MasterName2Code(CStr(ReportFilters(2)), 101, 0) & "))   "
         End If
@@ -180,7 +180,7 @@ Partial Public Class OutStandRepModule
             Do While Not ObjTrans.EOF
                 ' Abort is checked once per account. Rows already added stay in the list, and
                 ' EndUpdate is still called so they are drawn.
-                If gRptVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
+                If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                 ' The bar value is zz / RecordCount * 100 with zz counting from 1, so 3 of 4
                 ' accounts gives 75. This needs RecordCount to be known, which the check above
                 ' also relies on.
@@ -188,7 +188,7 @@ Partial Public Class OutStandRepModule
                 zz += 1
                 recvchno = ""
                 If IsDBNull(ObjTrans.Fields("recvchno").Value) = False Then recvchno = recvchno + Trim(ObjTrans.Fields("recvchno").Value)
-                If gRptVar.Comp_CompanyDateType = BSDate Then
+                If AppGlobals.Comp_CompanyDateType = BSDate Then
 
                     If IsDBNull(ObjTrans.Fields("recdated").Value) = False Then recvchno = recvchno + " ; " & as_(CDate(ObjTrans.Fields("recdated").Value))
 
@@ -385,7 +385,7 @@ Partial Public Class OutStandRepModule
         End If
         MastList.EndUpdate()
         ' The flag is left True after a full load as well as after the early exit above.
-        gRptVar.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -17,8 +17,8 @@ Partial Public Class OutStandRepModule
         ' When the report is already loaded and RefreshReport is checked, nothing is rebuilt. The
         ' same flags are set as at the end of a full load.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GblVars.tmpentercnt = True
-            GblVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -36,11 +36,11 @@ Partial Public Class OutStandRepModule
         Call ClearFooterDetail(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim Tmp_Series_Str As String
         Tmp_Series_Str = ""
-        If GblVars.ReportBranchName <> "ALL" Then
-            If GblVars.ReportBranchGroup = "ONE" Then
-                Tmp_Series_Str = Tmp_Series_Str & " and seriescode in (" & Report_Series_Str(GblVars.ReportBranchName, False) & " ) "
-            ElseIf GblVars.ReportBranchGroup = "GROUP" Then
-                Tmp_Series_Str = Tmp_Series_Str & " and seriescode in (" & Report_Series_Str(GblVars.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                Tmp_Series_Str = Tmp_Series_Str & " and seriescode in (" & Report_Series_Str(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                Tmp_Series_Str = Tmp_Series_Str & " and seriescode in (" & Report_Series_Str(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -75,13 +75,13 @@ Partial Public Class OutStandRepModule
             Lbl_Header2.Text = "Category Name : " & ReportFilters(2)
         End If
 
-        If GblVars.Comp_CompanyDateType = BSDateWord Then
+        If AppGlobals.Comp_CompanyDateType = BSDateWord Then
             Lbl_Header5.Text = "Report Date As On : " & BsDate(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "Report Date As On : " & VB.Format(CType(ReportFilters(5), Date), "dd-MM-yyyy")
         End If
 
-        If GblVars.Comp_CompanyDateType = BSDateWord Then
+        If AppGlobals.Comp_CompanyDateType = BSDateWord Then
             Lbl_Header4.Text = "From : " & BsDate(CDate(ReportFilters(3))) & " To : " & BsDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header4.Text = "From : " & VB.Format(CType(ReportFilters(3), Date), "dd-MM-yyyy") & " To : " & VB.Format(CType(ReportFilters(4), Date), "dd-MM-yyyy")
@@ -162,7 +162,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedAccount is placed in the IN list as-is, so it must already be a
             ' comma-separated list of codes.
-            sqlstr = sqlstr & " and mastercode in (" & GblVars.TempSelectedAccount & ")   "
+            sqlstr = sqlstr & " and mastercode in (" & AppGlobals.TempSelectedAccount & ")   "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sqlstr = sqlstr & " and mastercode in(select mastercode from mastercategory where catecode in (" & objMaster.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
 
@@ -182,7 +182,7 @@ Partial Public Class OutStandRepModule
         Dim clmncnt As Integer
         clmncnt = 0
         Dim mrs As New ADODB.Recordset
-        mrs = objGlobal.RunSqlQueryReturn(sqlstr, 1)
+        mrs = AppGlobals.RunSqlQueryReturn(sqlstr, 1)
 
         ' Row counter for the progress bar, e.g. the 3rd of 12 rows gives 25.
         ix = 1
@@ -196,7 +196,7 @@ Partial Public Class OutStandRepModule
         While Not mrs.EOF
 
             ' Checked on each row so a long load can be stopped midway.
-            If GblVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
 
@@ -313,8 +313,8 @@ Partial Public Class OutStandRepModule
         ' Saved widths are applied only after all columns exist.
         LoadListColWidth("BillsPayableSummary", MastList)
         ' These flags match the early-return path, so both exits leave the same state.
-        GblVars.tmpentercnt = True
-        GblVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -19,8 +19,8 @@ Partial Public Class OutStandRepModule
                                      ByRef ReportReload As Boolean)
         Dim tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVariable.tmpentercnt = True
-            GlobalVariable.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -35,11 +35,11 @@ Partial Public Class OutStandRepModule
         Dim Branch_Query As String = ""
         If CompanyProperty.EnableMultiBranch Then
             Branch_Query = " and branchcode = 0 "
-            If Not GlobalVariable.ReportBranchName = "ALL" Then
-                If GlobalVariable.ReportBranchGroup = "ONE" Then
-                    Branch_Query = " and branchcode = " & MasterServ.MasterName2Code(GlobalVariable.ReportBranchName, 24, 0)
-                ElseIf GlobalVariable.ReportBranchGroup = "GROUP" Then
-                    Branch_Query = " and branchcode = " & MasterServ.MasterName2Code(GlobalVariable.ReportBranchName, 23, 0)
+            If Not AppGlobals.ReportBranchName = "ALL" Then
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    Branch_Query = " and branchcode = " & MasterServ.MasterName2Code(AppGlobals.ReportBranchName, 24, 0)
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    Branch_Query = " and branchcode = " & MasterServ.MasterName2Code(AppGlobals.ReportBranchName, 23, 0)
                 End If
             End If
         End If
@@ -54,7 +54,7 @@ Partial Public Class OutStandRepModule
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        If GlobalVariable.Comp_CompanyDateType = ComAndEngConst Then
+        If AppGlobals.Comp_CompanyDateType = ComAndEngConst Then
             Lbl_Header2.Text = "As On : " & StringtoDate(CDate(ReportFilters.Item(3)))
         Else
             Lbl_Header2.Text = "As On : " & Strings.Format(CType(ReportFilters.Item(3), Date), "dd-MM-yyyy")
@@ -86,7 +86,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             SqlStr = SqlStr & " and t.ParentCode   in (" & PassMasterGroup1(CStr(ReportFilters.Item(1)), False) & "-1)  "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            SqlStr = SqlStr & " and  t.MasterCode1 in (" & GlobalVariable.TempSelectedAccount & ") "
+            SqlStr = SqlStr & " and  t.MasterCode1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
             SqlStr = SqlStr & " and t.MasterCode1 in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
         Else
@@ -110,7 +110,7 @@ Partial Public Class OutStandRepModule
         Dim CrDrTmp As Double = 0
         MastList.BeginUpdate()
         While Not rs.EOF
-            If GlobalVariable.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 Exit Sub
             End If
@@ -142,14 +142,14 @@ Partial Public Class OutStandRepModule
             Call MakeEntryInListView(MastList, tmpdata, rs.Fields("pcode").Value, 1, 1, 1, 0)
 
             lvitm = New System.Windows.Forms.ListViewItem(tmpdata)
-            lvitm.Tag = "Ledger" & ";" & "ONE" & ";" & "" & ";" & rs.Fields("accname2").Value & ";" & GlobalVariable.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+            lvitm.Tag = "Ledger" & ";" & "ONE" & ";" & "" & ";" & rs.Fields("accname2").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
             MastList.Items.Add(lvitm)
             rs.MoveNext()
         End While
         Throw_Total_Footer = MakeTotalFooter(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
-        GlobalVariable.tmpentercnt = True
-        GlobalVariable.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -173,8 +173,8 @@ Partial Public Class OutStandRepModule
                                      ByRef ReportReload As Boolean)
         Dim tmpcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVariable.tmpentercnt = True
-            GlobalVariable.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -194,7 +194,7 @@ Partial Public Class OutStandRepModule
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        If GlobalVariable.Comp_CompanyDateType = ComAndEngConst Then
+        If AppGlobals.Comp_CompanyDateType = ComAndEngConst Then
             Lbl_Header2.Text = "As On : " & StringtoDate(CDate(ReportFilters.Item(3)))
         Else
             Lbl_Header2.Text = "As On : " & Strings.Format(CType(ReportFilters.Item(3), Date), "dd-MM-yyyy")
@@ -225,7 +225,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters.Item(0) = "GROUP" Then
             SqlStr = SqlStr & " and code in (select m.code from master1 as m where m.parentgrp in (" & PassMasterGroup1(CStr(ReportFilters.Item(1)), False) & "-1) ) "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            SqlStr = SqlStr & " and code in (" & GlobalVariable.TempSelectedAccount & ") "
+            SqlStr = SqlStr & " and code in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
             SqlStr = SqlStr & " and code in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(CStr(ReportFilters.Item(2)), 101, 0) & ") "
         Else
@@ -240,7 +240,7 @@ Partial Public Class OutStandRepModule
         Dim tmpstring As String = ""
         Dim CrDrTmp As Double = 0
         While Not rs.EOF
-            If GlobalVariable.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             PrgressBar.Value = tmpcnt / rs.RecordCount * 100
@@ -269,13 +269,13 @@ Partial Public Class OutStandRepModule
                     TotalRow = TotalRow + 1
                 End If
                 lvitm = New System.Windows.Forms.ListViewItem(tmpdata)
-                lvitm.Tag = "Ledger" & ";" & "ONE" & ";" & "" & ";" & rs.Fields("accname1").Value & ";" & GlobalVariable.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
+                lvitm.Tag = "Ledger" & ";" & "ONE" & ";" & "" & ";" & rs.Fields("accname1").Value & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & ReportFilters.Item(3) & ";" & ReportFilters.Item(4) & ";" & "Single Account (Auto)" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";" & "N" & ";"
                 MastList.Items.Add(lvitm)
             End If
             rs.MoveNext()
         End While
-        GlobalVariable.tmpentercnt = True
-        GlobalVariable.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -297,8 +297,8 @@ Partial Public Class OutStandRepModule
                                      ByRef RefreshReport As CheckBox, _
                                      ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVariable.tmpentercnt = True
-            GlobalVariable.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

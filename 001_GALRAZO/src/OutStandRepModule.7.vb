@@ -7,8 +7,8 @@ Partial Public Class OutStandRepModule
                               ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpint As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -20,11 +20,11 @@ Partial Public Class OutStandRepModule
         MastList.Refresh()
         ClearFooterVariable(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim SQL2 As String = ""
-        If GlobalVar.ReportBranchName <> "ALL" Then
-            If GlobalVar.ReportBranchGroup = "ONE" Then
-                SQL2 = SQL2 + " and seriescode in (" & Quote2(GlobalVar.ReportBranchName, False) & " ) "
-            ElseIf GlobalVar.ReportBranchGroup = "GROUP" Then
-                SQL2 = SQL2 + " and seriescode in (" & Quote2(GlobalVar.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                SQL2 = SQL2 + " and seriescode in (" & Quote2(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                SQL2 = SQL2 + " and seriescode in (" & Quote2(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
         Dim FieldName(10) As String, FieldValue(10) As Object
@@ -42,54 +42,54 @@ Partial Public Class OutStandRepModule
         End If
         MastList.Columns.Add("Total Amt.", 100, HorizontalAlignment.Right)
         Dim outstr As String = "", AcGlType As String
-        FieldValue(0) = AgeingSlabS.StartSlab1
-        FieldValue(1) = AgeingSlabS.EndSlab1
-        FieldValue(2) = AgeingSlabS.StartSlab2
-        FieldValue(3) = AgeingSlabS.EndSlab2
-        FieldValue(4) = AgeingSlabS.StartSlab3
-        FieldValue(5) = AgeingSlabS.EndSlab3
-        FieldValue(6) = AgeingSlabS.StartSlab4
-        FieldValue(7) = AgeingSlabS.EndSlab4
-        FieldValue(8) = AgeingSlabS.StartSlab5
-        FieldValue(9) = AgeingSlabS.EndSlab5
-        If AgeingSlabS.NoOfSlab = 1 Then
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab1 & "-" & AgeingSlabS.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & AgeingSlabS.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSlabS.NoOfSlab = 2 Then
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab1 & "-" & AgeingSlabS.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab2 & "-" & AgeingSlabS.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & AgeingSlabS.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSlabS.NoOfSlab = 3 Then
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab1 & "-" & AgeingSlabS.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab2 & "-" & AgeingSlabS.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab3 & "-" & AgeingSlabS.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & AgeingSlabS.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSlabS.NoOfSlab = 4 Then
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab1 & "-" & AgeingSlabS.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab2 & "-" & AgeingSlabS.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab3 & "-" & AgeingSlabS.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab4 & "-" & AgeingSlabS.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & AgeingSlabS.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf AgeingSlabS.NoOfSlab = 5 Then
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab1 & "-" & AgeingSlabS.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab2 & "-" & AgeingSlabS.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab3 & "-" & AgeingSlabS.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab4 & "-" & AgeingSlabS.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & AgeingSlabS.StartSlab5 & "-" & AgeingSlabS.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & AgeingSlabS.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        FieldValue(0) = AppGlobals.StartSlab1
+        FieldValue(1) = AppGlobals.EndSlab1
+        FieldValue(2) = AppGlobals.StartSlab2
+        FieldValue(3) = AppGlobals.EndSlab2
+        FieldValue(4) = AppGlobals.StartSlab3
+        FieldValue(5) = AppGlobals.EndSlab3
+        FieldValue(6) = AppGlobals.StartSlab4
+        FieldValue(7) = AppGlobals.EndSlab4
+        FieldValue(8) = AppGlobals.StartSlab5
+        FieldValue(9) = AppGlobals.EndSlab5
+        If AppGlobals.NoOfSlab = 1 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 2 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 3 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 4 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 5 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab5 & "-" & AppGlobals.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
         End If
         changeFontOfLstview(MastList)
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
         SColorListView("AgeingReceivables", MastList)
-        If GlobalVar.Comp_CompanyDateType = CompDateType Then
+        If AppGlobals.Comp_CompanyDateType = CompDateType Then
             Lbl_Header3.Text = "From : " & ADDate(ReportFilters(4)) & " To : " & ADDate(ReportFilters(5))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
         End If
         Lbl_Header5.Text = "Report as on : " & ReportFilters(6)
-        If GlobalVar.Comp_CompanyDateType = CompDateType Then
+        If AppGlobals.Comp_CompanyDateType = CompDateType Then
             Lbl_Header5.Text = "Report as on : " & ADDate(ReportFilters(6))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -114,7 +114,7 @@ Partial Public Class OutStandRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             AcGlType = " in (select m1.code from master1 as m1 where m1.mastertype=2) "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            AcGlType = " in (" & GlobalVar.TempSelectedAccount & ") "
+            AcGlType = " in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             AcGlType = " in (select mastercode from mastercategory where catecode=" & MasterS.MasterName2Code(ReportFilters(2), 101, 0) & ") "
         End If
@@ -127,7 +127,7 @@ Partial Public Class OutStandRepModule
             Dim SlabAmt1 As Double = 0, SlabAmt2 As Double = 0, SlabAmt3 As Double = 0, SlabAmt4 As Double = 0, SlabAmt5 As Double = 0, SlabAmt6 As Double = 0, TotCLAmt As Double = 0
             Dim NoOfDaysDiff As Object
 
-            If GlobalVar.reportAbort Then Exit While
+            If AppGlobals.reportAbort Then Exit While
             PrgressBar.Value = ((tmpint / Mastrs.RecordCount) * 100)
             tmpint += 1
 
@@ -150,13 +150,13 @@ Partial Public Class OutStandRepModule
             While Not Brs.EOF
                 If ReportFilters(3) = "B" Then ReportDate = CDate(Brs.Fields("dated").Value) Else ReportDate = CDate(Brs.Fields("Duedate").Value)
                 NoOfDaysDiff = DateDiff(DateInterval.Day, ReportDate, CDate(ReportFilters(6)))
-                If AgeingSlabS.NoOfSlab = 1 Then
+                If AppGlobals.NoOfSlab = 1 Then
                     If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                         SlabAmt1 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     ElseIf NoOfDaysDiff >= FieldValue(1) + 1 Then
                         SlabAmt2 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     End If
-                ElseIf AgeingSlabS.NoOfSlab = 2 Then
+                ElseIf AppGlobals.NoOfSlab = 2 Then
                     If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                         SlabAmt1 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     ElseIf NoOfDaysDiff >= FieldValue(2) And NoOfDaysDiff <= FieldValue(3) Then
@@ -164,7 +164,7 @@ Partial Public Class OutStandRepModule
                     ElseIf NoOfDaysDiff >= FieldValue(3) + 1 Then
                         SlabAmt3 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     End If
-                ElseIf AgeingSlabS.NoOfSlab = 3 Then
+                ElseIf AppGlobals.NoOfSlab = 3 Then
                     If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                         SlabAmt1 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     ElseIf NoOfDaysDiff >= FieldValue(2) And NoOfDaysDiff <= FieldValue(3) Then
@@ -174,7 +174,7 @@ Partial Public Class OutStandRepModule
                     ElseIf NoOfDaysDiff >= FieldValue(5) + 1 Then
                         SlabAmt4 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     End If
-                ElseIf AgeingSlabS.NoOfSlab = 4 Then
+                ElseIf AppGlobals.NoOfSlab = 4 Then
                     If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                         SlabAmt1 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     ElseIf NoOfDaysDiff >= FieldValue(2) And NoOfDaysDiff <= FieldValue(3) Then
@@ -186,7 +186,7 @@ Partial Public Class OutStandRepModule
                     ElseIf NoOfDaysDiff >= FieldValue(7) + 1 Then
                         SlabAmt5 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     End If
-                ElseIf AgeingSlabS.NoOfSlab = 5 Then
+                ElseIf AppGlobals.NoOfSlab = 5 Then
                     If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                         SlabAmt1 += CDbl(FGCV(Brs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace))
                     ElseIf NoOfDaysDiff >= FieldValue(2) And NoOfDaysDiff <= FieldValue(3) Then
@@ -233,7 +233,7 @@ Partial Public Class OutStandRepModule
                 If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
                 Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + TotCLAmt, CompanyS.CurrencyDecimalPlace)
                 UpIDt = UpIDt + 1
-                If AgeingSlabS.NoOfSlab = 1 Then
+                If AppGlobals.NoOfSlab = 1 Then
                     FieldName(UpIDt) = FGCV(SlabAmt1, CompanyS.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + SlabAmt1, CompanyS.CurrencyDecimalPlace)
@@ -243,7 +243,7 @@ Partial Public Class OutStandRepModule
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + (SlabAmt2 + SlabAmt3 + SlabAmt4 + SlabAmt5 + SlabAmt6), CompanyS.CurrencyDecimalPlace)
                     UpIDt = UpIDt + 1
 
-                ElseIf AgeingSlabS.NoOfSlab = 2 Then
+                ElseIf AppGlobals.NoOfSlab = 2 Then
                     FieldName(UpIDt) = FGCV(SlabAmt1, CompanyS.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + SlabAmt1, CompanyS.CurrencyDecimalPlace)
@@ -257,7 +257,7 @@ Partial Public Class OutStandRepModule
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + (SlabAmt3 + SlabAmt4 + SlabAmt5 + SlabAmt6), CompanyS.CurrencyDecimalPlace)
                     UpIDt = UpIDt + 1
 
-                ElseIf AgeingSlabS.NoOfSlab = 3 Then
+                ElseIf AppGlobals.NoOfSlab = 3 Then
                     FieldName(UpIDt) = FGCV(SlabAmt1, CompanyS.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + SlabAmt1, CompanyS.CurrencyDecimalPlace)
@@ -275,7 +275,7 @@ Partial Public Class OutStandRepModule
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + (SlabAmt4 + SlabAmt5 + SlabAmt6), CompanyS.CurrencyDecimalPlace)
                     UpIDt = UpIDt + 1
 
-                ElseIf AgeingSlabS.NoOfSlab = 4 Then
+                ElseIf AppGlobals.NoOfSlab = 4 Then
                     FieldName(UpIDt) = FGCV(SlabAmt1, CompanyS.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + SlabAmt1, CompanyS.CurrencyDecimalPlace)
@@ -297,7 +297,7 @@ Partial Public Class OutStandRepModule
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + (SlabAmt5 + SlabAmt6), CompanyS.CurrencyDecimalPlace)
                     UpIDt = UpIDt + 1
 
-                ElseIf AgeingSlabS.NoOfSlab = 5 Then
+                ElseIf AppGlobals.NoOfSlab = 5 Then
                     FieldName(UpIDt) = FGCV(SlabAmt1, CompanyS.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
                     Throw_Total_Footer(UpIDt) = FGCV(Throw_Total_Footer(UpIDt) + SlabAmt1, CompanyS.CurrencyDecimalPlace)
@@ -374,7 +374,7 @@ Partial Public Class OutStandRepModule
                         FieldName(UpIDt) = ""
                         UpIDt = UpIDt + 1
                         NoOfDaysDiff = DateDiff(DateInterval.Day, DueDate, CDate(ReportFilters(6)))
-                        If AgeingSlabS.NoOfSlab = 1 Then
+                        If AppGlobals.NoOfSlab = 1 Then
                             If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                                 FieldName(UpIDt) = FGCV(Artrs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
@@ -388,7 +388,7 @@ Partial Public Class OutStandRepModule
                             End If
                             UpIDt = UpIDt + 1
 
-                        ElseIf AgeingSlabS.NoOfSlab = 2 Then
+                        ElseIf AppGlobals.NoOfSlab = 2 Then
                             If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                                 FieldName(UpIDt) = FGCV(Artrs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
@@ -408,7 +408,7 @@ Partial Public Class OutStandRepModule
                             End If
                             UpIDt = UpIDt + 1
 
-                        ElseIf AgeingSlabS.NoOfSlab = 3 Then
+                        ElseIf AppGlobals.NoOfSlab = 3 Then
                             If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                                 FieldName(UpIDt) = FGCV(Artrs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
@@ -434,7 +434,7 @@ Partial Public Class OutStandRepModule
                             End If
                             UpIDt = UpIDt + 1
 
-                        ElseIf AgeingSlabS.NoOfSlab = 4 Then
+                        ElseIf AppGlobals.NoOfSlab = 4 Then
                             If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                                 FieldName(UpIDt) = FGCV(Artrs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
@@ -466,7 +466,7 @@ Partial Public Class OutStandRepModule
                             End If
                             UpIDt = UpIDt + 1
 
-                        ElseIf AgeingSlabS.NoOfSlab = 5 Then
+                        ElseIf AppGlobals.NoOfSlab = 5 Then
                             If NoOfDaysDiff >= FieldValue(0) And NoOfDaysDiff <= FieldValue(1) Then
                                 FieldName(UpIDt) = FGCV(Artrs.Fields("Pending").Value, CompanyS.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(UpIDt))) = 0 Then Throw_Total_Footer(UpIDt) = 0
@@ -535,8 +535,8 @@ Partial Public Class OutStandRepModule
         End While
 
         MastList.EndUpdate()
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -21,7 +21,7 @@ Partial Public Class OutStandRepModule
         ' raises the stop flags and hides the progress bar. Any other call sets ReportReload, so
         ' the next ticked call takes this stop path.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         Else
             ReportReload = True
         End If
@@ -34,11 +34,11 @@ Partial Public Class OutStandRepModule
         Dim LocationStr As String = ""
         ' "ALL" means no branch filter. A group value other than "ONE" or "GROUP" also leaves the
         ' filter empty. The codes go inside an SQL IN list.
-        If GlobalVars.ReportBranchName <> "ALL" Then
-            If GlobalVars.ReportBranchGroup = "ONE" Then
-                LocationStr = LocationStr + " and seriescode in (" & Branch2Codes(GlobalVars.ReportBranchName, False) & " ) "
-            ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then
-                LocationStr = LocationStr + " and seriescode in (" & Branch2Codes(GlobalVars.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                LocationStr = LocationStr + " and seriescode in (" & Branch2Codes(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                LocationStr = LocationStr + " and seriescode in (" & Branch2Codes(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -52,53 +52,53 @@ Partial Public Class OutStandRepModule
         MastList.Columns.Add("Due Date", 100, HorizontalAlignment.Left)
         MastList.Columns.Add("Total Amt.", 120, HorizontalAlignment.Right)
         MastList.Columns.Add("Pending Amt", 120, HorizontalAlignment.Right)
-        clmstx(0) = SlabSetting.StartSlab1
-        clmstx(1) = SlabSetting.EndSlab1
-        clmstx(2) = SlabSetting.StartSlab2
-        clmstx(3) = SlabSetting.EndSlab2
-        clmstx(4) = SlabSetting.StartSlab3
-        clmstx(5) = SlabSetting.EndSlab3
-        clmstx(6) = SlabSetting.StartSlab4
-        clmstx(7) = SlabSetting.EndSlab4
-        clmstx(8) = SlabSetting.StartSlab5
-        clmstx(9) = SlabSetting.EndSlab5
+        clmstx(0) = AppGlobals.StartSlab1
+        clmstx(1) = AppGlobals.EndSlab1
+        clmstx(2) = AppGlobals.StartSlab2
+        clmstx(3) = AppGlobals.EndSlab2
+        clmstx(4) = AppGlobals.StartSlab3
+        clmstx(5) = AppGlobals.EndSlab3
+        clmstx(6) = AppGlobals.StartSlab4
+        clmstx(7) = AppGlobals.EndSlab4
+        clmstx(8) = AppGlobals.StartSlab5
+        clmstx(9) = AppGlobals.EndSlab5
         ' One column is added per configured band, plus an open band starting at the last end + 1.
         ' Slabs 0-30 and 31-60 give "(0-30) Days", "(31-60) Days" and "(>= 61) Days". In the
         ' label, + binds tighter than &, so the end is added to before it is joined. A NoOfSlab
         ' outside 1 to 5 gives no age columns, and no amount is put in a band.
-        If SlabSetting.NoOfSlab = 1 Then
-            MastList.Columns.Add("(" & SlabSetting.StartSlab1 & "-" & SlabSetting.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSetting.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSetting.NoOfSlab = 2 Then
-            MastList.Columns.Add("(" & SlabSetting.StartSlab1 & "-" & SlabSetting.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab2 & "-" & SlabSetting.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSetting.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSetting.NoOfSlab = 3 Then
-            MastList.Columns.Add("(" & SlabSetting.StartSlab1 & "-" & SlabSetting.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab2 & "-" & SlabSetting.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab3 & "-" & SlabSetting.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSetting.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSetting.NoOfSlab = 4 Then
-            MastList.Columns.Add("(" & SlabSetting.StartSlab1 & "-" & SlabSetting.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab2 & "-" & SlabSetting.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab3 & "-" & SlabSetting.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab4 & "-" & SlabSetting.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSetting.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf SlabSetting.NoOfSlab = 5 Then
-            MastList.Columns.Add("(" & SlabSetting.StartSlab1 & "-" & SlabSetting.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab2 & "-" & SlabSetting.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab3 & "-" & SlabSetting.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab4 & "-" & SlabSetting.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & SlabSetting.StartSlab5 & "-" & SlabSetting.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & SlabSetting.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        If AppGlobals.NoOfSlab = 1 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 2 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 3 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 4 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 5 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab5 & "-" & AppGlobals.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
         End If
         Lbl_Header2.Text = "AccountName : " & ReportFilters(2)
-        If GlobalVars.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header3.Text = "From : " & BS_Date(CDate(ReportFilters(4))) & " To : " & BS_Date(CDate(ReportFilters(5)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
         End If
-        If GlobalVars.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header5.Text = "Report as on : " & BS_Date(CDate(ReportFilters(6)))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -112,11 +112,11 @@ Partial Public Class OutStandRepModule
         ' Only rows with a positive debit and one of the listed methods are read. The account name
         ' is turned into its code for the filter. The bill date range is inclusive at both ends.
         SqlQryStr = SqlQryStr + " from masteropening  mo LEFT JOIN tran1 t  ON t.vchcode = mo.vchcode where debitamt>0 and method in('new ref.','Adj. Ref.','Append Ref.','Advance') and mastercode=" & cmp.MasterName2Code(CStr(ReportFilters(2)), 2, 0) & " " & LocationStr
-        SqlQryStr = SqlQryStr + "  and mo.dated >= " & aconv.DateForDB(CDate(ReportFilters(4)), 0, False) & " and mo.dated <= " & aconv.DateForDB(CDate(ReportFilters(5)), 0, False) & "" & ""
+        SqlQryStr = SqlQryStr + "  and mo.dated >= " & SqlFormatter.DateForDB(CDate(ReportFilters(4)), 0, False) & " and mo.dated <= " & SqlFormatter.DateForDB(CDate(ReportFilters(5)), 0, False) & "" & ""
         ' Under "D" only rows due on or before the as-on date are read, so every age is zero or
         ' more. Under "B" due date does not limit the rows.
         If ReportFilters(3) = "D" Then
-            SqlQryStr = SqlQryStr + " and duedate <= " & aconv.DateForDB(CDate(ReportFilters(6)), 0, False) & "  "
+            SqlQryStr = SqlQryStr + " and duedate <= " & SqlFormatter.DateForDB(CDate(ReportFilters(6)), 0, False) & "  "
         Else
             SqlQryStr = SqlQryStr + " "
         End If
@@ -124,7 +124,7 @@ Partial Public Class OutStandRepModule
         Dim AgeDate As Date
         Do Until MasterRel.EOF = True
             ' The stop flag is checked before each row, so the run ends part way through the list.
-            If GlobalVars.reportAbort Then MastList.EndUpdate() : Exit Sub
+            If AppGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
             ' Progress is rows visited divided by RecordCount. For example, the 10th of 50 rows
             ' shows 20. This needs RecordCount to give the real row count. The counter also moves
             ' on for skipped rows, so the bar can reach 100.
@@ -148,12 +148,12 @@ Partial Public Class OutStandRepModule
 
             ' Dates are shown through BS_Date when the company date type is BSDate. Otherwise they
             ' are shown as dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = BSDate Then
+            If AppGlobals.Comp_CompanyDateType = BSDate Then
                 GrpStr1(2) = BS_Date(CDate(MasterRel.Fields("dated").Value))
             Else
                 GrpStr1(2) = Format(MasterRel.Fields("dated").Value, "dd-MM-yyyy")
             End If
-            If GlobalVars.Comp_CompanyDateType = BSDate Then
+            If AppGlobals.Comp_CompanyDateType = BSDate Then
                 GrpStr1(3) = BS_Date(CDate(MasterRel.Fields("duedate").Value))
             Else
                 GrpStr1(3) = Format(MasterRel.Fields("duedate").Value, "dd-MM-yyyy")
@@ -182,7 +182,7 @@ Partial Public Class OutStandRepModule
             ' and the open band after the last end goes one column further. With 2 slabs of 0-30
             ' and 31-60, an age of 45 fills column 7 and an age of 75 fills column 8. Ages in a
             ' gap between one band's end and the next band's start fill no column.
-            If SlabSetting.NoOfSlab = 1 Then
+            If AppGlobals.NoOfSlab = 1 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
                     GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -192,7 +192,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
                     Throw_Total_Footer(7) = dr2no(CDbl(Throw_Total_Footer(7)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
-            ElseIf SlabSetting.NoOfSlab = 2 Then
+            ElseIf AppGlobals.NoOfSlab = 2 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
                     GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -206,7 +206,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
                     Throw_Total_Footer(8) = dr2no(CDbl(Throw_Total_Footer(8)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
-            ElseIf SlabSetting.NoOfSlab = 3 Then
+            ElseIf AppGlobals.NoOfSlab = 3 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
                     GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -224,7 +224,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
                     Throw_Total_Footer(9) = dr2no(CDbl(Throw_Total_Footer(9)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
-            ElseIf SlabSetting.NoOfSlab = 4 Then
+            ElseIf AppGlobals.NoOfSlab = 4 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
                     GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -246,7 +246,7 @@ Partial Public Class OutStandRepModule
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
                     Throw_Total_Footer(10) = dr2no(CDbl(Throw_Total_Footer(10)) + CDbl(MasterRel.Fields("Pending").Value), 2)
                 End If
-            ElseIf SlabSetting.NoOfSlab = 5 Then
+            ElseIf AppGlobals.NoOfSlab = 5 Then
                 If (DayDiff >= clmstx(0)) And (DayDiff <= clmstx(1)) Then
                     GrpStr1(6) = dr2no(MasterRel.Fields("Pending").Value, DefaultInfoSettings.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
@@ -283,7 +283,7 @@ Partial Public Class OutStandRepModule
         Loop
         MastList.EndUpdate()
         ' The end of a full run leaves the same flag state as the stop path at the top.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 #End Region
 

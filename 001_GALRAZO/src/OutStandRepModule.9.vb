@@ -13,8 +13,8 @@ Partial Public Class OutStandRepModule
         ' only raises the stop flags, which the row loop polls, hides the progress bar and
         ' returns.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gRsr.tmpentercnt = True
-            gRsr.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -42,45 +42,45 @@ Partial Public Class OutStandRepModule
         MastList.Columns.Add("Total Amt.", 120, HorizontalAlignment.Right)
         MastList.Columns.Add("Pending Amt", 120, HorizontalAlignment.Right)
 
-        RepVar(0) = gSwitch.StartSlab1
-        RepVar(1) = gSwitch.EndSlab1
-        RepVar(2) = gSwitch.StartSlab2
-        RepVar(3) = gSwitch.EndSlab2
-        RepVar(4) = gSwitch.StartSlab3
-        RepVar(5) = gSwitch.EndSlab3
-        RepVar(6) = gSwitch.StartSlab4
-        RepVar(7) = gSwitch.EndSlab4
-        RepVar(8) = gSwitch.StartSlab5
-        RepVar(9) = gSwitch.EndSlab5
+        RepVar(0) = AppGlobals.StartSlab1
+        RepVar(1) = AppGlobals.EndSlab1
+        RepVar(2) = AppGlobals.StartSlab2
+        RepVar(3) = AppGlobals.EndSlab2
+        RepVar(4) = AppGlobals.StartSlab3
+        RepVar(5) = AppGlobals.EndSlab3
+        RepVar(6) = AppGlobals.StartSlab4
+        RepVar(7) = AppGlobals.EndSlab4
+        RepVar(8) = AppGlobals.StartSlab5
+        RepVar(9) = AppGlobals.EndSlab5
 
         ' NoOfSlab n adds n range columns and one open-ended column, at indexes 6 to 6+n. For
         ' example, slabs 0-30 and 31-60 give "(0-30) Days", "(31-60) Days" and "(>= 61) Days". A
         ' value outside 1 to 5 adds no bracket columns, and rows get no bracket amount.
-        If gSwitch.NoOfSlab = 1 Then
-            MastList.Columns.Add("(" & gSwitch.StartSlab1 & "-" & gSwitch.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & gSwitch.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf gSwitch.NoOfSlab = 2 Then
-            MastList.Columns.Add("(" & gSwitch.StartSlab1 & "-" & gSwitch.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab2 & "-" & gSwitch.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & gSwitch.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf gSwitch.NoOfSlab = 3 Then
-            MastList.Columns.Add("(" & gSwitch.StartSlab1 & "-" & gSwitch.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab2 & "-" & gSwitch.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab3 & "-" & gSwitch.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & gSwitch.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf gSwitch.NoOfSlab = 4 Then
-            MastList.Columns.Add("(" & gSwitch.StartSlab1 & "-" & gSwitch.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab2 & "-" & gSwitch.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab3 & "-" & gSwitch.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab4 & "-" & gSwitch.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & gSwitch.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
-        ElseIf gSwitch.NoOfSlab = 5 Then
-            MastList.Columns.Add("(" & gSwitch.StartSlab1 & "-" & gSwitch.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab2 & "-" & gSwitch.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab3 & "-" & gSwitch.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab4 & "-" & gSwitch.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(" & gSwitch.StartSlab5 & "-" & gSwitch.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
-            MastList.Columns.Add("(>= " & gSwitch.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        If AppGlobals.NoOfSlab = 1 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab1 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 2 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab2 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 3 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab3 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 4 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab4 + 1 & ") Days", 100, HorizontalAlignment.Right)
+        ElseIf AppGlobals.NoOfSlab = 5 Then
+            MastList.Columns.Add("(" & AppGlobals.StartSlab1 & "-" & AppGlobals.EndSlab1 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab2 & "-" & AppGlobals.EndSlab2 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab3 & "-" & AppGlobals.EndSlab3 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab4 & "-" & AppGlobals.EndSlab4 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(" & AppGlobals.StartSlab5 & "-" & AppGlobals.EndSlab5 & ") Days", 100, HorizontalAlignment.Right)
+            MastList.Columns.Add("(>= " & AppGlobals.EndSlab5 + 1 & ") Days", 100, HorizontalAlignment.Right)
         End If
         MastList.View = View.Details
         MastList.GridLines = True
@@ -90,13 +90,13 @@ Partial Public Class OutStandRepModule
 
         Lbl_Header2.Text = "AccountName : " & ReportFilters(0)
 
-        If gRsr.Comp_CompanyDateType = gEnglishDate Then
+        If AppGlobals.Comp_CompanyDateType = gEnglishDate Then
             Lbl_Header3.Text = "From : " & GetEnglishDate(ReportFilters(2)) & " To : " & GetEnglishDate(ReportFilters(3)) & ""
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & ""
         End If
 
-        If gRsr.Comp_CompanyDateType = gEnglishDate Then
+        If AppGlobals.Comp_CompanyDateType = gEnglishDate Then
             Lbl_Header5.Text = "Report as on : " & GetEnglishDate(ReportFilters(4))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -124,7 +124,7 @@ Partial Public Class OutStandRepModule
         Do While AgeingRS.EOF = False
             ' Stops at once and leaves the rows added so far in the list. The closing steps at the
             ' end of this method do not run on this path.
-            If gRsr.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 AgeingRS.Close()
                 Exit Sub
             End If
@@ -155,29 +155,29 @@ Partial Public Class OutStandRepModule
                 ListData(1) = (gMaster.Vchtype2ShortName(AgeingRS.Fields("vchtype").Value))
             End If
 
-            If gRsr.Comp_CompanyDateType = gEnglishDate Then
+            If AppGlobals.Comp_CompanyDateType = gEnglishDate Then
                 ListData(2) = GetEnglishDate(AgeingRS.Fields("dated").Value)
             Else
                 ListData(2) = Format(AgeingRS.Fields("dated").Value, "dd-MM-yyyy")
             End If
 
-            If gRsr.Comp_CompanyDateType = gEnglishDate Then
+            If AppGlobals.Comp_CompanyDateType = gEnglishDate Then
                 ListData(3) = GetEnglishDate(AgeingRS.Fields("duedate").Value)
             Else
                 ListData(3) = Format(AgeingRS.Fields("duedate").Value, "dd-MM-yyyy")
             End If
 
-            ListData(4) = MiscFunctions.FormatThePaise(AgeingRS.Fields("debitamt").Value, gCompany.CurrencyDecimalPlace)
+            ListData(4) = NumberToWords.FormatThePaise(AgeingRS.Fields("debitamt").Value, gCompany.CurrencyDecimalPlace)
             ' A blank total is seeded with 0 so that CDbl does not fail on an empty string. Totals
             ' add onto whatever the array already holds, because this method does not clear them.
             If Len(Trim(Throw_Total_Footer(4))) = 0 Then Throw_Total_Footer(4) = 0
             ' Totals are rounded to 2 places, while row cells use the company's currency decimal
             ' places.
-            Throw_Total_Footer(4) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(4)) + CDbl(AgeingRS.Fields("debitamt").Value), 2)
+            Throw_Total_Footer(4) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(4)) + CDbl(AgeingRS.Fields("debitamt").Value), 2)
 
-            ListData(5) = MiscFunctions.FormatThePaise(AgeingRS.Fields("pending").Value, gCompany.CurrencyDecimalPlace)
+            ListData(5) = NumberToWords.FormatThePaise(AgeingRS.Fields("pending").Value, gCompany.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(5))) = 0 Then Throw_Total_Footer(5) = 0
-            Throw_Total_Footer(5) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(5)) + CDbl(AgeingRS.Fields("pending").Value), 2)
+            Throw_Total_Footer(5) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(5)) + CDbl(AgeingRS.Fields("pending").Value), 2)
             Dim ReportAsOnDate As DateTime
 
             If ReportFilters(1) = "B" Then
@@ -192,95 +192,95 @@ Partial Public Class OutStandRepModule
             ' The first matching range wins, so overlapping slabs go to the lower one. A DiffDays
             ' below StartSlab1, or one in a gap between slabs, fills no bracket; the row still
             ' shows its total and pending amounts.
-            If gSwitch.NoOfSlab = 1 Then
+            If AppGlobals.NoOfSlab = 1 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(1) + 1 Then
-                    ListData(7) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
-            ElseIf gSwitch.NoOfSlab = 2 Then
+            ElseIf AppGlobals.NoOfSlab = 2 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(3) + 1 Then
-                    ListData(8) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
-            ElseIf gSwitch.NoOfSlab = 3 Then
+            ElseIf AppGlobals.NoOfSlab = 3 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(4) And DiffDays <= RepVar(5) Then
-                    ListData(8) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(5) + 1 Then
-                    ListData(9) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                    Throw_Total_Footer(9) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(9) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
-            ElseIf gSwitch.NoOfSlab = 4 Then
+            ElseIf AppGlobals.NoOfSlab = 4 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(4) And DiffDays <= RepVar(5) Then
-                    ListData(8) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(6) And DiffDays <= RepVar(7) Then
-                    ListData(9) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                    Throw_Total_Footer(9) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(9) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(7) + 1 Then
-                    ListData(10) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(10) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                    Throw_Total_Footer(10) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(10)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(10) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(10)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
-            ElseIf gSwitch.NoOfSlab = 5 Then
+            ElseIf AppGlobals.NoOfSlab = 5 Then
                 If DiffDays >= RepVar(0) And DiffDays <= RepVar(1) Then
-                    ListData(6) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(6) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(6))) = 0 Then Throw_Total_Footer(6) = 0
-                    Throw_Total_Footer(6) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(6) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(6)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(2) And DiffDays <= RepVar(3) Then
-                    ListData(7) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(7) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(7))) = 0 Then Throw_Total_Footer(7) = 0
-                    Throw_Total_Footer(7) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(7) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(7)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(4) And DiffDays <= RepVar(5) Then
-                    ListData(8) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(8) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(8))) = 0 Then Throw_Total_Footer(8) = 0
-                    Throw_Total_Footer(8) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(8) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(8)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(6) And DiffDays <= RepVar(7) Then
-                    ListData(9) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(9) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(9))) = 0 Then Throw_Total_Footer(9) = 0
-                    Throw_Total_Footer(9) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(9) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(9)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(8) And DiffDays <= RepVar(9) Then
-                    ListData(10) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(10) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(10))) = 0 Then Throw_Total_Footer(10) = 0
-                    Throw_Total_Footer(10) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(10)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(10) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(10)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 ElseIf DiffDays >= RepVar(9) + 1 Then
-                    ListData(11) = MiscFunctions.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
+                    ListData(11) = NumberToWords.FormatThePaise(AgeingRS.Fields("Pending").Value, gCompany.CurrencyDecimalPlace)
                     If Len(Trim(Throw_Total_Footer(11))) = 0 Then Throw_Total_Footer(11) = 0
-                    Throw_Total_Footer(11) = MiscFunctions.FormatThePaise(CDbl(Throw_Total_Footer(11)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
+                    Throw_Total_Footer(11) = NumberToWords.FormatThePaise(CDbl(Throw_Total_Footer(11)) + CDbl(AgeingRS.Fields("Pending").Value), 2)
                 End If
             End If
             ' All 16 array slots become subitems, including the ones beyond the visible columns.
@@ -295,8 +295,8 @@ Partial Public Class OutStandRepModule
         AgeingRS.Close()
         ' A normal finish sets the same flags and hides the bar exactly as the stop branch at the
         ' top does.
-        gRsr.tmpentercnt = True
-        gRsr.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

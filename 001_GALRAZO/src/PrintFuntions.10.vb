@@ -34,11 +34,11 @@ Partial Public Class PrintFuntions
                 ' state and 6 total tax. Type 1 prints central and state tax, with field sizes 15
                 ' + 9 + 4 × 10 = 64.
                 If TMPSRNO = 1 Then
-                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
                     ' Type 2 prints integrated tax in place of central and state, with field sizes
                     ' 15 + 9 + 3 × 10 = 54.
-                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -54,9 +54,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -88,9 +88,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If TMPSRNO = 1 Then
-                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -105,9 +105,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -139,9 +139,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If TMPSRNO = 1 Then
-                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                    RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -156,9 +156,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
+                        RSTRING = "{TEXT," & CStr(DatabaseHandles.Recordset2.Fields(0).Value) & ",15,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & "%,9,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(6).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -194,10 +194,10 @@ Partial Public Class PrintFuntions
                     ' Field sizes match the type 1 rate lines (15, 9, then four of 10) so the
                     ' totals sit under their columns. The 9-sized slot fills the rate column. Keep
                     ' these in step if the rate lines change.
-                    RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,65}"
+                    RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,65}"
                 ElseIf TMPSRNO = 2 Then
                     ' Type 2 matches the three-amount layout of the type 2 rate lines.
-                    RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,55}"
+                    RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,55}"
                 End If
             End If
         Else
@@ -212,9 +212,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,65}"
+                        RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,65}"
                     ElseIf TMPSRNO = 2 Then
-                        RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,55}"
+                        RSTRING = "{BOLD_ON}{TEXT,Total,15,L}{TEXT,,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,55}"
                     End If
                 End If
             End If

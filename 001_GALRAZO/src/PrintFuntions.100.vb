@@ -42,10 +42,10 @@ Partial Public Class PrintFuntions
         RetStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Consumed_Total_Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                Consumed_Total_Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 ' Negative sums are printed by their size alone, so -1250.5 is formatted the same
                 ' as 1250.5.
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Consumed_Total_Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Consumed_Total_Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
             End If
         End If
     End Function
@@ -63,8 +63,8 @@ Partial Public Class PrintFuntions
         RetStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Generated_Total_Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Generated_Total_Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                Generated_Total_Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Generated_Total_Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
             End If
         End If
     End Function
@@ -265,9 +265,9 @@ Partial Public Class PrintFuntions
         ' If no line has this SrNo, no row comes back and the result is "".
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields("Amt").Value) = False Then
-                WorkOrder_Total_Qty = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("Amt").Value, 2)
+                WorkOrder_Total_Qty = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("Amt").Value, 2)
                 ' As with the other totals, a negative sum is printed without its sign.
-                If DatabaseHandles.Recordset2.Fields("Amt").Value < 0 Then WorkOrder_Total_Qty = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("Amt").Value * -1, 2)
+                If DatabaseHandles.Recordset2.Fields("Amt").Value < 0 Then WorkOrder_Total_Qty = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("Amt").Value * -1, 2)
             End If
         End If
     End Function

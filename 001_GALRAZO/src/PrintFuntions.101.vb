@@ -238,9 +238,9 @@ Partial Public Class PrintFuntions
                         If rsParameterValues.Fields("MQ").Value < 0 Then
                             ' FormatNumber with 0 decimals rounds the width here, so 170 / 16 =
                             ' 10.625 gives 11. The other cells pass the raw quotient.
-                            ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & ReportHelper.Chk4Dec((rsParameterValues.Fields("MQ").Value * -1), AppGlobals.InventorySettings.QtyDecimal) & "," & FormatNumber(Recordset2.Fields("Width").Value / 16, 0) & ",C}"
+                            ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & Chk4Dec((rsParameterValues.Fields("MQ").Value * -1), AppGlobals.InventorySettings.QtyDecimal) & "," & FormatNumber(Recordset2.Fields("Width").Value / 16, 0) & ",C}"
                         Else
-                            ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & ReportHelper.Chk4Dec(rsParameterValues.Fields("MQ").Value, AppGlobals.InventorySettings.QtyDecimal) & "," & FormatNumber(Recordset2.Fields("Width").Value / 16, 0) & ",C}"
+                            ParametersPerRow = ParametersPerRow & "{VERTICAL_LINE_FULL}{TEXT," & Chk4Dec(rsParameterValues.Fields("MQ").Value, AppGlobals.InventorySettings.QtyDecimal) & "," & FormatNumber(Recordset2.Fields("Width").Value / 16, 0) & ",C}"
                         End If
                     Else
                         ' Each columnar-value cell is filled by SumItemParamQty. It receives this

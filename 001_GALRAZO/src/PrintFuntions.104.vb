@@ -242,27 +242,27 @@ Partial Public Class PrintFuntions
                         ' list price, discount and amount below. Quantity uses QtyDecimal. The
                         ' three money columns use ItemPriceDecimal, including Amt.
                         If RecParam.Fields("MQ").Value < 0 Then
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & ReportHelper.AmountDecimal(RecParam.Fields("MQ").Value * (-1), InventorySettings.QtyDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & AmountDecimal(RecParam.Fields("MQ").Value * (-1), InventorySettings.QtyDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         Else
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & ReportHelper.AmountDecimal(RecParam.Fields("MQ").Value, InventorySettings.QtyDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & AmountDecimal(RecParam.Fields("MQ").Value, InventorySettings.QtyDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf CacheRecordset.Fields("SrNo").Value = 203 Then
                         If RecParam.Fields("ListPrice").Value < 0 Then
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberFormatter.CurrencyDecimal(RecParam.Fields("ListPrice").Value * (-1), InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberToWords.CurrencyDecimal(RecParam.Fields("ListPrice").Value * (-1), InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         Else
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberFormatter.CurrencyDecimal(RecParam.Fields("ListPrice").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberToWords.CurrencyDecimal(RecParam.Fields("ListPrice").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf CacheRecordset.Fields("SrNo").Value = 204 Then
                         If RecParam.Fields("Discount").Value < 0 Then
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberFormatter.CurrencyDecimal(RecParam.Fields("Discount").Value * (-1), InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberToWords.CurrencyDecimal(RecParam.Fields("Discount").Value * (-1), InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         Else
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberFormatter.CurrencyDecimal(RecParam.Fields("Discount").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberToWords.CurrencyDecimal(RecParam.Fields("Discount").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf CacheRecordset.Fields("SrNo").Value = 207 Then
                         If RecParam.Fields("Amt").Value < 0 Then
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberFormatter.CurrencyDecimal(RecParam.Fields("Amt").Value * (-1), InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberToWords.CurrencyDecimal(RecParam.Fields("Amt").Value * (-1), InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         Else
-                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberFormatter.CurrencyDecimal(RecParam.Fields("Amt").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
+                            CmndParam = CmndParam & "{VERTICAL_LINE_FULL}{TEXT," & NumberToWords.CurrencyDecimal(RecParam.Fields("Amt").Value, InventorySettings.ItemPriceDecimal) & "," & FormatNumber(CacheRecordset.Fields("Width").Value / 15, 0) & ",C}"
                         End If
                     ElseIf Not {197, 198, 199, 200, 201, 202, 205, 206}.Contains(pos) Then
                         ' This receives the current RecParam row and the grid number. The cell

@@ -314,7 +314,7 @@ ErrExit:  ' Error-handling routine.
                 ' Negative sums are shown without the sign. For example, -12.5 is passed to
                 ' FormatDecimal as 12.5 with the QtyDecimal setting.
                 If MR1.Fields(0).Value < 0 Then
-                    bal = ReportHelper.FormatDecimal(MR1.Fields(0).Value * -1, AppGlobals.InventorySettings.QtyDecimal)
+                    bal = FormatDecimal(MR1.Fields(0).Value * -1, AppGlobals.InventorySettings.QtyDecimal)
                 End If
             End If
         End If

@@ -29,20 +29,20 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             DatabaseHandles.CacheRecordset.MoveFirst()
             Do While DatabaseHandles.CacheRecordset.EOF = False
-                TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,10,L}"
+                TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,10,L}"
                 If DatabaseHandles.CacheRecordset.Fields(1).Value < 0 Then
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value * -1, 2) & ",12,R}"
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value * -1, 2) & ",12,R}"
                 Else
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",12,R}"
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",12,R}"
                 End If
                 ' The VAT and Total Tax columns both show column 5, so the same figure is printed
                 ' twice.
                 If DatabaseHandles.CacheRecordset.Fields(5).Value < 0 Then
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}"
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}" & vbCrLf
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}"
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}" & vbCrLf
                 Else
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}"
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}" & vbCrLf
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}"
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}" & vbCrLf
                 End If
                 IGSTAMT = IGSTAMT + DatabaseHandles.CacheRecordset.Fields(2).Value
                 CGSTAMT = CGSTAMT + DatabaseHandles.CacheRecordset.Fields(3).Value
@@ -65,18 +65,18 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
                 DatabaseHandles.CacheRecordset.MoveFirst()
                 Do While DatabaseHandles.CacheRecordset.EOF = False
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,10,L}"
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,10,L}"
                     If DatabaseHandles.CacheRecordset.Fields(1).Value < 0 Then
-                        TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value * -1, 2) & ",12,R}"
+                        TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value * -1, 2) & ",12,R}"
                     Else
-                        TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",12,R}"
+                        TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",12,R}"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(5).Value < 0 Then
-                        TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}"
-                        TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}" & vbCrLf
+                        TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}"
+                        TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value * -1, 2) & ",12,R}" & vbCrLf
                     Else
-                        TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}"
-                        TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}" & vbCrLf
+                        TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}"
+                        TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",12,R}" & vbCrLf
                     End If
                     IGSTAMT = IGSTAMT + DatabaseHandles.CacheRecordset.Fields(2).Value
                     CGSTAMT = CGSTAMT + DatabaseHandles.CacheRecordset.Fields(3).Value
@@ -91,16 +91,16 @@ Partial Public Class PrintFuntions
         ' The sign is dropped only after summing. Rows of +1000 and -400 give a total of 600, not
         ' 1400.
         If TMPTOTAL < 0 Then
-            TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(TMPTOTAL * -1, 2) & ",12,R}"
+            TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(TMPTOTAL * -1, 2) & ",12,R}"
         Else
-            TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(TMPTOTAL, 2) & ",12,R}"
+            TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(TMPTOTAL, 2) & ",12,R}"
         End If
         If TMPVAT < 0 Then
-            TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(TMPVAT * -1, 2) & ",12,R}"
-            TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(TMPVAT * -1, 2) & ",12,R}"
+            TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(TMPVAT * -1, 2) & ",12,R}"
+            TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(TMPVAT * -1, 2) & ",12,R}"
         Else
-            TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(TMPVAT, 2) & ",12,R}"
-            TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(TMPVAT, 2) & ",12,R}"
+            TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(TMPVAT, 2) & ",12,R}"
+            TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(TMPVAT, 2) & ",12,R}"
         End If
         TSTR = TSTR & "{BOLD_OFF}{HLINE2,10,46}" & vbCrLf
         VAT_Summary = TSTR
@@ -131,7 +131,7 @@ Partial Public Class PrintFuntions
             Do While DatabaseHandles.CacheRecordset.EOF = False
                 ' Total Tax is column 5, which also includes IGST, and IGST has no column of its
                 ' own. CGST + SGST equals Total Tax only when IGST is zero.
-                TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,9,L}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",10,R}" & vbCrLf
+                TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,9,L}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",10,R}" & vbCrLf
                 IGSTAMT = IGSTAMT + DatabaseHandles.CacheRecordset.Fields(2).Value
                 CGSTAMT = CGSTAMT + DatabaseHandles.CacheRecordset.Fields(3).Value
                 SGSTAMT = SGSTAMT + DatabaseHandles.CacheRecordset.Fields(4).Value
@@ -151,7 +151,7 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
                 DatabaseHandles.CacheRecordset.MoveFirst()
                 Do While DatabaseHandles.CacheRecordset.EOF = False
-                    TSTR = TSTR & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,9,L}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",10,R}" & vbCrLf
+                    TSTR = TSTR & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) & "%,9,L}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(1).Value, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(3).Value, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(4).Value, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(5).Value, 2) & ",10,R}" & vbCrLf
                     IGSTAMT = IGSTAMT + DatabaseHandles.CacheRecordset.Fields(2).Value
                     CGSTAMT = CGSTAMT + DatabaseHandles.CacheRecordset.Fields(3).Value
                     SGSTAMT = SGSTAMT + DatabaseHandles.CacheRecordset.Fields(4).Value
@@ -163,7 +163,7 @@ Partial Public Class PrintFuntions
         End If
         ' The CGST and SGST totals are sums of the per-rate values. The grand Total Tax is the sum
         ' of column 5, so it likewise includes IGST.
-        TSTR = TSTR & "{BOLD_ON}" & "{TEXT,Total,9,L}" & "{TEXT," & NumberFormatter.FormatAmount(TMPTOTAL, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(CGSTAMT, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(SGSTAMT, 2) & ",10,R}" & "{TEXT," & NumberFormatter.FormatAmount(TMPVAT, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,49}" & vbCrLf
+        TSTR = TSTR & "{BOLD_ON}" & "{TEXT,Total,9,L}" & "{TEXT," & NumberToWords.FormatAmount(TMPTOTAL, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(CGSTAMT, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(SGSTAMT, 2) & ",10,R}" & "{TEXT," & NumberToWords.FormatAmount(TMPVAT, 2) & ",10,R}{BOLD_OFF}{HLINE2,10,49}" & vbCrLf
         Tax_Summary = TSTR
     End Function
 End Class

@@ -68,7 +68,7 @@ Partial Public Class PrintFuntions
             Do Until DatabaseHandles.Recordset2.EOF
                 ' A null field keeps the value read for the previous row, here and for the names
                 ' and date below.
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) Then TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) Then TMPDOUBLE1 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value, 2)
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     TMPprocessname = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -140,9 +140,9 @@ Partial Public Class PrintFuntions
                 ' The quantity is printed to 2 decimals as an absolute value, so -5 prints as
                 ' 5.00.
                 TMPDOUBLE1 = 0
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) Then TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) Then TMPDOUBLE1 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value, 2)
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("v1").Value) AndAlso DatabaseHandles.Recordset2.Fields("v1").Value < 0 Then
-                    TMPDOUBLE1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value * -1, 2)
+                    TMPDOUBLE1 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("v1").Value * -1, 2)
                 End If
 
                 TMPprocessname = "" : TMPitemname = "" : TMPpdate = ""
@@ -205,9 +205,9 @@ Partial Public Class PrintFuntions
                         If Not IsDBNull(TMPRS2.Fields("para5").Value) Then TMPPARA5 = MasterParameterCode2Name(TMPRS2.Fields("para5").Value)
                         If Not IsDBNull(TMPRS2.Fields("LotNo").Value) Then TMPLOTNO = TMPRS2.Fields("LotNo").Value
                         ' A lot's Mainqty prints as an absolute value, like the item quantity.
-                        TMPDOUBLE1 = NumberFormatter.FormatAmount2(TMPRS2.Fields("Mainqty").Value, 2)
+                        TMPDOUBLE1 = NumberToWords.FormatAmount2(TMPRS2.Fields("Mainqty").Value, 2)
                         If TMPRS2.Fields("Mainqty").Value < 0 Then
-                            TMPDOUBLE1 = NumberFormatter.FormatAmount2(TMPRS2.Fields("Mainqty").Value * -1, 2)
+                            TMPDOUBLE1 = NumberToWords.FormatAmount2(TMPRS2.Fields("Mainqty").Value * -1, 2)
                         End If
 
                         ' Lot lines leave the process and item cells blank, so each lot reads as
@@ -331,7 +331,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TMPSTR3, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             Do Until DatabaseHandles.Recordset2.EOF
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then totalcap = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then totalcap = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("MT").Value, 2)
                 DatabaseHandles.Recordset2.MoveNext()
             Loop
         End If

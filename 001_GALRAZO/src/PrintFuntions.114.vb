@@ -97,7 +97,7 @@ Partial Public Class PrintFuntions
             ' appended to the output here.
             Do While DatabaseHandles.Recordset2.EOF = False
 
-                Qty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value), 2))
+                Qty = CDbl(NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value), 2))
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     ProcessName = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -181,7 +181,7 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             Do While DatabaseHandles.Recordset2.EOF = False
-                Qty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value), 2))
+                Qty = CDbl(NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value), 2))
 
                 ProcessName = ""
                 TMPItemName = ""
@@ -193,7 +193,7 @@ Partial Public Class PrintFuntions
                 par15 = ""
                 TrackingNo = ""
                 ' Row quantities print as their absolute value, so -3.5 prints as 3.5.
-                If DatabaseHandles.Recordset2.Fields("v3").Value < 0 Then Qty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value * -1), 2))
+                If DatabaseHandles.Recordset2.Fields("v3").Value < 0 Then Qty = CDbl(NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("v3").Value * -1), 2))
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("ProcessName").Value) Then
                     ProcessName = DatabaseHandles.Recordset2.Fields("ProcessName").Value
                 End If
@@ -325,7 +325,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(str8, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             Do While DatabaseHandles.Recordset2.EOF = False
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then TMPTotalqty = CDbl(NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("MT").Value), 2))
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MT").Value) Then TMPTotalqty = CDbl(NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields("MT").Value), 2))
                 DatabaseHandles.Recordset2.MoveNext()
             Loop
 

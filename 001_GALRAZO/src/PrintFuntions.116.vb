@@ -95,9 +95,9 @@ Partial Public Class PrintFuntions
                             ' Quantities are printed without a sign, for example -12.5 is passed
                             ' to the formatter as 12.5.
                             If CDbl(Recordset2.Fields("mainqty").Value) < 0 Then
-                                NewItemStr = NewItemStr & ";" & NumberFormatter.FormatAmount2(CDbl(Recordset2.Fields("mainqty").Value) * -1, 2) & " " & Recordset2.Fields("unit").Value
+                                NewItemStr = NewItemStr & ";" & NumberToWords.FormatAmount2(CDbl(Recordset2.Fields("mainqty").Value) * -1, 2) & " " & Recordset2.Fields("unit").Value
                             Else
-                                NewItemStr = NewItemStr & ";" & NumberFormatter.FormatAmount2(Recordset2.Fields("mainqty").Value, 2) & " " & Recordset2.Fields("unit").Value
+                                NewItemStr = NewItemStr & ";" & NumberToWords.FormatAmount2(Recordset2.Fields("mainqty").Value, 2) & " " & Recordset2.Fields("unit").Value
 
                             End If
                         End If
@@ -178,7 +178,7 @@ Partial Public Class PrintFuntions
                 If Recordset2.RecordCount > 0 Then
                     ' A null weight still emits a row marker so the line keeps its own row. A line
                     ' with no tran2 row emits nothing.
-                    If IsDBNull(Recordset2.Fields(0).Value) = False Then NewRefstr = NewRefstr & NumberFormatter.FormatAmount2(Recordset2.Fields(0).Value, 2) & "<NewRow>"
+                    If IsDBNull(Recordset2.Fields(0).Value) = False Then NewRefstr = NewRefstr & NumberToWords.FormatAmount2(Recordset2.Fields(0).Value, 2) & "<NewRow>"
                     If IsDBNull(Recordset2.Fields(0).Value) = True Then NewRefstr = NewRefstr & "<NewRow>"
                 End If
             End If
@@ -266,9 +266,9 @@ Partial Public Class PrintFuntions
         RetVal = ""
         If Recordset2.RecordCount > 0 Then
             If IsDBNull(Recordset2.Fields(0).Value) = False Then
-                Amt = NumberFormatter.FormatAmount2(Recordset2.Fields(0).Value, 2)
+                Amt = NumberToWords.FormatAmount2(Recordset2.Fields(0).Value, 2)
                 ' A negative AltQty is printed without its sign.
-                If Recordset2.Fields(0).Value < 0 Then Amt = NumberFormatter.FormatAmount2(Recordset2.Fields(0).Value * -1, 2)
+                If Recordset2.Fields(0).Value < 0 Then Amt = NumberToWords.FormatAmount2(Recordset2.Fields(0).Value * -1, 2)
             End If
 
         End If
@@ -288,9 +288,9 @@ Partial Public Class PrintFuntions
         RetVal = ""
         If Recordset2.RecordCount > 0 Then
             If IsDBNull(Recordset2.Fields(0).Value) = False Then
-                Amt = NumberFormatter.FormatAmount2(Recordset2.Fields(0).Value, 2)
+                Amt = NumberToWords.FormatAmount2(Recordset2.Fields(0).Value, 2)
                 ' A negative SubQty is printed without its sign.
-                If Recordset2.Fields(0).Value < 0 Then Amt = NumberFormatter.FormatAmount2(Recordset2.Fields(0).Value * -1, 2)
+                If Recordset2.Fields(0).Value < 0 Then Amt = NumberToWords.FormatAmount2(Recordset2.Fields(0).Value * -1, 2)
             End If
         End If
         Return Amt
@@ -355,7 +355,7 @@ Partial Public Class PrintFuntions
             Loop
         End If
         KP_Rs.Close()
-        Return NumberFormatter.FormatAmount2(AmtValue, v7)
+        Return NumberToWords.FormatAmount2(AmtValue, v7)
     End Function
     ''' <summary>
     ''' Same lookup as KPMainQtyFormat, but the decimals for alternate quantities come from V10.
@@ -378,7 +378,7 @@ Partial Public Class PrintFuntions
             Loop
         End If
         KP_Rs.Close()
-        Return NumberFormatter.FormatAmount2(AmtValue, v7)
+        Return NumberToWords.FormatAmount2(AmtValue, v7)
     End Function
 
 

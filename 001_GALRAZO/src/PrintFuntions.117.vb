@@ -30,7 +30,7 @@ Partial Public Class PrintFuntions
         End If
 
         RsTemp.Close()
-        KPSubQtyFormat = NumberFormatter.FormatAmount2(AmtValue, mPoint)
+        KPSubQtyFormat = NumberToWords.FormatAmount2(AmtValue, mPoint)
     End Function
     ''' <summary>
     ''' Returns AmtValue formatted with the price decimal places held in column V8 of the same
@@ -59,7 +59,7 @@ Partial Public Class PrintFuntions
         End If
 
         RsTemp.Close()
-        KPPriceFormat = NumberFormatter.FormatAmount2(AmtValue, mPoint)
+        KPPriceFormat = NumberToWords.FormatAmount2(AmtValue, mPoint)
     End Function
     ''' <summary>
     ''' Returns the alias of the Para1 code stored on the first parameter row of a voucher line. It
@@ -342,9 +342,9 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                 ' The decimal places are fixed at 2 here, not taken from the setting that
                 ' KPPriceFormat reads, so a change to that setting does not reach this value.
-                TmpAmount = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                TmpAmount = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                 ' A stored -1250.5 is formatted from 1250.5 with 2 decimal places.
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpAmount = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpAmount = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Param_Amount_First = TmpAmount
@@ -361,8 +361,8 @@ Partial Public Class PrintFuntions
         Dim StrTmp1 As String = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TmpPrice = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                TmpPrice = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Param_ListPrice_First = TmpPrice
@@ -379,8 +379,8 @@ Partial Public Class PrintFuntions
         Dim StrTmp1 As String = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TmpPrice = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                TmpPrice = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Param_Price_First = TmpPrice
@@ -397,8 +397,8 @@ Partial Public Class PrintFuntions
         Dim StrTmp1 As String = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TmpPrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                TmpPrice1 = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice1 = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Param_SalesPrice1_First = TmpPrice1
@@ -415,8 +415,8 @@ Partial Public Class PrintFuntions
         Dim StrTmp1 As String = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TmpPrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                TmpPrice1 = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice1 = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Param_SalesPrice2_First = TmpPrice1
@@ -433,8 +433,8 @@ Partial Public Class PrintFuntions
         Dim StrTmp1 As String = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TmpPrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                TmpPrice1 = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then TmpPrice1 = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Param_SalesPrice3_First = TmpPrice1

@@ -21,10 +21,10 @@ Partial Public Class PrintFuntions
         Param_MRP_First = ""
         If CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                sPara = NumberFormatter.FormatAmount2(CacheRecordset.Fields(0).Value, 2)
+                sPara = NumberToWords.FormatAmount2(CacheRecordset.Fields(0).Value, 2)
                 ' Negative amounts print without their sign, so -12.5 prints the same as 12.5.
                 If CacheRecordset.Fields(0).Value < 0 Then
-                    sPara = NumberFormatter.FormatAmount2(CacheRecordset.Fields(0).Value * -1, 2)
+                    sPara = NumberToWords.FormatAmount2(CacheRecordset.Fields(0).Value * -1, 2)
                 End If
             End If
         End If
@@ -45,9 +45,9 @@ Partial Public Class PrintFuntions
         Param_Markup_First = ""
         If CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                sPara = NumberFormatter.FormatAmount2(CacheRecordset.Fields(0).Value, 2)
+                sPara = NumberToWords.FormatAmount2(CacheRecordset.Fields(0).Value, 2)
                 If CacheRecordset.Fields(0).Value < 0 Then
-                    sPara = NumberFormatter.FormatAmount2(CacheRecordset.Fields(0).Value * -1, 2)
+                    sPara = NumberToWords.FormatAmount2(CacheRecordset.Fields(0).Value * -1, 2)
                 End If
             End If
         End If
@@ -68,9 +68,9 @@ Partial Public Class PrintFuntions
         Param_Discount_First = ""
         If CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                sPara = NumberFormatter.FormatAmount2(CacheRecordset.Fields(0).Value, 2)
+                sPara = NumberToWords.FormatAmount2(CacheRecordset.Fields(0).Value, 2)
                 If CacheRecordset.Fields(0).Value < 0 Then
-                    sPara = NumberFormatter.FormatAmount2(CacheRecordset.Fields(0).Value * -1, 2)
+                    sPara = NumberToWords.FormatAmount2(CacheRecordset.Fields(0).Value * -1, 2)
                 End If
             End If
         End If

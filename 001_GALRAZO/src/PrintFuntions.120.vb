@@ -238,9 +238,9 @@ Partial Public Class PrintFuntions
         TMPBATCHNO = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                TMPAMT = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                TMPAMT = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    TMPAMT = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                    TMPAMT = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                 End If
             End If
         End If
@@ -262,9 +262,9 @@ Partial Public Class PrintFuntions
         TMPBATCHNO = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                TListPrice = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                TListPrice = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    TListPrice = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                    TListPrice = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                 End If
             End If
         End If
@@ -284,9 +284,9 @@ Partial Public Class PrintFuntions
         TMPBATCHNO = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                TMPPRICE = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                TMPPRICE = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    TMPPRICE = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                    TMPPRICE = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                 End If
             End If
         End If
@@ -310,9 +310,9 @@ Partial Public Class PrintFuntions
             TMPBATCHNO = ""
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    TMPSP1 = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                    TMPSP1 = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                     If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                        TMPSP1 = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                        TMPSP1 = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                     End If
                 End If
             End If
@@ -349,9 +349,9 @@ Partial Public Class PrintFuntions
             TMPBATCHNO = ""
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    TMPSP2 = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                    TMPSP2 = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                     If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                        TMPSP2 = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                        TMPSP2 = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                     End If
                 End If
             End If
@@ -387,9 +387,9 @@ Partial Public Class PrintFuntions
             TMPBATCHNO = ""
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    TMPSP3 = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                    TMPSP3 = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                     If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                        TMPSP3 = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                        TMPSP3 = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                     End If
                 End If
             End If

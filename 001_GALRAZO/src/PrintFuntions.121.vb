@@ -32,12 +32,12 @@ Partial Public Class PrintFuntions
 
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                    Param_SalesPrice2_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Param_SalesPrice2_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
 
                     ' Negative stored prices print as their absolute value, so a stored -125.5 is
                     ' formatted as 125.5.
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        Param_SalesPrice2_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                        Param_SalesPrice2_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
                     End If
 
 
@@ -53,7 +53,7 @@ Partial Public Class PrintFuntions
                     ' null.
                     If rsTmp1.RecordCount > 0 Then
                         If IsDBNull(rsTmp1.Fields("v3").Value) = False Then
-                            Param_SalesPrice2_DateWise = NumberFormatter.FormatAmount(CDbl(rsTmp1.Fields("v3").Value), 2)
+                            Param_SalesPrice2_DateWise = NumberToWords.FormatAmount(CDbl(rsTmp1.Fields("v3").Value), 2)
                         End If
                     End If
 
@@ -112,10 +112,10 @@ Partial Public Class PrintFuntions
 
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                    Param_SalesPrice3_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Param_SalesPrice3_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
 
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        Param_SalesPrice3_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                        Param_SalesPrice3_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
                     End If
 
 
@@ -126,7 +126,7 @@ Partial Public Class PrintFuntions
                     rsTmp1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(dStr, 0)
                     If rsTmp1.RecordCount > 0 Then
                         If IsDBNull(rsTmp1.Fields("v4").Value) = False Then
-                            Param_SalesPrice3_DateWise = NumberFormatter.FormatAmount(CDbl(rsTmp1.Fields("v4").Value), 2)
+                            Param_SalesPrice3_DateWise = NumberToWords.FormatAmount(CDbl(rsTmp1.Fields("v4").Value), 2)
                         End If
                     End If
 
@@ -184,10 +184,10 @@ Partial Public Class PrintFuntions
 
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                    Param_SalesPrice1_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Param_SalesPrice1_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
 
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        Param_SalesPrice1_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                        Param_SalesPrice1_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
                     End If
 
 
@@ -198,7 +198,7 @@ Partial Public Class PrintFuntions
                     rsTmp1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(dStr, 0)
                     If rsTmp1.RecordCount > 0 Then
                         If IsDBNull(rsTmp1.Fields("v2").Value) = False Then
-                            Param_SalesPrice1_DateWise = NumberFormatter.FormatAmount(CDbl(rsTmp1.Fields("v2").Value), 2)
+                            Param_SalesPrice1_DateWise = NumberToWords.FormatAmount(CDbl(rsTmp1.Fields("v2").Value), 2)
                         End If
                     End If
 
@@ -255,10 +255,10 @@ Partial Public Class PrintFuntions
 
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                    Param_MRP_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Param_MRP_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
 
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        Param_MRP_DateWise = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                        Param_MRP_DateWise = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
                     End If
 
 
@@ -267,7 +267,7 @@ Partial Public Class PrintFuntions
                     rsTmp1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(dStr, 0)
                     If rsTmp1.RecordCount > 0 Then
                         If IsDBNull(rsTmp1.Fields("v1").Value) = False Then
-                            Param_MRP_DateWise = NumberFormatter.FormatAmount(CDbl(rsTmp1.Fields("v1").Value), 2)
+                            Param_MRP_DateWise = NumberToWords.FormatAmount(CDbl(rsTmp1.Fields("v1").Value), 2)
                         End If
                     End If
 
@@ -288,7 +288,7 @@ Partial Public Class PrintFuntions
 
             If rsTmp.RecordCount > 0 Then
 
-                If IsDBNull(rsTmp.Fields("MRP").Value) = False Then Param_MRP_DateWise = NumberFormatter.FormatAmount(CDbl(rsTmp.Fields("MRP").Value), 2)
+                If IsDBNull(rsTmp.Fields("MRP").Value) = False Then Param_MRP_DateWise = NumberToWords.FormatAmount(CDbl(rsTmp.Fields("MRP").Value), 2)
 
             End If
 
@@ -321,10 +321,10 @@ Partial Public Class PrintFuntions
 
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                    Param_MRP = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Param_MRP = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
 
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        Param_MRP = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                        Param_MRP = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
                     End If
 
 
@@ -345,7 +345,7 @@ Partial Public Class PrintFuntions
 
             If rsTmp.RecordCount > 0 Then
 
-                If IsDBNull(rsTmp.Fields("MRP").Value) = False Then Param_MRP = NumberFormatter.FormatAmount(CDbl(rsTmp.Fields("MRP").Value), 2)
+                If IsDBNull(rsTmp.Fields("MRP").Value) = False Then Param_MRP = NumberToWords.FormatAmount(CDbl(rsTmp.Fields("MRP").Value), 2)
 
             End If
 

@@ -182,9 +182,9 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_Price = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Bundle_Price = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 ' For example, a stored -150.5 goes through FormatAmount as 150.5 with 2 decimals.
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Price = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Price = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function
@@ -200,8 +200,8 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                Bundle_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function
@@ -216,8 +216,8 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_ListPrice_Main = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_ListPrice_Main = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                Bundle_ListPrice_Main = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_ListPrice_Main = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function
@@ -232,8 +232,8 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_ListPrice_Alt = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_ListPrice_Alt = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                Bundle_ListPrice_Alt = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_ListPrice_Alt = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function
@@ -248,8 +248,8 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_ListPrice_Sub = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_ListPrice_Sub = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                Bundle_ListPrice_Sub = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_ListPrice_Sub = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function
@@ -265,8 +265,8 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_Discount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Discount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                Bundle_Discount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Discount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function
@@ -282,8 +282,8 @@ Partial Public Class PrintFuntions
         stMain = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Bundle_Markup = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Markup = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                Bundle_Markup = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Bundle_Markup = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
             End If
         End If
     End Function

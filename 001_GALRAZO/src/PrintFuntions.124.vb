@@ -51,7 +51,7 @@ Partial Public Class PrintFuntions
         PC_GrossWeight = ""
         ' The weight is converted with CDbl and handed to FormatAmount with 2 places, the same as
         ' the amount and weight totals.
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return str
     End Function
 
@@ -64,7 +64,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(qry, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Gross_Weight = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return Str
     End Function
 
@@ -74,7 +74,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(qry, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Tare_Weight = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return str
     End Function
 
@@ -85,7 +85,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(qry, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Net_Weight = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return str
     End Function
 
@@ -129,7 +129,7 @@ Partial Public Class PrintFuntions
         PC_Amount = ""
         ' The line amount is formatted with 2 places, the same as PC_Total_Amount, so the lines
         ' and their total print with the same precision.
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return str
     End Function
 
@@ -290,7 +290,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(qry, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         PC_Total_GrossWeight = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return str
     End Function
 
@@ -300,7 +300,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(qry, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         PC_Total_Amount = ""
-        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+        If DatabaseHandles.Recordset2.RecordCount > 0 Then If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then str = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         Return str
     End Function
 

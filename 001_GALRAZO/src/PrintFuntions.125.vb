@@ -299,7 +299,7 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' MRP from V56. It goes through NumberFormatter.FormatAmount with 2 as the second argument,
+    ''' MRP from V56. It goes through NumberToWords.FormatAmount with 2 as the second argument,
     ''' the same call Packed_Amount uses, so both print in one style.
     ''' </summary>
     Public Function Packed_MRP(ByVal TMPVCHCODE As Long, ByVal ItemSrno As Long, Optional ByVal SrNo As Long = 0) As String
@@ -315,7 +315,7 @@ Partial Public Class PrintFuntions
         tempserial = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                RetStr = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
 
@@ -433,7 +433,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             ' CDbl raises if V19 holds something that cannot be converted to Double.
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                RetStr = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
 

@@ -216,10 +216,10 @@ Partial Public Class PrintFuntions
         Packed_MRP_1 = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If (Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value)) Then
-                ' The MRP is stored in V56 and formatted by NumberFormatter.FormatAmount with 2 as
+                ' The MRP is stored in V56 and formatted by NumberToWords.FormatAmount with 2 as
                 ' the second argument. Packed_Amount_1 formats V19 the same way, so both amounts
                 ' print alike.
-                TMPSTR1 = (NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2))
+                TMPSTR1 = (NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2))
             End If
         End If
 
@@ -320,7 +320,7 @@ Partial Public Class PrintFuntions
         Packed_Amount_1 = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If (Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value)) Then
-                TMPSTR1 = (NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2))
+                TMPSTR1 = (NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2))
             End If
         End If
 

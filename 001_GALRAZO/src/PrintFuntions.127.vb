@@ -97,7 +97,7 @@ Partial Public Class PrintFuntions
         Exit Function
     End Function
     ''' <summary>
-    ''' MRP of the srno 2 row. V56 goes through NumberFormatter.FormatAmount with 2 as the second
+    ''' MRP of the srno 2 row. V56 goes through NumberToWords.FormatAmount with 2 as the second
     ''' argument.
     ''' </summary>
     Public Function Packed_MRP_2(ByVal TMPVCHCODE As Long, ByVal ItemSrno As Long) As String
@@ -113,7 +113,7 @@ Partial Public Class PrintFuntions
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ' CDbl throws if the stored value cannot be read as a number. Only null is
                 ' screened out above.
-                retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Packed_MRP_2 = retval
@@ -217,7 +217,7 @@ Partial Public Class PrintFuntions
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ' As in Packed_MRP_2, a value CDbl cannot convert raises an error instead of
                 ' returning "".
-                retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Packed_Amount_2 = retval
@@ -523,7 +523,7 @@ Partial Public Class PrintFuntions
         TMPSRNO = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Packed_MRP_3 = retval

@@ -87,7 +87,7 @@ Partial Public Class PrintFuntions
         Packed_Amount_3 = ""
         ' CDbl runs before formatting. A stored value that cannot convert to Double raises an
         ' error instead of giving an empty string.
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
         Return Amount
     End Function
 #End Region
@@ -281,7 +281,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(Q1, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Packed_MRP_4 = ""
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then MRP = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then MRP = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
         Return MRP
     End Function
     ''' <summary>
@@ -347,7 +347,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.State = ADODB.ObjectStateEnum.adStateOpen Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(Q1, DatabaseHandles.CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Packed_Amount_4 = ""
-        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+        If DatabaseHandles.CacheRecordset.RecordCount > 0 Then If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
         Return Amount
     End Function
 #End Region

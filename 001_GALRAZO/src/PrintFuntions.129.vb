@@ -235,7 +235,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' FormatAmount2 with 2 as its second argument is the same call used for the amount
                 ' in V19, so MRP and amount print in the same form.
-                RetVal = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetVal = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return RetVal
@@ -307,7 +307,7 @@ Partial Public Class PrintFuntions
         Packed_Amount_5 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                RetVal = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetVal = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return RetVal

@@ -121,7 +121,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(Q11, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Packed_MRP_6 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then value11 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then value11 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
         Return value11
     End Function
@@ -183,7 +183,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(Q11, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Packed_Amount_6 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then value11 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then value11 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
         Return value11
     End Function

@@ -106,7 +106,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                 ' CDbl runs before formatting, so a stored value that cannot convert to Double
                 ' raises an error here instead of returning blank.
-                Packed_MRP_7 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Packed_MRP_7 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function
@@ -202,7 +202,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                 ' A null V19 gives blank rather than a formatted zero.
-                Packed_Amount_7 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Packed_Amount_7 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function
@@ -479,7 +479,7 @@ Partial Public Class PrintFuntions
         ItemCode = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                Packed_MRP_8 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Packed_MRP_8 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function

@@ -93,7 +93,7 @@ Partial Public Class PrintFuntions
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
                 ' CDbl runs before formatting, so a stored value that cannot be read as a number
                 ' raises an exception instead of returning an empty string.
-                Packed_Amount_8 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Packed_Amount_8 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function
@@ -332,7 +332,7 @@ Partial Public Class PrintFuntions
         Packed_MRP_9 = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
-                Packed_MRP_9 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Packed_MRP_9 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function
@@ -410,7 +410,7 @@ Partial Public Class PrintFuntions
         Packed_Amount_9 = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
-                Packed_Amount_9 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Packed_Amount_9 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function

@@ -224,7 +224,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' V56 is converted to Double before formatting. A NULL price leaves "", and
                 ' FormatAmount2 is not called.
-                Out = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Out = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Packed_MRP_10 = Out
@@ -297,7 +297,7 @@ Partial Public Class PrintFuntions
         Packed_Amount_10 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Out = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Out = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Packed_Amount_10 = Out

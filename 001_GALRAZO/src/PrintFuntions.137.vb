@@ -256,9 +256,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TmpStr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            ' MRP and the three sale prices all go through NumberFormatter.FormatAmount2 with the
+            ' MRP and the three sale prices all go through NumberToWords.FormatAmount2 with the
             ' same second argument 2, so they print alike.
-            FG_Param_MRP = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            FG_Param_MRP = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
     End Function
 
@@ -269,7 +269,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TmpStr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' A missing parameter row gives the empty string rather than a formatted zero.
-            FG_Param_SalePrice1 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            FG_Param_SalePrice1 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
     End Function
     Public Function FG_Param_SalePrice2(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
@@ -278,7 +278,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TmpStr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            FG_Param_SalePrice2 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            FG_Param_SalePrice2 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
     End Function
     Public Function FG_Param_SalePrice3(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
@@ -287,7 +287,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.State = 1 Then DatabaseHandles.Recordset2.Close()
         DatabaseHandles.Recordset2.Open(TmpStr, DatabaseHandles.Connection2, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdUnspecified)
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            FG_Param_SalePrice3 = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            FG_Param_SalePrice3 = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
     End Function
 

@@ -475,7 +475,7 @@ Partial Public Class PrintFuntions
     Function CLP_Point_Earned_Amt(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         ' This is the default result when the total is null, which is what a SQL SUM gives when no
         ' rows match.
-        Dim Rstr As String = NumberFormatter.FormatAmount2(0, 2)
+        Dim Rstr As String = NumberToWords.FormatAmount2(0, 2)
 
 
         Dim gs1 As String = "select Sum(PointsVal) as ernpnt From VchPoints Where vchcode=" & TMPVCHCODE & " and method=1 "
@@ -487,11 +487,11 @@ Partial Public Class PrintFuntions
 
             If IsDBNull(DatabaseHandles.Recordset2.Fields("ernpnt").Value) = False Then
 
-                Rstr = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("ernpnt").Value, 2)
+                Rstr = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("ernpnt").Value, 2)
                 ' A negative total is shown as its absolute value, so a total of -12.5 is
                 ' formatted the same way as 12.5.
                 If DatabaseHandles.Recordset2.Fields("ernpnt").Value < 0 Then
-                    Rstr = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields("ernpnt").Value * -1, 2)
+                    Rstr = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields("ernpnt").Value * -1, 2)
                 End If
             End If
 

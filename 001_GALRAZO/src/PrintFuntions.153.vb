@@ -186,7 +186,7 @@ Partial Public Class PrintFuntions
     End Function
     ''' <summary>
     ''' V93 to V95 hold the commission amounts, converted with CDbl and passed to
-    ''' NumberFormatter.FormatAmount2 with 2 as its second argument. A non-null value that CDbl
+    ''' NumberToWords.FormatAmount2 with 2 as its second argument. A non-null value that CDbl
     ''' cannot convert raises an exception instead of giving an empty result.
     ''' </summary>
     Public Function Salesman1_Commission_Amount_ItemWise(ByVal TMPVCHCODE As Int64, ByVal TMPSRNO As Int64) As String
@@ -198,7 +198,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TmpSQLStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Salesman1_Commission_Amount_ItemWise = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Salesman1_Commission_Amount_ItemWise = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Salesman1_Commission_Amount_ItemWise = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Salesman2_Commission_Amount_ItemWise(ByVal TMPVCHCODE As Int64, ByVal TMPSRNO As Int64) As String
@@ -210,7 +210,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TmpSQLStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Salesman2_Commission_Amount_ItemWise = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Salesman2_Commission_Amount_ItemWise = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Salesman2_Commission_Amount_ItemWise = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Salesman3_Commission_Amount_ItemWise(ByVal TMPVCHCODE As Int64, ByVal TMPSRNO As Int64) As String
@@ -222,7 +222,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(TmpSQLStr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Salesman3_Commission_Amount_ItemWise = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Salesman3_Commission_Amount_ItemWise = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Salesman3_Commission_Amount_ItemWise = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     ''' <summary>
@@ -331,7 +331,7 @@ Partial Public Class PrintFuntions
     End Function
     ''' <summary>
     ''' Builds the same entries as Bundle_ItemName_Qty_Continous, each followed by a space and
-    ''' mainprice formatted through NumberFormatter.FormatAmount2 with 2 as its second argument.
+    ''' mainprice formatted through NumberToWords.FormatAmount2 with 2 as its second argument.
     ''' </summary>
     Public Function Bundle_ItemQty_Amt_Continous(ByVal TMPVCHCODE As Int64, ByVal VchItemSrno As Int64, Optional ByVal GridSN As Int64 = 1) As String
         Bundle_ItemQty_Amt_Continous = ""
@@ -345,7 +345,7 @@ Partial Public Class PrintFuntions
                 If DatabaseHandles.Recordset2.RecordCount > 1 And Bundle_ItemQty_Amt_Continous <> "" Then Bundle_ItemQty_Amt_Continous = Bundle_ItemQty_Amt_Continous & ", "
                 ' CDbl is applied to mainprice on every row that has a name, so mainprice must be
                 ' non-null there or the call raises an exception.
-                If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Bundle_ItemQty_Amt_Continous = Bundle_ItemQty_Amt_Continous & (DatabaseHandles.Recordset2.Fields(0).Value & "   " & DatabaseHandles.Recordset2.Fields(1).Value & " " & DatabaseHandles.Recordset2.Fields(2).Value & " " & NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2))
+                If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Bundle_ItemQty_Amt_Continous = Bundle_ItemQty_Amt_Continous & (DatabaseHandles.Recordset2.Fields(0).Value & "   " & DatabaseHandles.Recordset2.Fields(1).Value & " " & DatabaseHandles.Recordset2.Fields(2).Value & " " & NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2))
                 DatabaseHandles.Recordset2.MoveNext()
             Loop
         End If

@@ -19,11 +19,11 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' The DBNull check comes before CDbl, because CDbl cannot convert DBNull.
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 ' Negative amounts are reformatted from their magnitude, so -12.5 prints like
                 ' 12.5. The printed value never shows a sign.
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -41,9 +41,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -62,9 +62,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -82,9 +82,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -102,9 +102,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -122,9 +122,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -142,9 +142,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -162,9 +162,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -182,9 +182,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -202,9 +202,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -222,9 +222,9 @@ Partial Public Class PrintFuntions
         SqlStr1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    RetStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    RetStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
             End If
         End If

@@ -295,7 +295,7 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             ' CDbl converts the stored value before formatting, so a non-numeric V1 throws here
             ' instead of returning an empty string.
-            If IsDBNull(Recordset2("V1").Value) = False Then TC_Head_Percentage = NumberFormatter.FormatAmount2(CDbl(Recordset2("V1").Value), 2)
+            If IsDBNull(Recordset2("V1").Value) = False Then TC_Head_Percentage = NumberToWords.FormatAmount2(CDbl(Recordset2("V1").Value), 2)
         End If
     End Function
     ''' <summary>

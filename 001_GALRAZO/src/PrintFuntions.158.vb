@@ -38,7 +38,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(Str, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.CacheRecordset.Fields("V5").Value) = False Then tt = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields("V5").Value, 2)
+            If IsDBNull(DatabaseHandles.CacheRecordset.Fields("V5").Value) = False Then tt = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields("V5").Value, 2)
         End If
         TC_Head_Price = tt
     End Function
@@ -51,7 +51,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.CacheRecordset.State = 1 Then DatabaseHandles.CacheRecordset.Close()
         DatabaseHandles.CacheRecordset.Open(Str, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.CacheRecordset.Fields("V8").Value) = False Then tt = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields("V8").Value, 2)
+            If IsDBNull(DatabaseHandles.CacheRecordset.Fields("V8").Value) = False Then tt = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields("V8").Value, 2)
         End If
         TC_Head_Amount = tt
     End Function
@@ -95,7 +95,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.CacheRecordset.Open(Str, DatabaseHandles.CacheConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             ' V9 is formatted with the same FormatAmount2 call as the amount in V8.
-            If IsDBNull(DatabaseHandles.CacheRecordset.Fields("V9").Value) = False Then tt = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields("V9").Value, 2)
+            If IsDBNull(DatabaseHandles.CacheRecordset.Fields("V9").Value) = False Then tt = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields("V9").Value, 2)
         End If
         TC_Head_Operated_On = tt
     End Function
@@ -148,7 +148,7 @@ Partial Public Class PrintFuntions
         st = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
-                tt = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                tt = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
             End If
         End If
         TC_Voucher_Qty = tt
@@ -163,7 +163,7 @@ Partial Public Class PrintFuntions
         st = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
-                tt = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                tt = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
             End If
         End If
         TC_Voucher_Rate = tt
@@ -177,7 +177,7 @@ Partial Public Class PrintFuntions
         st = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
-                tt = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                tt = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
             End If
         End If
         TC_Voucher_Amount = tt

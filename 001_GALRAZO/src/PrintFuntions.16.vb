@@ -62,19 +62,19 @@ Partial Public Class PrintFuntions
                         TMPStr = TMPStr & "{TEXT," & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("TempMainQty").Value) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("temptaxamt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("tempIgstamt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value, 2) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("TempActualAmt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     End If
                     TMPStr = TMPStr & vbCrLf
                 Else
@@ -86,24 +86,24 @@ Partial Public Class PrintFuntions
                         TMPStr = TMPStr & "{TEXT," & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("TempMainQty").Value) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("temptaxamt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("tempCgstamt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value, 2) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("tempSgstamt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value, 2) & ",12,R}"
                     End If
                     If DatabaseHandles.Recordset2.Fields("TempActualAmt").Value < 0 Then
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     Else
-                        TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     End If
                     TMPStr = TMPStr & vbCrLf
                 End If
@@ -145,19 +145,19 @@ Partial Public Class PrintFuntions
                             TMPStr = TMPStr & "{TEXT," & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("TempMainQty").Value) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("temptaxamt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("tempIgstamt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempIgstamt").Value, 2) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("TempActualAmt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         End If
                         TMPStr = TMPStr & vbCrLf
                     Else
@@ -169,24 +169,24 @@ Partial Public Class PrintFuntions
                             TMPStr = TMPStr & "{TEXT," & KPAltQtyFormat(DatabaseHandles.Recordset2.Fields("TempMainQty").Value) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("temptaxamt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("temptaxamt").Value, 2) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("tempCgstamt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempCgstamt").Value, 2) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("tempSgstamt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("tempSgstamt").Value, 2) & ",12,R}"
                         End If
                         If DatabaseHandles.Recordset2.Fields("TempActualAmt").Value < 0 Then
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         Else
-                            TMPStr = TMPStr & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            TMPStr = TMPStr & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         End If
                         TMPStr = TMPStr & vbCrLf
                     End If
@@ -239,9 +239,9 @@ Partial Public Class PrintFuntions
             ' The empty 9-wide cell keeps the totals aligned under the rate column.
             TMPTotalStr = "{BOLD_ON}{TEXT,Total,12,L}{TEXT,,9,L}"
             TMPTotalStr = TMPTotalStr & "{TEXT," & KPAltQtyFormat(TMPQty) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPTaxable, 2) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPIGST, 2) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPNetAmt, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPTaxable, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPIGST, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPNetAmt, 2) & ",12,R}"
             TMPTotalStr = TMPTotalStr & "{BOLD_OFF}{HLINE2,10,69}" & vbCrLf
         Else
             ' UtState changes only the column label. The figure under it is the sgstamt total in
@@ -255,10 +255,10 @@ Partial Public Class PrintFuntions
             End If
             TMPTotalStr = "{BOLD_ON}{TEXT,Total,12,L}{TEXT,,9,L}"
             TMPTotalStr = TMPTotalStr & "{TEXT," & KPAltQtyFormat(TMPQty) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPTaxable, 2) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPCGST, 2) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPUTGST, 2) & ",12,R}"
-            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberFormatter.FormatAmount(TMPNetAmt, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPTaxable, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPCGST, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPUTGST, 2) & ",12,R}"
+            TMPTotalStr = TMPTotalStr & "{TEXT," & NumberToWords.FormatAmount(TMPNetAmt, 2) & ",12,R}"
             TMPTotalStr = TMPTotalStr & "{BOLD_OFF}{HLINE2,10,81}" & vbCrLf
         End If
 

@@ -327,8 +327,8 @@ Partial Public Class PrintFuntions
                     ' The sign picks the suffix. A negative amount prints its absolute value with
                     ' "Cr.", and zero or positive prints with "Dr.". For -1500 the text is the
                     ' formatted 1500 followed by "Cr.<NewRow>".
-                    If CDbl(DatabaseHandles.Recordset2.Fields(0).Value) < 0 Then BBB = BBB & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2) & "Cr.<NewRow>"
-                    If CDbl(DatabaseHandles.Recordset2.Fields(0).Value) >= 0 Then BBB = BBB & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "Dr.<NewRow>"
+                    If CDbl(DatabaseHandles.Recordset2.Fields(0).Value) < 0 Then BBB = BBB & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2) & "Cr.<NewRow>"
+                    If CDbl(DatabaseHandles.Recordset2.Fields(0).Value) >= 0 Then BBB = BBB & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "Dr.<NewRow>"
                 End If
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = True Then BBB = BBB & "<NewRow>"
                 DatabaseHandles.Recordset2.MoveNext()
@@ -353,7 +353,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             While Not DatabaseHandles.Recordset2.EOF
                 ' The stored value is passed to the formatter as is, with no Dr./Cr. suffix.
-                If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then BBB = BBB & NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "<NewRow>"
+                If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then BBB = BBB & NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "<NewRow>"
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = True Then BBB = BBB & "<NewRow>"
                 DatabaseHandles.Recordset2.MoveNext()
             End While

@@ -36,10 +36,10 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
                     ' A negative balance is printed without its sign and marked Cr. For example,
                     ' -1500 is formatted to two decimals and followed by "Cr.".
-                    If CDbl(CacheRecordset.Fields(0).Value) < 0 Then TMPFIELDS = TMPFIELDS & NumberFormatter.FormatAmount(CacheRecordset.Fields(0).Value * -1, 2) & "Cr." & "<NewRow>"
+                    If CDbl(CacheRecordset.Fields(0).Value) < 0 Then TMPFIELDS = TMPFIELDS & NumberToWords.FormatAmount(CacheRecordset.Fields(0).Value * -1, 2) & "Cr." & "<NewRow>"
                     ' Zero counts as Dr. together with positive balances, so a settled reference
                     ' prints as a zero amount with "Dr.".
-                    If CDbl(CacheRecordset.Fields(0).Value) >= 0 Then TMPFIELDS = TMPFIELDS & NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2) & "Dr." & "<NewRow>"
+                    If CDbl(CacheRecordset.Fields(0).Value) >= 0 Then TMPFIELDS = TMPFIELDS & NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2) & "Dr." & "<NewRow>"
                 End If
 
                 ' A null balance still adds an empty row, so the row count stays equal to the

@@ -71,36 +71,36 @@ Partial Public Class PrintFuntions
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("tempIgstamt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         End If
                     End If
                     totalPrintString = totalPrintString & vbCrLf
@@ -121,47 +121,47 @@ Partial Public Class PrintFuntions
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("tempCgstamt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("tempSgstamt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                         End If
                     End If
                     If VchType = 9 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     ElseIf VchType = 2 Then
-                        totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     Else
                         If CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         Else
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         End If
                     End If
                     totalPrintString = totalPrintString & vbCrLf
@@ -209,36 +209,36 @@ Partial Public Class PrintFuntions
                             End If
                         End If
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                             End If
                         End If
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("tempIgstamt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                             End If
                         End If
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                             End If
                         End If
                         totalPrintString = totalPrintString & vbCrLf
@@ -257,48 +257,48 @@ Partial Public Class PrintFuntions
                             End If
                         End If
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                             End If
                         End If
 
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("tempCgstamt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                             End If
                         End If
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("tempSgstamt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                             End If
                         End If
                         If VchType = 9 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         ElseIf VchType = 2 Then
-                            totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         Else
                             If CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                             Else
-                                totalPrintString = totalPrintString & "{TEXT," & NumberFormatter.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                                totalPrintString = totalPrintString & "{TEXT," & NumberToWords.FormatAmount(CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                             End If
                         End If
                         totalPrintString = totalPrintString & vbCrLf
@@ -351,9 +351,9 @@ Partial Public Class PrintFuntions
             ' the amount columns.
             TotalQty = "{BOLD_ON}" & "{TEXT,Total,12,L}" & "{TEXT,,9,L}"
             TotalQty = TotalQty & "{TEXT," & KPAltQtyFormat(TmpOPAltQty) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpTotalTaxAmt, 2) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpIGSTAmt, 2) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpActualAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpTotalTaxAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpIGSTAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpActualAmt, 2) & ",12,R}"
             TotalQty = TotalQty & "{BOLD_OFF}" & "{HLINE2,10,69}" & vbCrLf
         Else
             ' Only the column label changes here; the column still shows the sgstamt total.
@@ -364,10 +364,10 @@ Partial Public Class PrintFuntions
             End If
             TotalQty = "{BOLD_ON}" & "{TEXT,Total,12,L}" & "{TEXT,,9,L}"
             TotalQty = TotalQty & "{TEXT," & KPAltQtyFormat(TmpOPAltQty) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpTotalTaxAmt, 2) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpCGSTAmt, 2) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpSGSTAmt, 2) & ",12,R}"
-            TotalQty = TotalQty & "{TEXT," & NumberFormatter.FormatAmount(TmpActualAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpTotalTaxAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpCGSTAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpSGSTAmt, 2) & ",12,R}"
+            TotalQty = TotalQty & "{TEXT," & NumberToWords.FormatAmount(TmpActualAmt, 2) & ",12,R}"
             ' The width of 81 matches the seven-column layout summed for the detail lines.
             TotalQty = TotalQty & "{BOLD_OFF}" & "{HLINE2,10,81}" & vbCrLf
         End If

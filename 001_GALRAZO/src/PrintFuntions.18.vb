@@ -134,59 +134,59 @@ Partial Public Class PrintFuntions
                     ' prints as stored, and any other type prints the absolute value. For example,
                     ' a stored -1180 prints as 1180 for type 9 and as -1180 for type 2.
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                     End If
 
 
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                     End If
 
                     ' The cess cells must come in the same order as the header: Cess, then Add
                     ' Cess, then Total Tax.
                     If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                         End If
                     End If
 
                     If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                         End If
                     End If
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     End If
 
                     ' Each rate group ends its own printed line.
@@ -198,33 +198,33 @@ Partial Public Class PrintFuntions
                     VchType = DatabaseHandles.CacheRecordset.Fields("vchtype").Value
 
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                     End If
 
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                     End If
 
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                     End If
 
 
@@ -232,36 +232,36 @@ Partial Public Class PrintFuntions
                     ' both layouts share one header pattern.
                     If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                         End If
                     End If
 
                     If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                         End If
                     End If
 
                     If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     ElseIf DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                     Else
-                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                        GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                     End If
 
                     GSTDetStringC = GSTDetStringC & vbCrLf
@@ -315,57 +315,57 @@ Partial Public Class PrintFuntions
                         VchType = DatabaseHandles.CacheRecordset.Fields("vchtype").Value
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         End If
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempIgstamt").Value, 2) & ",12,R}"
                         End If
 
                         If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                             If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value < 0 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                             Else
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                             End If
                         End If
 
                         If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                             If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value < 0 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                             Else
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                             End If
                         End If
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         End If
 
                         GSTDetStringC = GSTDetStringC & vbCrLf
@@ -374,68 +374,68 @@ Partial Public Class PrintFuntions
                         VchType = DatabaseHandles.CacheRecordset.Fields("vchtype").Value
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("temptaxamt").Value, 2) & ",12,R}"
                         End If
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCgstamt").Value, 2) & ",12,R}"
                         End If
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempSgstamt").Value, 2) & ",12,R}"
                         End If
 
 
                         If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then
                             If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value < 0 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value * -1, 2) & ",12,R}"
                             Else
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempCessamt").Value, 2) & ",12,R}"
                             End If
                         End If
 
                         If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then
                             If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                             ElseIf DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value < 0 Then
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value * -1, 2) & ",12,R}"
                             Else
-                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
+                                GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("tempAcessamt").Value, 2) & ",12,R}"
                             End If
                         End If
 
                         If DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 2 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         ElseIf DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value < 0 Then
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value * -1, 2) & ",12,R}"
                         Else
-                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
+                            GSTDetStringC = GSTDetStringC & "{TEXT," & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("TempActualAmt").Value, 2) & ",12,R}"
                         End If
 
                         GSTDetStringC = GSTDetStringC & vbCrLf
@@ -519,12 +519,12 @@ Partial Public Class PrintFuntions
             TotalTaxGSTDetString = "{BOLD_ON}" & "{TEXT,Total,9,L}"
             ' The totals row uses the same widths as the header and the rows, so each total sits
             ' under its column.
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalTaxAmt, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalTaxAmt, 2) & ",12,R}"
 
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalIgstAmt, 2) & ",12,R}"
-            If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalCess, 2) & ",12,R}"
-            If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalACess, 2) & ",12,R}"
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalVchAmt, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalIgstAmt, 2) & ",12,R}"
+            If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalCess, 2) & ",12,R}"
+            If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalACess, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalVchAmt, 2) & ",12,R}"
 
             ' The totals row is bold, then bold is turned off and a closing rule of the same
             ' length is drawn.
@@ -544,14 +544,14 @@ Partial Public Class PrintFuntions
             End If
 
             TotalTaxGSTDetString = "{BOLD_ON}" & "{TEXT,Total,9,L}"
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalTaxAmt, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalTaxAmt, 2) & ",12,R}"
             ' The CGST layout prints no IGST total. Any IGST amounts are still summed into
             ' TotalIgstAmt, but they are not shown in this layout.
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalCgstAmt, 2) & ",12,R}"
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalSgstAmt, 2) & ",12,R}"
-            If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalCess, 2) & ",12,R}"
-            If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalACess, 2) & ",12,R}"
-            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberFormatter.FormatAmount(TotalVchAmt, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalCgstAmt, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalSgstAmt, 2) & ",12,R}"
+            If EnableCess = True Or AppGlobals.GstInfoSettings.EnableCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalCess, 2) & ",12,R}"
+            If EnableACess = True Or AppGlobals.GstInfoSettings.EnableAddCess = True Then TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalACess, 2) & ",12,R}"
+            TotalTaxGSTDetString = TotalTaxGSTDetString & "{TEXT," & NumberToWords.FormatAmount(TotalVchAmt, 2) & ",12,R}"
             TotalTaxGSTDetString = TotalTaxGSTDetString & "{BOLD_OFF}" & "{HLINE2,10," & HdLineG & "}" & vbCrLf
 
         End If

@@ -20,7 +20,7 @@ Partial Public Class PrintFuntions
         ' no ORDER BY, so which one is used is not fixed.
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TMPval = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                TMPval = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
             End If
         End If
         Return TMPval
@@ -360,12 +360,12 @@ Partial Public Class PrintFuntions
         Dim Tmp As String = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                TMPVAl = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                TMPVAl = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                 ' A negative amount replaces the text formatted above with the text for its
                 ' absolute value. For example, -1250.5 is formatted as 1250.5, and 1250.5 stays
                 ' 1250.5. Zero is not below zero and keeps the first formatting.
                 If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                    TMPVAl = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                    TMPVAl = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
                 End If
             End If
         End If

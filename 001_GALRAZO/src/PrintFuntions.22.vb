@@ -22,12 +22,12 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                TmpStr2 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                TmpStr2 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 ' The sign is dropped. A stored -1250.5 is formatted again from 1250.5, so debit
                 ' and credit amounts of the same size print alike. The format just above stands
                 ' only for zero and positive amounts.
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    TmpStr2 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * (-1)), 2)
+                    TmpStr2 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * (-1)), 2)
                 End If
             End If
         End If

@@ -303,9 +303,9 @@ Partial Public Class PrintFuntions
                 ' positive balance with " Cr.". For example, -1250.5 is passed to FormatAmount as
                 ' 1250.5 with 2 decimals and then gets " Dr." appended, and 0 prints as Cr.
                 If Tmpvar < 0 Then
-                    Party_Balance = NumberFormatter.FormatAmount(Tmpvar * -1, 2) & " Dr."
+                    Party_Balance = NumberToWords.FormatAmount(Tmpvar * -1, 2) & " Dr."
                 Else
-                    Party_Balance = NumberFormatter.FormatAmount(Tmpvar, 2) & " Cr."
+                    Party_Balance = NumberToWords.FormatAmount(Tmpvar, 2) & " Cr."
                 End If
             End If
         End If
@@ -333,9 +333,9 @@ Partial Public Class PrintFuntions
                 ' The sign rule matches Party_Balance, with no period after Dr or Cr. For example,
                 ' 300 gives "(Cur. Balance. " followed by FormatAmount(300, 2) and " Cr)".
                 If Tmpvar < 0 Then
-                    Account_Balance = "(Cur. Balance. " & NumberFormatter.FormatAmount(Tmpvar * -1, 2) & " Dr)"
+                    Account_Balance = "(Cur. Balance. " & NumberToWords.FormatAmount(Tmpvar * -1, 2) & " Dr)"
                 Else
-                    Account_Balance = "(Cur. Balance. " & NumberFormatter.FormatAmount(Tmpvar, 2) & " Cr)"
+                    Account_Balance = "(Cur. Balance. " & NumberToWords.FormatAmount(Tmpvar, 2) & " Cr)"
                 End If
             End If
         End If

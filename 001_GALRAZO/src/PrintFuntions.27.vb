@@ -129,10 +129,10 @@ Partial Public Class PrintFuntions
                 ' A dc value of 2 prints the credit amount with " Cr". Any other dc value prints
                 ' the debit amount with " Dr". Only one of the two amount fields is ever shown.
                 If DatabaseHandles.Recordset2.Fields(4).Value = 2 Then
-                    aramt = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & " Cr"
+                    aramt = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & " Cr"
                     If T2 = True Then Bill_By_Bill_ReferanceNo_Continuous = Bill_By_Bill_ReferanceNo_Continuous & aramt.ToString.PadLeft(20, " ")
                 Else
-                    aramt = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & " Dr"
+                    aramt = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & " Dr"
                     If T2 = True Then Bill_By_Bill_ReferanceNo_Continuous = Bill_By_Bill_ReferanceNo_Continuous & aramt.ToString.PadLeft(20, " ")
                 End If
                 ' aramt is cleared so that the next step appends exactly two spaces, matching the

@@ -131,7 +131,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                 ' The value is converted to Double and formatted with 2 decimals. A null value
                 ' leaves the result empty rather than showing zero.
-                BS_Operated_On = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                BS_Operated_On = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
             End If
         End If
     End Function

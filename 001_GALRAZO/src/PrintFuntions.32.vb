@@ -475,7 +475,7 @@ Partial Public Class PrintFuntions
                     ' CDbl throws InvalidCastException if the stored value cannot be read as a
                     ' number. NULL is filtered out one line above, so it never reaches CDbl. The
                     ' amount is always passed to FormatAmount with 2 as the second argument.
-                    Comission_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Comission_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
                 End If
         End Select
         Return Comission_Amount
@@ -493,7 +493,7 @@ Partial Public Class PrintFuntions
                 If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
                     ' As for salesman 1, a non-numeric stored value makes CDbl throw, and a NULL
                     ' leaves the result empty.
-                    Comission_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                    Comission_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
                 End If
         End Select
         Return Comission_Amount

@@ -213,7 +213,7 @@ Partial Public Class PrintFuntions
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 ' The sign is dropped, so a sum of -1250.5 is formatted as 1250.5 and a negative
                 ' total prints the same as a positive one.
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
             ' GSTSummaryOtherVch is read only when the gstsummary query gives no total. Keep both
@@ -223,7 +223,7 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 End If
             End If
         End If
@@ -244,7 +244,7 @@ Partial Public Class PrintFuntions
         tmpSTR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
             tmpQry = "SELECT sum(TaxAmt) as tamt FROM GSTSummaryOtherVch WHERE VCHCODE= " & TMPVCHCODE & " and taxrate<>0 "
@@ -252,7 +252,7 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 End If
             End If
         End If
@@ -273,7 +273,7 @@ Partial Public Class PrintFuntions
         tmpSTR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
             tmpQry = "SELECT sum(TaxAmt) as tamt FROM GSTSummaryOtherVch WHERE VCHCODE= " & TMPVCHCODE & " and taxrate=0 "
@@ -281,7 +281,7 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 End If
             End If
         End If
@@ -304,7 +304,7 @@ Partial Public Class PrintFuntions
         tmpSTR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
             ' Keep the same three-column sum as the gstsummary query, so both tables give the same
@@ -314,7 +314,7 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 End If
             End If
         End If
@@ -332,7 +332,7 @@ Partial Public Class PrintFuntions
         tmpSTR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
             tmpQry = "SELECT SUM(cgstamt)  FROM GSTSummaryOtherVch WHERE VCHCODE= " & TMPVCHCODE & " "
@@ -340,7 +340,7 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 End If
             End If
         End If
@@ -358,7 +358,7 @@ Partial Public Class PrintFuntions
         tmpSTR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 AndAlso IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         Else
             tmpQry = "SELECT SUM(sgstamt)  FROM GSTSummaryOtherVch WHERE VCHCODE= " & TMPVCHCODE & " "
@@ -366,7 +366,7 @@ Partial Public Class PrintFuntions
             DatabaseHandles.Recordset2.Open(tmpQry, DatabaseHandles.Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2) Else retStr = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 End If
             End If
         End If

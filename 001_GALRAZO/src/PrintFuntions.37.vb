@@ -238,7 +238,7 @@ Partial Public Class PrintFuntions
         If CacheRecordset.RecordCount > 0 Then
             ' The amount goes through NumberFormatter with an argument of 2 rather than through a
             ' KP format helper.
-            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_First = NumberFormatter.FormatAmount2(CacheRecordset(0).Value, 2)
+            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_First = NumberToWords.FormatAmount2(CacheRecordset(0).Value, 2)
         End If
 
     End Function
@@ -251,7 +251,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
         If CacheRecordset.RecordCount > 0 Then
-            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Second = NumberFormatter.FormatAmount2(CacheRecordset(0).Value, 2)
+            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Second = NumberToWords.FormatAmount2(CacheRecordset(0).Value, 2)
         End If
 
     End Function
@@ -264,7 +264,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
         If CacheRecordset.RecordCount > 0 Then
-            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Third = NumberFormatter.FormatAmount2(CacheRecordset(0).Value, 2)
+            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Third = NumberToWords.FormatAmount2(CacheRecordset(0).Value, 2)
         End If
 
     End Function
@@ -277,7 +277,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
         If CacheRecordset.RecordCount > 0 Then
-            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Fourth = NumberFormatter.FormatAmount2(CacheRecordset(0).Value, 2)
+            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Fourth = NumberToWords.FormatAmount2(CacheRecordset(0).Value, 2)
         End If
 
     End Function
@@ -290,7 +290,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPQUERY1, CacheConnection, 2, 3)
         TMPFIELD1 = ""
         If CacheRecordset.RecordCount > 0 Then
-            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Fifth = NumberFormatter.FormatAmount2(CacheRecordset(0).Value, 2)
+            If IsDBNull(CacheRecordset(0).Value) = False Then Item_Amount_Fifth = NumberToWords.FormatAmount2(CacheRecordset(0).Value, 2)
         End If
 
     End Function

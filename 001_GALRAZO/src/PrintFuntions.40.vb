@@ -28,12 +28,12 @@ Partial Public Class PrintFuntions
                 ' A zero amount takes the Else branch and is still formatted, so zero prints as a
                 ' formatted zero. Only a missing row or a null value leaves the result empty.
                 If DatabaseHandles.Recordset2.Fields(0).Value > 0 Then
-                    Bill_Sundry5_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    Bill_Sundry5_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 Else
                     ' The sign is dropped so the amount always prints positive. For example, a
                     ' stored -150.5 is passed on as 150.5 with 2 decimals, the same as a stored
                     ' 150.5.
-                    Bill_Sundry5_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    Bill_Sundry5_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
 
             End If
@@ -60,9 +60,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If DatabaseHandles.Recordset2.Fields(0).Value > 0 Then
-                    Bill_Sundry6_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    Bill_Sundry6_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 Else
-                    Bill_Sundry6_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    Bill_Sundry6_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
 
             End If
@@ -87,9 +87,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If DatabaseHandles.Recordset2.Fields(0).Value > 0 Then
-                    Bill_Sundry7_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    Bill_Sundry7_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 Else
-                    Bill_Sundry7_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    Bill_Sundry7_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
 
             End If
@@ -114,9 +114,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If DatabaseHandles.Recordset2.Fields(0).Value > 0 Then
-                    Bill_Sundry8_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    Bill_Sundry8_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 Else
-                    Bill_Sundry8_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    Bill_Sundry8_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
 
             End If
@@ -141,9 +141,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If DatabaseHandles.Recordset2.Fields(0).Value > 0 Then
-                    Bill_Sundry9_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    Bill_Sundry9_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 Else
-                    Bill_Sundry9_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    Bill_Sundry9_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
 
             End If
@@ -168,9 +168,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If DatabaseHandles.Recordset2.Fields(0).Value > 0 Then
-                    Bill_Sundry10_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                    Bill_Sundry10_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
                 Else
-                    Bill_Sundry10_Amount = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
+                    Bill_Sundry10_Amount = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value * -1), 2)
                 End If
 
             End If

@@ -170,7 +170,7 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Returns the rate V7 of the charge picked by TMPSRNO, passed through NumberFormatter.ConvD
+    ''' Returns the rate V7 of the charge picked by TMPSRNO, passed through NumberToWords.ConvD
     ''' with 2.
     ''' </summary>
     Function BS_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
@@ -185,7 +185,7 @@ Partial Public Class PrintFuntions
 
         ' Only a rate above zero is formatted; zero, negative, null or a missing row all print as
         ' "".
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then BS_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then BS_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
 
     End Function
     ''' <summary>
@@ -200,7 +200,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then Bill_Sundry1_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then Bill_Sundry1_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     ''' <summary>
     ''' For SRNO 2 to 8 any non-null V7, zero and negative included, goes to ConvD, so a zero rate
@@ -216,7 +216,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry2_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry2_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry3_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry3_Percentage = ""
@@ -227,7 +227,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry3_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry3_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry4_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry4_Percentage = ""
@@ -238,7 +238,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry4_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry4_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry5_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry5_Percentage = ""
@@ -249,7 +249,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry5_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry5_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry6_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry6_Percentage = ""
@@ -260,7 +260,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry6_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry6_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry7_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry7_Percentage = ""
@@ -271,7 +271,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry7_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry7_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry8_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry8_Percentage = ""
@@ -282,7 +282,7 @@ Partial Public Class PrintFuntions
         CacheRecordset.Open(TMPs, CacheConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         TMPs = ""
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry8_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then Bill_Sundry8_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
     Function Bill_Sundry9_Percentage(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry9_Percentage = ""
@@ -294,7 +294,7 @@ Partial Public Class PrintFuntions
 
         TMPs = ""
         ' SRNO 9 uses the positive-only rule, like SRNO 1 and BS_Percentage.
-        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then Bill_Sundry9_Percentage = NumberFormatter.ConvD(CacheRecordset.Fields(0).Value, 2)
+        If CacheRecordset.RecordCount > 0 Then If Not IsDBNull(CacheRecordset.Fields(0).Value) Then If CacheRecordset.Fields(0).Value > 0 Then Bill_Sundry9_Percentage = NumberToWords.ConvD(CacheRecordset.Fields(0).Value, 2)
     End Function
 
 End Class

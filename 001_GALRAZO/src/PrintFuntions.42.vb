@@ -15,7 +15,7 @@ Partial Public Class PrintFuntions
         ' through to that value.
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Bill_Sundry10_Percentage = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Bill_Sundry10_Percentage = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
     End Function
@@ -70,7 +70,7 @@ Partial Public Class PrintFuntions
             End If
         End If
         ' V2 arrives already negated by the query, so it is added here, while V1 is subtracted.
-        BS_SubTotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        BS_SubTotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     ''' <summary>
     ''' Same calculation as BS_SubTotal with the cut-off fixed at 1. Only charge lines numbered
@@ -114,7 +114,7 @@ Partial Public Class PrintFuntions
             End If
         End If
         ' With no charge lines below 1, both sums are NULL and the result is the item total alone.
-        Bill_Sundry1_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry1_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry2_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry2_Subtotal = ""
@@ -150,7 +150,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry2_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry2_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry3_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry3_Subtotal = ""
@@ -186,7 +186,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry3_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry3_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry4_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry4_Subtotal = ""
@@ -222,7 +222,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry4_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry4_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry5_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry5_Subtotal = ""
@@ -258,7 +258,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry5_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry5_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry6_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry6_Subtotal = ""
@@ -294,7 +294,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry6_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry6_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry7_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry7_Subtotal = ""
@@ -330,7 +330,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry7_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry7_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry8_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry8_Subtotal = ""
@@ -366,7 +366,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry8_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry8_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry9_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry9_Subtotal = ""
@@ -402,7 +402,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry9_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry9_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     Public Function Bill_Sundry10_Subtotal(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
         Bill_Sundry10_Subtotal = ""
@@ -438,7 +438,7 @@ Partial Public Class PrintFuntions
                 Bamt3 = 0
             End If
         End If
-        Bill_Sundry10_Subtotal = NumberFormatter.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
+        Bill_Sundry10_Subtotal = NumberToWords.FormatAmount(Bamt1 + Bamt2 - Bamt3, 2)
     End Function
     ''' <summary>
     ''' Marks charge line TMPSRNO as "*", "ADD" or "LESS". "*" is returned when V26 on that line is

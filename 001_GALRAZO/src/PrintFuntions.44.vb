@@ -121,7 +121,7 @@ Partial Public Class PrintFuntions
             ' A null amount gives an empty string rather than a formatted zero, so a blank on the
             ' printout means nothing was stored for this mode. A non-null value is converted with
             ' CDbl and formatted to two decimals.
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -139,7 +139,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amt2 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -157,7 +157,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amt3 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -175,7 +175,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amt4 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -193,7 +193,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amt5 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -213,7 +213,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Party_Amt = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -231,7 +231,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Party_Amount = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -250,7 +250,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount1 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -268,7 +268,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount2 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -286,7 +286,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount3 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -304,7 +304,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount4 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -323,7 +323,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount5 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -341,7 +341,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount6 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -360,7 +360,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount7 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -379,7 +379,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount8 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -397,7 +397,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount9 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -415,7 +415,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount10 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -433,7 +433,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount11 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER
@@ -452,7 +452,7 @@ Partial Public Class PrintFuntions
 
         Settelment_Amount12 = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then STRMATTER = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
 
         End If
         Return STRMATTER

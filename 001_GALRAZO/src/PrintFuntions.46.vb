@@ -174,11 +174,11 @@ Partial Public Class PrintFuntions
             ' match returns an empty string rather than zero.
             If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    str = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                    str = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                     ' Negative totals are printed without their sign. A sum of -12.5 is formatted
                     ' from 12.5, so this text cannot show whether the total was positive or
                     ' negative.
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then str = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then str = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
 
                 End If
             End If
@@ -208,9 +208,9 @@ Partial Public Class PrintFuntions
             Dim TMPINAME As String = ""
             If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                    str = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                    str = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                     ' As with the quantity, a negative total is printed as its positive value.
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then str = NumberFormatter.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then str = NumberToWords.FormatAmount2(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
                 End If
             End If
 

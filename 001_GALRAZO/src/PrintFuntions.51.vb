@@ -145,7 +145,7 @@ Partial Public Class PrintFuntions
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
-        FINDSTR = NumberFormatter.FormatAmount2(TMPGT, 2)
+        FINDSTR = NumberToWords.FormatAmount2(TMPGT, 2)
         Return FINDSTR
     End Function
     ''' <summary>
@@ -170,7 +170,7 @@ Partial Public Class PrintFuntions
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
-        FINDSTR = NumberFormatter.FormatAmount2(TMPGT, 2)
+        FINDSTR = NumberToWords.FormatAmount2(TMPGT, 2)
         Return FINDSTR
     End Function
     ''' <summary>
@@ -195,7 +195,7 @@ Partial Public Class PrintFuntions
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
-        FINDSTR = NumberFormatter.FormatAmount2(TMPGT, 2)
+        FINDSTR = NumberToWords.FormatAmount2(TMPGT, 2)
         Return FINDSTR
     End Function
     ''' <summary>
@@ -231,7 +231,7 @@ Partial Public Class PrintFuntions
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
-        FINDSTR = NumberFormatter.FormatAmount2(TMPGT, 2)
+        FINDSTR = NumberToWords.FormatAmount2(TMPGT, 2)
         Return FINDSTR
     End Function
     ''' <summary>
@@ -268,7 +268,7 @@ Partial Public Class PrintFuntions
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
-        FINDSTR = NumberFormatter.FormatAmount2(TMPGT, 2)
+        FINDSTR = NumberToWords.FormatAmount2(TMPGT, 2)
         Return FINDSTR
     End Function
     ''' <summary>

@@ -245,7 +245,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description1_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description1_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t2.
@@ -269,7 +269,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description2_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description2_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t3.
@@ -293,7 +293,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description3_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description3_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t4.
@@ -317,7 +317,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description4_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description4_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t5.
@@ -341,7 +341,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description5_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description5_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t6.
@@ -365,7 +365,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description6_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description6_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t7.
@@ -389,7 +389,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description7_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description7_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t8.
@@ -413,7 +413,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description8_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description8_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t9.
@@ -437,7 +437,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description9_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description9_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t10.
@@ -461,7 +461,7 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description10_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description10_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
     ''' <summary>
     ''' This works the same as Item_Description1_Total, for column t11.
@@ -485,6 +485,6 @@ Partial Public Class PrintFuntions
                 Recordset2.MoveNext()
             Loop
         End If
-        Item_Description11_Total = NumberFormatter.FormatAmount(ITMTOT, 2)
+        Item_Description11_Total = NumberToWords.FormatAmount(ITMTOT, 2)
     End Function
 End Class

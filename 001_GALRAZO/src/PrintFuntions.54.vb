@@ -48,7 +48,7 @@ Partial Public Class PrintFuntions
 
         ' The sum is held as a Double and brought to two decimals only here, so row values are not
         ' rounded one by one. If no row matches, the total stays zero and zero is formatted.
-        Item_Description12_Total = NumberFormatter.FormatAmount(TMP_T12, 2)
+        Item_Description12_Total = NumberToWords.FormatAmount(TMP_T12, 2)
 
     End Function
 
@@ -82,7 +82,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description13_Total = NumberFormatter.FormatAmount(TMP_T13, 2)
+        Item_Description13_Total = NumberToWords.FormatAmount(TMP_T13, 2)
 
     End Function
 
@@ -116,7 +116,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description14_Total = NumberFormatter.FormatAmount(TMP_T14, 2)
+        Item_Description14_Total = NumberToWords.FormatAmount(TMP_T14, 2)
 
     End Function
 
@@ -150,7 +150,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description15_Total = NumberFormatter.FormatAmount(TMP_T15, 2)
+        Item_Description15_Total = NumberToWords.FormatAmount(TMP_T15, 2)
 
     End Function
 
@@ -184,7 +184,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description16_Total = NumberFormatter.FormatAmount(TMP_T16, 2)
+        Item_Description16_Total = NumberToWords.FormatAmount(TMP_T16, 2)
 
     End Function
 
@@ -218,7 +218,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description17_Total = NumberFormatter.FormatAmount(TMP_T17, 2)
+        Item_Description17_Total = NumberToWords.FormatAmount(TMP_T17, 2)
 
     End Function
 
@@ -252,7 +252,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description18_Total = NumberFormatter.FormatAmount(TMP_T18, 2)
+        Item_Description18_Total = NumberToWords.FormatAmount(TMP_T18, 2)
 
     End Function
 
@@ -286,7 +286,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description19_Total = NumberFormatter.FormatAmount(TMP_T19, 2)
+        Item_Description19_Total = NumberToWords.FormatAmount(TMP_T19, 2)
 
     End Function
 
@@ -320,7 +320,7 @@ Partial Public Class PrintFuntions
             End While
         End If
 
-        Item_Description20_Total = NumberFormatter.FormatAmount(TMP_T20, 2)
+        Item_Description20_Total = NumberToWords.FormatAmount(TMP_T20, 2)
 
     End Function
 
@@ -440,7 +440,7 @@ Partial Public Class PrintFuntions
 
         ' Each cell follows the same null and non-numeric rule as the single-column totals.
         ' Rounding to two decimals happens once, on the grand sum, not per column.
-        Item_Desccription_Grand_Total = NumberFormatter.FormatAmount(TMP_Total, 2)
+        Item_Desccription_Grand_Total = NumberToWords.FormatAmount(TMP_Total, 2)
 
 
     End Function

@@ -53,7 +53,7 @@ Partial Public Class PrintFuntions
         End If
         ' Formatting runs even when no rows were read, so an empty voucher still returns zero
         ' formatted to two decimals rather than an empty string.
-        VarItem_Desccription_Sub_Total = NumberFormatter.FormatAmount(MyAmount, 2)
+        VarItem_Desccription_Sub_Total = NumberToWords.FormatAmount(MyAmount, 2)
         Return VarItem_Desccription_Sub_Total
     End Function
     ''' <summary>

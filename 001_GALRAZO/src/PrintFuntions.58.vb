@@ -202,13 +202,13 @@ Partial Public Class PrintFuntions
             ' For voucher types 9 and 2, V11 is printed with its sign kept. All other types print
             ' the magnitude.
             If DatabaseHandles.Recordset2.Fields(1).Value = 9 Or DatabaseHandles.Recordset2.Fields(1).Value = 2 Then
-                Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             Else
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                        Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                        Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
                     Else
-                        Amount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                        Amount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                     End If
                 End If
             End If
@@ -225,8 +225,8 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Amount_Before_Discount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Amount_Before_Discount = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
+                Amount_Before_Discount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then Amount_Before_Discount = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * -1, 2)
             End If
         End If
     End Function
@@ -250,8 +250,8 @@ Partial Public Class PrintFuntions
         ' The sign is applied to the total, not to each line. Lines of 100 and -30 give 70, and
         ' lines of -100 and 30 also give 70. With no rows, the formatted total of 0 is returned,
         ' not "".
-        Grand_Total_Amount_Before_Discount = NumberFormatter.FormatAmount2(TMPTOTAL, 2)
-        If TMPTOTAL < 0 Then Grand_Total_Amount_Before_Discount = NumberFormatter.FormatAmount2(TMPTOTAL * -1, 2)
+        Grand_Total_Amount_Before_Discount = NumberToWords.FormatAmount2(TMPTOTAL, 2)
+        If TMPTOTAL < 0 Then Grand_Total_Amount_Before_Discount = NumberToWords.FormatAmount2(TMPTOTAL * -1, 2)
     End Function
 
     Public Function List_Price_Grand_Total(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -270,8 +270,8 @@ Partial Public Class PrintFuntions
                 DatabaseHandles.Recordset2.MoveNext()
             Loop
         End If
-        List_Price_Grand_Total = NumberFormatter.FormatAmount2(TMPTOTAL, 2)
-        If TMPTOTAL < 0 Then List_Price_Grand_Total = NumberFormatter.FormatAmount2(TMPTOTAL * -1, 2)
+        List_Price_Grand_Total = NumberToWords.FormatAmount2(TMPTOTAL, 2)
+        If TMPTOTAL < 0 Then List_Price_Grand_Total = NumberToWords.FormatAmount2(TMPTOTAL * -1, 2)
     End Function
 
     Public Function Amount_Before_Markup(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -284,7 +284,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(RSTEMP, DatabaseHandles.Connection2, 2, 3)
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Amount_Before_Markup = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+            If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then Amount_Before_Markup = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
         End If
     End Function
 

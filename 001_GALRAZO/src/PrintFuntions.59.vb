@@ -211,7 +211,7 @@ Partial Public Class PrintFuntions
 
                 ' CDbl converts the field value before formatting, so a non-numeric value raises
                 ' an error here rather than returning "".
-                Markup_Percentage1 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage1 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -237,7 +237,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage2 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage2 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -263,7 +263,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage3 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage3 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -289,7 +289,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage4 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage4 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -315,7 +315,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage5 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage5 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -341,7 +341,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage6 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage6 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -367,7 +367,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage7 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage7 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -393,7 +393,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage8 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage8 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -419,7 +419,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage9 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage9 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If
@@ -445,7 +445,7 @@ Partial Public Class PrintFuntions
 
             If (IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False) Then
 
-                Markup_Percentage10 = NumberFormatter.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Markup_Percentage10 = NumberToWords.ConvDecimalDigits_DCCurrencies(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
 
         End If

@@ -325,7 +325,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Total_No_of_Items = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                Total_No_of_Items = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             End If
         End If
     End Function
@@ -341,7 +341,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Total_No_of_Items_Unique = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                Total_No_of_Items_Unique = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             End If
         End If
     End Function
@@ -359,7 +359,7 @@ Partial Public Class PrintFuntions
         STR = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Total_No_of_Unique_Items = NumberFormatter.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                Total_No_of_Unique_Items = NumberToWords.FormatAmount(DatabaseHandles.Recordset2.Fields(0).Value, 2)
             End If
         End If
     End Function

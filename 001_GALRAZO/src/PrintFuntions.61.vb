@@ -209,7 +209,7 @@ Partial Public Class PrintFuntions
         ' The value returned is Discount_Amount, which stays "" when no row matches.
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -233,7 +233,7 @@ Partial Public Class PrintFuntions
         ' If several DiscountMarkup rows match, only the first one is read.
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -250,7 +250,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -266,7 +266,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -283,7 +283,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -299,7 +299,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -319,7 +319,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -336,7 +336,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -353,7 +353,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -370,7 +370,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount
@@ -387,7 +387,7 @@ Partial Public Class PrintFuntions
         Dim Discount_Amount_Tmp As String = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
-                Discount_Amount = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Discount_Amount = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Discount_Amount

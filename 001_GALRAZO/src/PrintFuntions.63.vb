@@ -161,7 +161,7 @@ Partial Public Class PrintFuntions
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' CDbl converts the provider's numeric value to Double before it is formatted.
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Multiple_Markup_Amount_Item_Total = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Multiple_Markup_Amount_Item_Total = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     ''' <summary>
@@ -179,7 +179,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount1 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount1 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount2(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -190,7 +190,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount2 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount2 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount3(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -201,7 +201,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount3 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount3 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount4(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -212,7 +212,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount4 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount4 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount5(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -223,7 +223,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount5 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount5 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     ''' <summary>
@@ -237,7 +237,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount6 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount6 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount7(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -248,7 +248,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount7 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount7 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount8(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -259,7 +259,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount8 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount8 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount9(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -270,7 +270,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount9 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount9 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
     Public Function Markup_Amount10(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long, Optional ByVal TMPDESCNO As Long = 0) As String
@@ -281,7 +281,7 @@ Partial Public Class PrintFuntions
         DatabaseHandles.Recordset2.Open(s, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         MyStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount10 = NumberFormatter.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Markup_Amount10 = NumberToWords.FormatAmount2(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
         End If
     End Function
 End Class

@@ -141,8 +141,8 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
                 ' The stored value is formatted first. The next line formats it again only when
                 ' the value is below zero.
-                IGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                If (CacheRecordset.Fields(0).Value) < 0 Then IGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                IGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                If (CacheRecordset.Fields(0).Value) < 0 Then IGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
             End If
         Else
             TMPs = "SELECT igstamt FROM GSTSummaryOtherVch WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
@@ -152,8 +152,8 @@ Partial Public Class PrintFuntions
 
             If CacheRecordset.RecordCount > 0 Then
                 If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                    IGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                    If (CacheRecordset.Fields(0).Value) < 0 Then IGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                    IGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                    If (CacheRecordset.Fields(0).Value) < 0 Then IGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -210,8 +210,8 @@ Partial Public Class PrintFuntions
         TMPAMT = ""
         If CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                CGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                If (CacheRecordset.Fields(0).Value) < 0 Then CGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                CGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                If (CacheRecordset.Fields(0).Value) < 0 Then CGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
             End If
         Else
             TMPs = "SELECT cgstamt FROM GSTSummaryOtherVch WHERE SRNO = " & TMPSRNO & " AND VCHCODE= " & TMPVCHCODE & " "
@@ -221,8 +221,8 @@ Partial Public Class PrintFuntions
 
             If CacheRecordset.RecordCount > 0 Then
                 If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                    CGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
-                    If (CacheRecordset.Fields(0).Value) < 0 Then CGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                    CGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                    If (CacheRecordset.Fields(0).Value) < 0 Then CGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
                 End If
             End If
         End If
@@ -280,9 +280,9 @@ Partial Public Class PrintFuntions
         SGST_UTGST_Amount = ""
         If CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                SGST_UTGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                SGST_UTGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
                 If (CacheRecordset.Fields(0).Value) < 0 Then
-                    SGST_UTGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                    SGST_UTGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
                 End If
             End If
         Else
@@ -293,9 +293,9 @@ Partial Public Class PrintFuntions
 
             If CacheRecordset.RecordCount > 0 Then
                 If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
-                    SGST_UTGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                    SGST_UTGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
                     If (CacheRecordset.Fields(0).Value) < 0 Then
-                        SGST_UTGST_Amount = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                        SGST_UTGST_Amount = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
                     End If
                 End If
             End If

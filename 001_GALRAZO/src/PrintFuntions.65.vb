@@ -19,11 +19,11 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
 
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 ' The sign is dropped, so negative totals print as positive amounts. This
                 ' overwrites the value rounded on the line above.
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                    tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
                 End If
             End If
         Else
@@ -35,9 +35,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
 
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                    tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                    tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                     If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                        tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                        tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
                     End If
                 End If
             End If
@@ -64,10 +64,10 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
 
                 If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                    tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                    tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
                 Else
 
-                    tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                    tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                 End If
             End If
         End If
@@ -135,10 +135,10 @@ Partial Public Class PrintFuntions
                     ItmArr = CDbl(DatabaseHandles.Recordset2.Fields(0).Value) / CDbl(DatabaseHandles.Recordset2.Fields(1).Value)
                 End If
                 If ItmArr < 0 Then
-                    tmpStr = NumberFormatter.Rounded(ItmArr * (-1), 2)
+                    tmpStr = NumberToWords.Rounded(ItmArr * (-1), 2)
                 Else
 
-                    tmpStr = NumberFormatter.Rounded(ItmArr, 2)
+                    tmpStr = NumberToWords.Rounded(ItmArr, 2)
                 End If
             End If
         End If
@@ -165,10 +165,10 @@ Partial Public Class PrintFuntions
                     ItmArr = CDbl(DatabaseHandles.Recordset2.Fields(0).Value) / CDbl(DatabaseHandles.Recordset2.Fields(1).Value)
                 End If
                 If ItmArr < 0 Then
-                    tmpStr = NumberFormatter.Rounded(ItmArr * (-1), 2)
+                    tmpStr = NumberToWords.Rounded(ItmArr * (-1), 2)
                 Else
 
-                    tmpStr = NumberFormatter.Rounded(ItmArr, 2)
+                    tmpStr = NumberToWords.Rounded(ItmArr, 2)
                 End If
             End If
         End If
@@ -194,9 +194,9 @@ Partial Public Class PrintFuntions
                     ItmArr = CDbl(DatabaseHandles.Recordset2.Fields(0).Value) / CDbl(DatabaseHandles.Recordset2.Fields(1).Value)
                 End If
                 If ItmArr < 0 Then
-                    tmpStr = NumberFormatter.Rounded(ItmArr * (-1), 2)
+                    tmpStr = NumberToWords.Rounded(ItmArr * (-1), 2)
                 Else
-                    tmpStr = NumberFormatter.Rounded(ItmArr, 2)
+                    tmpStr = NumberToWords.Rounded(ItmArr, 2)
                 End If
             End If
         End If
@@ -260,9 +260,9 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) AndAlso Not IsDBNull(DatabaseHandles.Recordset2.Fields(1).Value) AndAlso CDbl(DatabaseHandles.Recordset2.Fields(1).Value) <> 0 Then
                 Dim PerUnit As Double = CDbl(DatabaseHandles.Recordset2.Fields(0).Value) / CDbl(DatabaseHandles.Recordset2.Fields(1).Value)
                 If PerUnit < 0 Then
-                    tmpStr = NumberFormatter.Rounded(PerUnit * (-1), 2)
+                    tmpStr = NumberToWords.Rounded(PerUnit * (-1), 2)
                 Else
-                    tmpStr = NumberFormatter.Rounded(PerUnit, 2)
+                    tmpStr = NumberToWords.Rounded(PerUnit, 2)
                 End If
             End If
         Else
@@ -276,9 +276,9 @@ Partial Public Class PrintFuntions
 
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                     If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then
-                        tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                        tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
                     Else
-                        tmpStr = NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                        tmpStr = NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                     End If
                 End If
             End If
@@ -402,9 +402,9 @@ Partial Public Class PrintFuntions
                 ' printed positive.
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("V3").Value) And CostPriceV Then
                     If DatabaseHandles.Recordset2.Fields("V3").Value > 0 Then
-                        TmpPrt = TmpPrt & " , " & NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields("V3").Value, 2)
+                        TmpPrt = TmpPrt & " , " & NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields("V3").Value, 2)
                     ElseIf DatabaseHandles.Recordset2.Fields("V3").Value < 0 Then
-                        TmpPrt = TmpPrt & " , " & NumberFormatter.Rounded(DatabaseHandles.Recordset2.Fields("V3").Value * (-1), 2)
+                        TmpPrt = TmpPrt & " , " & NumberToWords.Rounded(DatabaseHandles.Recordset2.Fields("V3").Value * (-1), 2)
                     End If
                 End If
                 DatabaseHandles.Recordset2.MoveNext()

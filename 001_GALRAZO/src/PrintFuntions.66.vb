@@ -194,7 +194,7 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' Output is serial-mrp-saleprice at two decimals. The two price fields are not checked
             ' for null before CDbl.
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Single_Serial_Number_MRP_SP = CStr(DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & "-" & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2))
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Single_Serial_Number_MRP_SP = CStr(DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & "-" & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2))
         End If
     End Function
     ''' <summary>
@@ -209,7 +209,7 @@ Partial Public Class PrintFuntions
         TmpStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             ' Only SerialNo is checked for null; a null mrp reaches CDbl and raises an error.
-            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Single_Serial_Number_MRP = CStr(DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2))
+            If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Single_Serial_Number_MRP = CStr(DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2))
         End If
     End Function
     ''' <summary>
@@ -252,7 +252,7 @@ Partial Public Class PrintFuntions
             While Not DatabaseHandles.Recordset2.EOF
                 ' Each entry is serial, dash, then mrp with two decimals. Only SerialNo is checked
                 ' for null; mrp goes straight to CDbl, which raises an error on DBNull.
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Str1 = CStr(Str1 & " " & DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",")
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Str1 = CStr(Str1 & " " & DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",")
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If
@@ -274,7 +274,7 @@ Partial Public Class PrintFuntions
             While Not DatabaseHandles.Recordset2.EOF
                 ' Each entry is serial-mrp-saleprice with both amounts at two decimals, such as "
                 ' A1-100.00-90.00,". Only SerialNo is checked for null.
-                If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Str1 = CStr(Str1 & " " & DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & "-" & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",")
+                If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then Str1 = CStr(Str1 & " " & DatabaseHandles.Recordset2.Fields(0).Value & "-" & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & "-" & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",")
                 DatabaseHandles.Recordset2.MoveNext()
             End While
         End If

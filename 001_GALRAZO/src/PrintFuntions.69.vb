@@ -30,7 +30,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' The field is read by position, so the alias disc plays no part. Example: lines
                 ' holding 10.5 and 2.25 sum to 12.75, which is then formatted to 2 decimals.
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -50,7 +50,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -70,7 +70,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -89,7 +89,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -108,7 +108,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -127,7 +127,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -146,7 +146,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -165,7 +165,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -184,7 +184,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -204,7 +204,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -223,7 +223,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -242,7 +242,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -261,7 +261,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -280,7 +280,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -299,7 +299,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -318,7 +318,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -337,7 +337,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -356,7 +356,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -375,7 +375,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -394,7 +394,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -413,7 +413,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -432,7 +432,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -451,7 +451,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -470,7 +470,7 @@ Partial Public Class PrintFuntions
         DiscountPercentStr = ""
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2)
             End If
         End If
         Return Retval
@@ -495,7 +495,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' The five level sums are added before formatting. Example: 5, 2.5, 0, 0 and 1.25
                 ' give 8.75.
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value), 2)
             End If
         End If
         Return Retval
@@ -521,7 +521,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' Example: level sums of 4 and 1.5 with the other eight at 0 give 5.5, formatted
                 ' to 2 decimals.
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(5).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(6).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(7).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(8).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(9).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(5).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(6).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(7).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(8).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(9).Value), 2)
             End If
         End If
         Return Retval
@@ -546,7 +546,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' The five markup sums are added before formatting. Example: 3, 1.25, 0, 0 and
                 ' 0.75 give 5.00.
-                Retval = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value), 2)
             End If
         End If
         Return Retval

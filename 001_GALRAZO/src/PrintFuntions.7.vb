@@ -32,9 +32,9 @@ Partial Public Class PrintFuntions
                 ' Layout 1 leaves out the integrated tax column (field 2). Layout 2 leaves out
                 ' central and state (fields 3 and 4). Both end with the combined tax from field 5.
                 If TMPSRNO = 1 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -45,9 +45,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                     If TMPSRNO = 1 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -72,9 +72,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If TMPSRNO = 1 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -87,9 +87,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                     If TMPSRNO = 1 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -111,9 +111,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If TMPSRNO = 1 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -124,9 +124,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                     If TMPSRNO = 1 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -150,9 +150,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 If TMPSRNO = 1 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                    STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                 End If
             End If
         Else
@@ -163,9 +163,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                     If TMPSRNO = 1 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(3).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(4).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        STR = "{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
+                        STR = "{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(5).Value, 2) & ",10,R}"
                     End If
                 End If
             End If

@@ -46,10 +46,10 @@ Partial Public Class PrintFuntions
                 ' A negative sum is printed as its absolute value, and the sign never reaches the
                 ' cheque. Example: -1500 and 1500 give the same words.
                 If CacheRecordset.Fields(0).Value < 0 Then
-                    Cheque_Amount_in_Words_Line1 = Mid(NumberFormatter.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value * -1), ccstring, ccsubstring), 1, TempChar)
+                    Cheque_Amount_in_Words_Line1 = Mid(NumberToWords.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value * -1), ccstring, ccsubstring), 1, TempChar)
                 Else
 
-                    Cheque_Amount_in_Words_Line1 = Mid(NumberFormatter.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value), ccstring, ccsubstring), 1, TempChar)
+                    Cheque_Amount_in_Words_Line1 = Mid(NumberToWords.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value), ccstring, ccsubstring), 1, TempChar)
                 End If
             End If
 
@@ -89,10 +89,10 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(CacheRecordset.Fields(0).Value) Then
 
                 If CacheRecordset.Fields(0).Value < 0 Then
-                    Cheque_Amount_in_Words_Line2 = Mid(NumberFormatter.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value * -1), ccstring, ccsubstring), TempChar + 1, 300)
+                    Cheque_Amount_in_Words_Line2 = Mid(NumberToWords.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value * -1), ccstring, ccsubstring), TempChar + 1, 300)
                 Else
 
-                    Cheque_Amount_in_Words_Line2 = Mid(NumberFormatter.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value), ccstring, ccsubstring), TempChar + 1, 300)
+                    Cheque_Amount_in_Words_Line2 = Mid(NumberToWords.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value), ccstring, ccsubstring), TempChar + 1, 300)
                 End If
             End If
 
@@ -127,10 +127,10 @@ Partial Public Class PrintFuntions
                 If CacheRecordset.Fields(0).Value < 0 Then
                     ' Unlike Line1 and Line2, this passes "" in place of ccstring, so only the T1
                     ' name reaches ToCurrencyWords. The text is not cut to any length.
-                    Cheque_Amount_in_Words = NumberFormatter.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value * -1), "", ccsubstring)
+                    Cheque_Amount_in_Words = NumberToWords.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value * -1), "", ccsubstring)
                 Else
 
-                    Cheque_Amount_in_Words = NumberFormatter.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value), "", ccsubstring)
+                    Cheque_Amount_in_Words = NumberToWords.ToCurrencyWords(CDec(CacheRecordset.Fields(0).Value), "", ccsubstring)
                 End If
             End If
 
@@ -152,9 +152,9 @@ Partial Public Class PrintFuntions
                 ' The sum is first formatted with 2 decimals. When it is below zero, it is then
                 ' overwritten with the negated value, so the digits always show the absolute
                 ' amount.
-                Cheque_Amount_in_Digit = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
+                Cheque_Amount_in_Digit = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value), 2)
                 If CacheRecordset.Fields(0).Value < 0 Then
-                    Cheque_Amount_in_Digit = NumberFormatter.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
+                    Cheque_Amount_in_Digit = NumberToWords.FormatAmount(CDbl(CacheRecordset.Fields(0).Value * -1), 2)
                 End If
             End If
 

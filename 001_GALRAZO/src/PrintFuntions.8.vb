@@ -25,10 +25,10 @@ Partial Public Class PrintFuntions
                 If TMPSRNO = 1 Then
                     ' Field order follows the query: 0 rate, 1 taxable, 2 integrated, 3 central, 4
                     ' state, 5 the sum of the three taxes. Layout 1 skips the integrated column.
-                    strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                    strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
                     ' Layout 2 prints integrated tax and leaves out central and state.
-                    strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                    strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                 End If
             End If
         Else
@@ -42,11 +42,11 @@ Partial Public Class PrintFuntions
                     If TMPSRNO = 1 Then
                         ' This repeats the layout 1 line built from gstsummary, with the same
                         ' field indices.
-                        strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                        strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
                         ' This repeats the layout 2 line built from gstsummary, with the same
                         ' field indices.
-                        strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                        strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -69,9 +69,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If TMPSRNO = 1 Then
-                    strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                    strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                    strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                 End If
             End If
         Else
@@ -83,9 +83,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                        strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                        strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -108,9 +108,9 @@ Partial Public Class PrintFuntions
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                 If TMPSRNO = 1 Then
-                    strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                    strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                 ElseIf TMPSRNO = 2 Then
-                    strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                    strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                 End If
             End If
         Else
@@ -122,9 +122,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                        strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                     ElseIf TMPSRNO = 2 Then
-                        strmain = "{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
+                        strmain = "{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & "%,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(5).Value), 2) & ",10,R}"
                     End If
                 End If
             End If
@@ -152,11 +152,11 @@ Partial Public Class PrintFuntions
                 If TMPSRNO = 1 Then
                     ' Layout 1 has five columns with the rule length 50. Indices 2, 3 and 4 here
                     ' are central, state and total, one lower than in the per-rate lines.
-                    strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,50}"
+                    strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,50}"
                 ElseIf TMPSRNO = 2 Then
                     ' Layout 2 has four columns with the rule length 40. Indices 1 and 4 are
                     ' integrated and total tax.
-                    strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,40}"
+                    strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,40}"
                 End If
             End If
         Else
@@ -168,9 +168,9 @@ Partial Public Class PrintFuntions
             If DatabaseHandles.Recordset2.RecordCount > 0 Then
                 If IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) = False Then
                     If TMPSRNO = 1 Then
-                        strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,50}"
+                        strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(2).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(3).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,50}"
                     ElseIf TMPSRNO = 2 Then
-                        strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,40}"
+                        strmain = "{BOLD_ON}{TEXT,Total,9,L}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(1).Value), 2) & ",10,R}{TEXT," & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(4).Value), 2) & ",10,R}{BOLD_OFF}{HLINE2,10,40}"
                     End If
                 End If
             End If

@@ -127,9 +127,9 @@ Partial Public Class PrintFuntions
                         ' Vouchers of type 9, 11, 12 and 26 print quantities negated, so a stored
                         ' 5 is shown as -5. All other types print the stored sign.
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            templine = templine & " , " & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1), 2) & " " & DatabaseHandles.Recordset2.Fields("mu").Value
+                            templine = templine & " , " & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1), 2) & " " & DatabaseHandles.Recordset2.Fields("mu").Value
                         Else
-                            templine = templine & " , " & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("MainQty").Value), 2) & " " & DatabaseHandles.Recordset2.Fields("mu").Value
+                            templine = templine & " , " & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("MainQty").Value), 2) & " " & DatabaseHandles.Recordset2.Fields("mu").Value
                         End If
                     End If
                 End If
@@ -139,13 +139,13 @@ Partial Public Class PrintFuntions
                     If IsDBNull(DatabaseHandles.Recordset2.Fields("AltQty").Value) = False Then
                         If DatabaseHandles.Recordset2.Fields("AltQty").Value <> 0 Then
                             If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                                templine = templine & " , " & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1), 2) & " " & DatabaseHandles.Recordset2.Fields("au").Value
+                                templine = templine & " , " & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1), 2) & " " & DatabaseHandles.Recordset2.Fields("au").Value
                             Else
-                                templine = templine & " , " & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("AltQty").Value), 2) & " " & DatabaseHandles.Recordset2.Fields("au").Value
+                                templine = templine & " , " & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("AltQty").Value), 2) & " " & DatabaseHandles.Recordset2.Fields("au").Value
                             End If
                         End If
                     Else
-                        templine = templine & " , " & NumberFormatter.FormatAmount(0, 2) & " " & DatabaseHandles.Recordset2.Fields("au").Value
+                        templine = templine & " , " & NumberToWords.FormatAmount(0, 2) & " " & DatabaseHandles.Recordset2.Fields("au").Value
                     End If
                 End If
                 ' The flag b58 controls whether the secondary quantity is printed at all. It
@@ -155,13 +155,13 @@ Partial Public Class PrintFuntions
                     If IsDBNull(DatabaseHandles.Recordset2.Fields("SubQty").Value) = False Then
                         If DatabaseHandles.Recordset2.Fields("SubQty").Value <> 0 Then
                             If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                                templine = templine & " , " & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1), 2) & " " & DatabaseHandles.Recordset2.Fields("su").Value
+                                templine = templine & " , " & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1), 2) & " " & DatabaseHandles.Recordset2.Fields("su").Value
                             Else
-                                templine = templine & " , " & NumberFormatter.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("SubQty").Value), 2) & " " & DatabaseHandles.Recordset2.Fields("su").Value
+                                templine = templine & " , " & NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields("SubQty").Value), 2) & " " & DatabaseHandles.Recordset2.Fields("su").Value
                             End If
                         End If
                     Else
-                        templine = templine & " , " & NumberFormatter.FormatAmount(0, 2) & " " & DatabaseHandles.Recordset2.Fields("su").Value
+                        templine = templine & " , " & NumberToWords.FormatAmount(0, 2) & " " & DatabaseHandles.Recordset2.Fields("su").Value
                     End If
                 End If
                 DatabaseHandles.Recordset2.MoveNext()

@@ -140,9 +140,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MainQty").Value) Then
                     If DatabaseHandles.Recordset2.Fields("MainQty").Value <> 0 Then
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            PBarCde = PBarCde & " , " & NumberFormatter.FormatAmount((DatabaseHandles.Recordset2.Fields("MainQty").Value * (-1)), 2)
+                            PBarCde = PBarCde & " , " & NumberToWords.FormatAmount((DatabaseHandles.Recordset2.Fields("MainQty").Value * (-1)), 2)
                         Else
-                            PBarCde = PBarCde & " , " & NumberFormatter.FormatAmount((DatabaseHandles.Recordset2.Fields("MainQty").Value), 2)
+                            PBarCde = PBarCde & " , " & NumberToWords.FormatAmount((DatabaseHandles.Recordset2.Fields("MainQty").Value), 2)
                         End If
                     End If
                 End If
@@ -151,9 +151,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AltQty").Value) And B57 = True Then
                     If DatabaseHandles.Recordset2.Fields("AltQty").Value <> 0 Then
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            PBarCde = PBarCde & " , " & NumberFormatter.FormatAmount((DatabaseHandles.Recordset2.Fields("AltQty").Value * (-1)), 2)
+                            PBarCde = PBarCde & " , " & NumberToWords.FormatAmount((DatabaseHandles.Recordset2.Fields("AltQty").Value * (-1)), 2)
                         Else
-                            PBarCde = PBarCde & " , " & NumberFormatter.FormatAmount((DatabaseHandles.Recordset2.Fields("AltQty").Value), 2)
+                            PBarCde = PBarCde & " , " & NumberToWords.FormatAmount((DatabaseHandles.Recordset2.Fields("AltQty").Value), 2)
                         End If
                     End If
                 End If
@@ -162,9 +162,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SubQty").Value) And B58 = True Then
                     If DatabaseHandles.Recordset2.Fields("SubQty").Value <> 0 Then
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            PBarCde = PBarCde & " , " & NumberFormatter.FormatAmount((DatabaseHandles.Recordset2.Fields("SubQty").Value * (-1)), 2)
+                            PBarCde = PBarCde & " , " & NumberToWords.FormatAmount((DatabaseHandles.Recordset2.Fields("SubQty").Value * (-1)), 2)
                         Else
-                            PBarCde = PBarCde & " , " & NumberFormatter.FormatAmount((DatabaseHandles.Recordset2.Fields("SubQty").Value), 2)
+                            PBarCde = PBarCde & " , " & NumberToWords.FormatAmount((DatabaseHandles.Recordset2.Fields("SubQty").Value), 2)
                         End If
                     End If
                 End If

@@ -88,9 +88,9 @@ Partial Public Class PrintFuntions
                         ' prints as -5 with two decimals. Zero and null quantities are skipped
                         ' entirely.
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            TMPPARAM = TMPPARAM & " , " & NumberFormatter.FormatDecimal(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1, 2)
+                            TMPPARAM = TMPPARAM & " , " & NumberToWords.FormatDecimal(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1, 2)
                         Else
-                            TMPPARAM = TMPPARAM & " , " & NumberFormatter.FormatDecimal(DatabaseHandles.Recordset2.Fields("MainQty").Value, 2)
+                            TMPPARAM = TMPPARAM & " , " & NumberToWords.FormatDecimal(DatabaseHandles.Recordset2.Fields("MainQty").Value, 2)
                         End If
                     End If
                 End If
@@ -99,18 +99,18 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AltQty").Value) And Altunit = True Then
                     If DatabaseHandles.Recordset2.Fields("AltQty").Value <> 0 Then
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            TMPPARAM = TMPPARAM & " , " & NumberFormatter.FormatDecimal(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1, 2)
+                            TMPPARAM = TMPPARAM & " , " & NumberToWords.FormatDecimal(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1, 2)
                         Else
-                            TMPPARAM = TMPPARAM & " , " & NumberFormatter.FormatDecimal(DatabaseHandles.Recordset2.Fields("AltQty").Value, 2)
+                            TMPPARAM = TMPPARAM & " , " & NumberToWords.FormatDecimal(DatabaseHandles.Recordset2.Fields("AltQty").Value, 2)
                         End If
                     End If
                 End If
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SubQty").Value) And SubUnit = True Then
                     If DatabaseHandles.Recordset2.Fields("SubQty").Value <> 0 Then
                         If DatabaseHandles.Recordset2.Fields("vchtype").Value = 9 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 12 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 26 Or DatabaseHandles.Recordset2.Fields("vchtype").Value = 11 Then
-                            TMPPARAM = TMPPARAM & " , " & NumberFormatter.FormatDecimal(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1, 2)
+                            TMPPARAM = TMPPARAM & " , " & NumberToWords.FormatDecimal(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1, 2)
                         Else
-                            TMPPARAM = TMPPARAM & " , " & NumberFormatter.FormatDecimal(DatabaseHandles.Recordset2.Fields("SubQty").Value, 2)
+                            TMPPARAM = TMPPARAM & " , " & NumberToWords.FormatDecimal(DatabaseHandles.Recordset2.Fields("SubQty").Value, 2)
                         End If
                     End If
                 End If

@@ -138,9 +138,9 @@ Partial Public Class PrintFuntions
                         ' formatting to 2 decimals, so a stored 3 prints as -3. The same rule
                         ' applies to AltQty and SubQty below.
                         If (DatabaseHandles.Recordset2("vchtype").Value = 9 Or DatabaseHandles.Recordset2("vchtype").Value = 12 Or DatabaseHandles.Recordset2("vchtype").Value = 26 Or DatabaseHandles.Recordset2("vchtype").Value = 11) Then
-                            Param1str = Param1str & " , " & NumberFormatter.FormatNumber((DatabaseHandles.Recordset2("MainQty").Value * -1), 2)
+                            Param1str = Param1str & " , " & NumberToWords.FormatNumber((DatabaseHandles.Recordset2("MainQty").Value * -1), 2)
                         Else
-                            Param1str = Param1str & " , " & NumberFormatter.FormatNumber((DatabaseHandles.Recordset2("MainQty").Value), 2)
+                            Param1str = Param1str & " , " & NumberToWords.FormatNumber((DatabaseHandles.Recordset2("MainQty").Value), 2)
                         End If
 
                     End If
@@ -149,9 +149,9 @@ Partial Public Class PrintFuntions
                 If IsDBNull(DatabaseHandles.Recordset2("AltQty").Value) = False And printAuxPara Then
                     If DatabaseHandles.Recordset2("AltQty").Value <> 0 Then
                         If (DatabaseHandles.Recordset2("vchtype").Value = 9 Or DatabaseHandles.Recordset2("vchtype").Value = 12 Or DatabaseHandles.Recordset2("vchtype").Value = 26 Or DatabaseHandles.Recordset2("vchtype").Value = 11) Then
-                            Param1str = Param1str & " , " & NumberFormatter.FormatNumber((DatabaseHandles.Recordset2("AltQty").Value * -1), 2)
+                            Param1str = Param1str & " , " & NumberToWords.FormatNumber((DatabaseHandles.Recordset2("AltQty").Value * -1), 2)
                         Else
-                            Param1str = Param1str & " , " & NumberFormatter.FormatNumber((DatabaseHandles.Recordset2("AltQty").Value), 2)
+                            Param1str = Param1str & " , " & NumberToWords.FormatNumber((DatabaseHandles.Recordset2("AltQty").Value), 2)
                         End If
                     End If
                 End If
@@ -159,9 +159,9 @@ Partial Public Class PrintFuntions
                 If IsDBNull(DatabaseHandles.Recordset2("SubQty").Value) = False And printChemicalPara Then
                     If DatabaseHandles.Recordset2("SubQty").Value <> 0 Then
                         If (DatabaseHandles.Recordset2("vchtype").Value = 9 Or DatabaseHandles.Recordset2("vchtype").Value = 12 Or DatabaseHandles.Recordset2("vchtype").Value = 26 Or DatabaseHandles.Recordset2("vchtype").Value = 11) Then
-                            Param1str = Param1str & " , " & NumberFormatter.FormatNumber((DatabaseHandles.Recordset2("SubQty").Value * -1), 2)
+                            Param1str = Param1str & " , " & NumberToWords.FormatNumber((DatabaseHandles.Recordset2("SubQty").Value * -1), 2)
                         Else
-                            Param1str = Param1str & " , " & NumberFormatter.FormatNumber((DatabaseHandles.Recordset2("SubQty").Value), 2)
+                            Param1str = Param1str & " , " & NumberToWords.FormatNumber((DatabaseHandles.Recordset2("SubQty").Value), 2)
                         End If
                     End If
                 End If

@@ -102,31 +102,31 @@ Partial Public Class PrintFuntions
                 If tmpVal.EndsWith(" , ") Then tmpVal = tmpVal.Substring(0, tmpVal.Length - 3)
                 ' MRP prints only when the setting is on and the value is non-zero.
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MRP").Value) And TmpMRP = True Then
-                    If DatabaseHandles.Recordset2.Fields("MRP").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("MRP").Value, 2)
+                    If DatabaseHandles.Recordset2.Fields("MRP").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("MRP").Value, 2)
                 End If
                 ' The B62 setting gates the sale prices, and the V26 count picks how many of them
                 ' print.
                 If TmpPara_Pack2 = True Then
                     If Itempcount1 = 1 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SalePrice1").Value) Then
-                            If DatabaseHandles.Recordset2.Fields("SalePrice1").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice1").Value, 2)
+                            If DatabaseHandles.Recordset2.Fields("SalePrice1").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice1").Value, 2)
                         End If
                     ElseIf Itempcount1 = 2 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SalePrice1").Value) Then
-                            If DatabaseHandles.Recordset2.Fields("SalePrice1").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice1").Value, 2)
+                            If DatabaseHandles.Recordset2.Fields("SalePrice1").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice1").Value, 2)
                         End If
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SalePrice2").Value) Then
-                            If DatabaseHandles.Recordset2.Fields("SalePrice2").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice2").Value, 2)
+                            If DatabaseHandles.Recordset2.Fields("SalePrice2").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice2").Value, 2)
                         End If
                     ElseIf Itempcount1 = 3 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SalePrice1").Value) Then
-                            If DatabaseHandles.Recordset2.Fields("SalePrice1").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice1").Value, 2)
+                            If DatabaseHandles.Recordset2.Fields("SalePrice1").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice1").Value, 2)
                         End If
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SalePrice2").Value) Then
-                            If DatabaseHandles.Recordset2.Fields("SalePrice2").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice2").Value, 2)
+                            If DatabaseHandles.Recordset2.Fields("SalePrice2").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice2").Value, 2)
                         End If
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SalePrice3").Value) Then
-                            If DatabaseHandles.Recordset2.Fields("SalePrice3").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice3").Value, 2)
+                            If DatabaseHandles.Recordset2.Fields("SalePrice3").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SalePrice3").Value, 2)
                         End If
                     End If
                 End If
@@ -136,9 +136,9 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("MainQty").Value) Then
                     If DatabaseHandles.Recordset2.Fields("MainQty").Value <> 0 Then
                         If (DatabaseHandles.Recordset2.Fields("vchtype").Value = 9) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 12) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 26) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 11) Then
-                            tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1, 2)
+                            tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value * -1, 2)
                         Else
-                            tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value, 2)
+                            tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("MainQty").Value, 2)
                         End If
                     End If
                 End If
@@ -147,18 +147,18 @@ Partial Public Class PrintFuntions
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("AltQty").Value) And TmpAltQty = True Then
                     If DatabaseHandles.Recordset2.Fields("AltQty").Value <> 0 Then
                         If (DatabaseHandles.Recordset2.Fields("vchtype").Value = 9) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 12) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 26) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 11) Then
-                            tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1, 2)
+                            tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value * -1, 2)
                         Else
-                            tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value, 2)
+                            tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("AltQty").Value, 2)
                         End If
                     End If
                 End If
                 If Not IsDBNull(DatabaseHandles.Recordset2.Fields("SubQty").Value) And TmpSubQty = True Then
                     If DatabaseHandles.Recordset2.Fields("SubQty").Value <> 0 Then
                         If (DatabaseHandles.Recordset2.Fields("vchtype").Value = 9) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 12) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 26) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 11) Then
-                            tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1, 2)
+                            tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value * -1, 2)
                         Else
-                            tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value, 2)
+                            tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("SubQty").Value, 2)
                         End If
                     End If
                 End If
@@ -166,14 +166,14 @@ Partial Public Class PrintFuntions
                 ' voucher types.
                 If TmpPara_Pack1 = True Then
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("V4").Value) Then
-                        If DatabaseHandles.Recordset2.Fields("V4").Value <> 0 Then tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("V4").Value, 2)
+                        If DatabaseHandles.Recordset2.Fields("V4").Value <> 0 Then tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("V4").Value, 2)
                     End If
                     If Not IsDBNull(DatabaseHandles.Recordset2.Fields("V3").Value) Then
                         If DatabaseHandles.Recordset2.Fields("V3").Value <> 0 Then
                             If (DatabaseHandles.Recordset2.Fields("vchtype").Value = 9) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 12) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 26) Or (DatabaseHandles.Recordset2.Fields("vchtype").Value = 11) Then
-                                tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("V3").Value * -1, 2)
+                                tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("V3").Value * -1, 2)
                             Else
-                                tmpVal = tmpVal & " , " & NumberFormatter.NumberFormat(DatabaseHandles.Recordset2.Fields("V3").Value, 2)
+                                tmpVal = tmpVal & " , " & NumberToWords.NumberFormat(DatabaseHandles.Recordset2.Fields("V3").Value, 2)
                             End If
                         End If
                     End If

@@ -169,7 +169,7 @@ Partial Public Class PrintFuntions
                 ' MRP prints only when the MRP flag is set and the stored value is nonzero.
                 If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("MRP").Value)) And MRP = True Then
                     If DatabaseHandles.CacheRecordset.Fields("MRP").Value <> 0 Then
-                        TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("MRP").Value, 2)
+                        TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("MRP").Value, 2)
                     End If
                 End If
 
@@ -180,34 +180,34 @@ Partial Public Class PrintFuntions
                     If AltQtyFltr = 1 Then
                         If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value)) Then
                             If DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value <> 0 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value, 2)
                             End If
                         End If
                     ElseIf AltQtyFltr = 2 Then
                         If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value)) Then
                             If DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value <> 0 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value, 2)
                             End If
                         End If
                         If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value)) Then
                             If DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value <> 0 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value, 2)
                             End If
                         End If
                     ElseIf AltQtyFltr = 3 Then
                         If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value)) Then
                             If DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value <> 0 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice1").Value, 2)
                             End If
                         End If
                         If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value)) Then
                             If DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value <> 0 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice2").Value, 2)
                             End If
                         End If
                         If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SalePrice3").Value)) Then
                             If DatabaseHandles.CacheRecordset.Fields("SalePrice3").Value <> 0 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice3").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SalePrice3").Value, 2)
                             End If
                         End If
                     End If
@@ -223,9 +223,9 @@ Partial Public Class PrintFuntions
                         ' AltQty, SubQty and V3, and all four must stay identical or a line can
                         ' mix signs.
                         If (DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 12 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 26) Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 11 Then
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("MainQty").Value * -1, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("MainQty").Value * -1, 2)
                         Else
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("MainQty").Value, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("MainQty").Value, 2)
                         End If
                     End If
                 End If
@@ -233,9 +233,9 @@ Partial Public Class PrintFuntions
                 If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("AltQty").Value)) And AltQty = True Then
                     If DatabaseHandles.CacheRecordset.Fields("AltQty").Value <> 0 Then
                         If (DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 12 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 26) Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 11 Then
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("AltQty").Value * -1, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("AltQty").Value * -1, 2)
                         Else
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("AltQty").Value, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("AltQty").Value, 2)
                         End If
                     End If
                 End If
@@ -243,9 +243,9 @@ Partial Public Class PrintFuntions
                 If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("SubQty").Value)) And SubQty = True Then
                     If DatabaseHandles.CacheRecordset.Fields("SubQty").Value <> 0 Then
                         If (DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 12 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 26) Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 11 Then
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SubQty").Value * -1, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SubQty").Value * -1, 2)
                         Else
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SubQty").Value, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("SubQty").Value, 2)
                         End If
                     End If
                 End If
@@ -255,15 +255,15 @@ Partial Public Class PrintFuntions
                 If Para1 = True Then
                     If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("V4").Value)) Then
                         If DatabaseHandles.CacheRecordset.Fields("V4").Value <> 0 Then
-                            TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("V4").Value, 2)
+                            TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("V4").Value, 2)
                         End If
                     End If
                     If Not (IsDBNull(DatabaseHandles.CacheRecordset.Fields("V3").Value)) Then
                         If DatabaseHandles.CacheRecordset.Fields("V3").Value <> 0 Then
                             If (DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 9 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 12 Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 26) Or DatabaseHandles.CacheRecordset.Fields("vchtype").Value = 11 Then
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("V3").Value * -1, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("V3").Value * -1, 2)
                             Else
-                                TmpStr = TmpStr & " , " & NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields("V3").Value, 2)
+                                TmpStr = TmpStr & " , " & NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields("V3").Value, 2)
                             End If
                         End If
                     End If

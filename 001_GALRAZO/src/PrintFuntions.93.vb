@@ -136,7 +136,7 @@ Partial Public Class PrintFuntions
 
     ''' <summary>
     ''' Builds a TEXT block from column V3 of each parameter row, formatted by
-    ''' NumberFormatter.FormatAmount with 2 decimals. With CharSize 10 and CharAlign "R", values 7
+    ''' NumberToWords.FormatAmount with 2 decimals. With CharSize 10 and CharAlign "R", values 7
     ''' and NULL give "{TEXT,&lt;7 formatted&gt;&lt;NewRow&gt;&lt;0
     ''' formatted&gt;&lt;NewRow&gt;,10,R}".
     ''' </summary>
@@ -153,11 +153,11 @@ Partial Public Class PrintFuntions
                     If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
                         ' The sign is dropped for all price and amount columns, so a credit and a
                         ' debit of the same size print alike.
-                        RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
+                        RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberFormatter.FormatAmount(0, 2) + "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberToWords.FormatAmount(0, 2) + "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             End While
         End If
@@ -181,11 +181,11 @@ Partial Public Class PrintFuntions
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
-                        RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
+                        RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberFormatter.FormatAmount(0, 2) + "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberToWords.FormatAmount(0, 2) + "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             End While
         End If
@@ -209,11 +209,11 @@ Partial Public Class PrintFuntions
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
-                        RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
+                        RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberFormatter.FormatAmount(0, 2) + "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberToWords.FormatAmount(0, 2) + "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             End While
         End If
@@ -267,11 +267,11 @@ Partial Public Class PrintFuntions
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
-                        RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
+                        RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberFormatter.FormatAmount(0, 2) + "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberToWords.FormatAmount(0, 2) + "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             End While
         End If
@@ -295,11 +295,11 @@ Partial Public Class PrintFuntions
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
-                        RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
+                        RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberFormatter.FormatAmount(0, 2) + "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberToWords.FormatAmount(0, 2) + "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             End While
         End If
@@ -323,11 +323,11 @@ Partial Public Class PrintFuntions
             While DatabaseHandles.CacheRecordset.EOF = False
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value >= 0 Then
-                        RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
+                        RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2) + "<NewRow>"
                     End If
-                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
+                    If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then RStemp = RStemp + NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2) + "<NewRow>"
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberFormatter.FormatAmount(0, 2) + "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then RStemp = RStemp + NumberToWords.FormatAmount(0, 2) + "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             End While
         End If

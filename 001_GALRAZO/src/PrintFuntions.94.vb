@@ -32,17 +32,17 @@ Partial Public Class PrintFuntions
                     ' sign. A zero value matches neither test and adds no row, while a null value
                     ' adds a 0.00 row.
                     If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
-                        V = V & NumberFormatter.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value), 2) & "<NewRow>"
+                        V = V & NumberToWords.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value), 2) & "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        V = V & NumberFormatter.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value * (-1)), 2) & "<NewRow>"
+                        V = V & NumberToWords.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value * (-1)), 2) & "<NewRow>"
                     End If
 
 
                 End If
                 ' A null value still adds a row, so one null counts as one row in the printed
                 ' column.
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & NumberFormatter.FormatAmount((0), 2) & "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & NumberToWords.FormatAmount((0), 2) & "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             Loop
         End If
@@ -72,15 +72,15 @@ Partial Public Class PrintFuntions
             Do Until DatabaseHandles.CacheRecordset.EOF
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
-                        V = V & NumberFormatter.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value), 2) & "<NewRow>"
+                        V = V & NumberToWords.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value), 2) & "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        V = V & NumberFormatter.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value * (-1)), 2) & "<NewRow>"
+                        V = V & NumberToWords.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value * (-1)), 2) & "<NewRow>"
                     End If
 
 
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & NumberFormatter.FormatAmount((0), 2) & "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & NumberToWords.FormatAmount((0), 2) & "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             Loop
         End If
@@ -106,15 +106,15 @@ Partial Public Class PrintFuntions
             Do Until DatabaseHandles.CacheRecordset.EOF
                 If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
                     If DatabaseHandles.CacheRecordset.Fields(0).Value > 0 Then
-                        V = V & NumberFormatter.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value), 2) & "<NewRow>"
+                        V = V & NumberToWords.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value), 2) & "<NewRow>"
                     End If
                     If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then
-                        V = V & NumberFormatter.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value * (-1)), 2) & "<NewRow>"
+                        V = V & NumberToWords.FormatAmount((DatabaseHandles.CacheRecordset.Fields(0).Value * (-1)), 2) & "<NewRow>"
                     End If
 
 
                 End If
-                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & NumberFormatter.FormatAmount((0), 2) & "<NewRow>"
+                If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then V = V & NumberToWords.FormatAmount((0), 2) & "<NewRow>"
                 DatabaseHandles.CacheRecordset.MoveNext()
             Loop
         End If

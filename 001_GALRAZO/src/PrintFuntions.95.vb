@@ -130,7 +130,7 @@ Partial Public Class PrintFuntions
         Dim TMPQRY As String
         Param_Amount_Total = ""
         ' Same rules as the quantity totals, formatted to the 2 passed to
-        ' NumberFormatter.FormatNumber.
+        ' NumberToWords.FormatNumber.
         TMPQRY = "select sum(V3) from itemparameterdetails where vchcode=" & TMPVCHCODE & " and itemsrno=" & TMPSRNO & ""
         If Recordset2.State = 1 Then Recordset2.Close()
         Recordset2.Open(TMPQRY, Connection2, 3, 3)
@@ -139,14 +139,14 @@ Partial Public Class PrintFuntions
             Do While Not Recordset2.EOF
                 If Not IsDBNull(Recordset2.Fields(0).Value) Then
                     If Recordset2.Fields(0).Value > 0 Then
-                        TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields(0).Value), 2) & "<NewRow>"
+                        TMPSTR = TMPSTR & NumberToWords.FormatNumber(CDbl(Recordset2.Fields(0).Value), 2) & "<NewRow>"
                     End If
                     If Recordset2.Fields(0).Value < 0 Then
-                        TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields(0).Value * -1), 2) & "<NewRow>"
+                        TMPSTR = TMPSTR & NumberToWords.FormatNumber(CDbl(Recordset2.Fields(0).Value * -1), 2) & "<NewRow>"
                     End If
                 End If
                 If IsDBNull(Recordset2.Fields(0).Value) Then
-                    TMPSTR = TMPSTR & NumberFormatter.FormatNumber(0, 2) & "<NewRow>"
+                    TMPSTR = TMPSTR & NumberToWords.FormatNumber(0, 2) & "<NewRow>"
                 End If
                 Recordset2.MoveNext()
             Loop
@@ -313,7 +313,7 @@ ER:
                 If Not IsDBNull(Recordset2.Fields(0).Value) Then
                     ' A null MRP adds an empty row so the rows stay aligned with the other batch
                     ' columns.
-                    TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields("MRP").Value), 2) & "<NewRow>"
+                    TMPSTR = TMPSTR & NumberToWords.FormatNumber(CDbl(Recordset2.Fields("MRP").Value), 2) & "<NewRow>"
                 End If
                 If IsDBNull(Recordset2.Fields(0).Value) Then
                     TMPSTR = TMPSTR & "<NewRow>"
@@ -340,9 +340,9 @@ ER:
                     ' A negative quantity prints as its absolute value. A quantity of exactly 0
                     ' adds an empty row, so the rows stay aligned with the other batch columns.
                     If Recordset2.Fields("MainQty").Value > 0 Then
-                        TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields("MainQty").Value), 2) & "<NewRow>"
+                        TMPSTR = TMPSTR & NumberToWords.FormatNumber(CDbl(Recordset2.Fields("MainQty").Value), 2) & "<NewRow>"
                     ElseIf Recordset2.Fields("MainQty").Value < 0 Then
-                        TMPSTR = TMPSTR & NumberFormatter.FormatNumber(CDbl(Recordset2.Fields("MainQty").Value * -1), 2) & "<NewRow>"
+                        TMPSTR = TMPSTR & NumberToWords.FormatNumber(CDbl(Recordset2.Fields("MainQty").Value * -1), 2) & "<NewRow>"
                     Else
                         TMPSTR = TMPSTR & "<NewRow>"
                     End If

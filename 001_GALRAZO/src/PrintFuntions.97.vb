@@ -214,7 +214,7 @@ Partial Public Class PrintFuntions
     End Function
 
     ''' <summary>
-    ''' Returns the discount passed through NumberFormatter.FormatAmount with 2 as the second
+    ''' Returns the discount passed through NumberToWords.FormatAmount with 2 as the second
     ''' argument. The sign is dropped, and an empty string is returned on no row or null.
     ''' </summary>
     Public Function Batch_Discount(ByVal TMPVCHCODE As Long, ByVal TMPSRNO As Long) As String
@@ -232,10 +232,10 @@ Partial Public Class PrintFuntions
 
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                Result = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                Result = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
                 ' For a negative value the first result is replaced, so -7.5 and 7.5 print alike.
                 ' Multiplying by -1 happens before CDbl, on the field value itself.
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then Result = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then Result = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
 
             End If
 
@@ -262,8 +262,8 @@ Partial Public Class PrintFuntions
 
             If IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) = False Then
 
-                Result = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then Result = NumberFormatter.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
+                Result = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value), 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then Result = NumberToWords.FormatAmount(CDbl(DatabaseHandles.CacheRecordset.Fields(0).Value * -1), 2)
             End If
 
         End If

@@ -505,10 +505,10 @@ Partial Public Class PrintFuntions
         Item_MRP = ""
         If DatabaseHandles.CacheRecordset.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.CacheRecordset.Fields(0).Value) Then
-                Stmp = NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
+                Stmp = NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value, 2)
                 ' A negative stored MRP is printed as its positive value, so -125.5 is formatted
                 ' from 125.5. Zero is not negative and keeps the result of the first formatting.
-                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then Stmp = NumberFormatter.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
+                If DatabaseHandles.CacheRecordset.Fields(0).Value < 0 Then Stmp = NumberToWords.FormatAmount(DatabaseHandles.CacheRecordset.Fields(0).Value * -1, 2)
             End If
         End If
         Return Stmp

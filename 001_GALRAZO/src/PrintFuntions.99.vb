@@ -42,20 +42,20 @@ Partial Public Class PrintFuntions
                     If DatabaseHandles.Recordset2.Fields("apo").Value = 0 Or DatabaseHandles.Recordset2.Fields("apo").Value = 3 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
 
-                            TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                            TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
                             ' A negative stored value is formatted again from its absolute value,
                             ' so -12.5 is formatted as 12.5 and the sign never reaches the report.
-                            If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                            If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
                         End If
                     ElseIf DatabaseHandles.Recordset2.Fields("apo").Value = 1 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields(1).Value) Then
-                            TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2)
-                            If DatabaseHandles.Recordset2.Fields(1).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value * (-1), 2)
+                            TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2)
+                            If DatabaseHandles.Recordset2.Fields(1).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value * (-1), 2)
                         End If
                     ElseIf DatabaseHandles.Recordset2.Fields("apo").Value = 2 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields(2).Value) Then
-                            TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2)
-                            If DatabaseHandles.Recordset2.Fields(2).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value * (-1), 2)
+                            TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2)
+                            If DatabaseHandles.Recordset2.Fields(2).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value * (-1), 2)
                         End If
                     End If
                 End If
@@ -78,18 +78,18 @@ Partial Public Class PrintFuntions
                 If DatabaseHandles.Recordset2.RecordCount > 0 Then
                     If DatabaseHandles.Recordset2.Fields("apo").Value = 0 Or DatabaseHandles.Recordset2.Fields("apo").Value = 3 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                            TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                            If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                            TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                            If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
                         End If
                     ElseIf DatabaseHandles.Recordset2.Fields("apo").Value = 1 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields(1).Value) Then
-                            TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2)
-                            If DatabaseHandles.Recordset2.Fields(1).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value * (-1), 2)
+                            TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value, 2)
+                            If DatabaseHandles.Recordset2.Fields(1).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(1).Value * (-1), 2)
                         End If
                     ElseIf DatabaseHandles.Recordset2.Fields("apo").Value = 2 Then
                         If Not IsDBNull(DatabaseHandles.Recordset2.Fields(2).Value) Then
-                            TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2)
-                            If DatabaseHandles.Recordset2.Fields(2).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value * (-1), 2)
+                            TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value, 2)
+                            If DatabaseHandles.Recordset2.Fields(2).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(2).Value * (-1), 2)
                         End If
                     End If
                 End If
@@ -122,8 +122,8 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
             End If
         End If
         Item_MRP_Voucher = TMPAMOUNT
@@ -152,8 +152,8 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
             End If
         End If
         Item_MRP_SalesPrice1 = TMPAMOUNT
@@ -180,8 +180,8 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
             End If
         End If
         Item_MRP_SalesPrice2 = TMPAMOUNT
@@ -208,8 +208,8 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
             End If
         End If
         Item_MRP_SalesPrice3 = TMPAMOUNT
@@ -236,8 +236,8 @@ Partial Public Class PrintFuntions
 
         If DatabaseHandles.Recordset2.RecordCount > 0 Then
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
-                TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
-                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberFormatter.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
+                TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value, 2)
+                If DatabaseHandles.Recordset2.Fields(0).Value < 0 Then TMPAMOUNT = NumberToWords.FormatAmount2(DatabaseHandles.Recordset2.Fields(0).Value * (-1), 2)
             End If
         End If
         Item_MRP_Amount = TMPAMOUNT

@@ -9,8 +9,8 @@ Partial Public Class ProdRepModule
         ' When a refresh is requested on a report that has already loaded, this only cancels the
         ' running load and hides the progress bar. It does not rebuild the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -105,7 +105,7 @@ Partial Public Class ProdRepModule
 
         Do While Not MyRsIT_IB.EOF
 
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
 
                 MyRsIT_IB.Close()
                 Exit Sub
@@ -138,7 +138,7 @@ Partial Public Class ProdRepModule
 
             ColCounter = 0
 
-            If GlobalVars.Comp_CompanyDateType = GALRAZO.Comp_CompDateType_AD Then
+            If AppGlobals.Comp_CompanyDateType = GALRAZO.Comp_CompDateType_AD Then
                 ' The date and voucher headers are rewritten on every row, so they end up showing
                 ' the last row's values.
                 Lbl_Header2.Text = "Date : " & getDateForReport(MyRsIT_IB("dated").Value)
@@ -211,8 +211,8 @@ Partial Public Class ProdRepModule
         Loop
         MyRsIT_IB.Close()
         ' A completed load sets the same flags as the abort path above.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

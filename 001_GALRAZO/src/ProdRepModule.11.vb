@@ -29,8 +29,8 @@ Partial Public Class ProdRepModule
         ' report and hides the progress bar. Otherwise it marks the load as done, so the next
         ' refreshed call takes this exit.
         If (RefreshReport.Checked = True) And (ReportReload = True) Then
-            gblClass.tmpentercnt = True
-            gblClass.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -182,7 +182,7 @@ Partial Public Class ProdRepModule
 
         ' With company date type CTY the range is shown through as_ADStoBS; otherwise it is shown
         ' as dd-MM-yyyy.
-        If gblClass.Comp_CompanyDateType = CTY Then
+        If AppGlobals.Comp_CompanyDateType = CTY Then
             Lbl_Header2.Text = "From : " & as_ADStoBS(ReportFilters(7)) & " To : " & as_ADStoBS(ReportFilters(8))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -309,8 +309,8 @@ Partial Public Class ProdRepModule
         End If
 
         If ReportFilters(1) = "SELECTED" Then
-            ' gblClass.TempSelectedItem must hold a non-empty, comma-separated list of item codes.
-            WhereCond = WhereCond & " and  itemcode in ( " & gblClass.TempSelectedItem & ") "
+            ' AppGlobals.TempSelectedItem must hold a non-empty, comma-separated list of item codes.
+            WhereCond = WhereCond & " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         End If
 
         If ReportFilters(1) = "CATEGORY" Then
@@ -351,7 +351,7 @@ Partial Public Class ProdRepModule
         Do Until Recs.EOF
 
             ' A set reportAbort ends the load at once, keeping the rows added so far.
-            If gblClass.reportAbort = True Then Recs.Close() : Exit Sub
+            If AppGlobals.reportAbort = True Then Recs.Close() : Exit Sub
             ' Example: record 25 of 200 gives 12.5, which is rounded to a whole number for the
             ' bar.
             PrgressBar.Value = gblProgValue / Recs.RecordCount * 100
@@ -707,8 +707,8 @@ Partial Public Class ProdRepModule
 
         ' This ends in the same state as the refresh exit at the top: both flags set and the
         ' progress bar hidden.
-        gblClass.tmpentercnt = True
-        gblClass.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -20,8 +20,8 @@ Partial Public Class ProdRepModule
         ' stop request. It raises the abort flag that the row loops poll, hides the bar and
         ' returns without touching the grid.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentSession.tmpentercnt = True
-            CurrentSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -263,7 +263,7 @@ Partial Public Class ProdRepModule
                 End If
             End If
             ' The header dates follow the company date type. Otherwise they use day-month-year.
-            If CurrentSession.Comp_CompanyDateType = CompanyDateType_E Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_E Then
                 Lbl_Header2.Text = "From : " & DateFormatConversionE_B(ReportFilters(6)) & " To : " & DateFormatConversionE_B(ReportFilters(7))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -383,7 +383,7 @@ Partial Public Class ProdRepModule
             If ReportFilters(0) = "SELECTED" Then
                 ' TempSelectedItem is inserted as is inside "in ( )". It must be a non-empty
                 ' comma-separated list of item codes, or the statement does not parse.
-                query = query & " and  itemcode in ( " & CurrentSession.TempSelectedItem & ") "
+                query = query & " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(0) = "CATEGORY" Then
                 ' The category filter reaches items through mastercategory, with the category name
@@ -417,7 +417,7 @@ Partial Public Class ProdRepModule
                 ' An abort leaves straight away, skipping the closing steps at the end that hide
                 ' the progress bar. The end of this method leaves reportAbort True, so it has to
                 ' be cleared before the next run or this loop stops on its first row.
-                If CurrentSession.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 ' Progress is the share of rows read, scaled to 0-100 and rounded into an Integer.
@@ -1034,7 +1034,7 @@ Partial Public Class ProdRepModule
                     Lbl_Header3.Text = Lbl_Header3.Text & "P5" & " : " & Trim(Sptdata(0)) & ","
                 End If
             End If
-            If CurrentSession.Comp_CompanyDateType = CompanyDateType_E Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateType_E Then
                 Lbl_Header2.Text = "From : " & DateFormatConversionE_B(ReportFilters(6)) & " To : " & DateFormatConversionE_B(ReportFilters(7))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -1097,7 +1097,7 @@ Partial Public Class ProdRepModule
                 query = query & "      and  itemcode = " & cmp.MasterName2Code(ReportFilters(2), 6, 0) & ""
             End If
             If ReportFilters(0) = "SELECTED" Then
-                query = query & " and  itemcode in ( " & CurrentSession.TempSelectedItem & ") "
+                query = query & " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             End If
             If ReportFilters(0) = "CATEGORY" Then
                 query = query & " and  itemcode in (select mastercode from mastercategory where catecode in (" & cmp.MasterName2Code(ReportFilters(2), 121, 0) & "))"
@@ -1108,7 +1108,7 @@ Partial Public Class ProdRepModule
             rsMastList = ExeQuery.RunSqlQueryReturn(query, 1)
             tCnt = 1
             While rsMastList.EOF = False
-                If CurrentSession.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 PrgressBar.Value = (tCnt / rsMastList.RecordCount) * 100
@@ -1119,7 +1119,7 @@ Partial Public Class ProdRepModule
                     Sl = Sl + 1
                 Loop Until Sl > 39
                 ' Row dates use the same format rule as the header line.
-                If CurrentSession.Comp_CompanyDateType = CompanyDateType_E Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_E Then
                     SelectedColumns(0) = DateFormatConversionE_B(rsMastList("dated").Value)
                 Else
                     SelectedColumns(0) = Format(rsMastList("dated").Value, "dd-MM-yyyy")
@@ -1157,8 +1157,8 @@ Partial Public Class ProdRepModule
         End If
         ' Both paths end here: the abort flag is left raised, the bar is hidden and DoEvents
         ' repaints the grid.
-        CurrentSession.tmpentercnt = True
-        CurrentSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

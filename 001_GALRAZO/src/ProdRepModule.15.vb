@@ -39,8 +39,8 @@ Partial Public Class ProdRepModule
         ' before each row and returns on, hides the progress bar, and lets the form repaint.
         ' ReportReload is ByRef, so the caller sees it set to True once a load starts.
         If RefreshReport.Checked And ReportReload = True Then
-            ObjGlobal.tmpentercnt = True
-            ObjGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -510,7 +510,7 @@ Partial Public Class ProdRepModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         ' ObjGlobal.TempSelectedItem is inserted unchanged into IN (...). It must
                         ' hold a comma-separated list of at least one item code.
-                        q2 = q2 & " and V1.itemcode in (" & ObjGlobal.TempSelectedItem & ")"
+                        q2 = q2 & " and V1.itemcode in (" & AppGlobals.TempSelectedItem & ")"
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         ' A category is matched through mastercategory rows whose catecode is the
                         ' category's code.
@@ -552,7 +552,7 @@ Partial Public Class ProdRepModule
                             ' Returning here skips the closing block that hides the progress bar
                             ' and sets the flags. The stop request at the top of this method has
                             ' already done both.
-                            If ObjGlobal.reportAbort = True Then
+                            If AppGlobals.reportAbort = True Then
                                 Exit Sub
                             End If
                             ' i1index starts at 1, so the last row reaches 100: with 4 rows the
@@ -874,7 +874,7 @@ Partial Public Class ProdRepModule
                     ' With the commercial date type the header dates go through GetIndianDate;
                     ' otherwise they are shown as dd-MM-yyyy. CDate throws on text that is not a
                     ' date.
-                    If ObjGlobal.Comp_CompanyDateType = ctCDTCommercial Then
+                    If AppGlobals.Comp_CompanyDateType = ctCDTCommercial Then
                         Lbl_Header2.Text = "From : " & GetIndianDate(ReportFilters(6)) & " To : " & GetIndianDate(ReportFilters(8))
                     Else
                         Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(8)), "dd-MM-yyyy")
@@ -1182,7 +1182,7 @@ Partial Public Class ProdRepModule
                 ElseIf ReportFilters(0) = "GROUP" Then
                     q2 = q2 & "  and V1.itemcode in (" & ObjMasterService.MasterName2Code(ReportFilters(1), 5, 0) & ")"
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    q2 = q2 + "  and V1.itemcode in (" & ObjGlobal.TempSelectedItem & ")"
+                    q2 = q2 + "  and V1.itemcode in (" & AppGlobals.TempSelectedItem & ")"
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     q2 = q2 + "  and V1.itemcode in (select mastercode from mastercategory where catecode=" & ObjMasterService.MasterName2Code(ReportFilters(2), 121, 0) & " )"
                 End If
@@ -1211,7 +1211,7 @@ Partial Public Class ProdRepModule
                 If rsworkorder_MonthWise.RecordCount > 0 Then
 
                     While Not rsworkorder_MonthWise.EOF
-                        If ObjGlobal.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             Exit Sub
                         End If
                         PrgressBar.Value = (i1index / rsworkorder_MonthWise.RecordCount) * 100
@@ -1400,8 +1400,8 @@ Partial Public Class ProdRepModule
             End If
             ' The report finished: the same flags as a stop request are set, the bar is hidden,
             ' and DoEvents lets the form repaint.
-            ObjGlobal.tmpentercnt = True
-            ObjGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 

@@ -26,8 +26,8 @@ Partial Public Class ProdRepModule
             ' raises the abort flags and returns. Otherwise ReportReload is set, so the next such
             ' call is the one that stops.
             If RefreshReport.Checked And ReportReload = True Then
-                gGlobalVars.tmpentercnt = True
-                gGlobalVars.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 Application.DoEvents()
                 Exit Sub
@@ -93,7 +93,7 @@ Partial Public Class ProdRepModule
 
 
             ' Header dates follow the company date type, as the row dates do.
-            If gGlobalVars.Comp_CompanyDateType = BaseDateWA Then
+            If AppGlobals.Comp_CompanyDateType = BaseDateWA Then
                 Lbl_Header5.Text = "From : " & FormatBaseDate(CDate(ReportFilters(6))) & " To : " & FormatBaseDate(CDate(ReportFilters(7)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(7)), "dd-MM-yyyy")
@@ -140,7 +140,7 @@ Partial Public Class ProdRepModule
 
                 ' Checked once per row, so a raised reportAbort ends the load before the next row
                 ' is added.
-                If gGlobalVars.reportAbort Then
+                If AppGlobals.reportAbort Then
                     rs.Close()
                     Exit Sub
                 End If
@@ -186,7 +186,7 @@ Partial Public Class ProdRepModule
                 ' voucher's rows together.
                 If LastVchCode <> rs.Fields("vchcode").Value Then
 
-                    If gGlobalVars.Comp_CompanyDateType = BaseDateWA Then
+                    If AppGlobals.Comp_CompanyDateType = BaseDateWA Then
                         EntryData(ColIndx) = FormatBaseDate(CDate(rs.Fields("dated").Value))
                     Else
                         EntryData(ColIndx) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -334,8 +334,8 @@ Partial Public Class ProdRepModule
             rs.Close()
             ' Same closing steps as the early exit: raise the flags, hide the progress bar and let
             ' the UI update.
-            gGlobalVars.tmpentercnt = True
-            gGlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

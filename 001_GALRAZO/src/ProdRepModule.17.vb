@@ -26,8 +26,8 @@ Partial Public Class ProdRepModule
         ' A second call while RefreshReport is ticked does not reload. It sets the abort flags and
         ' returns, so a load still running stops at its next row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -116,7 +116,7 @@ Partial Public Class ProdRepModule
             Lbl_Header4.Text = "Proces Name : " & ReportFilters.Item(5)
         End If
 
-        If GlobalSettings.Comp_CompanyDateType = CompanyDateType_AD Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
             Lbl_Header5.Text = "From : " & SetDateFormatAsLocale(CDate(ReportFilters.Item(6))) & " To : " & SetDateFormatAsLocale(CDate(ReportFilters.Item(7)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy")
@@ -133,7 +133,7 @@ Partial Public Class ProdRepModule
         Do While Not TRANRs.EOF
             ' Aborting returns at once, leaving the rows added so far and the progress bar
             ' visible.
-            If GlobalSettings.reportAbort Then
+            If AppGlobals.reportAbort Then
                 TRANRs.Close()
                 Exit Sub
             End If
@@ -156,7 +156,7 @@ Partial Public Class ProdRepModule
             ' Only the first of consecutive rows with the same voucher shows its date and number.
             If K <> TRANRs.Fields("vchcode").Value Then
 
-                If GlobalSettings.Comp_CompanyDateType = CompanyDateType_AD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                     ColData(0) = SetDateFormatAsLocale(CDate(TRANRs.Fields("dated").Value))
                 Else
                     ColData(0) = Format(TRANRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -256,8 +256,8 @@ Partial Public Class ProdRepModule
         TRANRs.Close()
 
         ' A finished load leaves the same flags as the early return at the top.
-        GlobalSettings.tmpentercnt = True
-        GlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

@@ -29,8 +29,8 @@ Partial Public Class ProdRepModule
         ' flags and hides the progress bar. The caller must set ReportReload back to False to
         ' force a real reload.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GPrintReportLedger.tmpentercnt = True
-            GPrintReportLedger.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint the hidden progress bar before control returns.
             Application.DoEvents()
@@ -255,7 +255,7 @@ Partial Public Class ProdRepModule
 
             ' ReportFilters(0) and (1) must be strings CDate can parse, since the query below
             ' converts them as well.
-            If GPrintReportLedger.Comp_CompanyDateType = ReverseDateFormat Then
+            If AppGlobals.Comp_CompanyDateType = ReverseDateFormat Then
                 Lbl_Header5.Text = "Date From : " & ReverseDateString(ReportFilters(0)) & " To : " & ReverseDateString(ReportFilters(1))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -325,7 +325,7 @@ Partial Public Class ProdRepModule
                 ' False before the next load, or the loop stops at the first row. An early exit
                 ' leaves the list partly filled and skips the closing reset, so the progress bar
                 ' stays visible.
-                If GPrintReportLedger.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' Assumes the bar's default 0 to 100 range. With 4 records it shows 25, 50, 75,
                 ' then 100, because the counter starts at 1.
                 PrgressBar.Value = (ProgressCounter / Dt2.RecordCount) * 100
@@ -531,7 +531,7 @@ Partial Public Class ProdRepModule
                 If strVchno <> Dt2.Fields("vchno").Value Then
 
                     If IsDBNull(Dt2.Fields("Dated").Value) = False Then
-                        If GPrintReportLedger.Comp_CompanyDateType = ReverseDateFormat Then
+                        If AppGlobals.Comp_CompanyDateType = ReverseDateFormat Then
                             Pstr(indx) = ReverseDateString(Dt2.Fields("Dated").Value)
                         Else
                             Pstr(indx) = Format(Dt2.Fields("Dated").Value, "dd-MM-yyyy")
@@ -906,7 +906,7 @@ Partial Public Class ProdRepModule
             MastList.FullRowSelect = True
             SaveReportPrinterCodename("OpenJobCardSatusReport", MastList)
 
-            If GPrintReportLedger.Comp_CompanyDateType = ReverseDateFormat Then
+            If AppGlobals.Comp_CompanyDateType = ReverseDateFormat Then
                 Lbl_Header5.Text = "Date From : " & ReverseDateString(ReportFilters(0)) & " To : " & ReverseDateString(ReportFilters(1))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -954,7 +954,7 @@ Partial Public Class ProdRepModule
             Dt2 = objExecuteQuery.RunSqlQueryReturn(SQLQuery, 1)
             ProgressCounter = 1
             Do While Dt2.EOF = False
-                If GPrintReportLedger.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' Same 0 to 100 scaling as the parameter branch.
                 PrgressBar.Value = (ProgressCounter / Dt2.RecordCount) * 100
                 ProgressCounter = ProgressCounter + 1
@@ -1073,7 +1073,7 @@ Partial Public Class ProdRepModule
                 Dim indx As Integer = 0
 
                 If IsDBNull(Dt2.Fields("Dated").Value) = False Then
-                    If GPrintReportLedger.Comp_CompanyDateType = ReverseDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = ReverseDateFormat Then
                         Pstr(indx) = ReverseDateString(Dt2.Fields("Dated").Value)
                     Else
                         Pstr(indx) = Format(Dt2.Fields("Dated").Value, "dd-MM-yyyy")
@@ -1193,8 +1193,8 @@ Partial Public Class ProdRepModule
 
         ' Same flag values as the early return at the top, so the next call with RefreshReport
         ' checked returns without reloading until ReportReload is cleared.
-        GPrintReportLedger.tmpentercnt = True
-        GPrintReportLedger.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

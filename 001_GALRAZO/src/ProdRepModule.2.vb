@@ -10,8 +10,8 @@ Partial Public Class ProdRepModule
         ' reportAbort, hides the progress bar and leaves the list untouched. Any other pass sets
         ' ReportReload, so the next refresh with the box checked is the one that gets skipped.
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -32,11 +32,11 @@ Partial Public Class ProdRepModule
         ' This branch filter is shared by both header queries. ALL leaves it empty, while ONE and
         ' GROUP differ only in the second argument passed to Multi_CodeNameCollection.
         Dim SeriesSTR As String = ""
-        If ReportGlobals.ReportBranchName <> "ALL" Then
-            If ReportGlobals.ReportBranchGroup = "ONE" Then
-                SeriesSTR = SeriesSTR & " and seriescode in (" & Multi_CodeNameCollection(ReportGlobals.ReportBranchName, False) & " ) "
-            ElseIf ReportGlobals.ReportBranchGroup = "GROUP" Then
-                SeriesSTR = SeriesSTR & " and seriescode in (" & Multi_CodeNameCollection(ReportGlobals.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                SeriesSTR = SeriesSTR & " and seriescode in (" & Multi_CodeNameCollection(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                SeriesSTR = SeriesSTR & " and seriescode in (" & Multi_CodeNameCollection(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
         ' Cells are filled by position through tsrno, so every row must step through these columns
@@ -72,7 +72,7 @@ Partial Public Class ProdRepModule
         Lbl_Header4.Text = "Series Name : " & ReportFilters(3)
         ' An AD company date type uses the company formatter, and any other type prints
         ' dd-MM-yyyy.
-        If ReportGlobals.Comp_CompanyDateType = AD Then
+        If AppGlobals.Comp_CompanyDateType = AD Then
             Lbl_Header5.Text = "Date From : " & FormatCompanyDate(CDate(ReportFilters(1))) & " To : " & FormatCompanyDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -148,7 +148,7 @@ Partial Public Class ProdRepModule
         If Mastrs.RecordCount > 0 Then
             Do Until Mastrs.EOF
                 ' Aborting leaves at once, skipping the flag and progress bar steps at the end.
-                If ReportGlobals.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 Else
                     PrgressBar.Value = CInt(nextrow / Mastrs.RecordCount * 100)
@@ -233,7 +233,7 @@ Partial Public Class ProdRepModule
 
                 Mastrs1 = RsQuery.RunSqlQueryReturn(tstr1, 1)
                 Do Until Mastrs1.EOF
-                    If ReportGlobals.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Sub
                     End If
 
@@ -371,7 +371,7 @@ Partial Public Class ProdRepModule
                 End If
                 Mastrs1 = RsQuery.RunSqlQueryReturn(tstr1, 1)
                 Do Until Mastrs1.EOF
-                    If ReportGlobals.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Sub
                     End If
 
@@ -526,8 +526,8 @@ Partial Public Class ProdRepModule
 
         ' Runs the same closing steps as the skipped-refresh path at the top, once the list is
         ' complete.
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
 

@@ -12,8 +12,8 @@ Partial Public Class ProdRepModule
         If RefreshReport.Checked = True And ReportReload = True Then
             ' reportAbort is checked in every row loop, so setting it ends a load that is still in
             ' progress.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -66,7 +66,7 @@ Partial Public Class ProdRepModule
 
         ' The range header uses the same date style as the Date column, either the Indian fiscal
         ' format or dd-MM-yyyy.
-        If GlobalVars.Comp_CompanyDateType = IndianFiscalDateType Then Lbl_Header5.Text = "Date From : " & indFromFormat(CDate(ReportFilters(0))) & " To : " & indFromFormat(CDate(ReportFilters(1))) Else Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
+        If AppGlobals.Comp_CompanyDateType = IndianFiscalDateType Then Lbl_Header5.Text = "Date From : " & indFromFormat(CDate(ReportFilters(0))) & " To : " & indFromFormat(CDate(ReportFilters(1))) Else Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
         Dim LItems(40) As String
         Dim Item As System.Windows.Forms.ListViewItem
         Dim sSql As String
@@ -91,7 +91,7 @@ Partial Public Class ProdRepModule
         Do While rsLst.EOF = False
             ' Aborting leaves the rows added so far in the list and skips the closing steps at the
             ' end of the method.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' ReportRowCount starts at 1, so with 4 records the bar reads 25, 50, 75 and 100. An
             ' empty recordset never enters the loop, so RecordCount is never 0 here.
             PrgressBar.Value = ReportRowCount / rsLst.RecordCount * 100
@@ -153,7 +153,7 @@ Partial Public Class ProdRepModule
             cnt = 0
 
             If Not IsDBNull(rsLst.Fields("Dated").Value) Then
-                If GlobalVars.Comp_CompanyDateType = IndianFiscalDateType Then LItems(cnt) = indFromFormat(CDate(rsLst.Fields("Dated").Value)) Else LItems(cnt) = Format(rsLst.Fields("Dated").Value, "dd-MM-yyyy")
+                If AppGlobals.Comp_CompanyDateType = IndianFiscalDateType Then LItems(cnt) = indFromFormat(CDate(rsLst.Fields("Dated").Value)) Else LItems(cnt) = Format(rsLst.Fields("Dated").Value, "dd-MM-yyyy")
             End If
 
             cnt = cnt + 1
@@ -250,7 +250,7 @@ Partial Public Class ProdRepModule
                 Dim rsPara As New ADODB.Recordset
                 rsPara = ExQuery.RunSqlQueryReturn(sSql, 1)
                 Do While rsPara.EOF = False
-                    If GlobalVars.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     LItems(0) = ""
                     LItems(1) = ""
                     LItems(2) = ""
@@ -309,7 +309,7 @@ Partial Public Class ProdRepModule
                 Dim rsPro As New ADODB.Recordset
                 rsPro = ExQuery.RunSqlQueryReturn(sSql, 1)
                 Do While rsPro.EOF = False
-                    If GlobalVars.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     If Not IsDBNull(rsPro.Fields("statusdate1").Value) Then
                         LItems(0) = rsPro.Fields("statusdate1").Value
                     End If
@@ -345,8 +345,8 @@ Partial Public Class ProdRepModule
             rsLst.MoveNext()
         Loop
         ' A finished load sets the same flags as the abort path at the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -11,7 +11,7 @@ Partial Public Class ProdRepModule
         ' report (abort flag set, progress bar hidden) and does not reload. Otherwise it marks the
         ' report as loaded, so the next refresh goes through this branch.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
             Exit Sub
         Else
             ReportReload = True
@@ -121,7 +121,7 @@ Partial Public Class ProdRepModule
         While rst.EOF = False
             ' Progress is the current row's share of the record count. For example, row 5 of 20
             ' gives 25.
-            If GlobalVars.reportAbort = True Then Exit Sub Else PrgressBar.Value = (tmpentercnt / rst.RecordCount) * 100 : tmpentercnt = tmpentercnt + 1
+            If AppGlobals.reportAbort = True Then Exit Sub Else PrgressBar.Value = (tmpentercnt / rst.RecordCount) * 100 : tmpentercnt = tmpentercnt + 1
             RowData(0) = "" : RowData(1) = "" : RowData(2) = "" : RowData(3) = "" : RowData(4) = "" : RowData(5) = ""
             RowData(6) = "" : RowData(7) = "" : RowData(8) = "" : RowData(9) = "" : RowData(10) = ""
             RowData(11) = "" : RowData(12) = "" : RowData(13) = "" : RowData(14) = "" : RowData(15) = ""
@@ -228,13 +228,13 @@ Partial Public Class ProdRepModule
             ' When no status date is stored, the voucher date is shown instead. The format follows
             ' the company date type.
             If Not IsDBNull(rst.Fields("statusdate").Value) Then
-                If GlobalVars.Comp_CompanyDateType = CddMMyyyy Then
+                If AppGlobals.Comp_CompanyDateType = CddMMyyyy Then
                     RowData(mainrowcnt) = funFromDateString(rst.Fields("statusdate").Value)
                 Else
                     RowData(mainrowcnt) = Format((rst.Fields("statusdate").Value), "dd-MM-yyyy")
                 End If
             Else
-                If GlobalVars.Comp_CompanyDateType = CddMMyyyy Then
+                If AppGlobals.Comp_CompanyDateType = CddMMyyyy Then
                     RowData(mainrowcnt) = funFromDateString(rst.Fields("dated").Value)
                 Else
                     RowData(mainrowcnt) = Format((rst.Fields("dated").Value), "dd-MM-yyyy")
@@ -246,7 +246,7 @@ Partial Public Class ProdRepModule
 
             ' The header is written inside the loop, so it is updated only when at least one row
             ' is returned.
-            If GlobalVars.Comp_CompanyDateType = CddMMyyyy Then
+            If AppGlobals.Comp_CompanyDateType = CddMMyyyy Then
                 Lbl_Header5.Text = "From : " & funFromDateString(ReportFilters.Item(0)) & " To : " & funFromDateString(ReportFilters.Item(1))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -262,7 +262,7 @@ Partial Public Class ProdRepModule
 
         ' The same flags and hidden progress bar as the early exit are set here, which marks the
         ' load as finished.
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : System.Windows.Forms.Application.DoEvents()
         Exit Sub
     End Sub
 End Class

@@ -20,8 +20,8 @@ Partial Public Class ProdRepModule
         ' so a running load stops at its next row, then leaves. ReportReload is set below so the
         ' next call takes this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -52,7 +52,7 @@ Partial Public Class ProdRepModule
 
         ParGrpCode = -1
 
-        ParGrpCode = C_STM.MasterCode2ParGrpCode(C_STM.MasterName2Code(CStr(ReportFilters(2)), MasterType.ItemName, 0))
+        ParGrpCode = C_STM.MasterCode2ParGrpCode(C_STM.MasterName2Code(CStr(ReportFilters(2)), eMasterType.ItemName, 0))
 
         udtGrpM = C_MasterITM.LoadItemGrpMaster(ParGrpCode)
 
@@ -182,7 +182,7 @@ Partial Public Class ProdRepModule
         PrintingSerialNumber = 1
         While Not ds_StatusupReport.EOF
             ' Exits at once and skips the end-of-report steps at the bottom.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 ds_StatusupReport.Close()
                 Exit Sub
             End If
@@ -342,13 +342,13 @@ Partial Public Class ProdRepModule
 
             ' When no status date is stored, the voucher date is shown in its place.
             If Not IsDBNull(ds_StatusupReport.Fields("statusdate").Value) Then
-                If GlobalVars.Comp_CompanyDateType = ArabicDateType Then
+                If AppGlobals.Comp_CompanyDateType = ArabicDateType Then
                     dude_row(I) = funcGetArabicDate(CDate(ds_StatusupReport.Fields("statusdate").Value))
                 Else
                     dude_row(I) = Format(ds_StatusupReport.Fields("statusdate").Value, "dd-MM-yyyy")
                 End If
             Else
-                If GlobalVars.Comp_CompanyDateType = ArabicDateType Then
+                If AppGlobals.Comp_CompanyDateType = ArabicDateType Then
                     dude_row(I) = funcGetArabicDate(CDate(ds_StatusupReport.Fields("dated").Value))
                 Else
                     dude_row(I) = Format(ds_StatusupReport.Fields("dated").Value, "dd-MM-yyyy")
@@ -361,7 +361,7 @@ Partial Public Class ProdRepModule
 
             ' These header labels are set on every row, so Vch No and Party Name show the last
             ' row's values. When no rows match, they are not set here at all.
-            If GlobalVars.Comp_CompanyDateType = ArabicDateType Then
+            If AppGlobals.Comp_CompanyDateType = ArabicDateType Then
                 Lbl_Header5.Text = "From : " & funcGetArabicDate(CDate(ReportFilters(0))) & " To : " & funcGetArabicDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -381,8 +381,8 @@ Partial Public Class ProdRepModule
         ds_StatusupReport.Close()
 
         ' This is the same end state as the early exit at the top of the method.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -17,7 +17,7 @@ Partial Public Class ProdRepModule
         ' A call made after a load, with RefreshReport ticked, only sets the finishing flags and
         ' hides the progress bar, so the rows already shown are left in place.
         If RefreshReport.Checked = True And ReportReload = True Then 'Save Report
-            objGlobalVar.tmpentercnt = True : objGlobalVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
             Exit Sub
         End If
 
@@ -62,7 +62,7 @@ Partial Public Class ProdRepModule
 
         Call DateHead("OpenJobCardDetailed", MastList)
 
-        If objGlobalVar.Comp_CompanyDateType = strLongDateType Then
+        If AppGlobals.Comp_CompanyDateType = strLongDateType Then
             Lbl_Header5.Text = "Date From : " & funcDateFormat(CDate(ReportFilters(0))) & " To : " & funcDateFormat(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -107,7 +107,7 @@ Partial Public Class ProdRepModule
         Do While Not rsTrans.EOF = True
             ' An abort between cards keeps the rows already added, but skips the finishing flags
             ' and leaves the progress bar visible.
-            If objGlobalVar.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' tmprcnt starts at 1, so the bar already moves on the first card. For example, card
             ' 50 of 200 gives 25, and the last card gives 100.
             PrgressBar.Value = (tmprcnt / rsTrans.RecordCount) * 100
@@ -199,7 +199,7 @@ LL2:
             End If
 
             If IsDBNull(rsTrans.Fields("Dated").Value) = False Then
-                If objGlobalVar.Comp_CompanyDateType = strLongDateType Then
+                If AppGlobals.Comp_CompanyDateType = strLongDateType Then
                     Arr(ColCnt) = funcDateFormat(CDate(rsTrans.Fields("Dated").Value)) 'Date
                 Else
                     Arr(ColCnt) = Format(rsTrans.Fields("Dated").Value, "dd-MM-yyyy") 'Date
@@ -312,7 +312,7 @@ LL2:
                 Dim rs As New ADODB.Recordset
                 rs = objGPack.RunSqlQueryReturn(StrSql, 1)
                 Do While rs.EOF = False
-                    If objGlobalVar.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     ' Arr still holds the card row's values. Everything except Item Name is
                     ' cleared so the parameter row shows only the parameter text.
                     Arr(0) = ""
@@ -358,7 +358,7 @@ LL2:
         Loop
 
         ' These are the same finishing flags as the early exit at the top.
-        objGlobalVar.tmpentercnt = True : objGlobalVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
         Exit Sub
     End Sub
 

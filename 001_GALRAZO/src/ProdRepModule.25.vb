@@ -13,8 +13,8 @@ Partial Public Class ProdRepModule
         ' already started, a second call only sets reportAbort. The row loops check that flag on
         ' every record and leave the method, keeping the rows built so far.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents processes pending window messages, so the hidden progress bar is repainted
             ' before control returns.
@@ -121,7 +121,7 @@ Partial Public Class ProdRepModule
 
                     ' CompDtOnSysDt selects FormatSysDate. Otherwise dates show as dd-MM-yyyy. Row
                     ' dates below use the same rule, so the header and the rows agree.
-                    If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                    If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                         Lbl_Header5.Text = "From : " & FormatSysDate(ReportFilters(0)) & " To : " & FormatSysDate(ReportFilters(1))
                     Else
                         Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -159,7 +159,7 @@ Partial Public Class ProdRepModule
                     ' recordset is being read at the moment.
                     reccnt = 1
                     Do While Not deptrs2.EOF
-                        If objGlobal.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             Exit Sub
                         Else
                             ' Progress is the share of the current recordset read so far. Row 3 of
@@ -176,7 +176,7 @@ Partial Public Class ProdRepModule
                             ' and under the same conditions, or values land under the wrong
                             ' headers.
                             k = 0
-                            If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                            If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                                 Tarray(k) = FormatSysDate(deptrs2.Fields("dated").Value)
                             Else
                                 Tarray(k) = Format(deptrs2.Fields("dated").Value, "dd-MM-yyyy")
@@ -279,7 +279,7 @@ Partial Public Class ProdRepModule
                             ' last cell.
                             Tarray(k) = deptrs2.Fields("t4").Value
                             k += 1
-                            If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                            If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                                 Tarray(k) = FormatSysDate(deptrs2.Fields("duedate").Value)
                             Else
                                 Tarray(k) = Format(deptrs2.Fields("duedate").Value, "dd-MM-yyyy")
@@ -314,7 +314,7 @@ Partial Public Class ProdRepModule
                             deptrs3 = objExecuteQuery.RunSqlQueryReturn(sql3, 1)
                             reccnt = 1
                             Do While Not deptrs3.EOF
-                                If objGlobal.reportAbort = True Then
+                                If AppGlobals.reportAbort = True Then
                                     Exit Sub
                                 Else
                                     PrgressBar.Value = (reccnt / deptrs3.RecordCount) * 100
@@ -322,7 +322,7 @@ Partial Public Class ProdRepModule
                                     Tarray(0) = "" : Tarray(1) = "" : Tarray(2) = "" : Tarray(3) = "" : Tarray(4) = "" : Tarray(5) = "" : Tarray(6) = "" : Tarray(7) = ""
                                     Tarray(8) = "" : Tarray(9) = "" : Tarray(10) = "" : Tarray(11) = "" : Tarray(12) = "" : Tarray(13) = "" : Tarray(14) = "" : Tarray(15) = "" : Tarray(16) = "" : Tarray(17) = ""
                                     k = 0
-                                    If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                                    If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                                         Tarray(k) = FormatSysDate(deptrs3.Fields("dated").Value)
                                     Else
                                         Tarray(k) = Format(deptrs3.Fields("dated").Value, "dd-MM-yyyy")
@@ -402,7 +402,7 @@ Partial Public Class ProdRepModule
                                     End If
                                     Tarray(k) = deptrs3.Fields("t4").Value
                                     k += 1
-                                    If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                                    If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                                         Tarray(k) = FormatSysDate(deptrs3.Fields("duedate").Value)
                                     Else
                                         Tarray(k) = Format(deptrs3.Fields("duedate").Value, "dd-MM-yyyy")
@@ -459,7 +459,7 @@ Partial Public Class ProdRepModule
                 MastList.GridLines = True
                 MastList.FullRowSelect = True
 
-                If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                     Lbl_Header5.Text = "From : " & FormatSysDate(ReportFilters(0)) & " To : " & FormatSysDate(ReportFilters(1))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -487,7 +487,7 @@ Partial Public Class ProdRepModule
                 deptrs = objExecuteQuery.RunSqlQueryReturn(Sql, 1)
                 reccnt = 1
                 Do While Not deptrs.EOF
-                    If objGlobal.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Sub
                     Else
                         PrgressBar.Value = (reccnt / deptrs.RecordCount) * 100
@@ -495,7 +495,7 @@ Partial Public Class ProdRepModule
                         Tarray(0) = "" : Tarray(1) = "" : Tarray(2) = "" : Tarray(3) = "" : Tarray(4) = "" : Tarray(5) = "" : Tarray(6) = "" : Tarray(7) = ""
                         Tarray(8) = "" : Tarray(9) = "" : Tarray(10) = "" : Tarray(11) = "" : Tarray(12) = "" : Tarray(13) = "" : Tarray(14) = "" : Tarray(15) = "" : Tarray(16) = "" : Tarray(17) = ""
                         k = 0
-                        If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                        If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                             Tarray(k) = FormatSysDate(deptrs.Fields("dated").Value)
                         Else
                             Tarray(k) = Format(deptrs.Fields("dated").Value, "dd-MM-yyyy")
@@ -541,7 +541,7 @@ Partial Public Class ProdRepModule
                         End If
                         Tarray(k) = deptrs.Fields("t4").Value
                         k += 1
-                        If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                        If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                             Tarray(k) = FormatSysDate(deptrs.Fields("duedate").Value)
                         Else
                             Tarray(k) = Format(deptrs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -573,7 +573,7 @@ Partial Public Class ProdRepModule
                         deptrs3 = objExecuteQuery.RunSqlQueryReturn(Sql3, 1)
                         reccnt = 1
                         Do While Not deptrs3.EOF
-                            If objGlobal.reportAbort = True Then
+                            If AppGlobals.reportAbort = True Then
                                 Exit Sub
                             Else
                                 PrgressBar.Value = (reccnt / deptrs3.RecordCount) * 100
@@ -581,7 +581,7 @@ Partial Public Class ProdRepModule
                                 Tarray(0) = "" : Tarray(1) = "" : Tarray(2) = "" : Tarray(3) = "" : Tarray(4) = "" : Tarray(5) = "" : Tarray(6) = "" : Tarray(7) = ""
                                 Tarray(8) = "" : Tarray(9) = "" : Tarray(10) = "" : Tarray(11) = "" : Tarray(12) = "" : Tarray(13) = "" : Tarray(14) = "" : Tarray(15) = "" : Tarray(16) = "" : Tarray(17) = ""
                                 k = 0
-                                If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                                If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                                     Tarray(k) = FormatSysDate(deptrs3.Fields("dated").Value)
                                 Else
                                     Tarray(k) = Format(deptrs3.Fields("dated").Value, "dd-MM-yyyy")
@@ -625,7 +625,7 @@ Partial Public Class ProdRepModule
                                 End If
                                 Tarray(k) = deptrs3.Fields("t4").Value
                                 k += 1
-                                If objGlobal.Comp_CompanyDateType = CompDtOnSysDt Then
+                                If AppGlobals.Comp_CompanyDateType = CompDtOnSysDt Then
                                     Tarray(k) = FormatSysDate(deptrs3.Fields("duedate").Value)
                                 Else
                                     Tarray(k) = Format(deptrs3.Fields("duedate").Value, "dd-MM-yyyy")
@@ -645,8 +645,8 @@ Partial Public Class ProdRepModule
             End If
             ' A completed load ends in the same state as a stop request: reportAbort set, the
             ' progress bar hidden and pending messages processed.
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         End If

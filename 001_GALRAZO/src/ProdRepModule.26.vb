@@ -27,10 +27,10 @@ Partial Public Class ProdRepModule
         'CHECK REPORT RELOAD
         If RefreshReport.Checked = True And ReportReload = True Then
             'Stop running report
-            GlobalVars.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' The row loops check this flag and leave the Sub on their next pass, so setting it
             ' here ends a run already in progress.
-            GlobalVars.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -129,7 +129,7 @@ Partial Public Class ProdRepModule
             Lbl_Header2.Text = "BOM/Process BOM : " & ReportFilters(0)
 
             'Chk Comp's Date Format
-            If GlobalVars.Comp_CompanyDateType = CalCompDateType Then
+            If AppGlobals.Comp_CompanyDateType = CalCompDateType Then
                 Lbl_Header3.Text = "Report As On : " & PrimaryToCompany(CDate(ReportFilters(1)))
             Else
                 Lbl_Header3.Text = "Report As On : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -164,7 +164,7 @@ Partial Public Class ProdRepModule
 
                     Do Until rsreg.EOF
 
-                        If GlobalVars.reportAbort Then
+                        If AppGlobals.reportAbort Then
                             Exit Sub
                         End If
 
@@ -212,7 +212,7 @@ Partial Public Class ProdRepModule
                             'Material Part Query
                             Do Until rsreg2.EOF
 
-                                If GlobalVars.reportAbort Then
+                                If AppGlobals.reportAbort Then
                                     Exit Sub
                                 End If
 
@@ -418,7 +418,7 @@ Partial Public Class ProdRepModule
                             'Cost Factor Part Start
                             Do Until rsreg2.EOF
 
-                                If GlobalVars.reportAbort Then
+                                If AppGlobals.reportAbort Then
                                     Exit Sub
                                 End If
 
@@ -653,8 +653,8 @@ Partial Public Class ProdRepModule
             End If
 
             ' Set again at the end of a run, so any later loop check sees the run as finished.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

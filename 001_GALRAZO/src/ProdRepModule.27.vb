@@ -16,8 +16,8 @@ Partial Public Class ProdRepModule
         ' A second call while Refresh is checked and ReportReload is already set does not rebuild
         ' the list. It only sets the stop flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlbVar.tmpentercnt = True
-            GlbVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Return
@@ -67,7 +67,7 @@ Partial Public Class ProdRepModule
 
         ' Dates of the BS company type go through as_date; others are shown as dd-MM-yyyy.
         ' ReportFilters(1) must parse as a date.
-        If GlbVar.Comp_CompanyDateType = Comp_CompanyDateTypeBS Then
+        If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateTypeBS Then
             Lbl_Header3.Text = "Report As On : " & as_date(CDate(ReportFilters(1)))
         Else
             Lbl_Header3.Text = "Report As On : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -124,7 +124,7 @@ Partial Public Class ProdRepModule
             rCnt = 1
             Do While Not rs.EOF
                 ' Stopping here leaves the rows added so far in the list and skips the footer.
-                If GlbVar.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' Progress is the share of processes started, so the 3rd of 4 sets 75. RecordCount
                 ' must be a real count, and the value is rounded to an Integer.
                 PrgressBar.Value = (rCnt / (rs.RecordCount) * 100)
@@ -156,7 +156,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " order by srno,ModeType"
                 rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
                 Do While Not rs1.EOF
-                    If GlbVar.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
                     c = 0
                     If Not IsDBNull(rs1.Fields("IBSName").Value) Then Fields(c) = " => " & Trim(rs1.Fields("IBSName").Value)
@@ -328,7 +328,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " order by srno,ModeType"
                 rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
                 Do While Not rs1.EOF
-                    If GlbVar.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
                     c = 0
                     If Not IsDBNull(rs1.Fields("IBSName").Value) Then Fields(c) = " => " & Trim(rs1.Fields("IBSName").Value)
@@ -437,7 +437,7 @@ Partial Public Class ProdRepModule
                 ' divided.
                 If rs1.RecordCount > 0 Then UCost = (InputMaterialTotalCost - CostFactorTotalCost) / rs1.RecordCount
                 Do While Not rs1.EOF
-                    If GlbVar.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
                     c = 0
                     If Not IsDBNull(rs1.Fields("IBSName").Value) Then Fields(c) = " => " & Trim(rs1.Fields("IBSName").Value)
@@ -576,7 +576,7 @@ Partial Public Class ProdRepModule
                 qur = qur & " order by srno,ModeType"
                 rs1 = ExecQry.RunSqlQueryReturn(qur, 1)
                 Do While Not rs1.EOF
-                    If GlbVar.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     For lc = 0 To 19 : Fields(lc) = "" : Next
                     c = 0
                     If Not IsDBNull(rs1.Fields("IBSName").Value) Then Fields(c) = " => " & Trim(rs1.Fields("IBSName").Value)
@@ -756,7 +756,7 @@ Partial Public Class ProdRepModule
                 ' shown above, reach later processes.
                 If rs1.RecordCount > 0 Then UCost = (InputMaterialTotalCost + FCostFactorTotalCost - CostFactorTotalCost) / rs1.RecordCount
                 Do While Not rs1.EOF
-                    If GlbVar.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     qty = 0
                     If ReportFilters(3) = "All" Then
                         If Not IsDBNull(rs1.Fields("qty").Value) Then
@@ -800,8 +800,8 @@ Partial Public Class ProdRepModule
         ' Shows the grand total of the last process listed, or 0 when no process was listed.
         Lbl_Footer2.Text = "Final Cost Amount : " & FormatAmt(FOutputMaterialTotalCost + FCostFactorTotalCost, 2)
         ' Sets the same flags as the early return at the top.
-        GlbVar.tmpentercnt = True
-        GlbVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

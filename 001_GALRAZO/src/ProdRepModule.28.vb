@@ -42,8 +42,8 @@ Partial Public Class ProdRepModule
         ' A second call while the refresh box is checked and a report has already started acts as
         ' cancel: reportAbort stops the row loops at their next check.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -128,7 +128,7 @@ Partial Public Class ProdRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        Lbl_Header4.Text = "Company Name : " & AppState.Comp_Name
+        Lbl_Header4.Text = "Company Name : " & AppGlobals.Comp_Name
         Lbl_Header5.Text = "Date : " & Format(CDate(ReportFilters.Item(1)), "dd-MMM-yyyy")
 
         ' addVal is reused for every row and holds indexes 0..400, so a row fits at most 199 items
@@ -159,7 +159,7 @@ Partial Public Class ProdRepModule
         If rsEntries.RecordCount > 0 Then
 
             While rsEntries.EOF = False
-                If AppState.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' Computed before the counter moves on, so the first of 4 rows shows 25 and the
                 ' last shows 100.
                 PrgressBar.Value = ReportRowNo / rsEntries.RecordCount * 100
@@ -229,7 +229,7 @@ Partial Public Class ProdRepModule
 
                 tmax = 0
                 While rs4p.EOF = False
-                    If AppState.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     ' Item codes are kept in the same name order as the columns, so ItemCode(k)
                     ' lines up with column k.
                     ItemCode(tmax) = rs4p.Fields("mastercode1").Value
@@ -335,8 +335,8 @@ Partial Public Class ProdRepModule
         Lbl_Footer2.Text = "Total Production : " & FormatDecimal(total1, 2)
 
         ' Leaves both flags set, as on the cancel path at the top.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         ' Lets the hidden progress bar and new labels repaint before control returns.

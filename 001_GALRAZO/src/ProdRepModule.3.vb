@@ -17,8 +17,8 @@ Partial Public Class ProdRepModule
         ' the abort flags. The loops below test reportAbort, so a run still in progress stops and
         ' the list is not rebuilt.
         If RefreshReport.Checked = True And ReportReload = True Then
-            udtGlobalVar.tmpentercnt = True
-            udtGlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False : Windows.Forms.Application.DoEvents()
             Exit Sub
         End If
@@ -160,7 +160,7 @@ Partial Public Class ProdRepModule
         Lbl_Header4.Text = "Series Name : " & ReportFilters(4)
         ' Dates are shown in AD form or as dd-MM-yyyy, depending on the company date type. The
         ' voucher rows below follow the same rule.
-        If udtGlobalVar.Comp_CompanyDateType = CompanyDateTypeAD Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
             Lbl_Header5.Text = "Date From : " + GetADDate(ReportFilters(2)) + " To : " + GetADDate(ReportFilters(3))
         Else
             Lbl_Header5.Text = "Date From : " + Format(CDate(ReportFilters(2)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -224,14 +224,14 @@ Partial Public Class ProdRepModule
             Do While Not rs.EOF
                 ' Leaves at once, without hiding the progress bar, and the rows added so far stay
                 ' in the list.
-                If udtGlobalVar.reportAbort = True Then rs.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then rs.Close() : Exit Sub
                 ' The counter starts at 1, so the bar reaches 100 on the last row. For example,
                 ' row 3 of 12 gives 3 / 12 * 100 = 25.
                 PrgressBar.Value = ReportRowCounter / rs.RecordCount * 100 : ReportRowCounter = ReportRowCounter + 1
                 strArr(0) = "" : strArr(1) = "" : strArr(2) = "" : strArr(3) = "" : strArr(4) = "" : strArr(5) = "" : strArr(6) = "" : strArr(7) = "" : strArr(8) = "" : strArr(9) = "" : strArr(10) = "" : strArr(11) = "" : strArr(12) = "" : strArr(13) = "" : strArr(14) = "" : strArr(15) = ""
                 For k As Integer = 16 To 40 : strArr(k) = "" : Next
                 i = 0
-                If udtGlobalVar.Comp_CompanyDateType = CompanyDateTypeAD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                     strArr(i) = GetADDate(rs.Fields("dated").Value)
                 Else
                     strArr(i) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -368,7 +368,7 @@ Partial Public Class ProdRepModule
                 Query = Query & " from master1 where   code=" & rs.Fields("v35").Value & ""
                 rs32 = objExecuteQuery.RunSqlQueryReturn(Query, 1)
                 Do While Not rs32.EOF
-                    If udtGlobalVar.reportAbort = True Then rs32.Close() : rs.Close() : Exit Sub
+                    If AppGlobals.reportAbort = True Then rs32.Close() : rs.Close() : Exit Sub
                     strArr(0) = "" : strArr(1) = "" : strArr(2) = "" : strArr(3) = "" : strArr(4) = "" : strArr(5) = "" : strArr(6) = "" : strArr(7) = "" : strArr(8) = "" : strArr(9) = "" : strArr(10) = "" : strArr(11) = "" : strArr(12) = "" : strArr(13) = "" : strArr(14) = "" : strArr(15) = ""
                     For k As Integer = 16 To 40 : strArr(k) = "" : Next
                     i = 0
@@ -453,7 +453,7 @@ Partial Public Class ProdRepModule
                 ' read to the end.
                 rs32 = objExecuteQuery.RunSqlQueryReturn(Query, 1)
                 Do While Not rs32.EOF
-                    If udtGlobalVar.reportAbort = True Then rs32.Close() : rs.Close() : Exit Sub
+                    If AppGlobals.reportAbort = True Then rs32.Close() : rs.Close() : Exit Sub
                     strArr(0) = "" : strArr(1) = "" : strArr(2) = "" : strArr(3) = "" : strArr(4) = "" : strArr(5) = "" : strArr(6) = "" : strArr(7) = "" : strArr(8) = "" : strArr(9) = "" : strArr(10) = "" : strArr(11) = "" : strArr(12) = "" : strArr(13) = "" : strArr(14) = "" : strArr(15) = ""
                     For k As Integer = 16 To 40 : strArr(k) = "" : Next
                     i = 0
@@ -581,7 +581,7 @@ Partial Public Class ProdRepModule
         rs.Close()
         ' A finished run sets the same flags as the abort path, so a following call with refresh
         ' checked returns at once.
-        udtGlobalVar.tmpentercnt = True : udtGlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False : Windows.Forms.Application.DoEvents()
     End Sub
 End Class

@@ -17,8 +17,8 @@ Partial Public Class ProdRepModule
         ' the abort flags, hides the progress bar and returns without rebuilding the list.
         ' Otherwise ReportReload is set so the next such call takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint and pending UI messages run before returning.
             Application.DoEvents()
@@ -73,7 +73,7 @@ Partial Public Class ProdRepModule
         MastList.FullRowSelect = True
         ' Called after every column exists, so it sees this report's full column set.
         Call FieldsVisibility("Pending_job_charges_statement3", MastList)
-        If GlobalVar.Comp_CompanyDateType = CompDateEngDate Then
+        If AppGlobals.Comp_CompanyDateType = CompDateEngDate Then
             ' The header dates use the same format choice as the row dates.
             Lbl_Header5.Text = "Date From : " & DisplayDate(CDate(ReportFilters(0))) & " To : " & DisplayDate(CDate(ReportFilters(1)))
         Else
@@ -134,7 +134,7 @@ Partial Public Class ProdRepModule
         Do While AL_Rsmaster.EOF = False
             ' An abort exits at once and skips the cleanup at the end of the method. Rows already
             ' added stay in the list and the progress bar stays visible.
-            If GlobalVar.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Worked example: on the 3rd of 12 records the bar shows 25. ProgressCounter restarts
             ' at 1 for the return pass, so the bar fills twice.
             PrgressBar.Value = (ProgressCounter) / AL_Rsmaster.RecordCount * 100
@@ -166,7 +166,7 @@ Partial Public Class ProdRepModule
 
                 ' A null Dated leaves the date column blank instead of failing in CDate.
                 If IsDBNull(AL_Rsmaster.Fields("Dated").Value) = False Then
-                    If GlobalVar.Comp_CompanyDateType = CompDateEngDate Then
+                    If AppGlobals.Comp_CompanyDateType = CompDateEngDate Then
                         MainDet(coll) = DisplayDate(CDate(AL_Rsmaster.Fields("Dated").Value))
                     Else
                         MainDet(coll) = Format(AL_Rsmaster.Fields("Dated").Value, "dd-MM-yyyy")
@@ -301,7 +301,7 @@ Partial Public Class ProdRepModule
 
         ProgressCounter = 1
         Do While AL_Rsmaster1.EOF = False
-            If GlobalVar.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (ProgressCounter) / AL_Rsmaster1.RecordCount * 100
             ProgressCounter = ProgressCounter + 1
 
@@ -324,7 +324,7 @@ Partial Public Class ProdRepModule
 
             Dim coll As Integer
             coll = 0
-            If GlobalVar.Comp_CompanyDateType = CompDateEngDate Then
+            If AppGlobals.Comp_CompanyDateType = CompDateEngDate Then
                 MainDet(coll) = DisplayDate(CDate(AL_Rsmaster1.Fields("Dated").Value))
             Else
                 MainDet(coll) = Format(AL_Rsmaster1.Fields("Dated").Value, "dd-MM-yyyy")
@@ -415,8 +415,8 @@ Partial Public Class ProdRepModule
         ' Leaves reportAbort True after a normal finish, the same state as the early exit above.
         ' Any later run of these loops stops on its first row unless the flag is cleared before
         ' that run.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

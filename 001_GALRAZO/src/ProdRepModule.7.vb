@@ -37,8 +37,8 @@ Partial Public Class ProdRepModule
         ' so loops that check it stop at their next row. It then hides the progress bar and
         ' returns without rebuilding the list.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            g_AppGlobals.tmpentercnt = True
-            g_AppGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -123,7 +123,7 @@ Partial Public Class ProdRepModule
                 Call ProcessEmployeesReturnToListView("Pending_job_charges_statement_sale1", MastList)
                 ' Dates are either stored as codes, turned into text by getdatebyCode, or as real
                 ' dates, formatted dd-MM-yyyy. The same switch is used for every date cell.
-                If (g_AppGlobals.Comp_CompanyDateType = vbYrCnt) Then
+                If (AppGlobals.Comp_CompanyDateType = vbYrCnt) Then
                     Lbl_Header3.Text = "From : " & getdatebyCode(ReportFilters.Item(2)) & " To : " & getdatebyCode(ReportFilters.Item(3))
                 Else
                     Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -179,7 +179,7 @@ Partial Public Class ProdRepModule
                 RowCount = 1
                 Do While RS1.EOF = False
 
-                    If (g_AppGlobals.reportAbort = True) Then
+                    If (AppGlobals.reportAbort = True) Then
                         Exit Sub
                     End If
 
@@ -210,7 +210,7 @@ Partial Public Class ProdRepModule
                     MasterNameCode = 0
 
                     If Not IsDBNull(RS1.Fields("Dated").Value) Then
-                        If g_AppGlobals.Comp_CompanyDateType = vbYrCnt Then
+                        If AppGlobals.Comp_CompanyDateType = vbYrCnt Then
                             txtArr(cnt) = getdatebyCode(RS1.Fields("Dated").Value)
                         Else
                             txtArr(cnt) = Format(RS1.Fields("Dated").Value, "dd-MM-yyyy")
@@ -351,7 +351,7 @@ Partial Public Class ProdRepModule
 
                     Do While RS2.EOF = False
 
-                        If (g_AppGlobals.reportAbort = True) Then
+                        If (AppGlobals.reportAbort = True) Then
                             Exit Sub
                         End If
 
@@ -366,7 +366,7 @@ Partial Public Class ProdRepModule
                             rc_qty = 0
 
                             If Not IsDBNull(RS2.Fields("Dated").Value) Then
-                                If g_AppGlobals.Comp_CompanyDateType = vbYrCnt Then
+                                If AppGlobals.Comp_CompanyDateType = vbYrCnt Then
                                     txtArr(cnt) = getdatebyCode(RS2.Fields("Dated").Value)
                                 Else
                                     txtArr(cnt) = Format(RS2.Fields("Dated").Value, "dd-MM-yyyy")
@@ -518,7 +518,7 @@ Partial Public Class ProdRepModule
             MastList.GridLines = True
             MastList.FullRowSelect = True
             Call ProcessEmployeesReturnToListView("job_work_statementfg2", MastList)
-            If (g_AppGlobals.Comp_CompanyDateType = vbYrCnt) Then
+            If (AppGlobals.Comp_CompanyDateType = vbYrCnt) Then
                 Lbl_Header3.Text = "From : " & getdatebyCode(ReportFilters.Item(2)) & " To : " & getdatebyCode(ReportFilters.Item(3))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -555,7 +555,7 @@ Partial Public Class ProdRepModule
             RowCount = 1
             Do While RS1.EOF = False
 
-                If (g_AppGlobals.reportAbort = True) Then
+                If (AppGlobals.reportAbort = True) Then
                     Exit Sub
                 End If
 
@@ -582,7 +582,7 @@ Partial Public Class ProdRepModule
                 MasterNameCode = 0
 
                 If Not IsDBNull(RS1.Fields("Dated").Value) Then
-                    If g_AppGlobals.Comp_CompanyDateType = vbYrCnt Then
+                    If AppGlobals.Comp_CompanyDateType = vbYrCnt Then
                         txtArr(cnt) = getdatebyCode(RS1.Fields("Dated").Value)
                     Else
                         txtArr(cnt) = Format(RS1.Fields("Dated").Value, "dd-MM-yyyy")
@@ -666,7 +666,7 @@ Partial Public Class ProdRepModule
 
                 Do While RS2.EOF = False
 
-                    If (g_AppGlobals.reportAbort = True) Then
+                    If (AppGlobals.reportAbort = True) Then
                         Exit Sub
                     End If
 
@@ -681,7 +681,7 @@ Partial Public Class ProdRepModule
                     rc_qty = 0
 
                     If Not IsDBNull(RS2.Fields("Dated").Value) Then
-                        If g_AppGlobals.Comp_CompanyDateType = vbYrCnt Then
+                        If AppGlobals.Comp_CompanyDateType = vbYrCnt Then
                             txtArr(cnt) = getdatebyCode(RS2.Fields("Dated").Value)
                         Else
                             txtArr(cnt) = Format(RS2.Fields("Dated").Value, "dd-MM-yyyy")
@@ -762,9 +762,9 @@ Partial Public Class ProdRepModule
 
         ' The method ends with the same flags as the early exit: reportAbort raised and the
         ' progress bar hidden.
-        g_AppGlobals.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
 
-        g_AppGlobals.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

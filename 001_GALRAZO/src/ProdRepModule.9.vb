@@ -28,10 +28,10 @@ Partial Public Class ProdRepModule
         ' bar; nothing is reloaded. The Else branch sets ReportReload, so the next such call takes
         ' this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' The row loop checks reportAbort before each record and leaves the Sub as soon as it
             ' is True, keeping whatever rows and totals were already added.
-            GlobalVar.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -52,9 +52,9 @@ Partial Public Class ProdRepModule
             ' P captions, the report uses. ONE takes the parent group of the named item; GROUP
             ' takes the named group.
             If ReportFilters.Item(0) = "ONE" Then
-                MasterItemGrpCode = as_MasterCache.MasterCode2ParGrpCode(as_MasterCache.MasterName2Code(ReportFilters.Item(2), MasterType.Items, 0))
+                MasterItemGrpCode = as_MasterCache.MasterCode2ParGrpCode(as_MasterCache.MasterName2Code(ReportFilters.Item(2), eMasterType.Items, 0))
             ElseIf ReportFilters.Item(0) = "GROUP" Then
-                MasterItemGrpCode = as_MasterCache.MasterName2Code(ReportFilters.Item(1), MasterType.ItemGroup, 0)
+                MasterItemGrpCode = as_MasterCache.MasterName2Code(ReportFilters.Item(1), eMasterType.ItemGroup, 0)
             End If
 
             udtMasterItemGrp = as_CoreInitiate.LoadItemGrpMaster(MasterItemGrpCode)
@@ -221,7 +221,7 @@ Partial Public Class ProdRepModule
 
             '**Setting Report Output Header line
             Lbl_Header2.Text = "Unit : " & ReportFilters.Item(9) & ""
-            If GlobalVar.Comp_CompanyDateType = OtherCalendar Then
+            If AppGlobals.Comp_CompanyDateType = OtherCalendar Then
                 ' Header dates follow the company calendar setting in the same way as the row
                 ' dates below.
                 Lbl_Header3.Text = "From : " & as_DvpToOth(CDate(ReportFilters.Item(6))) & " To : " & as_DvpToOth(CDate(ReportFilters.Item(7)))
@@ -279,7 +279,7 @@ Partial Public Class ProdRepModule
                     If Trim(strArr(1)) = "Default" Then
                         Para1ParentGrpCode = -1
                     Else
-                        Para1ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), MasterType.ItemGroup, 0)
+                        Para1ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), eMasterType.ItemGroup, 0)
                     End If
                     ' The value compared is the code found for the parameter name, with @#@#@#
                     ' placed in front of it.
@@ -297,7 +297,7 @@ Partial Public Class ProdRepModule
                     If Trim(strArr(1)) = "Default" Then
                         Para2ParentGrpCode = -1
                     Else
-                        Para2ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), MasterType.ItemGroup, 0)
+                        Para2ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), eMasterType.ItemGroup, 0)
                     End If
                     Dim Pdgwpara2 = "@#@#@#" & as_MasterCache.MasterParaName2Code(Trim(strArr(0)), 2, 0, Para2ParentGrpCode)
                     lvstr = lvstr & " and para2 = '" & Pdgwpara2 & "' "
@@ -313,7 +313,7 @@ Partial Public Class ProdRepModule
                     If Trim(strArr(1)) = "Default" Then
                         Para3ParentGrpCode = -1
                     Else
-                        Para3ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), MasterType.ItemGroup, 0)
+                        Para3ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), eMasterType.ItemGroup, 0)
                     End If
                     Dim Pdgwpara3 = "@#@#@#" & as_MasterCache.MasterParaName2Code(Trim(strArr(0)), 3, 0, Para3ParentGrpCode)
                     lvstr = lvstr & " and para3 = '" & Pdgwpara3 & "' "
@@ -329,7 +329,7 @@ Partial Public Class ProdRepModule
                     If Trim(strArr(1)) = "Default" Then
                         Para4ParentGrpCode = -1
                     Else
-                        Para4ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), MasterType.ItemGroup, 0)
+                        Para4ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), eMasterType.ItemGroup, 0)
                     End If
                     Dim Pdgwpara4 = "@#@#@#" & as_MasterCache.MasterParaName2Code(Trim(strArr(0)), 4, 0, Para4ParentGrpCode)
                     lvstr = lvstr & " and para4 = '" & Pdgwpara4 & "' "
@@ -345,7 +345,7 @@ Partial Public Class ProdRepModule
                     If Trim(strArr(1)) = "Default" Then
                         Para5ParentGrpCode = -1
                     Else
-                        Para5ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), MasterType.ItemGroup, 0)
+                        Para5ParentGrpCode = as_MasterCache.MasterName2Code(Trim(strArr(1)), eMasterType.ItemGroup, 0)
                     End If
                     Dim Pdgwpara5 = "@#@#@#" & as_MasterCache.MasterParaName2Code(Trim(strArr(0)), 5, 0, Para5ParentGrpCode)
                     lvstr = lvstr & " and para5 = '" & Pdgwpara5 & "' "
@@ -420,10 +420,10 @@ Partial Public Class ProdRepModule
             ElseIf ReportFilters.Item(3) = "GROUP" Then
                 ' GROUP matches every process whose parentgrp is the named group; only one level
                 ' of parentgrp is followed here.
-                Main_Querry = Main_Querry & " and  v4 in (select code from master1 as m where m.parentgrp=" & as_MasterCache.MasterName2Code(ReportFilters.Item(4), MasterType.Parameter1, 0) & ")"
+                Main_Querry = Main_Querry & " and  v4 in (select code from master1 as m where m.parentgrp=" & as_MasterCache.MasterName2Code(ReportFilters.Item(4), eMasterType.Parameter1, 0) & ")"
 
             Else
-                Main_Querry = Main_Querry & " and  v4 = " & as_MasterCache.MasterName2Code(ReportFilters.Item(5), MasterType.Parameter2, 0) & ""
+                Main_Querry = Main_Querry & " and  v4 = " & as_MasterCache.MasterName2Code(ReportFilters.Item(5), eMasterType.Parameter2, 0) & ""
             End If
 
             If ReportFilters.Item(0) = "ALL" Then
@@ -433,15 +433,15 @@ Partial Public Class ProdRepModule
                 ' comma. When it returns an empty string the list is just (-1).
                 Main_Querry = Main_Querry & " and  itemcode in (select code from master1 where parentgrp in (" & SubMaster(ReportFilters.Item(1)) & "-1))"
             ElseIf ReportFilters.Item(0) = "ONE" Then
-                Main_Querry = Main_Querry & " and  itemcode = " & as_MasterCache.MasterName2Code(ReportFilters.Item(2), MasterType.Items, 0) & ""
+                Main_Querry = Main_Querry & " and  itemcode = " & as_MasterCache.MasterName2Code(ReportFilters.Item(2), eMasterType.Items, 0) & ""
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                ' GlobalVar.TempSelectedItem is inserted as it stands. It must hold a
+                ' AppGlobals.TempSelectedItem is inserted as it stands. It must hold a
                 ' comma-separated list of item codes before this call.
-                Main_Querry = Main_Querry & " and  itemcode in ( " & GlobalVar.TempSelectedItem & ") "
+                Main_Querry = Main_Querry & " and  itemcode in ( " & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters.Item(0) = "CATEGORY" Then
                 ' CATEGORY keeps items linked in mastercategory to the one category named in slot
                 ' 2.
-                Main_Querry = Main_Querry & " and  itemcode in(select mastercode from mastercategory where catecode in (" & as_MasterCache.MasterName2Code(ReportFilters.Item(2), MasterType.ItemCategory, 0) & "))"
+                Main_Querry = Main_Querry & " and  itemcode in(select mastercode from mastercategory where catecode in (" & as_MasterCache.MasterName2Code(ReportFilters.Item(2), eMasterType.ItemCategory, 0) & "))"
             End If
 
             ' itemsrno as the last key keeps the lines of one voucher in entry order on each run.
@@ -462,7 +462,7 @@ Partial Public Class ProdRepModule
                     ' and on stop, and nothing in this method sets it back. If the caller does not
                     ' reset it before a reload, the loop exits on the first record with an empty
                     ' list.
-                    If GlobalVar.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Sub
                     End If
 
@@ -505,7 +505,7 @@ Partial Public Class ProdRepModule
                     ' A Null date leaves the Date cell blank; k still advances so the later cells
                     ' keep their columns.
                     If IsDBNull(.Fields("dated").Value) = False Then
-                        If GlobalVar.Comp_CompanyDateType = OtherCalendar Then
+                        If AppGlobals.Comp_CompanyDateType = OtherCalendar Then
                             BuildValue(k) = as_DvpToOth(CDate(.Fields("dated").Value))
                         Else
                             BuildValue(k) = Format(.Fields("dated").Value, "dd-MM-yyyy")
@@ -1558,7 +1558,7 @@ Partial Public Class ProdRepModule
                                 End If
 
                                 If IsDBNull(ChildTempRs.Fields("dated").Value) = False Then
-                                    If GlobalVar.Comp_CompanyDateType = OtherCalendar Then
+                                    If AppGlobals.Comp_CompanyDateType = OtherCalendar Then
                                         BuildValue(k) = as_DvpToOth(CDate(ChildTempRs.Fields("dated").Value))
                                     Else
                                         BuildValue(k) = Format(ChildTempRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1704,8 +1704,8 @@ recordsetnext:
                 ' Normal completion sets the same flags as the stop branch, and ReportReload stays
                 ' True. So the next call with RefreshReport ticked takes the stop branch instead
                 ' of loading again.
-                GlobalVar.tmpentercnt = True
-                GlobalVar.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 System.Windows.Forms.Application.DoEvents()
 

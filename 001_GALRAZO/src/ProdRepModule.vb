@@ -23,8 +23,8 @@ Partial Public Class ProdRepModule
         ' bar. ReportReload is ByRef, so setting it below sends the caller's next call down this
         ' path.
         If (RefreshReport.Checked And ReportReload = True) Then
-            ReportStatus.tmpentercnt = True
-            ReportStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -57,7 +57,7 @@ Partial Public Class ProdRepModule
         Dim Lvt As ListViewItem
         Dim tip As New ToolTip
         Dim dbRec As New ADODB.Recordset
-        With DataAccess.QueryRunner
+        With AppGlobals.QueryRunner
             ' Grouping on all three columns drops duplicate rows, and rows come back sorted by
             ' name.
             dbRec = .RunSqlQueryReturn(" select code,Name,alias from blendMaster group by code,Name,alias order by name ", 1)
@@ -94,8 +94,8 @@ Partial Public Class ProdRepModule
 
         ' These are the same flags as the early exit. DoEvents lets the form repaint the hidden
         ' bar before returning.
-        ReportStatus.tmpentercnt = True
-        ReportStatus.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

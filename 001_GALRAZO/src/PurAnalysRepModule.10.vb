@@ -287,7 +287,7 @@ Partial Public Class PurAnalysRepModule
         QueryString = QueryString & "   ) as v where qty<>0 ORDER BY party, partycode"
 
 
-        RS1 = gRsExecuteQuery.RunSqlQueryReturn(QueryString, 1)
+        RS1 = AppGlobals.RunSqlQueryReturn(QueryString, 1)
 
         tradeOrder = ""
         ' This sentinel means "no party yet" and fits in a Long. It must never equal a real party
@@ -648,7 +648,7 @@ Partial Public Class PurAnalysRepModule
                 ' The tag is semicolon-separated: a marker, the party's name, then filters from
                 ' slot 3 on. The account filters 0-2 are left out because the named party replaces
                 ' them.
-                lvi.Tag = "PartyPurchaseTrans;" & gMasterNames.MasterCode2Name(RS1.Fields("partycode").Value) & ";"
+                lvi.Tag = "PartyPurchaseTrans;" & AppGlobals.MasterCode2Name(RS1.Fields("partycode").Value) & ";"
                 For j = 3 To ReportFilters.Count - 1
                     lvi.Tag = lvi.Tag & ReportFilters(j) & ";"
                 Next j

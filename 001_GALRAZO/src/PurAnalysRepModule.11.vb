@@ -12,8 +12,8 @@ Partial Public Class PurAnalysRepModule
         ' report. Instead it raises the abort flag that the group loop checks and hides the
         ' progress bar.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 
@@ -80,7 +80,7 @@ Partial Public Class PurAnalysRepModule
             Call reportHeaderWithoutBatch(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' Only the header text depends on the company date type; the query dates always go
             ' through Date2StringG.
-            If GlobalVar.Comp_CompanyDateType = DefaultDateType Then
+            If AppGlobals.Comp_CompanyDateType = DefaultDateType Then
                 Lbl_Header2.Text = "From : " & DefaultDateFormatG(CDate(ReportFilters.Item(2))) & " To : " & DefaultDateFormatG(CDate(ReportFilters.Item(3)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -91,17 +91,17 @@ Partial Public Class PurAnalysRepModule
             ' Groups with parentgrp 0 are left out. Each remaining group becomes at most one row.
             query = "select code, name from master1 where mastertype=1 and parentgrp<>0"
             Dim Rs_Pur As New ADODB.Recordset
-            Rs_Pur = ReturnDataReader.RunSqlQueryReturn(query, 1)
+            Rs_Pur = AppGlobals.RunSqlQueryReturn(query, 1)
             J = 1
             Dim No_of_Vchr, Total_Debit_Note, Pur_Qty, Pur_Ret_Qty As Double
             Dim Nett_Pur_Qty, Pur_Amt, Pur_Ret_Amt, Nett_Pur_Amt As Double
             Dim total_Tax_percent, Total_discount_percent As Double
             Dim ColNo As Integer
-            ' GlobalVar.reportAbort must be False when this method starts, or the loop stops at
+            ' AppGlobals.reportAbort must be False when this method starts, or the loop stops at
             ' its first group.
             While Not Rs_Pur.EOF
                 ' The flag is checked once per group. Rows already added stay in the list.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
                     Exit Sub
@@ -123,7 +123,7 @@ Partial Public Class PurAnalysRepModule
                 ' row with trantype 1 and vchtype 2, at any date.
                 query_IG = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype=2) and parentgrp in (" & Rs_Pur.Fields("code").Value & ")"
                 Dim Rs_IG As New ADODB.Recordset
-                Rs_IG = ReturnDataReader.RunSqlQueryReturn(query_IG, 1)
+                Rs_IG = AppGlobals.RunSqlQueryReturn(query_IG, 1)
                 ' A group with no such item gets no row at all, not a row of zeros, and adds
                 ' nothing to the footer.
                 If Rs_IG.RecordCount > 0 Then
@@ -236,7 +236,7 @@ Partial Public Class PurAnalysRepModule
                             query_p = query_p & " and t.mastercode2 in (" & MasterServ.MasterName2Code(ReportFilters.Item(1), 11, 0) & ")"
                         End If
                         Dim Rs_E As New ADODB.Recordset
-                        Rs_E = ReturnDataReader.RunSqlQueryReturn(query_p, 1)
+                        Rs_E = AppGlobals.RunSqlQueryReturn(query_p, 1)
 
                         While Not Rs_E.EOF
                             If IsDBNull(Rs_E.Fields("salevch").Value) = False Then
@@ -404,9 +404,9 @@ Partial Public Class PurAnalysRepModule
                 Rs_Pur.MoveNext()
             End While
             MastList.EndUpdate()
-            GlobalVar.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' A completed load leaves the same flags set as the abort branch.
-            GlobalVar.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -17,8 +17,8 @@ Partial Public Class PurAnalysRepModule
         ' done flags, hides the progress bar and returns, leaving the grid as it is. Any other
         ' call sets ReportReload so that the next checked call takes this branch.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before control goes back to the form.
             Application.DoEvents()
@@ -40,7 +40,7 @@ Partial Public Class PurAnalysRepModule
         ' month counted from the books start date. With books from 1 April, mnths(0) = "Apr" and
         ' month_no(0) = 4, while mnths(9) = "Jan" and month_no(9) = 1.
         Dim mnths(12), month_no(12) As Object
-        Dim bk_from As Date = GlobalVars.Comp_BooksFrom
+        Dim bk_from As Date = AppGlobals.Comp_BooksFrom
         For i As Integer = 0 To 11
             ' The first three letters of the month name become the column caption. MonthName
             ' follows the current culture, so the captions are in the user's language.
@@ -142,9 +142,9 @@ Partial Public Class PurAnalysRepModule
         ' even, giving 38.
         cnt = 1
         While (Not rssales.EOF)
-            ' Checked once per group and once per month row, so setting GlobalVars.reportAbort
+            ' Checked once per group and once per month row, so setting AppGlobals.reportAbort
             ' elsewhere stops the report part way.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -189,7 +189,7 @@ Partial Public Class PurAnalysRepModule
 
                     If recSet.RecordCount <> 0 Then
                         While (Not recSet.EOF)
-                            If GlobalVars.reportAbort = True Then
+                            If AppGlobals.reportAbort = True Then
                                 MastList.EndUpdate()
                                 PrgressBar.Visible = False
                                 Exit Sub
@@ -507,8 +507,8 @@ Partial Public Class PurAnalysRepModule
 
         ' Drawing resumes only here. The same two flags are set as on the early return at the top.
         MastList.EndUpdate()
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         ' The progress bar is hidden and the form repainted once the grid is complete.
         PrgressBar.Visible = False

@@ -26,8 +26,8 @@ Partial Public Class PurAnalysRepModule
         ' running build. It sets the abort flag and hides the progress bar. Any other call builds
         ' the report.
         If RefreshReport.Checked = True And ReportReload = True Then
-            bkj.tmpentercnt = True
-            bkj.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -39,7 +39,7 @@ Partial Public Class PurAnalysRepModule
             LoadReportHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim monthNames(12) As Object
             Dim quaters(12) As Object
-            Dim mdate As Date = bkj.Comp_BooksFrom
+            Dim mdate As Date = AppGlobals.Comp_BooksFrom
             Dim i As Integer = 0
             ' Each entry holds the calendar month that is i months after the books start, so the
             ' quarters follow the financial year. For example, books starting in April give 4,5,6
@@ -132,7 +132,7 @@ Partial Public Class PurAnalysRepModule
 
                 ' The flag is checked once per group and once per month row. A stop request ends
                 ' the build part-way and keeps the rows already added.
-                If bkj.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     Exit Sub
                 End If
@@ -220,7 +220,7 @@ Partial Public Class PurAnalysRepModule
                         LedgerCode = 999999999999999999
                         If rs.RecordCount <> 0 Then
                             While Not rs.EOF
-                                If bkj.reportAbort = True Then
+                                If AppGlobals.reportAbort = True Then
                                     MastList.EndUpdate()
                                     Exit Sub
                                 End If
@@ -418,8 +418,8 @@ Partial Public Class PurAnalysRepModule
             MastList.EndUpdate()
 
             ' A finished build leaves the same flags and hidden progress bar as a stop request.
-            bkj.tmpentercnt = True
-            bkj.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         End If

@@ -12,8 +12,8 @@ Partial Public Class PurAnalysRepModule
         ' Otherwise ReportReload is set True through ByRef, so the caller's flag shows that a load
         ' has started.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -34,7 +34,7 @@ Partial Public Class PurAnalysRepModule
         ' are only passed on in the row Tag.
         Lbl_Header2.Text = "Item Name  : " & ReportFilters(0)
         If ReportFilters(1) = "Y" Then Lbl_Header4.Text = "Material Center : " & ReportFilters(2)
-        If AppState.Comp_CompanyDateType = Company_Financial Then
+        If AppGlobals.Comp_CompanyDateType = Company_Financial Then
             Lbl_Header3.Text = "From : " & FormatDate(CDate(ReportFilters(3))) & " To : " & FormatDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -50,11 +50,11 @@ Partial Public Class PurAnalysRepModule
         End If
         Dim gstorpan As String = ""
         If ReportFilters(8) = "Y" Then
-            If AppState.Comp_CompanyDateType = Company_Financial Then
+            If AppGlobals.Comp_CompanyDateType = Company_Financial Then
                 MastList.Columns.Add("PAN No.", 100, HorizontalAlignment.Left)
                 gstorpan = " T12 "
             Else
-                If AppState.Comp_GSTType <> "VAT" Then
+                If AppGlobals.Comp_GSTType <> "VAT" Then
                     MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
                     gstorpan = " T10 "
                 Else
@@ -96,7 +96,7 @@ Partial Public Class PurAnalysRepModule
             End If
         End If
         If ReportFilters(10) = "Y" Then
-            If AppState.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 If ReportFilters(5) = "Purchase Only" Then
                     MastList.Columns.Add("GST Amt (Purchase)", 100, HorizontalAlignment.Right)
                 ElseIf ReportFilters(5) = "Purchase Return Only" Then
@@ -181,7 +181,7 @@ Partial Public Class PurAnalysRepModule
             ' This method only ever sets reportAbort to True and never back to False. It must be
             ' False on entry, otherwise the loop exits before the first party and MastList keeps
             ' only its new columns.
-            If AppState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -217,40 +217,40 @@ Partial Public Class PurAnalysRepModule
             ' following subqueries unclosed. Vouchers are counted once each, however many lines
             ' carry the item. This count has no trantype=1 test, unlike the quantity and amount
             ' sums.
-            SqlStr = SqlStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2) "
+            SqlStr = SqlStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " ) "
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as m ) as salevch"
             End If
 
-            SqlStr = SqlStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10)  "
+            SqlStr = SqlStr & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10)  "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " ) "
 
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as v ) as srtnvch"
             End If
 
-            SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2)  "
+            SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2  and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2)  "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as saleqty"
             End If
 
-            SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10) "
+            SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " ) "
 
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as srtnqty"
             End If
@@ -258,41 +258,41 @@ Partial Public Class PurAnalysRepModule
             ' Net quantity is one sum over both voucher types, not purchase minus return worked
             ' out here. It equals purchase minus return only when the two are stored with opposite
             ' signs, and its absolute value is taken when read back.
-            SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2,10) "
+            SqlStr = SqlStr & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2,10) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as nettsaleqty"
             End If
 
             ' v3 is summed as the amount.
-            SqlStr = SqlStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2) "
+            SqlStr = SqlStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as saleamt"
             End If
 
-            SqlStr = SqlStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10) "
+            SqlStr = SqlStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as srtnamt"
             End If
 
             ' Net amount is likewise one sum over types 2 and 10, and its stored sign is kept when
             ' read back.
-            SqlStr = SqlStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2,10) "
+            SqlStr = SqlStr & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2,10) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as nettsaleamt"
             End If
@@ -300,20 +300,20 @@ Partial Public Class PurAnalysRepModule
             ' Tax is read from gstsummary by itemcode and summed as igst + cgst + sgst, whether
             ' the header says GST or VAT. In SQL, a row where any of the three is null adds
             ' nothing to the sum.
-            SqlStr = SqlStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2) "
+            SqlStr = SqlStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=2 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (2) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as salegstamt"
             End If
 
-            SqlStr = SqlStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10) "
+            SqlStr = SqlStr & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and vchtype=10 and vchcode in (select vchcode from tran1 where v1 in (" & RS.Fields("v1").Value & ") and  vchtype in (10) "
             SqlStr = SqlStr & " and dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             SqlStr = SqlStr & " )"
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
+                SqlStr = SqlStr & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(1) = "N" Then
                 SqlStr = SqlStr & ") as srtngstamt"
             End If
@@ -323,10 +323,10 @@ Partial Public Class PurAnalysRepModule
             ' These are the driving rows for the subqueries above, and they are not summed
             ' themselves. Here the date test is on t.dated, while the subqueries test the date on
             ' tran1.
-            SqlStr = SqlStr & " FROM tran2 as t  WHERE t.mastercode1 in (" & masterone.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (2,10)  "
+            SqlStr = SqlStr & " FROM tran2 as t  WHERE t.mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(0), 6, 0) & ") and t.trantype=1 and t.vchtype in (2,10)  "
             SqlStr = SqlStr & " and t.dated >= " & GetSQLDateString(CDate(ReportFilters(3)), 0, False) & "  and t.dated <= " & GetSQLDateString(CDate(ReportFilters(4)), 0, False)
             If ReportFilters(1) = "Y" Then
-                SqlStr = SqlStr & " and t.mastercode2 in (" & masterone.MasterName2Code(ReportFilters(2), 11, 0) & ")"
+                SqlStr = SqlStr & " and t.mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(2), 11, 0) & ")"
             End If
 
             Dim RS1 As ADODB.Recordset = New ADODB.Recordset
@@ -769,8 +769,8 @@ Partial Public Class PurAnalysRepModule
 
         ' Leaves the same state as the early exit at the top: abort raised and progress bar
         ' hidden.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -3,8 +3,8 @@ Partial Public Class PurAnalysRepModule
     Public Sub loadPurchaseOneItemGroupAllParties(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim RecordCounter As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -20,7 +20,7 @@ Partial Public Class PurAnalysRepModule
         If ReportFilters(1) = "Y" Then
             Lbl_Header4.Text = "Material Center : " & ReportFilters(2)
         End If
-        If GlobalSettings.Comp_CompanyDateType = DateType_AD Then
+        If AppGlobals.Comp_CompanyDateType = DateType_AD Then
             Lbl_Header3.Text = "From : " & changedateformat(CDate(ReportFilters(3))) & " To : " & changedateformat(CDate(ReportFilters(4)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -33,7 +33,7 @@ Partial Public Class PurAnalysRepModule
         End If
 
         If ReportFilters(8) = "Y" Then
-            If GlobalSettings.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 MastList.Columns.Add("GSTIN No.", 100, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("TIN No.", 100, HorizontalAlignment.Left)
@@ -71,7 +71,7 @@ Partial Public Class PurAnalysRepModule
         End If
 
         If ReportFilters(10) = "Y" Then
-            If GlobalSettings.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 If ReportFilters(5) = "Purchase Only" Then
                     MastList.Columns.Add("GST Amt (Purchase)", 100, HorizontalAlignment.Right)
                 ElseIf ReportFilters(5) = "Purchase Return Only" Then
@@ -136,7 +136,7 @@ Partial Public Class PurAnalysRepModule
         SelectedMasterRecordset = QueryRunner.RunSqlQueryReturn(OpenQuery, 1)
         RecordCounter = 1
         While SelectedMasterRecordset.EOF = False
-            If GlobalSettings.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 SelectedMasterRecordset.Close()
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
@@ -824,8 +824,8 @@ Partial Public Class PurAnalysRepModule
         End While
         SelectedMasterRecordset.Close()
         MastList.EndUpdate()
-        GlobalSettings.tmpentercnt = True
-        GlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -3,8 +3,8 @@ Partial Public Class PurAnalysRepModule
         Dim rsMaster As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -26,7 +26,7 @@ Partial Public Class PurAnalysRepModule
         End If
 
 
-        If GlobalVars.Comp_CompanyDateType = CompanyDateType_Financial Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_Financial Then
             Lbl_Header3.Text = "From : " & FormatedDate(CDate(ReportFilters.Item(3))) & " To : " & FormatedDate(CDate(ReportFilters.Item(4)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -74,7 +74,7 @@ Partial Public Class PurAnalysRepModule
         End If
 
         If ReportFilters.Item(9) = "Y" Then
-            If GlobalVars.Comp_GSTType = "VAT" Then
+            If AppGlobals.Comp_GSTType = "VAT" Then
                 If ReportFilters.Item(5) = "Nett Purchase" Then
                     MastList.Columns.Add("VAT Amt (Purchase)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("VAT Amt (Purchase Return)", 100, HorizontalAlignment.Right)
@@ -132,7 +132,7 @@ Partial Public Class PurAnalysRepModule
         MasterRs = QueryExecutor.RunSqlQueryReturn(SqlQuery, 1)
         rsMaster = 1
         Do While Not MasterRs.EOF
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -557,8 +557,8 @@ Partial Public Class PurAnalysRepModule
             MasterRs.MoveNext()
         Loop
         MastList.EndUpdate()
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

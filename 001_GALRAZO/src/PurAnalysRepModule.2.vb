@@ -6,8 +6,8 @@ Partial Public Class PurAnalysRepModule
         Dim reportcounter As Long
         If RefreshReport.Checked Then
             If ReportReload = True Then
-                GlobalVars.tmpentercnt = True
-                GlobalVars.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 Application.DoEvents()
                 Exit Sub
@@ -26,7 +26,7 @@ Partial Public Class PurAnalysRepModule
         ClearHeadFoot(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Dim MothName(12) As Object, MothCode(12) As Object, CrDate As Date
-        CrDate = GlobalVars.Comp_BooksFrom
+        CrDate = AppGlobals.Comp_BooksFrom
         For i As Integer = 0 To 11
             MothName(i) = Mid(MonthName(Month(DateAdd(DateInterval.Month, i, CrDate))), 1, 3)
             MothCode(i) = Month(DateAdd(DateInterval.Month, i, CrDate))
@@ -35,7 +35,7 @@ Partial Public Class PurAnalysRepModule
 
 
         Dim dateCondition As String = ""
-        If GlobalVars.Comp_CompanyDateType = FiscalYear Then
+        If AppGlobals.Comp_CompanyDateType = FiscalYear Then
             dateCondition = checkYearCondition(ReportFilters(9), ReportFilters(10))
         Else
             dateCondition = checkBooksDateCondition(ReportFilters(9), ReportFilters(10))
@@ -148,7 +148,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             sqlQry &= ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sqlQry &= " and mastercode1 in (" & GlobalVars.TempSelectedItem & ") "
+            sqlQry &= " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sqlQry &= " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -158,7 +158,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             sqlQry &= " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & TmpGroupCode & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            sqlQry &= " and  vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVars.TempSelectedAccount & ")) "
+            sqlQry &= " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         End If
 
         If ReportFilters(6) = "ONE" Then
@@ -168,7 +168,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(6) = "ALL" Then
             sqlQry &= ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            sqlQry &= "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+            sqlQry &= "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         If DatabaseType = "Acc_Model" Then
@@ -197,7 +197,7 @@ Partial Public Class PurAnalysRepModule
         reportcounter = 1
         If dtMaster.RecordCount <> 0 Then
             While Not dtMaster.EOF
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 PrgressBar.Value = (CDbl(reportcounter) / dtMaster.RecordCount) * 100
@@ -1320,8 +1320,8 @@ Partial Public Class PurAnalysRepModule
             End While
             MastList.Items.Add(ItemListView)
         End If
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

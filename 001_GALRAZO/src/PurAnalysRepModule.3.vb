@@ -274,7 +274,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             MyStr = MyStr & " and mastercode1 in (" & TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            MyStr = MyStr & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & gMasterDB.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            MyStr = MyStr & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -1201,7 +1201,7 @@ Partial Public Class PurAnalysRepModule
                 ListItem = New ListViewItem(items)
 
                 'To Add Tag Value in Listview for Item Drill - Down
-                ListItem.Tag = "ItemPurchaseTrans;" & gMasterDB.MasterCode2Name(rsFilt.Fields("mastercode1").Value) & ";"
+                ListItem.Tag = "ItemPurchaseTrans;" & AppGlobals.MasterCode2Name(rsFilt.Fields("mastercode1").Value) & ";"
                 For i = 3 To ReportFilters.Count - 1
                     ListItem.Tag = ListItem.Tag & ReportFilters(i) & ";"
                 Next

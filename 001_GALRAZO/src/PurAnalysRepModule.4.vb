@@ -52,8 +52,8 @@ Partial Public Class PurAnalysRepModule
 		' When Refresh is ticked and a report is already loaded, the call only stops the report:
 		' it sets the abort flag and hides the progress bar, and nothing is rebuilt.
 		If RefreshReport.Checked = True And ReportReload = True Then
-			GlobalVar.tmpentercnt = True
-			GlobalVar.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			System.Windows.Forms.Application.DoEvents()
 		Else
@@ -78,12 +78,12 @@ Partial Public Class PurAnalysRepModule
 			ReDim MonthList(12)
 			ReDim MonthListN(12)
 			
-			StartDate = GlobalVar.Comp_BooksFrom
+			StartDate = AppGlobals.Comp_BooksFrom
 			' Index 0 is the month named by Comp_BooksFrom, and the rest follow in order. Outside
 			' CalenderA, MonthListN holds month numbers. For example, books from April give
 			' 4,5,...,12,1,2,3, so Q1 is April to June and Q4 is January to March.
 			For cnt = 0 To 11
-				If GlobalVar.Comp_CompanyDateType = CalenderA Then
+				If AppGlobals.Comp_CompanyDateType = CalenderA Then
 					MonthList(cnt) = LocalizeMonthName(RemoveApostFromStr(MonthName(Month(DateAdd(Microsoft.VisualBasic.DateInterval.Month, cnt, StartDate)))))
 					MonthListN(cnt) = RemoveApostFromStr(MonthName(Month(DateAdd(Microsoft.VisualBasic.DateInterval.Month, cnt, StartDate))))
 				Else
@@ -200,7 +200,7 @@ Partial Public Class PurAnalysRepModule
 			ElseIf ReportFilters(0) = "SELECTED" Then 
 				' TempSelectedItem is placed into the SQL as a ready-made comma-separated list of
 				' codes. An empty list gives "in ()", which the SQL will not accept.
-				ReportName = ReportName & " and mastercode1 in (" & GlobalVar.TempSelectedItem & ") "
+				ReportName = ReportName & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
 			ElseIf ReportFilters(0) = "CATEGORY" Then 
 				ReportName = ReportName & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & gMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 			End If
@@ -212,7 +212,7 @@ Partial Public Class PurAnalysRepModule
 			ElseIf ReportFilters(3) = "GROUP" Then 
 				ReportName = ReportName & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & acccodegrp & " -1 ) )) "
 			ElseIf ReportFilters(3) = "SELECTED" Then 
-				ReportName = ReportName & " and  vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVar.TempSelectedAccount & " )) "
+				ReportName = ReportName & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & " )) "
 			End If
 			
 			If ReportFilters(6) = "ONE" Then
@@ -222,7 +222,7 @@ Partial Public Class PurAnalysRepModule
 			ElseIf ReportFilters(6) = "ALL" Then 
 				ReportName = ReportName & ""
 			ElseIf ReportFilters(6) = "SELECTED" Then 
-				ReportName = ReportName & "  and mastercode2 in (" & GlobalVar.TempSelectedMC & " ) "
+				ReportName = ReportName & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & " ) "
 			End If
 			
 			' Grouping also by v4 means one item can return more than one row for the same month.
@@ -267,7 +267,7 @@ Partial Public Class PurAnalysRepModule
 			While Not MyRecordSet.EOF
                 ' The method never clears reportAbort, and it sets it to True at the end. The
                 ' caller must reset it before each run, or the loop stops at the first record.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
                     Exit Sub
@@ -794,10 +794,10 @@ Partial Public Class PurAnalysRepModule
 ' EndUpdate.
 cals: 
 			MastList.EndUpdate()
-			GlobalVar.tmpentercnt = True
+			AppGlobals.tmpentercnt = True
 			' Setting the abort flag at the end matches the refresh-stop path, so both leave the
 			' same state behind.
-			GlobalVar.reportAbort = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			System.Windows.Forms.Application.DoEvents()
 		End If

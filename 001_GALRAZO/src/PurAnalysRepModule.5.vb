@@ -6,8 +6,8 @@ Partial Public Class PurAnalysRepModule
     Public Sub loadPurchaseItemGroupWiseStandardDateRange(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim Counter As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -24,7 +24,7 @@ Partial Public Class PurAnalysRepModule
 
         Call AccountReportProperty(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         If ReportFilters(0) = "Y" Then Lbl_Header4.Text = "Material Center : " & ReportFilters(1)
-        If CompInfo.Comp_CompanyDateType = AccountsDateType Then
+        If AppGlobals.Comp_CompanyDateType = AccountsDateType Then
             Lbl_Header3.Text = "From : " & ConvertDateTimeFormate(CDate(ReportFilters(2))) & " To : " & ConvertDateTimeFormate(CDate(ReportFilters(3)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -61,7 +61,7 @@ Partial Public Class PurAnalysRepModule
             End If
         End If
         If ReportFilters(8) = "Y" Then
-            If CompInfo.Comp_CompanyDateType = AccountsDateType Then
+            If AppGlobals.Comp_CompanyDateType = AccountsDateType Then
                 If ReportFilters(9) = "Nett Purchase" Then
                     MastList.Columns.Add("Vat Amt (Purchase)", 100, HorizontalAlignment.Right)
                     MastList.Columns.Add("Vat Amt (Purchase Return)", 100, HorizontalAlignment.Right)
@@ -74,7 +74,7 @@ Partial Public Class PurAnalysRepModule
                     MastList.Columns.Add("Vat Amt (Purchase Return)", 100, HorizontalAlignment.Right)
                 End If
             Else
-                If CompInfo.Comp_GSTType <> "VAT" Then
+                If AppGlobals.Comp_GSTType <> "VAT" Then
                     If ReportFilters(9) = "Nett Purchase" Then
                         MastList.Columns.Add("GST Amt (Purchase)", 100, HorizontalAlignment.Right)
                         MastList.Columns.Add("GST Amt (Purchase Return)", 100, HorizontalAlignment.Right)
@@ -129,7 +129,7 @@ Partial Public Class PurAnalysRepModule
 
         Dim ItemFld As ADODB.Recordset
         ItemFld = New ADODB.Recordset
-        ItemFld = RsMaster1.RunSqlQueryReturn(StrQry, 1)
+        ItemFld = AppGlobals.RunSqlQueryReturn(StrQry, 1)
 
         Counter = 1
         Dim totpurch As Double
@@ -143,7 +143,7 @@ Partial Public Class PurAnalysRepModule
         Dim fldcnt As Integer
         Dim Hsncode As String = ""
         While ItemFld.EOF = False
-            If CompInfo.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -169,7 +169,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " ) "
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as m ) as salevch"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as m ) as salevch"
             End If
@@ -178,7 +178,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " ) "
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as v ) as srtnvch"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as v ) as srtnvch"
             End If
@@ -187,7 +187,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleqty"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as saleqty"
             End If
@@ -196,7 +196,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " ) "
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnqty"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as srtnqty"
             End If
@@ -205,7 +205,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleqty"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as nettsaleqty"
             End If
@@ -214,7 +214,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleamt"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as saleamt"
             End If
@@ -222,7 +222,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnamt"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as srtnamt"
             End If
@@ -230,7 +230,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleamt"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as nettsaleamt"
             End If
@@ -238,7 +238,7 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as salegstamt"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as salegstamt"
             End If
@@ -246,19 +246,19 @@ Partial Public Class PurAnalysRepModule
             StrQry = StrQry & " and dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             StrQry = StrQry & " )"
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtngstamt"
+                StrQry = StrQry & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(0) = "N" Then
                 StrQry = StrQry & ") as srtngstamt"
             End If
             StrQry = StrQry & " FROM tran2 as t  WHERE t.mastercode1 in (select code from master1 where parentgrp = " & ItemFld.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (2,10) "
             StrQry = StrQry & " and t.dated >= " & FormatTextForInsert(CDate(ReportFilters(2)), 0, False) & "  and t.dated <= " & FormatTextForInsert(CDate(ReportFilters(3)), 0, False) & ""
             If ReportFilters(0) = "Y" Then
-                StrQry = StrQry & " and t.mastercode2 in (" & MastCol.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                StrQry = StrQry & " and t.mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 11, 0) & ")"
             End If
 
             Dim Readhsndetl As ADODB.Recordset
             Readhsndetl = New ADODB.Recordset
-            Readhsndetl = RsMaster1.RunSqlQueryReturn(StrQry, 1)
+            Readhsndetl = AppGlobals.RunSqlQueryReturn(StrQry, 1)
             While Readhsndetl.EOF = False
                 If IsDBNull(Readhsndetl.Fields("salevch").Value) = False Then purchvch = Readhsndetl.Fields("salevch").Value Else purchvch = 0.0
                 If IsDBNull(Readhsndetl.Fields("srtnvch").Value) = False Then srtnvch = Readhsndetl.Fields("srtnvch").Value Else srtnvch = 0.0
@@ -486,7 +486,7 @@ Partial Public Class PurAnalysRepModule
                 End If
 
                 EachItem = New ListViewItem(Rowdata)
-                EachItem.Tag = "PurchaseItemGroupWiseStandardDateRange2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & MastCol.MasterCode2Name(ItemFld.Fields("code").Value) & ";"
+                EachItem.Tag = "PurchaseItemGroupWiseStandardDateRange2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & AppGlobals.MasterCode2Name(ItemFld.Fields("code").Value) & ";"
                 MastList.Items.Add(EachItem)
 
             ElseIf totpurch <> 0 Or totReturn <> 0 Then
@@ -662,14 +662,14 @@ Partial Public Class PurAnalysRepModule
 
                 Call ProcessBarTitleCaption(MastList, Rowdata, 0, 1, 1, 1, ItemFld.Fields("code").Value)
                 EachItem = New ListViewItem(Rowdata)
-                EachItem.Tag = "PurchaseItemGroupWiseStandardDateRange2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & MastCol.MasterCode2Name(ItemFld.Fields("code").Value) & ";"
+                EachItem.Tag = "PurchaseItemGroupWiseStandardDateRange2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & ReportFilters(4) & ";" & ReportFilters(5) & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & ReportFilters(10) & ";" & ReportFilters(11) & ";" & AppGlobals.MasterCode2Name(ItemFld.Fields("code").Value) & ";"
                 MastList.Items.Add(EachItem)
             End If
             ItemFld.MoveNext()
         End While
         MastList.EndUpdate()
-        CompInfo.tmpentercnt = True
-        CompInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
         Exit Sub

@@ -17,8 +17,8 @@ Partial Public Class PurAnalysRepModule
         ' the abort flags and hides the progress bar. ReportReload is set to True just below on
         ' every full load, so alternate refresh clicks either load or stop.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objgen.tmpentercnt = True
-            objgen.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -34,7 +34,7 @@ Partial Public Class PurAnalysRepModule
 
         Dim SelectedMonths(12) As Object
         Dim SelectedMonthsNumber(12) As Object
-        Dim bfrom As DateTime = objgen.Comp_BooksFrom
+        Dim bfrom As DateTime = AppGlobals.Comp_BooksFrom
         For I1 = 0 To 11
             SelectedMonths(I1) = Mid(MonthName(Month(DateAdd(DateInterval.Month, I1, bfrom)), False), 1, 3)
             ' Only the month number is kept, not the year. The queries below have no date range,
@@ -119,7 +119,7 @@ Partial Public Class PurAnalysRepModule
             ' The loop stops as soon as reportAbort is set, for example by the Refresh path above
             ' when it runs during DoEvents. Because this flag is set to True again at the end of
             ' every run, it must be cleared before the next call reaches this loop.
-            If objgen.reportAbort Then mPrimaryRs.Close() : MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
+            If AppGlobals.reportAbort Then mPrimaryRs.Close() : MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
             ' The percentage is based on the group count. Example: the 3rd of 12 groups gives 25.
             PrgressBar.Value = CInt((tmpI / mPrimaryRs.RecordCount) * 100)
             tmpI = tmpI + 1
@@ -541,8 +541,8 @@ Partial Public Class PurAnalysRepModule
 
         ' The same flags and cleanup as the Refresh exit at the top are used when a load finishes
         ' normally.
-        objgen.tmpentercnt = True
-        objgen.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -496,8 +496,8 @@ Partial Public Class PurAnalysRepModule
         ' abort flags and returns. The running loop sees reportAbort and stops. Any other call
         ' marks the report as loaded.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -531,7 +531,7 @@ Partial Public Class PurAnalysRepModule
             MastList.Columns.Add("Amount", 140, HorizontalAlignment.Right)
         End If
         If ReportFilters(17) = "Y" Then
-            If GlobalVars.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 MastList.Columns.Add("GST amt", 140, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("Vat amt ", 140, HorizontalAlignment.Left)
@@ -583,7 +583,7 @@ Partial Public Class PurAnalysRepModule
             Account = " in (select code from master1 where  mastertype = 2)"
         ElseIf ReportFilters(3) = "SELECTED" Then
             Lbl_Header4.Text = "Account : Selected "
-            Account = "in (" & GlobalVars.TempSelectedAccount & ")"
+            Account = "in (" & AppGlobals.TempSelectedAccount & ")"
         End If
 
 
@@ -598,13 +598,13 @@ Partial Public Class PurAnalysRepModule
         End If
 
         If ReportFilters(9) = "Date-Wise" Then
-            If GlobalVars.Comp_CompanyDateType = DateForm Then
+            If AppGlobals.Comp_CompanyDateType = DateForm Then
                 Lbl_Header5.Text = "Date From : " & Show_Date(CDate(ReportFilters(11))) & " To : " & Show_Date(CDate(ReportFilters(13)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(13)), "dd-MM-yyyy")
             End If
         Else
-            If GlobalVars.Comp_CompanyDateType = DateForm Then
+            If AppGlobals.Comp_CompanyDateType = DateForm Then
                 Lbl_Header5.Text = "Vch No. From : " & ReportFilters(10) & " To : " & ReportFilters(12)
             Else
                 Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
@@ -677,7 +677,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             SqlQuery = SqlQuery & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            SqlQuery = SqlQuery & " and mastercode1 in (" & GlobalVars.TempSelectedItem & ") "
+            SqlQuery = SqlQuery & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             SqlQuery = SqlQuery & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterNo.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -690,7 +690,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AllAccountList & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVars.TempSelectedAccount & ")) "
+            SqlQuery = SqlQuery & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         End If
         If ReportFilters(6) = "ONE" Then
             SqlQuery = SqlQuery & " and  mastercode2 in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters(8) & "", "'", "''") & "' or alias='" & Replace(ReportFilters(8) & "", "'", "''") & "') ) "
@@ -699,7 +699,7 @@ Partial Public Class PurAnalysRepModule
         ElseIf ReportFilters(6) = "ALL" Then
             SqlQuery = SqlQuery & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            SqlQuery = SqlQuery & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+            SqlQuery = SqlQuery & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         ' Grouping by v4 as well as by the item code gives an item one row for each distinct v4.
         ' This grouping is also what lets the "Main" unit subquery refer to tran2.v4.
@@ -722,7 +722,7 @@ Partial Public Class PurAnalysRepModule
         TotalRecs = 1
         While Dsr.EOF = False
             ' Set by the re-entrant call above. Leaving here keeps the rows already added.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -893,8 +893,8 @@ Partial Public Class PurAnalysRepModule
 
         ' A completed load ends with the same flags as the abort path: reportAbort is True and the
         ' progress bar is hidden.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -35,8 +35,8 @@ Partial Public Class QuotationRepModule
         ' of reloading. It raises reportAbort, which both row loops check on every row, and
         ' returns. ReportReload is never cleared in this method.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -239,7 +239,7 @@ Partial Public Class QuotationRepModule
         ElseIf ReportFilters(3) = "ONE" Then
             tString = tString & " itemcode = " & EN.MasterName2Code(ReportFilters(5), 6, 0) & " and "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            tString = tString & " itemcode in ( " & GlobalVars.TempSelectedItem & ") and  "
+            tString = tString & " itemcode in ( " & AppGlobals.TempSelectedItem & ") and  "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             tString = tString & " itemcode in(select mastercode from mastercategory where catecode in (" & EN.MasterName2Code(ReportFilters(5), 121, 0) & ")) and "
         End If
@@ -252,7 +252,7 @@ Partial Public Class QuotationRepModule
             ' inside the string literal.
             tString = tString & " partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            tString = tString & " partycode in (" & GlobalVars.TempSelectedAccount & ") and "
+            tString = tString & " partycode in (" & AppGlobals.TempSelectedAccount & ") and "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             tString = tString & " partycode in(select mastercode from mastercategory where catecode in (" & EN.MasterName2Code(ReportFilters(2), 101, 0) & ")) and "
         End If
@@ -270,7 +270,7 @@ Partial Public Class QuotationRepModule
         ElseIf ReportFilters(6) = "ONE" Then
             tString = tString & " mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') ) and "
         ElseIf ReportFilters(6) = "SELECTED" Then
-            tString = tString & " mccode in (" & GlobalVars.TempSelectedMC & ") and "
+            tString = tString & " mccode in (" & AppGlobals.TempSelectedMC & ") and "
         End If
         ' Every optional clause above ends in "and", because this final condition is always
         ' appended. Only method 1 rows of voucher type 27 become report lines. Method 2 rows with
@@ -284,7 +284,7 @@ Partial Public Class QuotationRepModule
         rsTemp = QueryExec.RunSqlQueryReturn(tString, 1)
         i = 1
         Do While rsTemp.EOF = False
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 rsTemp.Close()
                 Exit Sub
             End If
@@ -346,7 +346,7 @@ Partial Public Class QuotationRepModule
                 ' Date, voucher number and party are printed only on the first shown row of a
                 ' voucher. Later rows of the same voucher get blanks in those three columns.
                 If tempCode <> rsTemp.Fields("vchno").Value Then
-                    If GlobalVars.Comp_CompanyDateType = MiddleDistYear Then
+                    If AppGlobals.Comp_CompanyDateType = MiddleDistYear Then
                         ' The date format follows the company date type, for both quotation and
                         ' adjustment rows.
                         EleString(ReportRowcount) = FormatTDateTran(rsTemp.Fields("dated").Value)
@@ -569,7 +569,7 @@ Partial Public Class QuotationRepModule
                     Dim rsTemp1 As Recordset = New Recordset
                     rsTemp1 = QueryExec.RunSqlQueryReturn(tString, 1)
                     Do While rsTemp1.EOF = False
-                        If GlobalVars.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             rsTemp1.Close()
                             rsTemp.Close()
                             Exit Sub
@@ -708,7 +708,7 @@ Partial Public Class QuotationRepModule
                                 ReportRowcount = ReportRowcount + 1
                             End If
                         End If
-                        If GlobalVars.Comp_CompanyDateType = MiddleDistYear Then
+                        If AppGlobals.Comp_CompanyDateType = MiddleDistYear Then
                             EleString(ReportRowcount) = FormatTDateTran(rsTemp1.Fields("dated").Value)
                         Else
                             EleString(ReportRowcount) = VB.Format((rsTemp1.Fields("dated").Value), "dd-MM-yyyy")
@@ -776,7 +776,7 @@ Partial Public Class QuotationRepModule
         MastList.FullRowSelect = True
         ' This leaves reportAbort True. The row loop exits on its first pass while the flag is
         ' True, so it must be False before the next run reaches the loop.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

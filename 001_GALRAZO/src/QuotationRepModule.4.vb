@@ -24,8 +24,8 @@ Partial Public Class QuotationRepModule
         ' progress bar and returns. ReportReload is ByRef, so setting it in the Else arms this
         ' guard in the caller for the next call.
         If RefreshReport.Checked = True And ReportReload = True Then
-            WDREPModule.tmpentercnt = True
-            WDREPModule.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -325,17 +325,17 @@ Partial Public Class QuotationRepModule
             ' inside the report dates, so clearings dated outside the range do not count. Example:
             ' a line of 10 with clearing rows totalling -4 gives mainAdj -4, shown as Cleared
             ' 4.00, and mainPend 6.
-            qrystring = qrystring & " mainqty,(select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainAdj, "
-            qrystring = qrystring & " (select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainPend, "
+            qrystring = qrystring & " mainqty,(select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainAdj, "
+            qrystring = qrystring & " (select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainPend, "
             ' mUnit, aUnit and sUnit are the names of the masters the item holds in v1, v4 and v8.
             qrystring = qrystring & " (select name from master1 where code in(select v1 from master1 as m where m.Code=vchitemref.itemcode)) as mUnit, "
             ' Alt and sub cleared and pending sums follow the same RefCode and date rule as the
             ' main ones.
-            qrystring = qrystring & " altqty,(select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altAdj,  "
-            qrystring = qrystring & " (select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altPend, "
+            qrystring = qrystring & " altqty,(select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altAdj,  "
+            qrystring = qrystring & " (select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altPend, "
             qrystring = qrystring & " (select name from master1 where code in(select v4 from master1 as m where m.Code=vchitemref.itemcode)) as aUnit, "
-            qrystring = qrystring & " subqty,(select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subAdj, "
-            qrystring = qrystring & " (select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subPend, "
+            qrystring = qrystring & " subqty,(select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subAdj, "
+            qrystring = qrystring & " (select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subPend, "
             qrystring = qrystring & " (select name from master1 where code in(select v8 from master1 as m where m.Code=vchitemref.itemcode)) as sUnit "
 
             ' Each filter fragment below ends in "and", and an unused filter adds an empty string.
@@ -362,7 +362,7 @@ Partial Public Class QuotationRepModule
                 ' TempSelectedItem goes into the query as raw list text and must hold at least one
                 ' code, or the brackets are empty and the query fails. The same holds for the
                 ' selected account and MC lists below.
-                qrystring = qrystring & " itemcode in ( " & WDREPModule.TempSelectedItem & ") and  "
+                qrystring = qrystring & " itemcode in ( " & AppGlobals.TempSelectedItem & ") and  "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 qrystring = qrystring & " itemcode in(select mastercode from mastercategory where catecode in (" & AgL.PubMasterDescConn.MasterName2Code(ReportFilters(5), 121, 0) & ")) and "
             End If
@@ -375,7 +375,7 @@ Partial Public Class QuotationRepModule
                 ' Matches on name or alias; single quotes are doubled for the SQL literal.
                 qrystring = qrystring & " partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and "
             ElseIf ReportFilters(0) = "SELECTED" Then
-                qrystring = qrystring & " partycode in (" & WDREPModule.TempSelectedAccount & ") and "
+                qrystring = qrystring & " partycode in (" & AppGlobals.TempSelectedAccount & ") and "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 qrystring = qrystring & " partycode in(select mastercode from mastercategory where catecode in (" & AgL.PubMasterDescConn.MasterName2Code(ReportFilters(2), 101, 0) & ")) and "
             End If
@@ -399,14 +399,14 @@ Partial Public Class QuotationRepModule
             ElseIf ReportFilters(6) = "ONE" Then
                 qrystring = qrystring & " mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') ) and "
             ElseIf ReportFilters(6) = "SELECTED" Then
-                qrystring = qrystring & " mccode in (" & WDREPModule.TempSelectedMC & ") and "
+                qrystring = qrystring & " mccode in (" & AppGlobals.TempSelectedMC & ") and "
             End If
 
             ' Always last: this keeps only the quotation lines themselves (vchtype 26, method 1)
             ' in the date range. It closes the and-chain and keeps the clearing rows out of the
             ' main list.
             qrystring = qrystring & " vchtype=26 and method =1"
-            qrystring = qrystring & " and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & "   "
+            qrystring = qrystring & " and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & "   "
             ' Sorting by vchno keeps every line of a voucher adjacent. The Prevvoucherno and
             ' Prevdate checks rely on this to print the voucher fields only once per voucher.
             qrystring = qrystring & " order by vchno,itemcode "
@@ -424,14 +424,14 @@ Partial Public Class QuotationRepModule
             qrystring = qrystring & "  (select name from master1 where code in  (select v84 from tran2 as t where t.srno=VchItemRef.ItemSrNo and t.mastercode1=VchItemRef.itemcode and t.vchcode=VchItemRef.vchcode  )) as saleman1,"
             qrystring = qrystring & " (select name from master1 where code in  (select v85 from tran2 as t where t.srno=VchItemRef.ItemSrNo and t.mastercode1=VchItemRef.itemcode and t.vchcode=VchItemRef.vchcode  )) as saleman2,"
             qrystring = qrystring & " (select name from master1 where code in  (select v86 from tran2 as t where t.srno=VchItemRef.ItemSrNo and t.mastercode1=VchItemRef.itemcode and t.vchcode=VchItemRef.vchcode  )) as saleman3,"
-            qrystring = qrystring & " mainqty,(select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2  and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainAdj, "
-            qrystring = qrystring & " (select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainPend,  "
+            qrystring = qrystring & " mainqty,(select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2  and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainAdj, "
+            qrystring = qrystring & " (select sum(mainqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as mainPend,  "
             qrystring = qrystring & " (select name from master1 where code in(select v1 from master1 as m where m.Code=vchitemref.itemcode)) as mUnit,  "
-            qrystring = qrystring & " altqty,(select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altAdj,   "
-            qrystring = qrystring & " (select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altPend,  "
+            qrystring = qrystring & " altqty,(select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altAdj,   "
+            qrystring = qrystring & " (select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as altPend,  "
             qrystring = qrystring & " (select name from master1 where code in(select v4 from master1 as m where m.Code=vchitemref.itemcode)) as aUnit,  "
-            qrystring = qrystring & " subqty,(select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subAdj,  "
-            qrystring = qrystring & " (select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subPend, "
+            qrystring = qrystring & " subqty,(select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2 and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subAdj,  "
+            qrystring = qrystring & " (select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & " ) as subPend, "
             qrystring = qrystring & " (select name from master1 where code in(select v8 from master1 as m where m.Code=vchitemref.itemcode)) as sUnit  "
             ' The filters below apply to the derived table v and mirror those of the parameter
             ' branch. A change to one set has to be repeated in the other.
@@ -449,7 +449,7 @@ Partial Public Class QuotationRepModule
             ElseIf ReportFilters(3) = "ONE" Then
                 qrystring = qrystring & " itemcode = " & AgL.PubMasterDescConn.MasterName2Code(ReportFilters(5), 6, 0) & " and "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                qrystring = qrystring & " itemcode in ( " & WDREPModule.TempSelectedItem & ") and  "
+                qrystring = qrystring & " itemcode in ( " & AppGlobals.TempSelectedItem & ") and  "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 qrystring = qrystring & " itemcode in(select mastercode from mastercategory where catecode in (" & AgL.PubMasterDescConn.MasterName2Code(ReportFilters(5), 121, 0) & ")) and "
             End If
@@ -461,7 +461,7 @@ Partial Public Class QuotationRepModule
             ElseIf ReportFilters(0) = "ONE" Then
                 qrystring = qrystring & " partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') ) and "
             ElseIf ReportFilters(0) = "SELECTED" Then
-                qrystring = qrystring & " partycode in (" & WDREPModule.TempSelectedAccount & ") and "
+                qrystring = qrystring & " partycode in (" & AppGlobals.TempSelectedAccount & ") and "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 qrystring = qrystring & " partycode in(select mastercode from mastercategory where catecode in (" & AgL.PubMasterDescConn.MasterName2Code(ReportFilters(2), 101, 0) & ")) and "
             End If
@@ -483,11 +483,11 @@ Partial Public Class QuotationRepModule
             ElseIf ReportFilters(6) = "ONE" Then
                 qrystring = qrystring & " mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(CStr(ReportFilters(8)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(8)), "'", "''") & "') ) and "
             ElseIf ReportFilters(6) = "SELECTED" Then
-                qrystring = qrystring & " mccode in (" & WDREPModule.TempSelectedMC & ") and "
+                qrystring = qrystring & " mccode in (" & AppGlobals.TempSelectedMC & ") and "
             End If
 
             qrystring = qrystring & " vchtype=26 and method =1"
-            qrystring = qrystring & " and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & "   "
+            qrystring = qrystring & " and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & "   "
             ' Every column that is not summed is listed in group by. A column added to the outer
             ' select list must be added here too.
             qrystring = qrystring & "  group by dated,duedate,vchno,partyName,itemName,itemcode,saleman1, saleman2, saleman3,mUnit,aUnit,sUnit,vchcode,vchtype,series,bincode,mccode,rectype  order by vchno,itemcode"
@@ -500,7 +500,7 @@ Partial Public Class QuotationRepModule
         MastList.BeginUpdate()
         While Not ItemStockRs.EOF
             ' Polled once per row; when set, the method returns at once.
-            If WDREPModule.reportAbort = True Then MastList.EndUpdate() : Exit Sub
+            If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
             ' Percent done; for example, row 3 of 12 gives 25. The Double result is rounded when
             ' stored in the Integer Value.
             PrgressBar.Value = (ProgressCounter / ItemStockRs.RecordCount) * 100
@@ -586,7 +586,7 @@ Partial Public Class QuotationRepModule
                     If Prevvoucherno <> ItemStockRs.Fields("vchno").Value Then
                         ' Under AD_DATE_TYPE the date goes through AD2BS; otherwise it is printed
                         ' as dd-MM-yyyy.
-                        If WDREPModule.Comp_CompanyDateType = AD_DATE_TYPE Then
+                        If AppGlobals.Comp_CompanyDateType = AD_DATE_TYPE Then
                             ItemDetail(ColCount) = AD2BS(CDate(ItemStockRs.Fields("dated").Value))
                         Else
                             ItemDetail(ColCount) = Format(ItemStockRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -827,30 +827,30 @@ Partial Public Class QuotationRepModule
                     If ReportFilters(16) = "All" Then
                         ItemDetail(ColCount) = ItemStockRs.Fields("mUnit").Value
                         ColCount = ColCount + 1
-                        ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty").Value), 2)
+                        ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty").Value), 2)
 
                         ' An empty footer slot is seeded with 0 first because CDbl of an empty
                         ' string throws. The running total is stored as the text FormatDecimal
                         ' returns and is read back with CDbl on the next row.
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty").Value), 2)
+                        Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty").Value), 2)
 
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainAdj").Value) Then
                             ' Cleared shows the negation of mainAdj, so clearing rows summed as
                             ' negative quantities appear positive.
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainPend").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend").Value), 2)
 
                         End If
 
@@ -858,65 +858,65 @@ Partial Public Class QuotationRepModule
                         If ReportFilters(17) = "Y" Then
                             ' Price is derived as amount over quantity. Example: an amount of 450
                             ' on 9 units gives 50.00.
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("mainqty").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("mainqty").Value), 2)
                             ColCount = ColCount + 1
                         End If
                         If AgL.PubBaseCurrency.AltUnit = True Then
                             ItemDetail(ColCount) = ItemStockRs.Fields("aUnit").Value
                             ColCount = ColCount + 1
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("altqty").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("altqty").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altqty").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altqty").Value), 2)
 
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("altAdj").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("altAdj").Value * -1), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("altAdj").Value * -1), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altAdj").Value * -1), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altAdj").Value * -1), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("altPend").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("altPend").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("altPend").Value), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altPend").Value), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altPend").Value), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If ReportFilters(17) = "Y" Then
                                 ' Alt and sub prices divide the same line amount by that unit's
                                 ' quantity; for example, 450 over 3 alt units gives 150.00.
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("altqty").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("altqty").Value), 2)
                                 ColCount = ColCount + 1
                             End If
                         End If
                         If AgL.PubBaseCurrency.SubUnit = True Then
                             ItemDetail(ColCount) = ItemStockRs.Fields("sUnit").Value
                             ColCount = ColCount + 1
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("subqty").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("subqty").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subqty").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subqty").Value), 2)
 
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("subAdj").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("subAdj").Value * -1), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("subAdj").Value * -1), 2)
                                 ' Val returns 0 for an empty slot, so no seeding is needed on this
                                 ' line.
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Val(Throw_Total_Footer(ColCount))) + CDbl(ItemStockRs.Fields("subAdj").Value * -1), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Val(Throw_Total_Footer(ColCount))) + CDbl(ItemStockRs.Fields("subAdj").Value * -1), 2)
                             End If
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("subPend").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("subPend").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("subPend").Value), 2)
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subPend").Value), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subPend").Value), 2)
                             End If
                             ColCount = ColCount + 1
                             If ReportFilters(17) = "Y" Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("subqty").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("subqty").Value), 2)
                                 ColCount = ColCount + 1
                             End If
                         End If
@@ -924,7 +924,7 @@ Partial Public Class QuotationRepModule
                         ' through FormatDecimal.
                         ItemDetail(ColCount) = ItemStockRs.Fields("amount").Value
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount").Value), 2)
+                        Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount").Value), 2)
                         ColCount = ColCount + 1
 
                     Else
@@ -932,35 +932,35 @@ Partial Public Class QuotationRepModule
                         ' together when ReportFilters(17) = "Y".
                         ItemDetail(ColCount) = ItemStockRs.Fields("mUnit").Value
                         ColCount = ColCount + 1
-                        ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty").Value), 2)
+                        ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty").Value), 2)
 
 
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty").Value), 2)
+                        Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty").Value), 2)
 
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainAdj").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj").Value * -1), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainPend").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend").Value), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If ReportFilters(17) = "Y" Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("mainqty").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value / ItemStockRs.Fields("mainqty").Value), 2)
                             ColCount = ColCount + 1
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount").Value), 2)
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount").Value), 2)
                             ColCount = ColCount + 1
                         End If
                     End If
@@ -971,7 +971,7 @@ Partial Public Class QuotationRepModule
                     ' cell so the columns stay aligned.
                     If Prevdate <> ItemStockRs.Fields("vchno").Value Then
                         If ReportFilters(23) = "Y" Then
-                            If WDREPModule.Comp_CompanyDateType = AD_DATE_TYPE Then
+                            If AppGlobals.Comp_CompanyDateType = AD_DATE_TYPE Then
                                 ItemDetail(ColCount) = AD2BS(CDate(ItemStockRs.Fields("duedate").Value))
                             Else
                                 ItemDetail(ColCount) = Format(ItemStockRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1006,7 +1006,7 @@ Partial Public Class QuotationRepModule
                     ' fields. It writes no parameter cells, since those columns exist only in
                     ' parameter mode.
                     If Prevvoucherno <> ItemStockRs.Fields("vchno").Value Then
-                        If WDREPModule.Comp_CompanyDateType = AD_DATE_TYPE Then
+                        If AppGlobals.Comp_CompanyDateType = AD_DATE_TYPE Then
                             ItemDetail(ColCount) = AD2BS(CDate(ItemStockRs.Fields("dated").Value))
                         Else
                             ItemDetail(ColCount) = Format(ItemStockRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1066,132 +1066,132 @@ Partial Public Class QuotationRepModule
                     If ReportFilters(16) = "All" Then
                         ItemDetail(ColCount) = ItemStockRs.Fields("mUnit").Value
                         ColCount = ColCount + 1
-                        ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
+                        ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
 
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
+                        Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
 
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainAdj1").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainPend1").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If ReportFilters(17) = "Y" Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("mainqty1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("mainqty1").Value), 2)
                             ColCount = ColCount + 1
                         End If
                         If AgL.PubBaseCurrency.AltUnit = True Then
                             ItemDetail(ColCount) = ItemStockRs.Fields("aUnit").Value
                             ColCount = ColCount + 1
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("altqty1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("altqty1").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altqty1").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altqty1").Value), 2)
 
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("altAdj1").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("altAdj1").Value * -1), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("altAdj1").Value * -1), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altAdj1").Value * -1), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altAdj1").Value * -1), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("altPend1").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("altPend1").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("altPend1").Value), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altPend1").Value), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("altPend1").Value), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If ReportFilters(17) = "Y" Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("altqty1").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("altqty1").Value), 2)
                                 ColCount = ColCount + 1
                             End If
                         End If
                         If AgL.PubBaseCurrency.SubUnit = True Then
                             ItemDetail(ColCount) = ItemStockRs.Fields("sUnit").Value
                             ColCount = ColCount + 1
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("subqty1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("subqty1").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subqty1").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subqty1").Value), 2)
 
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("subAdj1").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("subAdj1").Value * -1), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("subAdj1").Value * -1), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subAdj1").Value * -1), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subAdj1").Value * -1), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If Not IsDBNull(ItemStockRs.Fields("subPend1").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("subPend1").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("subPend1").Value), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subPend1").Value), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("subPend1").Value), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If ReportFilters(17) = "Y" Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("subqty1").Value), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("subqty1").Value), 2)
                                 ColCount = ColCount + 1
                             End If
                         End If
                         ItemDetail(ColCount) = ItemStockRs.Fields("amount1").Value
 
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount1").Value), 2)
+                        Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount1").Value), 2)
 
                         ColCount = ColCount + 1
 
                     Else
                         ItemDetail(ColCount) = ItemStockRs.Fields("mUnit").Value
                         ColCount = ColCount + 1
-                        ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
+                        ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
 
 
                         If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                        Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
+                        Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainqty1").Value), 2)
 
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainAdj1").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainAdj1").Value * -1), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If Not IsDBNull(ItemStockRs.Fields("mainPend1").Value) Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("mainPend1").Value), 2)
 
                         End If
                         ColCount = ColCount + 1
                         If ReportFilters(17) = "Y" Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("mainqty1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value / ItemStockRs.Fields("mainqty1").Value), 2)
                             ColCount = ColCount + 1
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemStockRs.Fields("amount1").Value), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount1").Value), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemStockRs.Fields("amount1").Value), 2)
 
                             ColCount = ColCount + 1
                         End If
@@ -1200,7 +1200,7 @@ Partial Public Class QuotationRepModule
                     ' The same first-row-of-voucher rule applies to the due date here.
                     If Prevdate <> ItemStockRs.Fields("vchno").Value Then
                         If ReportFilters(23) = "Y" Then
-                            If WDREPModule.Comp_CompanyDateType = AD_DATE_TYPE Then
+                            If AppGlobals.Comp_CompanyDateType = AD_DATE_TYPE Then
                                 ItemDetail(ColCount) = AD2BS(CDate(ItemStockRs.Fields("duedate").Value))
                             Else
                                 ItemDetail(ColCount) = Format(ItemStockRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1235,7 +1235,7 @@ Partial Public Class QuotationRepModule
                         qrystring = qrystring & " altqty,(select sum(altqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2) as altAdj,"
                         qrystring = qrystring & " subqty,(select sum(subqty) from vchitemref as m where m.RefCode =vchitemref.RefCode and method=2) as subAdj,"
                         qrystring = qrystring & " amount,narration  from VchItemRef where RefCode =" & ItemStockRs.Fields("refcode").Value & " and method =2 "
-                        qrystring = qrystring & "  and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & ""
+                        qrystring = qrystring & "  and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & ""
                     Else
                         ' The grouped query returns no refcode column, so clearing rows are
                         ' matched by itemcode alone. Every method 2 row of the item inside the
@@ -1245,7 +1245,7 @@ Partial Public Class QuotationRepModule
                         qrystring = qrystring & " (select sum(altqty) from vchitemref as m where m.itemcode =vchitemref.itemcode and method=2) as altAdj, subqty,"
                         qrystring = qrystring & " (select sum(subqty) from vchitemref as m where m.itemcode =vchitemref.itemcode and method=2) as subAdj, amount,narration "
                         qrystring = qrystring & " from VchItemRef where   method =2 and itemcode =" & ItemStockRs.Fields("itemcode").Value & ""
-                        qrystring = qrystring & "  and dated>=" & DateUtil.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & DateUtil.ConvertDate(CDate(ReportFilters(14)), 0, False) & ""
+                        qrystring = qrystring & "  and dated>=" & SqlFormatter.ConvertDate(CDate(ReportFilters(13)), 0, False) & "  and dated<=" & SqlFormatter.ConvertDate(CDate(ReportFilters(14)), 0, False) & ""
                     End If
                     Dim ItemAdjRs As ADODB.Recordset
                     ItemAdjRs = New ADODB.Recordset
@@ -1253,7 +1253,7 @@ Partial Public Class QuotationRepModule
                     ' A second recordset, opened once per shown line.
                     ItemAdjRs = AgL.PubConn.RunSqlQueryReturn(qrystring, 1)
                     While Not ItemAdjRs.EOF
-                        If WDREPModule.reportAbort = True Then MastList.EndUpdate() : Exit Sub
+                        If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                         ' The same reset as in the main loop.
                         ItemDetail(0) = ""
                         ItemDetail(1) = ""
@@ -1431,7 +1431,7 @@ Partial Public Class QuotationRepModule
                             ItemDetail(ColCount) = ""
                             ColCount = ColCount + 1
                         End If
-                        If WDREPModule.Comp_CompanyDateType = AD_DATE_TYPE Then
+                        If AppGlobals.Comp_CompanyDateType = AD_DATE_TYPE Then
                             ItemDetail(ColCount) = AD2BS(CDate(ItemAdjRs.Fields("dated").Value))
                         Else
                             ItemDetail(ColCount) = Format(ItemAdjRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1445,51 +1445,51 @@ Partial Public Class QuotationRepModule
                             If Not IsDBNull(ItemAdjRs.Fields("mainqty").Value) Then
                                 ' Clearing quantities and the amount are negated as in the Cleared
                                 ' column, and each adds into its own footer slot.
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
 
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
 
                             End If
                             ColCount = ColCount + 1
                             If AgL.PubBaseCurrency.AltUnit = True Then
                                 If Not IsDBNull(ItemAdjRs.Fields("altqty").Value) Then
-                                    ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemAdjRs.Fields("altqty").Value * -1), 2)
+                                    ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemAdjRs.Fields("altqty").Value * -1), 2)
 
 
                                     If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                    Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("altqty").Value * -1), 2)
+                                    Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("altqty").Value * -1), 2)
 
                                 End If
                                 ColCount = ColCount + 1
                             End If
                             If AgL.PubBaseCurrency.SubUnit = True Then
                                 If Not IsDBNull(ItemAdjRs.Fields("subqty").Value) Then
-                                    ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemAdjRs.Fields("subqty").Value * -1), 2)
+                                    ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemAdjRs.Fields("subqty").Value * -1), 2)
 
 
                                     If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                    Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("subqty").Value * -1), 2)
+                                    Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("subqty").Value * -1), 2)
 
                                 End If
                                 ColCount = ColCount + 1
                             End If
                         Else
                             If Not IsDBNull(ItemAdjRs.Fields("mainqty").Value) Then
-                                ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
+                                ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
 
                                 If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                                Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
+                                Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("mainqty").Value * -1), 2)
 
                             End If
                             ColCount = ColCount + 1
                         End If
                         If ReportFilters(17) = "Y" Then
-                            ItemDetail(ColCount) = NumUtil.FormatDecimal(CDbl(ItemAdjRs.Fields("amount").Value * -1), 2)
+                            ItemDetail(ColCount) = NumberToWords.FormatDecimal(CDbl(ItemAdjRs.Fields("amount").Value * -1), 2)
 
                             If Len(Trim(Throw_Total_Footer(ColCount))) = 0 Then Throw_Total_Footer(ColCount) = 0
-                            Throw_Total_Footer(ColCount) = NumUtil.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("amount").Value * -1), 2)
+                            Throw_Total_Footer(ColCount) = NumberToWords.FormatDecimal(CDbl(Throw_Total_Footer(ColCount)) + CDbl(ItemAdjRs.Fields("amount").Value * -1), 2)
 
                             ColCount = ColCount + 1
                         End If
@@ -1517,7 +1517,7 @@ Partial Public Class QuotationRepModule
         MastList.FullRowSelect = True
         ListviewSort("SalesQuotation", MastList)
         ' reportAbort is left True on completion, the same state the early-exit path sets.
-        WDREPModule.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

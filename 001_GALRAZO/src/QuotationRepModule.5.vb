@@ -13,8 +13,8 @@ Partial Public Class QuotationRepModule
         ' When refresh is ticked and the report is already loaded, this call only sets the abort
         ' flags and hides the progress bar instead of rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then
-            RepGlobals.tmpentercnt = True
-            RepGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -60,7 +60,7 @@ Partial Public Class QuotationRepModule
 
         ' Dates show in BS form when the company uses that date type, otherwise as dd-MM-yyyy;
         ' rows below follow the same rule.
-        If RepGlobals.Comp_CompanyDateType = RepDateBS Then
+        If AppGlobals.Comp_CompanyDateType = RepDateBS Then
             Lbl_Header5.Text = "From : " & BSDate(ReportFilters(3)) & " To : " & BSDate(ReportFilters(4))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -94,7 +94,7 @@ Partial Public Class QuotationRepModule
             SQuery1 = SQuery1 & " and partycode = " & ObjMasterService.MasterName2Code(ReportFilters(2), 2, 0) & ""
 
         ElseIf ReportFilters(0) = "SELECTED" Then
-            SQuery1 = SQuery1 & " and partycode in (" & RepGlobals.TempSelectedAccount & ")"
+            SQuery1 = SQuery1 & " and partycode in (" & AppGlobals.TempSelectedAccount & ")"
 
         ElseIf ReportFilters(0) = "CATEGORY" Then 'for account category
 
@@ -119,7 +119,7 @@ Partial Public Class QuotationRepModule
 
             ' This stops between parties once the abort flag is set elsewhere; rows added so far
             ' stay in the list.
-            If RepGlobals.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit While
             End If
 
@@ -202,7 +202,7 @@ Partial Public Class QuotationRepModule
                             i += 1
                             BItems(i) = Trim(RsType1.Fields("vchno").Value)
                             i += 1
-                            If RepGlobals.Comp_CompanyDateType = RepDateBS Then
+                            If AppGlobals.Comp_CompanyDateType = RepDateBS Then
                                 BItems(i) = BSDate(RsType1.Fields("dated").Value)
                             Else
                                 BItems(i) = Format(RsType1.Fields("dated").Value, "dd-MM-yyyy")
@@ -224,7 +224,7 @@ Partial Public Class QuotationRepModule
                             BItems(i) = Trim(RsType1.Fields("vchno").Value)
 
                             i += 1
-                            If RepGlobals.Comp_CompanyDateType = RepDateBS Then
+                            If AppGlobals.Comp_CompanyDateType = RepDateBS Then
                                 BItems(i) = BSDate(RsType1.Fields("dated").Value)
                             Else
                                 BItems(i) = Format(RsType1.Fields("dated").Value, "dd-MM-yyyy")
@@ -270,8 +270,8 @@ Partial Public Class QuotationRepModule
 
         ' This ends with the same flags and hidden progress bar as the early exit, so both paths
         ' leave the screen in one state.
-        RepGlobals.tmpentercnt = True
-        RepGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

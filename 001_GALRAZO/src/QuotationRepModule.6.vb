@@ -9,8 +9,8 @@ Partial Public Class QuotationRepModule
         ' report. It raises the abort flag, hides the progress bar and returns. Otherwise this
         ' call marks the run as active.
         If RefreshReport.Checked And ReportReload = True Then
-            ReportGlobals.tmpentercnt = True
-            ReportGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint and handle pending input before returning.
             System.Windows.Forms.Application.DoEvents()
@@ -57,7 +57,7 @@ Partial Public Class QuotationRepModule
         End If
         ' The date style in the heading follows the company date type, the same as each row's date
         ' column.
-        If ReportGlobals.Comp_CompanyDateType = DateType_AD Then
+        If AppGlobals.Comp_CompanyDateType = DateType_AD Then
             Lbl_Header5.Text = "From : " & getDateForReportHeading(CDate(ReportFilters(3))) & " To : " & getDateForReportHeading(CDate(ReportFilters(4)))
         Else
             Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -96,7 +96,7 @@ Partial Public Class QuotationRepModule
         Do While Not rs.EOF
             ' The abort flag is checked once per item and once per quotation row, so a stop takes
             ' effect part way through.
-            If ReportGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
+            If AppGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
             ' The value stays within 0 to 100 while tcnt is at most the record count. For example,
             ' the 3rd of 12 items gives 25.
             PrgressBar.Value = (tcnt / rs.RecordCount) * 100
@@ -146,7 +146,7 @@ Partial Public Class QuotationRepModule
                     tcnt = 1
 
                     Do While Not rs_Main.EOF
-                        If ReportGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
+                        If AppGlobals.reportAbort Then MastList.EndUpdate() : Exit Sub
                         PrgressBar.Value = (tcnt / rs_Main.RecordCount) * 100
                         tcnt = tcnt + 1
                         ' Bal is reused for every row, so these slots are cleared first. This
@@ -188,7 +188,7 @@ Partial Public Class QuotationRepModule
                             j = j + 1
                             bal(j) = Trim(rs_Main.Fields("vchno").Value)
                             j = j + 1
-                            If ReportGlobals.Comp_CompanyDateType = DateType_AD Then
+                            If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                                 bal(j) = getDateForReportHeading(CDate(rs_Main.Fields("dated").Value))
                             Else
                                 bal(j) = VB.Format((rs_Main.Fields("dated").Value), "dd-MM-yyyy")
@@ -209,7 +209,7 @@ Partial Public Class QuotationRepModule
                             j = j + 1
                             bal(j) = Trim(rs_Main.Fields("vchno").Value)
                             j = j + 1
-                            If ReportGlobals.Comp_CompanyDateType = DateType_AD Then
+                            If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                                 bal(j) = getDateForReportHeading(CDate(rs_Main.Fields("dated").Value))
                             Else
                                 bal(j) = VB.Format((rs_Main.Fields("dated").Value), "dd-MM-yyyy")
@@ -244,8 +244,8 @@ Partial Public Class QuotationRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' Finishing sets the same flags as a stop, so the run is marked as no longer active.
-        ReportGlobals.tmpentercnt = True
-        ReportGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

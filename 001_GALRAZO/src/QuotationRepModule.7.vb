@@ -27,8 +27,8 @@ Partial Public Class QuotationRepModule
         Dim tmpPname() As String
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.ReportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.ReportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -45,11 +45,11 @@ Partial Public Class QuotationRepModule
 
         Dim tmpBranchStr As String = ""
         '===== Select Branch Name 
-        If GlobalVar.ReportBranchName <> "ALL" Then
-            If GlobalVar.ReportBranchGroup = "ONE" Then
-                tmpBranchStr = tmpBranchStr & " and seriescode in (" & ToBranchCode(GlobalVar.ReportBranchName, False) & " ) "
-            ElseIf GlobalVar.ReportBranchGroup = "GROUP" Then
-                tmpBranchStr = tmpBranchStr & " and seriescode in (" & ToBranchCode(GlobalVar.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                tmpBranchStr = tmpBranchStr & " and seriescode in (" & ToBranchCode(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                tmpBranchStr = tmpBranchStr & " and seriescode in (" & ToBranchCode(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -74,7 +74,7 @@ Partial Public Class QuotationRepModule
             End If
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
 
-            mtmpSQl = mtmpSQl & " and mastercode1 in (" & GlobalVar.TempSelectedItem & ")"
+            mtmpSQl = mtmpSQl & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then '===== BSR
                 mtmpSQl = mtmpSQl & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & cGlobalReports.MasterName2Code(ReportFilters.Item(4), 13, 0) & "))"
@@ -494,7 +494,7 @@ Partial Public Class QuotationRepModule
             End If
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
 
-            tmpSqlstr = tmpSqlstr & " and mastercode1 in (" & GlobalVar.TempSelectedItem & ")"
+            tmpSqlstr = tmpSqlstr & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")"
 
             If ReportFilters.Item(3) = "ONE" Then '===== BSR
                 tmpSqlstr = tmpSqlstr & " and  vchcode in(select vchcode from tran1 as t where t.v3 in (" & cGlobalReports.MasterName2Code(ReportFilters.Item(4), 13, 0) & "))"
@@ -538,7 +538,7 @@ Partial Public Class QuotationRepModule
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(5)
 
-        If GlobalVar.Comp_CompanyDateType = ENG Then
+        If AppGlobals.Comp_CompanyDateType = ENG Then
             Lbl_Header5.Text = "From : " & FromDate(CDate(ReportFilters.Item(6))) & " To : " & FromDate(CDate(ReportFilters.Item(7)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy")
@@ -551,7 +551,7 @@ Partial Public Class QuotationRepModule
 
         Do While Not rsCompany.EOF
             '===== For BreakPoint
-            If GlobalVar.ReportAbort = True Then Exit Sub
+            If AppGlobals.ReportAbort = True Then Exit Sub
 
             PrgressBar.Value = (tmpProgressCnt / rsCompany.RecordCount) * 100
             tmpProgressCnt = tmpProgressCnt + 1
@@ -560,7 +560,7 @@ Partial Public Class QuotationRepModule
                 tmpMastItems(tmpcnt) = ""
             Next tmpcnt
 
-            If GlobalVar.Comp_CompanyDateType = ENG Then
+            If AppGlobals.Comp_CompanyDateType = ENG Then
                 tmpMastItems(0) = FromDate(rsCompany.Fields("dated").Value)
             Else
                 tmpMastItems(0) = Format(rsCompany.Fields("dated").Value, "dd-MM-yyyy")
@@ -1112,8 +1112,8 @@ Partial Public Class QuotationRepModule
         Loop
         Throw_Total_Footer = PrintTotalFooter(MastList, Throw_Total_Footer)
 
-        GlobalVar.tmpentercnt = True
-        GlobalVar.ReportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.ReportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -18,8 +18,8 @@ Partial Public Class QuotationRepModule
         ' ticked only raises reportAbort, which the loops below check to stop a running build, and
         ' then exits without rebuilding.
         If RefreshReport.Checked And ReportReload = True Then
-            gVar.tmpentercnt = True
-            gVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -184,17 +184,17 @@ Partial Public Class QuotationRepModule
             ' TempSelectedItem is pasted into the IN list as it stands, so it must hold a
             ' comma-separated list of codes. The same holds for TempSelectedAccount and
             ' TempSelectedMC.
-            If ReportFilters(3) = "SELECTED" Then SqlStr = SqlStr & " itemcode in ( " & gVar.TempSelectedItem & ") and  "
+            If ReportFilters(3) = "SELECTED" Then SqlStr = SqlStr & " itemcode in ( " & AppGlobals.TempSelectedItem & ") and  "
             If ReportFilters(3) = "CATEGORY" Then SqlStr = SqlStr & " itemcode in(select mastercode from mastercategory where catecode in (" & gMasterService.MasterName2Code(ReportFilters(5), 121) & ")) and "
             ' A single party or MC name matches either name or alias, with single quotes doubled
             ' for the SQL literal.
             If ReportFilters(0) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(0) = "GROUP" Then SqlStr = SqlStr & " partycode in (select code from master1 where mastertype=2 and parentgrp in (" & GetLPGString(ReportFilters(1), False) & "-1)) and " Else If ReportFilters(0) = "ONE" Then SqlStr = SqlStr & " partycode in (select code from master1 where  mastertype=2  and (name='" & Replace(ReportFilters(2), "'", "''") & "' or alias='" & Replace(ReportFilters(2), "'", "''") & "') ) and "
-            If ReportFilters(0) = "SELECTED" Then SqlStr = SqlStr & " partycode in (" & gVar.TempSelectedAccount & ") and "
+            If ReportFilters(0) = "SELECTED" Then SqlStr = SqlStr & " partycode in (" & AppGlobals.TempSelectedAccount & ") and "
             If ReportFilters(0) = "CATEGORY" Then SqlStr = SqlStr & " partycode in(select mastercode from mastercategory where catecode in (" & gMasterService.MasterName2Code(ReportFilters(2), 101) & ")) and "
             ' The whole bin chain runs only when bins are enabled. "Under MC" filters by mccode
             ' here, independently of the MC filter on the next line.
             If gItemConfig.EnableBin Then If ReportFilters(9) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(9) = "Under MC" Then SqlStr = SqlStr & " mccode = " & gMasterService.MasterName2Code(ReportFilters(10), 11) & " and  " Else If ReportFilters(9) = "ONE" Then SqlStr = SqlStr & " Bincode = " & gMasterService.MasterName2Code(ReportFilters(11), 130) & " and  "
-            If ReportFilters(6) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(6) = "GROUP" Then SqlStr = SqlStr & " mccode in (select code from master1 where mastertype=11 and parentgrp in (" & getMCString(ReportFilters(7)) & "-1)) and " Else If ReportFilters(6) = "ONE" Then SqlStr = SqlStr & " mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters(8), "'", "''") & "' or alias= '" & Replace(ReportFilters(8), "'", "''") & "') ) and " Else If ReportFilters(6) = "SELECTED" Then SqlStr = SqlStr & " mccode in (" & gVar.TempSelectedMC & ") and "
+            If ReportFilters(6) = "ALL" Then SqlStr = SqlStr & "" Else If ReportFilters(6) = "GROUP" Then SqlStr = SqlStr & " mccode in (select code from master1 where mastertype=11 and parentgrp in (" & getMCString(ReportFilters(7)) & "-1)) and " Else If ReportFilters(6) = "ONE" Then SqlStr = SqlStr & " mccode in (select code from master1 where  mastertype=11  and (name='" & Replace(ReportFilters(8), "'", "''") & "' or alias= '" & Replace(ReportFilters(8), "'", "''") & "') ) and " Else If ReportFilters(6) = "SELECTED" Then SqlStr = SqlStr & " mccode in (" & AppGlobals.TempSelectedMC & ") and "
             ' Method 1 rows are the quotation lines themselves; the adjustment sums above pick up
             ' method 2 rows through RefCode.
             SqlStr = SqlStr & " vchtype=27 and method =1"
@@ -211,7 +211,7 @@ Partial Public Class QuotationRepModule
             RsReport = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
             cnt = 1
             While RsReport.EOF = False
-                If gVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
+                If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                 ' cnt starts at 1, so with 12 records the bar shows 8 after the first and 100 on
                 ' the last.
                 PrgressBar.Value = (cnt / RsReport.RecordCount) * 100
@@ -273,7 +273,7 @@ Partial Public Class QuotationRepModule
                     If tmpvchno <> RsReport("vchno").Value Then
                         ' Date format follows Comp_CompanyDateType, here and in the adjustment
                         ' rows.
-                        If gVar.Comp_CompanyDateType = conFinYearRev Then PrnLine(PLine) = ConvertDate(RsReport("dated").Value) Else PrnLine(PLine) = VB.Format(RsReport("dated").Value, "dd-MM-yyyy")
+                        If AppGlobals.Comp_CompanyDateType = conFinYearRev Then PrnLine(PLine) = ConvertDate(RsReport("dated").Value) Else PrnLine(PLine) = VB.Format(RsReport("dated").Value, "dd-MM-yyyy")
                         PLine = PLine + 1
                         PrnLine(PLine) = Trim(RsReport("vchno").Value)
                         PLine = PLine + 1
@@ -433,7 +433,7 @@ Partial Public Class QuotationRepModule
                         RsLineRef3 = New ADODB.Recordset
                         RsLineRef3 = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
                         While RsLineRef3.EOF = False
-                            If gVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
+                            If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                             SqlStr = "   select dated,vchtype,vchcode, mainqty,itemcode,"
                             SqlStr = SqlStr & " (select sum(mainqty) from vchitemref as m where m.itemcode =vchitemref.itemcode and method=2) as mainAdj,  altqty,"
                             SqlStr = SqlStr & "   (select seriescode from tran1 as t where t.vchcode=vchitemref.vchcode) as series,"
@@ -448,7 +448,7 @@ Partial Public Class QuotationRepModule
                             RsReport1 = New ADODB.Recordset
                             RsReport1 = gDbTransaction.RunSqlQueryReturn(SqlStr, 1)
                             While RsReport1.EOF = False
-                                If gVar.reportAbort = True Then MastList.EndUpdate() : Exit Sub
+                                If AppGlobals.reportAbort = True Then MastList.EndUpdate() : Exit Sub
                                 PrnLine(0) = ""
                                 PrnLine(1) = ""
                                 PrnLine(2) = ""
@@ -536,7 +536,7 @@ Partial Public Class QuotationRepModule
                                     ' are therefore skipped together when prices are off.
                                     If ReportFilters(17) = "Y" Then PrnLine(PLine) = "" : PLine = PLine + 1 : PrnLine(PLine) = "" : PLine = PLine + 1
                                 End If
-                                If gVar.Comp_CompanyDateType = conFinYearRev Then PrnLine(PLine) = ConvertDate(RsReport1("dated").Value) Else PrnLine(PLine) = VB.Format(RsReport1("dated").Value, "dd-MM-yyyy")
+                                If AppGlobals.Comp_CompanyDateType = conFinYearRev Then PrnLine(PLine) = ConvertDate(RsReport1("dated").Value) Else PrnLine(PLine) = VB.Format(RsReport1("dated").Value, "dd-MM-yyyy")
                                 PLine = PLine + 1
                                 PrnLine(PLine) = gMasterService.Vchtype2ShortName(RsReport1("vchtype").Value)
                                 PLine = PLine + 1
@@ -610,7 +610,7 @@ Partial Public Class QuotationRepModule
         CalculateListTotal("SalesQuotation", MastList)
         ' reportAbort is left True on completion. The loops stop as soon as they see it, so it
         ' must be cleared before another build reaches them.
-        gVar.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -33,8 +33,8 @@ Partial Public Class ReportTransactionList
 		' With Refresh checked and the list already built, nothing is reloaded; the flags and
 		' progress bar are left as they are at the normal end of the method.
 		If RefreshReport.Checked = True And ReportReload = True Then
-			GlobalValues.tmpentercnt = True
-			GlobalValues.reportAbort = True
+			AppGlobals.tmpentercnt = True
+			AppGlobals.reportAbort = True
 			PrgressBar.Visible = False
 			Application.DoEvents()
 			Exit Sub
@@ -322,7 +322,7 @@ Partial Public Class ReportTransactionList
 
 		' The header text depends on country, but both headers show the same master1.t10 value.
 		If ReportFilters(7) = "Y" Then
-			If GlobalValues.Comp_Country <> "India" Then
+			If AppGlobals.Comp_Country <> "India" Then
 				MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
 			Else
 				MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -533,7 +533,7 @@ Partial Public Class ReportTransactionList
 		Call AllocateHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer) '...... Allocate Header Titles
 
 		Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-		If GlobalValues.Comp_CompanyDateType = PxFinCr Then
+		If AppGlobals.Comp_CompanyDateType = PxFinCr Then
 			Lbl_Header5.Text = "From : " & FinancialDate(CDate(ReportFilters(1))) & " To : " & FinancialDate(CDate(ReportFilters(2)))
 		Else
 			Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -543,7 +543,7 @@ Partial Public Class ReportTransactionList
 		While Not (RsVch.EOF)
 			' Abort is checked once per row; leaving here keeps the rows already added and leaves
 			' the progress bar visible.
-			If GlobalValues.reportAbort = True Then
+			If AppGlobals.reportAbort = True Then
 				Exit Sub
 			End If
 
@@ -580,7 +580,7 @@ Partial Public Class ReportTransactionList
 
 					CurrEntryNo = CurrEntryNo + 1
 
-					If GlobalValues.Comp_CompanyDateType = PxFinCr Then
+					If AppGlobals.Comp_CompanyDateType = PxFinCr Then
 						Myitems(0) = FinancialDate(RsVch.Fields("dated").Value)
 					Else
 						Myitems(0) = Format(RsVch.Fields("dated").Value, "dd-MM-yyyy")
@@ -862,7 +862,7 @@ Partial Public Class ReportTransactionList
 				' "Cancelled" and the row is coloured Chocolate.
 				If ReportFilters(9) = "Y" Then
 
-					If GlobalValues.Comp_CompanyDateType = PxFinCr Then
+					If AppGlobals.Comp_CompanyDateType = PxFinCr Then
 						Myitems(0) = FinancialDate(RsVch.Fields("dated").Value)
 					Else
 						Myitems(0) = Format(RsVch.Fields("dated").Value, "dd-MM-yyyy")
@@ -906,9 +906,9 @@ Partial Public Class ReportTransactionList
 		End While
 
 		' The end state matches the early exit at the top, so a later Refresh sees the same flags.
-		GlobalValues.tmpentercnt = True
+		AppGlobals.tmpentercnt = True
 
-		GlobalValues.reportAbort = True
+		AppGlobals.reportAbort = True
 		PrgressBar.Visible = False
 		Application.DoEvents()
 

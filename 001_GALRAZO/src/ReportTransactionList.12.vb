@@ -14,8 +14,8 @@ Partial Public Class ReportTransactionList
         ' Once a load has set ReportReload, a call with RefreshReport checked does not rebuild the
         ' list. It only ends the run the same way the normal finish does.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets pending window messages run so the hidden progress bar is repainted before
             ' returning.
@@ -53,7 +53,7 @@ Partial Public Class ReportTransactionList
         MastList.Columns.Add("Vch No", 80, HorizontalAlignment.Center)
         MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
         If ReportFilters(6) = "Y" Then
-            If GlobalVars.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -155,7 +155,7 @@ Partial Public Class ReportTransactionList
 
         ' The header range uses the same date style as the rows: as_Date for this company date
         ' type, dd-MM-yyyy otherwise.
-        If GlobalVars.Comp_CompanyDateType = CompanyDateType_AC Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AC Then
             Lbl_Header5.Text = "From : " & as_Date(CType(ReportFilters(0), Date)) & " To : " & as_Date(CType(ReportFilters(1), Date))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -166,7 +166,7 @@ Partial Public Class ReportTransactionList
         While Not rsList.EOF
             ' Abort leaves rows already added in the list and returns without the closing steps
             ' below.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' Percent of rows read. For example, row 50 of 200 gives 25.
@@ -194,7 +194,7 @@ Partial Public Class ReportTransactionList
                     ' Counts vouchers, not lines, so all lines of one voucher carry the same
                     ' number in their Tag.
                     ReportRowCount = ReportRowCount + 1
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateType_AC Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AC Then
                         Filter(0) = as_Date(CType(rsList.Fields("dated").Value, Date))
                     Else
                         Filter(0) = Format((rsList.Fields("dated").Value), "dd-MM-yyyy")
@@ -462,7 +462,7 @@ Partial Public Class ReportTransactionList
                 ' Cancelled rows appear only when ReportFilters(8) is "Y". They show date, number
                 ' and "Cancelled" in the Party column, and they do not change Price.
                 If ReportFilters(8) = "Y" Then
-                    If GlobalVars.Comp_CompanyDateType = CompanyDateType_AC Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateType_AC Then
                         Filter(0) = as_Date(CType(rsList.Fields("dated").Value, Date))
                     Else
                         Filter(0) = Format((rsList.Fields("dated").Value), "dd-MM-yyyy")
@@ -496,8 +496,8 @@ Partial Public Class ReportTransactionList
         End While
         ' Normal finish, with the same flags and progress bar handling as the early exit at the
         ' top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class ReportTransactionList
         Dim OptionalFields As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         Dim rowcnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
 
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
@@ -300,7 +300,7 @@ Partial Public Class ReportTransactionList
         MastList.Columns.Add("Vch No", 100, HorizontalAlignment.Center)
         MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
         If ReportFilters.Item(7) = "Y" Then
-            If AppVars.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -498,14 +498,14 @@ Partial Public Class ReportTransactionList
         prntrow = ""
         Call BlankTotalArr(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
-        If AppVars.Comp_CompanyDateType = DateCyr Then
+        If AppGlobals.Comp_CompanyDateType = DateCyr Then
             Lbl_Header5.Text = "From : " & GetCYrFormatDate(CDate(ReportFilters.Item(1))) & " To : " & GetCYrFormatDate(CDate(ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
         End If
         rowcnt = 1
         Do While RepRecSet.EOF = False
-            If AppVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             PrgressBar.Value = ((rowcnt / RepRecSet.RecordCount) * 100)
@@ -529,7 +529,7 @@ Partial Public Class ReportTransactionList
             If RepRecSet.Fields("cancel").Value = 0 Then
                 If lastvchno <> RepRecSet.Fields("vchcode").Value Then
                     slno = slno + 1
-                    If AppVars.Comp_CompanyDateType = DateCyr Then
+                    If AppGlobals.Comp_CompanyDateType = DateCyr Then
                         MstArr(0) = GetCYrFormatDate(CDate(RepRecSet.Fields("dated").Value))
                     Else
                         MstArr(0) = VB.Format(RepRecSet.Fields("dated").Value, "dd-MM-yyyy")
@@ -789,7 +789,7 @@ Partial Public Class ReportTransactionList
                 End If
             Else
                 If ReportFilters.Item(9) = "Y" Then
-                    If AppVars.Comp_CompanyDateType = DateCyr Then
+                    If AppGlobals.Comp_CompanyDateType = DateCyr Then
                         MstArr(0) = GetCYrFormatDate(CDate(RepRecSet.Fields("dated").Value))
                     Else
                         MstArr(0) = VB.Format(RepRecSet.Fields("dated").Value, "dd-MM-yyyy")
@@ -823,8 +823,8 @@ Partial Public Class ReportTransactionList
             End If
             RepRecSet.MoveNext()
         Loop
-        AppVars.tmpentercnt = True
-        AppVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -16,8 +16,8 @@ Partial Public Class ReportTransactionList
         ' flags and hides the progress bar. A loop still running stops at its next abort check
         ' instead of a second load starting.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -58,7 +58,7 @@ Partial Public Class ReportTransactionList
         ' Column order here must match the order in which J fills Datas further down, or
         ' values land under the wrong heading.
         If ReportFilters.Item(5) = "Y" Then
-            If GlobalVars.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -140,7 +140,7 @@ Partial Public Class ReportTransactionList
 
         Call FillTheRepotrFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
-        If GlobalVars.Comp_CompanyDateType = CmpDteCommercial Then
+        If AppGlobals.Comp_CompanyDateType = CmpDteCommercial Then
             Lbl_Header5.Text = "From : " & FormatCommercialDate(CDate(ReportFilters.Item(0))) & " To : " & FormatCommercialDate(CDate(ReportFilters.Item(1))) & ""
 
         Else
@@ -150,7 +150,7 @@ Partial Public Class ReportTransactionList
         acntgoup = 1
         ' An abort exits at once, leaving the rows loaded so far and the progress bar visible.
         Do While rssales1.EOF = False
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' Percentage of rows processed, e.g. row 50 of 200 gives 25.
@@ -174,7 +174,7 @@ Partial Public Class ReportTransactionList
             ' K counts vouchers, not rows.
             If stkvchcode <> rssales1.Fields("vchcode").Value Then
                 K = K + 1
-                If GlobalVars.Comp_CompanyDateType = CmpDteCommercial Then
+                If AppGlobals.Comp_CompanyDateType = CmpDteCommercial Then
                     Datas(0) = FormatCommercialDate(CDate(rssales1.Fields("dated").Value))
                 Else
                     Datas(0) = VB.Format(rssales1.Fields("dated").Value, "dd-MM-yyyy")
@@ -269,8 +269,8 @@ Partial Public Class ReportTransactionList
         Loop
 
         ' The same flags are set on normal completion, so a later refresh call is not blocked.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

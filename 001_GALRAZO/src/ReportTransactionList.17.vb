@@ -12,7 +12,7 @@ Partial Public Class ReportTransactionList
         ' When the refresh box is ticked and this report has already been loaded once, the list is
         ' left as it is, and only the flags are set and the progress bar hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompanyDetails.tmpentercnt = True : CompanyDetails.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         End If
         ' Stays "-1" when the tag series lookup finds no row. Either way the text is pasted
@@ -162,7 +162,7 @@ Partial Public Class ReportTransactionList
         ' The heading depends on the company country, but the value shown is always t10 of a
         ' master1 record.
         If ReportFilters.Item(6) = "Y" Then
-            If CompanyDetails.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -251,7 +251,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
         ' Only the header follows the company date type. Row dates below always go through
         ' GetNepaliDate.
-        If CompanyDetails.Comp_CompanyDateType = NepaliDateType Then
+        If AppGlobals.Comp_CompanyDateType = NepaliDateType Then
             Lbl_Header5.Text = "From : " & GetNepaliDate(CDate(ReportFilters.Item(1))) & " To : " & GetNepaliDate(CDate(ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -384,7 +384,7 @@ Partial Public Class ReportTransactionList
         Do While rs.EOF = False
             ' Abort exits in the middle of the list, leaving the rows added so far on screen and
             ' the progress bar visible.
-            If CompanyDetails.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Progress is the share of rows processed: row 3 of 8 gives CInt(37.5), which is 38.
             ' The loop never runs on an empty result, so RecordCount is not 0 here.
             PrgressBar.Value = CInt((tmpentercnt1 / rs.RecordCount) * 100) : tmpentercnt1 = tmpentercnt1 + 1
@@ -584,7 +584,7 @@ Partial Public Class ReportTransactionList
             rs.MoveNext()
         Loop
         ' A normal finish sets the same two flags as the early exit at the top.
-        CompanyDetails.tmpentercnt = True : CompanyDetails.reportAbort = True
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
         PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 

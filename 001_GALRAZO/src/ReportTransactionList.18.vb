@@ -4,8 +4,8 @@ Partial Public Class ReportTransactionList
         Dim CompanySettings As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
         Dim ReportProgressCounter As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalSettings.tmpentercnt = True
-            GlobalSettings.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -39,7 +39,7 @@ Partial Public Class ReportTransactionList
         MastList.Columns.Add("Vch No", 80, HorizontalAlignment.Center)
         MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
         If ReportFilters(5) = "Y" Then
-            If GlobalSettings.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -115,14 +115,14 @@ Partial Public Class ReportTransactionList
         Dim tmp1 As String = ""
 
         ai_TotalColumnCount_Set(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-        If GlobalSettings.Comp_CompanyDateType = AlternateDateType Then
+        If AppGlobals.Comp_CompanyDateType = AlternateDateType Then
             Lbl_Header5.Text = "From : " & FormatDateByCompanyType(ReportFilters(0)) & " To : " & FormatDateByCompanyType(ReportFilters(1))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
         End If
         ReportProgressCounter = 1
         While (RSL.EOF = False)
-            If GlobalSettings.reportAbort = True Then RSL.Close() : Exit Sub  '---- Aborting Report
+            If AppGlobals.reportAbort = True Then RSL.Close() : Exit Sub  '---- Aborting Report
             PrgressBar.Value = ReportProgressCounter / RSL.RecordCount * 100
             ReportProgressCounter = ReportProgressCounter + 1
             '---- Progress Bar Display
@@ -139,7 +139,7 @@ Partial Public Class ReportTransactionList
             _sum = 0
             If Amt1 <> RSL.Fields("vchcode").Value Then
                 slno = slno + 1
-                If GlobalSettings.Comp_CompanyDateType = AlternateDateType Then
+                If AppGlobals.Comp_CompanyDateType = AlternateDateType Then
                     BlankRow(0) = FormatDateByCompanyType(RSL.Fields("dated").Value)
                 Else
                     BlankRow(0) = Format(RSL.Fields("dated").Value, "dd-MM-yyyy")
@@ -211,8 +211,8 @@ Partial Public Class ReportTransactionList
             RSL.MoveNext()
         End While
         RSL.Close()
-        GlobalSettings.tmpentercnt = True
-        GlobalSettings.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

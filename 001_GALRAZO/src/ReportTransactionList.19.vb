@@ -23,8 +23,8 @@ Partial Public Class ReportTransactionList
         ' once. It marks the report as aborted and hides the progress bar, so the list is built
         ' only once until the caller resets ReportReload.
         If RefreshReport.Checked And ReportReload = True Then
-            objglobal.tmpentercnt = True
-            objglobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint the hidden progress bar before returning.
             Application.DoEvents()
@@ -364,7 +364,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(7) = "Y" Then
             ' Only the caption depends on the country; the value is always master1.t10 of the
             ' party.
-            If objglobal.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 newColumn = MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 newColumn = MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -646,7 +646,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
         ' The date style chosen here matches the one used for each row's date further down, so
         ' header and rows agree.
-        If objglobal.Comp_CompanyDateType = UserDateType Then
+        If AppGlobals.Comp_CompanyDateType = UserDateType Then
             Lbl_Header5.Text = "From : " & UserDateFromSqlDate_New(CDate(ReportFilters.Item(1))) & " To : " & UserDateFromSqlDate_New(CDate(ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -657,7 +657,7 @@ Partial Public Class ReportTransactionList
         rsprocessgrp = New Recordset
 
         While rstmpreceipt.EOF = False
-            If objglobal.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
 
             ' Progress is the row counter over the row count, times 100. For example, row 50 of
             ' 200 gives 25. The loop only runs when there is at least one row.
@@ -726,7 +726,7 @@ Partial Public Class ReportTransactionList
             ' under their headers.
             If lastvchcode <> rstmpreceipt.Fields("vchcode").Value Then
                 lvwvchcount = lvwvchcount + 1
-                If objglobal.Comp_CompanyDateType = UserDateType Then
+                If AppGlobals.Comp_CompanyDateType = UserDateType Then
                     ThrowFieldsValue(ThrowFields) = UserDateFromSqlDate_New((rstmpreceipt.Fields("dated").Value))
                 Else
                     ThrowFieldsValue(ThrowFields) = Format(rstmpreceipt.Fields("dated").Value, "dd-MM-yyyy")
@@ -1460,8 +1460,8 @@ Partial Public Class ReportTransactionList
 
         ' An abort at the top of the loop leaves through Exit Sub and skips this block. In that
         ' case the progress bar stays visible and the flags stay as the aborting code set them.
-        objglobal.tmpentercnt = True
-        objglobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -27,8 +27,8 @@ Partial Public Class ReportTransactionList
         ' ReportReload is ByRef, so the caller sees the True written further down.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            Cloud.tmpentercnt = True
-            Cloud.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before returning.
             Application.DoEvents()
@@ -380,7 +380,7 @@ Partial Public Class ReportTransactionList
         MastList.Columns.Add("Party Name", 330, HorizontalAlignment.Left)
         If ReportFilters(7) = "Y" Then
             ' Only the caption depends on the country; both read the same gstno value.
-            If Cloud.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -780,7 +780,7 @@ Partial Public Class ReportTransactionList
 
         ' For ForienDateType companies, dates pass through ConvertorHijritoGregorian, here and on
         ' every row; other companies get dd-MM-yyyy.
-        If Cloud.Comp_CompanyDateType = ForienDateType Then
+        If AppGlobals.Comp_CompanyDateType = ForienDateType Then
             Lbl_Header5.Text = "From : " & ConvertorHijritoGregorian(CDate(ReportFilters(1))) & " To : " & ConvertorHijritoGregorian(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -821,11 +821,11 @@ Partial Public Class ReportTransactionList
             narration1 = ""
             narration2 = ""
 
-            ' The loop stops as soon as Cloud.reportAbort is True, and this method only ever sets
+            ' The loop stops as soon as AppGlobals.reportAbort is True, and this method only ever sets
             ' it to True, at the end and on the early exit. It has to be False on entry or no rows
             ' are added. Rows already added stay in the list, and EndUpdate after the loop still
             ' runs.
-            If Cloud.reportAbort = True Then Exit Do
+            If AppGlobals.reportAbort = True Then Exit Do
             ' The bar gets the share of rows done as a percentage. For example, row 3 of 8 gives
             ' 37.5, which the assignment to the Integer Value rounds to 38.
             PrgressBar.Value = (ReportStatus / udtRecordset.RecordCount) * 100
@@ -866,7 +866,7 @@ Partial Public Class ReportTransactionList
                 If tmpastheightno <> udtRecordset.Fields("vchcode").Value Then
                     serialNo = serialNo + 1
 
-                    If Cloud.Comp_CompanyDateType = ForienDateType Then
+                    If AppGlobals.Comp_CompanyDateType = ForienDateType Then
                         DisplayValue(Count) = ConvertorHijritoGregorian(CDate(udtRecordset.Fields("dated").Value))
                     Else
                         DisplayValue(Count) = Format(udtRecordset.Fields("dated").Value, "dd-MM-yyyy")
@@ -2104,7 +2104,7 @@ Partial Public Class ReportTransactionList
                 ' Tag.
                 If ReportFilters(12) = "Y" Then
                     If ReportFilters(15) = "Y" Then Count = 1
-                    If Cloud.Comp_CompanyDateType = ForienDateType Then
+                    If AppGlobals.Comp_CompanyDateType = ForienDateType Then
                         DisplayValue(Count) = ConvertorHijritoGregorian(CDate(udtRecordset.Fields("dated").Value))
                     Else
                         DisplayValue(Count) = Format(udtRecordset.Fields("dated").Value, "dd-MM-yyyy")
@@ -2142,8 +2142,8 @@ Partial Public Class ReportTransactionList
         ' Same end state as the early exit at the top: both flags True and the progress bar
         ' hidden. DoEvents lets the form repaint before control returns.
         MastList.EndUpdate()
-        Cloud.tmpentercnt = True
-        Cloud.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

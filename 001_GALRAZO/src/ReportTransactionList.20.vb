@@ -16,8 +16,8 @@ Partial Public Class ReportTransactionList
         ' then keeps the current list and only resets the progress state. The list is rebuilt only
         ' when refresh is off or ReportReload is False.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -59,7 +59,7 @@ Partial Public Class ReportTransactionList
             If ReportFilters.Item(6) = "Y" Then
                 ' Both labels head the same t10 value read for the party. Only the heading text
                 ' changes with the company country.
-                If GlobalVar.Comp_Country <> "India" Then
+                If AppGlobals.Comp_Country <> "India" Then
                     MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
                 Else : MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
                 End If
@@ -148,13 +148,13 @@ Partial Public Class ReportTransactionList
             ReportField_Position(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             ' The header shows the filter range. It goes through Format_GreToGre for Gregorian
             ' companies and is formatted dd-MM-yyyy otherwise.
-            If GlobalVar.Comp_CompanyDateType = DateTypeGregorian Then Lbl_Header5.Text = "From : " & Format_GreToGre(ReportFilters.Item(0)) & " To : " & Format_GreToGre(ReportFilters.Item(1)) Else Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
+            If AppGlobals.Comp_CompanyDateType = DateTypeGregorian Then Lbl_Header5.Text = "From : " & Format_GreToGre(ReportFilters.Item(0)) & " To : " & Format_GreToGre(ReportFilters.Item(1)) Else Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
             tmpcount = 1
             rsPname = New ADODB.Recordset
             While rsEntry.EOF = False
                 ' This is checked once per entry row. On abort the sub returns at once: rows added
                 ' so far stay in the list and the closing steps at the end are skipped.
-                If GlobalVar.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' This is the percentage of rows processed: row 3 of 12 gives CInt(3 / 12 * 100) =
                 ' 25.
                 PrgressBar.Value = CInt((tmpcount / rsEntry.RecordCount) * 100)
@@ -204,7 +204,7 @@ Partial Public Class ReportTransactionList
                 ' by one. Later lines of the same voucher get blanks in those columns.
                 If lasttrancode <> rsEntry.Fields("vchcode").Value Then
                     VoucherCount = VoucherCount + 1
-                    If GlobalVar.Comp_CompanyDateType = DateTypeGregorian Then rowItemsAdd(i) = Format_GreToGre(rsEntry.Fields("dated").Value) Else rowItemsAdd(i) = Format(rsEntry.Fields("dated").Value, "dd-MM-yyyy")
+                    If AppGlobals.Comp_CompanyDateType = DateTypeGregorian Then rowItemsAdd(i) = Format_GreToGre(rsEntry.Fields("dated").Value) Else rowItemsAdd(i) = Format(rsEntry.Fields("dated").Value, "dd-MM-yyyy")
                     i = i + 1
                     rowItemsAdd(i) = Trim(rsEntry.Fields("vchno").Value)
                     i = i + 1
@@ -715,10 +715,10 @@ Partial Public Class ReportTransactionList
                 End If
                 rsEntry.MoveNext()
             End While
-            ' Neither exit sets GlobalVar.reportAbort to False. It must be cleared before the next
+            ' Neither exit sets AppGlobals.reportAbort to False. It must be cleared before the next
             ' load, or the row loop returns on its first row.
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             ' DoEvents lets the form repaint the hidden progress bar and the filled list before
             ' control returns to the caller.
             PrgressBar.Visible = False

@@ -11,8 +11,8 @@ Partial Public Class ReportTransactionList
         ' When a refresh is requested and the list is already loaded, this only resets the flags
         ' and hides the progress bar, leaving the current rows as they are.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -141,7 +141,7 @@ Partial Public Class ReportTransactionList
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
 
-        If GlobalVars.Comp_CompanyDateType = AltCalendarDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
             Lbl_Header5.Text = "From : " & Date2Str(ReportFilters.Item(1)) & " To : " & Date2Str(ReportFilters.Item(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -153,7 +153,7 @@ Partial Public Class ReportTransactionList
         Do While rst.EOF = False
 
             ' Stops mid-list and keeps the rows added so far.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
 
             PrgressBar.Value = rpCnt / rst.RecordCount * 100
             rpCnt = rpCnt + 1
@@ -174,7 +174,7 @@ Partial Public Class ReportTransactionList
             ' Lines after the first leave the voucher columns blank.
             If grpCode <> rst.Fields("vchcode").Value Then
 
-                If GlobalVars.Comp_CompanyDateType = AltCalendarDateType Then
+                If AppGlobals.Comp_CompanyDateType = AltCalendarDateType Then
                     arrayLabels(colIndex) = Date2Str(rst.Fields("dated").Value)
                 Else
                     arrayLabels(colIndex) = Format(rst.Fields("dated").Value, "dd-MM-yyyy")
@@ -282,8 +282,8 @@ Partial Public Class ReportTransactionList
         ' The array returned by populateSummaryData replaces the running totals.
         Throw_Total_Footer = populateSummaryData(MastList, Throw_Total_Footer)
         ' Sets the same end state as the early exit at the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

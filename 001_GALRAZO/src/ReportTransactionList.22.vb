@@ -17,8 +17,8 @@ Partial Public Class ReportTransactionList
         ' When Refresh is ticked and the report has already been loaded once, the list is kept as
         ' it is. Only the end-of-run flags are set and the progress bar is hidden.
         If RefreshReport.Checked And ReportReload = True Then
-            mdlDbase.tmpentercnt = True
-            mdlDbase.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint so the hidden progress bar disappears before the method
             ' returns.
@@ -162,7 +162,7 @@ Partial Public Class ReportTransactionList
         While Not TrnRs.EOF
             ' An abort returns at once. Rows added so far stay in the list and the progress bar is
             ' left visible.
-            If mdlDbase.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Percent of vouchers processed. For example, the 3rd of 12 vouchers gives 3 / 12 *
             ' 100 = 25.
             PrgressBar.Value = entercnt / TrnRs.RecordCount * 100
@@ -205,7 +205,7 @@ Partial Public Class ReportTransactionList
                 ' The header labels are filled again for every active voucher, with the same
                 ' filter values each time.
                 Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-                If mdlDbase.Comp_CompanyDateType = LetCompFormat Then
+                If AppGlobals.Comp_CompanyDateType = LetCompFormat Then
                     Lbl_Header5.Text = "From : " & LocalDate(ReportFilters(1)) & " To : " & LocalDate(ReportFilters(2))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -234,7 +234,7 @@ Partial Public Class ReportTransactionList
                     ' rows of the same voucher keep the cleared slots but still receive a Tag.
                     If LastVchCode <> TrnItemRS.Fields("vchcode").Value Then
                         SrNo += 1
-                        If mdlDbase.Comp_CompanyDateType = LetCompFormat Then
+                        If AppGlobals.Comp_CompanyDateType = LetCompFormat Then
                             arrList(0) = LocalDate(TrnItemRS.Fields("dated").Value)
                         Else
                             arrList(0) = Format(TrnItemRS.Fields("dated").Value, "dd-MM-yyyy")
@@ -634,7 +634,7 @@ Partial Public Class ReportTransactionList
                 ' number and "Cancelled" in the From slot, and it adds nothing to the footer
                 ' totals.
                 If ReportFilters.Item(9) = "Y" Then
-                    If mdlDbase.Comp_CompanyDateType = LetCompFormat Then
+                    If AppGlobals.Comp_CompanyDateType = LetCompFormat Then
                         arrList(0) = LocalDate(TrnRs.Fields("dated").Value)
                     Else
                         arrList(0) = Format(TrnRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -661,8 +661,8 @@ Partial Public Class ReportTransactionList
         End While
         ' The normal run ends with the same flag and progress-bar steps as the early return at the
         ' top.
-        mdlDbase.tmpentercnt = True
-        mdlDbase.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

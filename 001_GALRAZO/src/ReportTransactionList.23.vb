@@ -28,8 +28,8 @@ Partial Public Class ReportTransactionList
         ' With Refresh checked, a report that is already loaded is kept. The method only marks the
         ' run finished and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            MainVars.tmpentercnt = True
-            MainVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents processes pending window messages, so the hidden progress bar is repainted
             ' before control returns.
@@ -150,7 +150,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters(7) = "Y" Then
             ' Both captions show t10 of the party master. Only the label depends on the company
             ' country.
-            If MainVars.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -345,17 +345,17 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
         ' Companies with the DTypeBS date type show dates through GetNepaliDate. All others show
         ' dates as dd-MM-yyyy.
-        If MainVars.Comp_CompanyDateType = DTypeBS Then
+        If AppGlobals.Comp_CompanyDateType = DTypeBS Then
             Lbl_Header5.Text = "From : " & GetNepaliDate(ReportFilters(1)) & " To : " & GetNepaliDate(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & VB.Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
         End If
         PStatusCount = 1
         Do While RsFilter.EOF <> True
-            ' MainVars.reportAbort is set True at both exits of this method. The caller must reset
+            ' AppGlobals.reportAbort is set True at both exits of this method. The caller must reset
             ' it to False before a new load, or the loop stops at the first row. Leaving here
             ' skips hiding the progress bar and setting tmpentercnt.
-            If MainVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
 
@@ -380,7 +380,7 @@ Partial Public Class ReportTransactionList
 
                     MainNo = MainNo + 1
 
-                    If MainVars.Comp_CompanyDateType = DTypeBS Then
+                    If AppGlobals.Comp_CompanyDateType = DTypeBS Then
                         t1(0) = GetNepaliDate(RsFilter.Fields("dated").Value)
                     Else
                         t1(0) = VB.Format(RsFilter.Fields("dated").Value, "dd-MM-yyyy")
@@ -917,7 +917,7 @@ Partial Public Class ReportTransactionList
                 ' row with its date, number and "Cancelled", no Tag, and nothing added to the
                 ' totals or to MainNo.
                 If ReportFilters(12) = "Y" Then
-                    If MainVars.Comp_CompanyDateType = DTypeBS Then
+                    If AppGlobals.Comp_CompanyDateType = DTypeBS Then
                         t1(0) = GetNepaliDate(RsFilter.Fields("dated").Value)
                     Else
                         t1(0) = VB.Format(RsFilter.Fields("dated").Value, "dd-MM-yyyy")
@@ -953,8 +953,8 @@ Partial Public Class ReportTransactionList
         Loop
         ' Normal completion matches the early exit at the top: both flags are set True and the
         ' progress bar is hidden.
-        MainVars.tmpentercnt = True
-        MainVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

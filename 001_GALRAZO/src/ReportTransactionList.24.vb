@@ -19,8 +19,8 @@ Partial Public Class ReportTransactionList
         ' Once a load has run, ReportReload stays True, so with the refresh box checked the list
         ' is kept as is and nothing is queried again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalState.tmpentercnt = True
-            GlobalState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -129,14 +129,14 @@ Partial Public Class ReportTransactionList
         Call PrintReportHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
-        If GlobalState.Comp_CompanyDateType = Comp_CompanyDateType_English Then
+        If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_English Then
             Lbl_Header5.Text = "From : " & BuildDate(CDate(ReportFilters.Item(1))) & " To : " & BuildDate(CDate(ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
         End If
         ProcRecordCnt = 1
         Do While Not ItemDetailRecordset.EOF
-            If GlobalState.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             ' RecordCount is above zero whenever the loop runs, so this cannot divide by zero.
             ' With 4 rows the bar shows 25, 50, 75 and 100.
             PrgressBar.Value = (ProcRecordCnt / ItemDetailRecordset.RecordCount) * 100
@@ -157,7 +157,7 @@ Partial Public Class ReportTransactionList
             ' Only a voucher's first row shows date, series, number, party and status. Its further
             ' item rows leave these columns blank.
             If Prevdated <> ItemDetailRecordset.Fields("vchcode").Value Then
-                If GlobalState.Comp_CompanyDateType = Comp_CompanyDateType_English Then
+                If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_English Then
                     TmpString(TmpMaxColCnt) = BuildDate(CDate(ItemDetailRecordset.Fields("dated").Value))
                 Else
                     TmpString(TmpMaxColCnt) = Format(ItemDetailRecordset.Fields("dated").Value, "dd-MM-yyyy")
@@ -240,8 +240,8 @@ Partial Public Class ReportTransactionList
         Loop
 
         ' The abort flag is set on completion as well, the same as on the early exit above.
-        GlobalState.tmpentercnt = True
-        GlobalState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

@@ -9,8 +9,8 @@ Partial Public Class ReportTransactionList
         If RefreshReport.Checked = True And ReportReload = True Then
             ' A second request while a report is still loading only raises the abort flags, which
             ' the row loop below checks, and returns without building anything.
-            gSession.tmpentercnt = True
-            gSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -114,7 +114,7 @@ Partial Public Class ReportTransactionList
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
-        If gSession.Comp_CompanyDateType = FinancialDateType Then
+        If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
             Lbl_Header5.Text = "From : " & MyStr(ReportFilters(1)) & " To : " & MyStr(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -122,7 +122,7 @@ Partial Public Class ReportTransactionList
 
         progresscount = 1
         Do While icr1.EOF = False
-            If gSession.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 icr1.Close()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -148,7 +148,7 @@ Partial Public Class ReportTransactionList
             ' Only the first line of a voucher shows date, series, number, party and centre; later
             ' lines leave these columns blank.
             If tmpGroupCode <> icr1.Fields("vchcode").Value Then
-                If gSession.Comp_CompanyDateType = FinancialDateType Then
+                If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                     tmpstring(x) = MyStr(icr1.Fields("dated").Value)
                 Else
                     tmpstring(x) = Format(icr1.Fields("dated").Value, "dd-MM-yyyy")
@@ -223,8 +223,8 @@ Partial Public Class ReportTransactionList
 
 
         '********Reset which is used to do some on progress operation
-        gSession.tmpentercnt = True
-        gSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -16,8 +16,8 @@ Partial Public Class ReportTransactionList
         ' With Refresh checked and ReportReload already True, nothing is rebuilt. The flags are
         ' set as at the normal end, and the current list stays as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            objGlobalVar.tmpentercnt = True
-            objGlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -336,7 +336,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters(7) = "Y" Then
             ' Only the caption depends on the country; the value always comes from the party's
             ' t10.
-            If objGlobalVar.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -586,7 +586,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
         ' The AD date type goes through ConvertDate, and other types show dd-MM-yyyy. The same
         ' choice is made for each voucher date in the rows.
-        If objGlobalVar.Comp_CompanyDateType = strADDateType Then
+        If AppGlobals.Comp_CompanyDateType = strADDateType Then
             Lbl_Header5.Text = "From : " & ConvertDate(CDate(ReportFilters(1))) & " To : " & ConvertDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -596,7 +596,7 @@ Partial Public Class ReportTransactionList
         Do While rsPRList.EOF = False
             ' This method never sets reportAbort to False; it only sets it True, in the early exit
             ' and at the end. It has to be False on entry, or the loop stops before the first row.
-            If objGlobalVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' Progress is pbrCnt over all fetched rows; for example, the 3rd of 12 rows gives 25.
@@ -624,7 +624,7 @@ Partial Public Class ReportTransactionList
                 ' Material Centre.
                 If dblTmpVchcode <> rsPRList("vchcode").Value Then
                     tmpCnt = tmpCnt + 1
-                    If objGlobalVar.Comp_CompanyDateType = strADDateType Then
+                    If AppGlobals.Comp_CompanyDateType = strADDateType Then
                         strArrInf(0) = ConvertDate(CDate(rsPRList("dated").Value))
                     Else
                         strArrInf(0) = Format(rsPRList("dated").Value, "dd-MM-yyyy")
@@ -1178,7 +1178,7 @@ Partial Public Class ReportTransactionList
                 ' Cancelled vouchers show date, number and "Cancelled" in the party column. They
                 ' add nothing to the totals, get no Tag, and leave dblTmpVchcode unchanged.
                 If ReportFilters(12) = "Y" Then
-                    If objGlobalVar.Comp_CompanyDateType = strADDateType Then
+                    If AppGlobals.Comp_CompanyDateType = strADDateType Then
                         strArrInf(0) = ConvertDate(CDate(rsPRList("dated").Value))
                     Else
                         strArrInf(0) = Format(rsPRList("dated").Value, "dd-MM-yyyy")
@@ -1217,8 +1217,8 @@ Partial Public Class ReportTransactionList
         ' This leaves the same final state as the early exit at the top: flags set and progress
         ' bar hidden. DoEvents lets pending messages, such as the repaint of the hidden bar, run
         ' before returning.
-        objGlobalVar.tmpentercnt = True
-        objGlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

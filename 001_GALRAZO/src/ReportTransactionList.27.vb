@@ -17,8 +17,8 @@ Partial Public Class ReportTransactionList
         ' When refresh is checked and a load has already run, only the end-of-report state is set
         ' and the current list is kept.
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -481,7 +481,7 @@ Partial Public Class ReportTransactionList
         rsTmp3 = New ADODB.Recordset
         rsTmp3 = QueryExec.RunSqlQueryReturn(q6, 1)
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-        If AppState.Comp_CompanyDateType = CompanyDateType_AD Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
             Lbl_Header5.Text = "From : " & Date2StrAD(CDate(ReportFilters(1))) & " To : " & Date2StrAD(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -493,7 +493,7 @@ Partial Public Class ReportTransactionList
         Do Until rsTmp3.EOF
             ' An abort keeps the rows already added but skips the last voucher's narration and the
             ' closing state below.
-            If AppState.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             ' ReportRowCount runs from 1 to RecordCount, so the value stays within 0 to 100. For
             ' example, row 125 of 250 gives 50.
             PrgressBar.Value = CInt((ReportRowCount / rsTmp3.RecordCount) * 100)
@@ -568,7 +568,7 @@ Partial Public Class ReportTransactionList
                     Loop
                 End If
                 altr = 0
-                If AppState.Comp_CompanyDateType = CompanyDateType_AD Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateType_AD Then
                     DataLst(Tmpamt) = Date2StrAD(CDate(rsTmp3.Fields("dated").Value))
                 Else
                     DataLst(Tmpamt) = Format(rsTmp3.Fields("dated").Value, "dd-MM-yyyy")
@@ -773,11 +773,11 @@ Partial Public Class ReportTransactionList
                 rsTmpNR.MoveNext()
             Loop
         End If
-        AppState.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' This leaves reportAbort True, and the row loop exits as soon as it sees that. The caller
-        ' must reset AppState.reportAbort to False before the next call, or the loop ends before
+        ' must reset AppGlobals.reportAbort to False before the next call, or the loop ends before
         ' adding any row. The early return at the top leaves the same state.
-        AppState.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -19,8 +19,8 @@ Partial Public Class ReportTransactionList
         ' A second call with Refresh checked and ReportReload already True only stops the load: it
         ' raises the abort flags and hides the bar, leaving the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -485,7 +485,7 @@ Partial Public Class ReportTransactionList
         Rec3 = QueryExec.RunSqlQueryReturn(SqlStr3, 1)
         Dim AccName As String = ""
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-        If GlobalVars.Comp_CompanyDateType = DisplayDate Then
+        If AppGlobals.Comp_CompanyDateType = DisplayDate Then
             Lbl_Header5.Text = "From : " & ConvertDate(ReportFilters(1)) & " To : " & ConvertDate(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -502,7 +502,7 @@ Partial Public Class ReportTransactionList
 
         While Rec3.EOF = False
             ' An abort leaves the rows added so far and skips the progress bar reset at the end.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' percReport starts at 1, so the bar reaches 100 on the last row. For example, with 50
@@ -603,7 +603,7 @@ Partial Public Class ReportTransactionList
                 End If
 
                 tmpCnt = 0
-                If GlobalVars.Comp_CompanyDateType = DisplayDate Then
+                If AppGlobals.Comp_CompanyDateType = DisplayDate Then
                     ColHd(0) = ConvertDate(Rec3.Fields("dated").Value)
                 Else
                     ColHd(0) = Format(Rec3.Fields("dated").Value, "dd-MM-yyyy")
@@ -821,8 +821,8 @@ Partial Public Class ReportTransactionList
 
         ' reportAbort is left True after a full run. The loop exits on its first row unless the
         ' flag is cleared before the next call.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

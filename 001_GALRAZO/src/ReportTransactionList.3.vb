@@ -18,8 +18,8 @@ Partial Public Class ReportTransactionList
         ' ReportReload is set True once the list has been built. A later call with Refresh checked
         ' therefore keeps the current list and only does the end-of-report cleanup.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' This lets the hidden progress bar repaint before control returns.
             Application.DoEvents()
@@ -579,7 +579,7 @@ Partial Public Class ReportTransactionList
 
         ' With company date type F_F, dates are shown converted by ConvDateToBS; otherwise they
         ' are shown as dd-MM-yyyy. The rows use the same rule.
-        If GlobalVar.Comp_CompanyDateType = F_F Then
+        If AppGlobals.Comp_CompanyDateType = F_F Then
             Lbl_Header5.Text = "From : " & ConvDateToBS(CDate(ReportFilters(1))) & " To : " & ConvDateToBS(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -601,7 +601,7 @@ Partial Public Class ReportTransactionList
         Do While Not rsListReport.EOF
             ' An abort ends the method here, leaving the rows added so far in the list and the
             ' progress bar as it is.
-            If GlobalVar.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
 
             ' The counter runs from 1 to RecordCount, so the value stays within 0 to 100. For
             ' example, with 50 records the 10th record sets 20. With no records the loop does not
@@ -704,7 +704,7 @@ Partial Public Class ReportTransactionList
                     Opcnt = Opcnt + 1
                 End If
 
-                If GlobalVar.Comp_CompanyDateType = F_F Then
+                If AppGlobals.Comp_CompanyDateType = F_F Then
                     tmpItemArr(Opcnt) = ConvDateToBS(rsListReport.Fields("dated").Value)
                 Else
                     tmpItemArr(Opcnt) = Format(rsListReport.Fields("dated").Value, "dd-MM-yyyy")
@@ -964,8 +964,8 @@ Partial Public Class ReportTransactionList
         End If
 
         ' This is the same cleanup as the early exit at the top, run once the list is complete.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -68,8 +68,8 @@ Partial Public Class ReportTransactionList
         ' Once a report has loaded, ReportReload is True, so a call made while RefreshReport is
         ' ticked only resets the flags and hides the bar. The list is left as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -512,7 +512,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
 
-        If AppState.Comp_CompanyDateType = CustomDateType Then
+        If AppGlobals.Comp_CompanyDateType = CustomDateType Then
             Lbl_Header5.Text = "From : " & DateToString(ReportFilters(1)) & " To : " & DateToString(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -521,7 +521,7 @@ Partial Public Class ReportTransactionList
         ReportRowCounter = 1
         While rsreportcrtr2.EOF = False
             ' The abort flag is checked once per row. Rows already added stay in the list.
-            If AppState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' The bar is set to a percentage of rows read. For example, row 50 of 200 gives 25.
@@ -616,7 +616,7 @@ Partial Public Class ReportTransactionList
 
                 End If
                 blankentry = 0
-                If AppState.Comp_CompanyDateType = CustomDateType Then
+                If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                     trow(0) = DateToString(rsreportcrtr2.Fields("dated").Value)
                 Else
                     trow(0) = Format(rsreportcrtr2.Fields("dated").Value, "dd-MM-yyyy")
@@ -804,8 +804,8 @@ Partial Public Class ReportTransactionList
         End If
         ' The same flags are set here as on the early exit, so the form sees a finished report
         ' whether it loaded or was skipped.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

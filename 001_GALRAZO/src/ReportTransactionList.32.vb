@@ -19,8 +19,8 @@ Partial Public Class ReportTransactionList
         ' set to True by the previous load. It still sets the completion flags and hides the
         ' progress bar, as a finished load would.
         If RefreshReport.Checked = True And ReportReload = True Then
-            myAppFlags.tmpentercnt = True
-            myAppFlags.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the form repaint the hidden progress bar before control returns.
             Application.DoEvents()
@@ -518,7 +518,7 @@ Partial Public Class ReportTransactionList
 
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
-        If myAppFlags.Comp_CompanyDateType = FinYearTypeFS Then
+        If AppGlobals.Comp_CompanyDateType = FinYearTypeFS Then
             Lbl_Header5.Text = "From : " & trnDisplayMwDates(ReportFilters.Item(1)) & " To : " & trnDisplayMwDates(ReportFilters.Item(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -526,10 +526,10 @@ Partial Public Class ReportTransactionList
         tmpenterrec = 1
 
         Do While crs.EOF = False
-            ' myAppFlags.reportAbort is never cleared in this method, and both exits set it to
+            ' AppGlobals.reportAbort is never cleared in this method, and both exits set it to
             ' True. The caller must reset it to False before calling, or the loop stops on the
             ' first row. Leaving here skips the hiding of the progress bar at the end.
-            If myAppFlags.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' tmpenterrec starts at 1, so the last row reaches exactly 100. For example, 4 rows
@@ -629,7 +629,7 @@ Partial Public Class ReportTransactionList
 
 
                     LastRowIndex = 0
-                    If myAppFlags.Comp_CompanyDateType = FinYearTypeFS Then
+                    If AppGlobals.Comp_CompanyDateType = FinYearTypeFS Then
                         CoulmnValue(0) = trnDisplayMwDates(crs.Fields("dated").Value)
                     Else
                         CoulmnValue(0) = Format(crs.Fields("dated").Value, "dd-MM-yyyy")
@@ -831,7 +831,7 @@ Partial Public Class ReportTransactionList
 
 
             Else
-                If myAppFlags.Comp_CompanyDateType = FinYearTypeFS Then
+                If AppGlobals.Comp_CompanyDateType = FinYearTypeFS Then
                     CoulmnValue(0) = trnDisplayMwDates(crs.Fields("dated").Value)
                 Else
                     CoulmnValue(0) = Format(crs.Fields("dated").Value, "dd-MM-yyyy")
@@ -861,8 +861,8 @@ Partial Public Class ReportTransactionList
 
         ' These flags are also set at the early exit. The calling code uses them to learn that
         ' loading has ended.
-        myAppFlags.tmpentercnt = True           'Flag For ThreadCheck
-        myAppFlags.reportAbort = True           'Flag For ThreadCheck
+        AppGlobals.tmpentercnt = True           'Flag For ThreadCheck
+        AppGlobals.reportAbort = True           'Flag For ThreadCheck
         PrgressBar.Visible = False   'After Report is Loaded 'ProgressBar Hidden
         Application.DoEvents()
 

@@ -14,8 +14,8 @@ Partial Public Class ReportTransactionList
             ' When refresh is checked and the report is already loaded (ReportReload is set True
             ' further down), the call only clears the busy state and returns. The list keeps its
             ' current rows and columns.
-            objGlobalVars.tmpentercnt = True
-            objGlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -314,7 +314,7 @@ Partial Public Class ReportTransactionList
         ' cancelled vouchers, 10 W.O. and process group, 11 optional fields, 12 job card, 13
         ' unapproved vouchers. Flags are compared with "Y" or "N" exactly.
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-        If objGlobalVars.Comp_CompanyDateType = vbBSInEn Then
+        If AppGlobals.Comp_CompanyDateType = vbBSInEn Then
             Lbl_Header5.Text = "From : " & FromSysDate(CDate(ReportFilters(1))) & " To : " & FromSysDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -491,7 +491,7 @@ Partial Public Class ReportTransactionList
             ' In this method reportAbort is only read here, and both exits set it to True. The
             ' caller therefore has to set it back to False before each load, or the loop stops on
             ' the first voucher.
-            If objGlobalVars.reportAbort = True Then Exit While
+            If AppGlobals.reportAbort = True Then Exit While
             ' Progress is tmpcounter / RecordCount * 100. tmpcounter starts at 1, so with 4
             ' vouchers the first shows 25 and the last 100. The loop never runs on an empty
             ' result, so RecordCount is never 0 here.
@@ -609,7 +609,7 @@ Partial Public Class ReportTransactionList
                         End If
 
 
-                        If objGlobalVars.Comp_CompanyDateType = vbBSInEn Then
+                        If AppGlobals.Comp_CompanyDateType = vbBSInEn Then
                             Vchdata(tmpinc) = FromSysDate(rsItem.Fields("dated").Value)
                         Else
                             Vchdata(tmpinc) = Format(rsItem.Fields("dated").Value, "dd-MM-yyyy")
@@ -1354,7 +1354,7 @@ Partial Public Class ReportTransactionList
                         Vchdata(tmpinc) = ""
                         tmpinc += 1
                     End If
-                    If objGlobalVars.Comp_CompanyDateType = vbBSInEn Then
+                    If AppGlobals.Comp_CompanyDateType = vbBSInEn Then
                         Vchdata(tmpinc) = FromSysDate(rsEntry.Fields("dated").Value)
                     Else
                         Vchdata(tmpinc) = Format(rsEntry.Fields("dated").Value, "dd-MM-yyyy")
@@ -1398,8 +1398,8 @@ Partial Public Class ReportTransactionList
         ' This ends the batch started before the loop, so the list repaints once.
         MastList.EndUpdate()
         ' This is the same busy-state reset as the early return, and it leaves reportAbort True.
-        objGlobalVars.tmpentercnt = True
-        objGlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

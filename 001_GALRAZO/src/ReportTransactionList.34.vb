@@ -18,8 +18,8 @@ Partial Public Class ReportTransactionList
         ' When the report is already loaded and refresh is checked, the list is left as it is.
         ' Only the end-of-run cleanup is repeated.
         If RefreshReport.Checked = True And ReportReload = True Then
-            Compdb.tmpentercnt = True
-            Compdb.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -144,7 +144,7 @@ Partial Public Class ReportTransactionList
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
-        If Compdb.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header5.Text = "From : " & PADdate(CDate(ReportFilters(1))) & " To : " & PADdate(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -157,7 +157,7 @@ Partial Public Class ReportTransactionList
 
         While PRS.EOF = False
             ' Aborting leaves the list partly filled and the progress bar visible.
-            If Compdb.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 PRS.Close()
                 Exit Sub
             End If
@@ -179,7 +179,7 @@ Partial Public Class ReportTransactionList
             ' are blanked so they show only once.
             If lastmastercode <> PRS.Fields("vchcode").Value Then
 
-                If Compdb.Comp_CompanyDateType = BSDate Then
+                If AppGlobals.Comp_CompanyDateType = BSDate Then
                     istr(mrow) = PADdate(PRS.Fields("dated").Value)
                 Else
                     istr(mrow) = Format(PRS.Fields("dated").Value, "dd-MM-yyyy")
@@ -274,8 +274,8 @@ Partial Public Class ReportTransactionList
         PRS.Close()
 
 
-        Compdb.tmpentercnt = True
-        Compdb.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

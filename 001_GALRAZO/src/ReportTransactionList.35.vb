@@ -9,8 +9,8 @@ Partial Public Class ReportTransactionList
         ' only raises the abort flags, hides the progress bar and returns without rebuilding the
         ' list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gCn2.tmpentercnt = True
-            gCn2.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before control returns.
             Application.DoEvents()
@@ -158,7 +158,7 @@ Partial Public Class ReportTransactionList
 
         ' When the company date type is gDtfyyyymmdd, dates go through gFormatDate. Any other type
         ' uses a fixed dd-MM-yyyy text. The same choice is made for each voucher's date cell.
-        If gCn2.Comp_CompanyDateType = gDtfyyyymmdd Then
+        If AppGlobals.Comp_CompanyDateType = gDtfyyyymmdd Then
             Lbl_Header5.Text = "From : " & gFormatDate(ReportFilters.Item(0)) & " To : " & gFormatDate(ReportFilters.Item(1))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -167,11 +167,11 @@ Partial Public Class ReportTransactionList
         Dim processGrp As String = ""
         gTmpEnterCnt = 1
         Do While rsvoh.EOF = False
-            ' gCn2.reportAbort is set to True at the end of every run and nothing in this method
+            ' AppGlobals.reportAbort is set to True at the end of every run and nothing in this method
             ' sets it back to False. It must therefore be False on entry, or the loop stops at its
             ' first row. Leaving here keeps the rows added so far and skips the closing steps, so
             ' the progress bar stays visible.
-            If gCn2.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' Progress is a percentage of rows read. Example: the 3rd of 40 rows gives 7.5, which
@@ -221,7 +221,7 @@ Partial Public Class ReportTransactionList
                 ' non-cancelled rows.
                 If TrnRefVchcode <> rsvoh.Fields("vchcode").Value Then 'entering
                     tReftrnrowcount = tReftrnrowcount + 1
-                    If gCn2.Comp_CompanyDateType = gDtfyyyymmdd Then
+                    If AppGlobals.Comp_CompanyDateType = gDtfyyyymmdd Then
                         array_cont(COLONEAMOUNT) = gFormatDate(rsvoh.Fields("dated").Value)
                     Else
                         array_cont(COLONEAMOUNT) = Format(rsvoh.Fields("dated").Value, "dd-MM-yyyy")
@@ -1120,7 +1120,7 @@ Partial Public Class ReportTransactionList
                 ' Cancelled vouchers appear only when filter 9 is Y. They add nothing to the
                 ' footer totals and carry no tag.
                 If ReportFilters.Item(9) = "Y" Then
-                    If gCn2.Comp_CompanyDateType = gDtfyyyymmdd Then
+                    If AppGlobals.Comp_CompanyDateType = gDtfyyyymmdd Then
                         array_cont(COLONEAMOUNT) = gFormatDate(rsvoh.Fields("dated").Value)
                     Else
                         array_cont(COLONEAMOUNT) = Format(rsvoh.Fields("dated").Value, "dd-MM-yyyy")
@@ -1177,8 +1177,8 @@ Partial Public Class ReportTransactionList
 
         ' The same flags are raised as on the early exit, so the form sees a finished run the same
         ' way whichever path ended it.
-        gCn2.tmpentercnt = True
-        gCn2.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -17,8 +17,8 @@ Partial Public Class ReportTransactionList
         ' When refresh is ticked and the report has already loaded once, nothing is re-queried.
         ' The flags and progress bar are left in the same state as after a normal finish.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalInfo.tmpentercnt = True
-            GlobalInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -199,7 +199,7 @@ Partial Public Class ReportTransactionList
 
         Lbl_Header4.Text = "Series Name : " & (ReportFilters(0))
 
-        If GlobalInfo.Comp_CompanyDateType = CommaDateType Then
+        If AppGlobals.Comp_CompanyDateType = CommaDateType Then
             Lbl_Header5.Text = "From : " & DtCommaPunc(CDate(ReportFilters(1))) & " To : " & DtCommaPunc(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -210,7 +210,7 @@ Partial Public Class ReportTransactionList
         ReportCounter = 1
         Do While Reader.EOF = False
             ' Aborting leaves the rows added so far in the list.
-            If GlobalInfo.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
 
@@ -232,7 +232,7 @@ Partial Public Class ReportTransactionList
             ' Only the first row of a voucher gets date, series, number, party and material
             ' centre. Later lines of the same voucher leave these cells blank.
             If tmpCode <> Reader.Fields("vchcode").Value Then
-                If GlobalInfo.Comp_CompanyDateType = CommaDateType Then
+                If AppGlobals.Comp_CompanyDateType = CommaDateType Then
                     tmpStr(cnt1) = DtCommaPunc(CDate(Reader.Fields("dated").Value))
                 Else
                     tmpStr(cnt1) = Format((Reader.Fields("dated").Value), "dd-MM-yyyy")
@@ -481,8 +481,8 @@ Partial Public Class ReportTransactionList
 
         ' A normal finish ends in the same state as the early exit at the top: both flags True and
         ' the progress bar hidden.
-        GlobalInfo.tmpentercnt = True
-        GlobalInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

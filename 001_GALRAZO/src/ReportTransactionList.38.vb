@@ -11,8 +11,8 @@ Partial Public Class ReportTransactionList
         Dim tobedeclared1 As Double
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -560,7 +560,7 @@ Partial Public Class ReportTransactionList
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
-        If AppState.Comp_CompanyDateType = VoucherDateType Then
+        If AppGlobals.Comp_CompanyDateType = VoucherDateType Then
             Lbl_Header5.Text = "From : " & VoucherDate(ReportFilters(1)) & " To : " & VoucherDate(ReportFilters(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -575,7 +575,7 @@ Partial Public Class ReportTransactionList
 
         Do Until rs.EOF
 
-            If AppState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
 
@@ -628,7 +628,7 @@ Partial Public Class ReportTransactionList
                 If rs.Fields("qty").Value > 0 Then
 
                     If tobedeclared1 <> rs.Fields("vchcode").Value Then
-                        If AppState.Comp_CompanyDateType = VoucherDateType Then
+                        If AppGlobals.Comp_CompanyDateType = VoucherDateType Then
                             LvItmLst(LvItmIndx) = VoucherDate(rs.Fields("dated").Value)
                         Else
                             LvItmLst(LvItmIndx) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -753,7 +753,7 @@ Partial Public Class ReportTransactionList
                 Else
 
                     If tobedeclared1 <> rs.Fields("vchcode").Value Then
-                        If AppState.Comp_CompanyDateType = VoucherDateType Then
+                        If AppGlobals.Comp_CompanyDateType = VoucherDateType Then
                             LvItmLst(LvItmIndx) = VoucherDate(rs.Fields("dated").Value)
                         Else
                             LvItmLst(LvItmIndx) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1284,7 +1284,7 @@ Partial Public Class ReportTransactionList
                     LvItmIndx = LvItmIndx + 1
                 End If
 
-                If AppState.Comp_CompanyDateType = VoucherDateType Then
+                If AppGlobals.Comp_CompanyDateType = VoucherDateType Then
                     LvItmLst(LvItmIndx) = VoucherDate(rs.Fields("dated").Value)
                 Else
                     LvItmLst(LvItmIndx) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1327,8 +1327,8 @@ Partial Public Class ReportTransactionList
 
             rs.MoveNext()
         Loop
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

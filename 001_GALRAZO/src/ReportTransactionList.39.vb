@@ -21,8 +21,8 @@ Partial Public Class ReportTransactionList
         ' steps as the end of a full load: set both flags, hide the progress bar, and pump
         ' messages.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -325,7 +325,7 @@ Partial Public Class ReportTransactionList
         ' This column shifts every later column one place to the right. The row builders add the
         ' same extra slot under the same filter so that cells and footer totals keep lining up.
         If ReportFilters.Item(7) = "Y" Then
-            If GlobalVars.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -542,7 +542,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
         ' EngMonths companies get dates converted through EngToOtherDate. All others use
         ' dd-MM-yyyy. The same choice is applied again to each voucher row.
-        If GlobalVars.Comp_CompanyDateType = EngMonths Then
+        If AppGlobals.Comp_CompanyDateType = EngMonths Then
             Lbl_Header5.Text = "From : " & EngToOtherDate(CDate(ReportFilters.Item(1))) & " To : " & EngToOtherDate(CDate(ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -554,7 +554,7 @@ Partial Public Class ReportTransactionList
         Do While Not (rsList.EOF)
             ' Leaving here skips the closing steps at the end of the method, so the progress bar
             ' stays visible and the flags keep their current values.
-            If GlobalVars.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             ' Percentage of rows handled. For example, row 50 of 200 gives 25. The counter runs
             ' from 1 up to RecordCount, so the value stays within 0 to 100. An empty result never
             ' enters the loop.
@@ -591,7 +591,7 @@ Partial Public Class ReportTransactionList
                     ' voucher reads as one block.
                     If CurTran <> rsList.Fields("vchcode").Value Then
                         Gtot1 = Gtot1 + 1
-                        If GlobalVars.Comp_CompanyDateType = EngMonths Then
+                        If AppGlobals.Comp_CompanyDateType = EngMonths Then
                             ListArr(0) = EngToOtherDate(CDate(rsList.Fields("dated").Value))
                         Else
                             ListArr(0) = Format(rsList.Fields("dated").Value, "dd-MM-yyyy")
@@ -717,7 +717,7 @@ Partial Public Class ReportTransactionList
                     ' Generated lines use PrevTran. This keeps their header decision independent
                     ' of the consumed lines of the same voucher.
                     If PrevTran <> rsList.Fields("vchcode").Value Then
-                        If GlobalVars.Comp_CompanyDateType = EngMonths Then
+                        If AppGlobals.Comp_CompanyDateType = EngMonths Then
                             ListArr(0) = EngToOtherDate(CDate(rsList.Fields("dated").Value))
                         Else
                             ListArr(0) = Format(rsList.Fields("dated").Value, "dd-MM-yyyy")
@@ -1268,7 +1268,7 @@ Partial Public Class ReportTransactionList
                 ' vouchers leave no row in the list, although the count query still includes them
                 ' in Gtot.
                 If ReportFilters.Item(5) = "Y" Then
-                    If GlobalVars.Comp_CompanyDateType = EngMonths Then
+                    If AppGlobals.Comp_CompanyDateType = EngMonths Then
                         ListArr(0) = EngToOtherDate(CDate(rsList.Fields("dated").Value))
                     Else
                         ListArr(0) = Format(rsList.Fields("dated").Value, "dd-MM-yyyy")
@@ -1303,8 +1303,8 @@ Partial Public Class ReportTransactionList
         Loop
         ' These closing steps match the early return at the top: both flags are set True, the
         ' progress bar is hidden, and pending messages are processed so it repaints.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -16,7 +16,7 @@ Partial Public Class ReportTransactionList
         Dim REPGRPOBJ As GALRAZO.UserControl.udtUserControl = AppGlobals.UserRights
         Dim tmpCustomOptionalFld As GALRAZO.ConfigurationInfo.udtVoucherSeriesConfig
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -220,7 +220,7 @@ Partial Public Class ReportTransactionList
             Rs1 = REPTRANQREYOBJ.RunSqlQueryReturn(SQLQuery, 1)
             TmpSrNo = 1
             While Rs1.EOF = False
-                If GlobalVars.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 PrgressBar.Value = (TmpSrNo / Rs1.RecordCount) * 100 : TmpSrNo = TmpSrNo + 1
                 ' A zero cancel value means the voucher's lines are listed. Any other value lists
                 ' the voucher as one "Cancelled" row, and only when ReportFilters(9) is "Y".
@@ -259,7 +259,7 @@ Partial Public Class ReportTransactionList
                     ' cancelled.
                     If ReportFilters(11) = "Y" Then Lbl_Footer3.Text = " * Unapproved Vouchers" : Lbl_Footer3.ForeColor = Color.Maroon
                     Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
-                    If GlobalVars.Comp_CompanyDateType = EnglishDate Then
+                    If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                         Lbl_Header5.Text = "From : " & GetDateInFormat(ReportFilters(1)) & " To : " & GetDateInFormat(ReportFilters(2))
                     Else
                         Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -295,7 +295,7 @@ Partial Public Class ReportTransactionList
                                 If Rs1.Fields("approvalstatus").Value = 0 Then RowData(tmpcolumn) = "*"
                                 tmpcolumn = tmpcolumn + 1
                             End If
-                            If GlobalVars.Comp_CompanyDateType = EnglishDate Then
+                            If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                                 RowData(tmpcolumn) = GetDateInFormat(Rs2.Fields("dated").Value)
                             Else
                                 RowData(tmpcolumn) = Format(Rs2.Fields("dated").Value, "dd-MM-yyyy")
@@ -740,7 +740,7 @@ Partial Public Class ReportTransactionList
                     If ReportFilters(9) = "Y" Then
                         tmpcolumn = 0
                         If ReportFilters(11) = "Y" Then RowData(tmpcolumn) = "" : tmpcolumn = tmpcolumn + 1
-                        If GlobalVars.Comp_CompanyDateType = EnglishDate Then
+                        If AppGlobals.Comp_CompanyDateType = EnglishDate Then
                             RowData(tmpcolumn) = GetDateInFormat(Rs1.Fields("dated").Value)
                         Else
                             RowData(tmpcolumn) = Format(Rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -759,7 +759,7 @@ Partial Public Class ReportTransactionList
                 End If
                 Rs1.MoveNext()
             End While
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

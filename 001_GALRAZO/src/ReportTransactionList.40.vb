@@ -38,8 +38,8 @@ Partial Public Class ReportTransactionList
         ' When the report is already loaded and refresh is checked, nothing is rebuilt. The flags
         ' and progress bar are set the same way as at the normal end.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -377,7 +377,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
         ' AD-dated companies go through ConvertTimeStampToLocalDate. All others use the dd-MM-yyyy
         ' format. The rows below follow the same rule.
-        If GlobalVar.Comp_CompanyDateType = CompanyDateTypeAD Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
             Lbl_Header5.Text = "From : " & ConvertTimeStampToLocalDate(CDate(ReportFilters.Item(1))) & " To : " & ConvertTimeStampToLocalDate(CDate(ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -426,7 +426,7 @@ Partial Public Class ReportTransactionList
                 ' The loop runs while reportAbort is False. Callers must clear it before calling,
                 ' because this method sets it to True on every exit path. Leaving through this
                 ' branch skips the cleanup at the end, so the progress bar stays visible.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 ' The loop body runs only when at least one row exists, so RecordCount is not zero
@@ -458,7 +458,7 @@ Partial Public Class ReportTransactionList
                 ' aligned.
                 If PrevVchcode <> MasterData.Fields("vchcode").Value Then
                     If IsDBNull(MasterData.Fields("dated").Value) = False Then
-                        If GlobalVar.Comp_CompanyDateType = CompanyDateTypeAD Then
+                        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                             ColArrayData(CountNo) = ConvertTimeStampToLocalDate(CDate(MasterData.Fields("dated").Value))
                         Else
                             ColArrayData(CountNo) = Format(MasterData.Fields("dated").Value, "dd-MM-yyyy")
@@ -790,7 +790,7 @@ Partial Public Class ReportTransactionList
             SqlText = SqlText & " order by dated,vchno,vchcode"
             MasterData = ExecQuery.RunSqlQueryReturn(SqlText, 1)
             While MasterData.EOF = False
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 PrgressBar.Value = (TotReportLineItems / MasterData.RecordCount) * 100
@@ -809,7 +809,7 @@ Partial Public Class ReportTransactionList
                 ColArrayData(8) = ""
                 ColArrayData(9) = ""
                 If IsDBNull(MasterData.Fields("dated").Value) = False Then
-                    If GlobalVar.Comp_CompanyDateType = CompanyDateTypeAD Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeAD Then
                         ColArrayData(0) = ConvertTimeStampToLocalDate(CDate(MasterData.Fields("dated").Value))
                     Else
                         ColArrayData(0) = Format(MasterData.Fields("dated").Value, "dd-MM-yyyy")
@@ -853,8 +853,8 @@ Partial Public Class ReportTransactionList
         End If
         ' Setting reportAbort here means the next call must clear it again before loading, or the
         ' loop stops at its first row.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -41,8 +41,8 @@ Partial Public Class ReportTransactionList
         Dim bln_MasterOptionalChecked20 As Boolean
         Dim MastCode As Long
         If ((RefreshReport.Checked = True) And (ReportReload = True)) Then
-            M.tmpentercnt = True
-            M.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -465,7 +465,7 @@ Partial Public Class ReportTransactionList
         ClearHeaderFooterLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
 
-        If M.Comp_CompanyDateType = ApplicationDateFormat Then
+        If AppGlobals.Comp_CompanyDateType = ApplicationDateFormat Then
             Lbl_Header5.Text = "From : " & ChangeDateFormat(ReportFilters.Item(1)) & " To : " & ChangeDateFormat((ReportFilters.Item(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -478,7 +478,7 @@ Partial Public Class ReportTransactionList
 
         Seriescode = ""
         Do While rs2.EOF = False
-            If M.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (cntrw / rs2.RecordCount) * 100
             cntrw = cntrw + 1
 
@@ -559,7 +559,7 @@ Partial Public Class ReportTransactionList
                 If TmpVchCode <> rs1.Fields("vchcode").Value Then
                     VchCount = VchCount + 1
                     'Fetching Details
-                    If M.Comp_CompanyDateType = ApplicationDateFormat Then
+                    If AppGlobals.Comp_CompanyDateType = ApplicationDateFormat Then
                         MyArray(tmpcnt) = ChangeDateFormat(rs1.Fields("dated").Value)
                     Else
                         MyArray(tmpcnt) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -1061,8 +1061,8 @@ Partial Public Class ReportTransactionList
         Loop
 
         Throw_Total_Footer = ShowValueOnFooterNew(MastList, Throw_Total_Footer)
-        M.tmpentercnt = True
-        M.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

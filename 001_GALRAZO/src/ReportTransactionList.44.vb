@@ -27,8 +27,8 @@ Partial Public Class ReportTransactionList
 
             ' This exit sets the same flags and hides the progress bar just as the normal end of
             ' the method does.
-            CR.tmpentercnt = True
-            CR.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -522,7 +522,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
 
         ' Header dates and row dates both follow the company calendar setting.
-        If CR.Comp_CompanyDateType = NepaliCalendarType Then
+        If AppGlobals.Comp_CompanyDateType = NepaliCalendarType Then
 
             Lbl_Header5.Text = "From : " & ConvertDateToNepali(CDate(ReportFilters.Item(1))) & " To : " & ConvertDateToNepali(CDate(ReportFilters.Item(2)))
         Else
@@ -541,7 +541,7 @@ Partial Public Class ReportTransactionList
 
             ' The abort flag is checked once per voucher. This method sets it True on both exits,
             ' so it must be False on entry, or the loop stops at the first voucher.
-            If CR.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' The value is taken before i is incremented. For example, the 3rd of 12 vouchers
             ' gives (3 / 12) * 100 = 25. With Option Strict Off, the Double result is converted to
             ' Integer on assignment.
@@ -644,7 +644,7 @@ Partial Public Class ReportTransactionList
                 ' vouchers, not lines, and becomes the fourth Tag field.
                 If PreviousVchCode <> rd_serial.Fields("vchcode").Value Then
                     Entryno = Entryno + 1
-                    If CR.Comp_CompanyDateType = NepaliCalendarType Then
+                    If AppGlobals.Comp_CompanyDateType = NepaliCalendarType Then
                         lvItemArray(j) = ConvertDateToNepali(CDate(rd_serial.Fields("dated").Value))
                     Else
                         lvItemArray(j) = Format(rd_serial.Fields("dated").Value, "dd-MM-yyyy")
@@ -1174,8 +1174,8 @@ Partial Public Class ReportTransactionList
         Loop
 
         ' The flags set here on completion are the same ones the early refresh exit sets.
-        CR.tmpentercnt = True
-        CR.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -47,8 +47,8 @@ Partial Public Class ReportTransactionList
         ' same end-of-run flags as the final lines are set. ReportReload is set True further down,
         ' so a second call with refresh checked stops here.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -140,7 +140,7 @@ Partial Public Class ReportTransactionList
         Call ShowReportHeader(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         ' Uses the same date format rule as the row dates further down: the back-date format when
         ' configured, otherwise dd-MM-yyyy.
-        If GlobalVars.Comp_CompanyDateType = FomatII_BackDate Then
+        If AppGlobals.Comp_CompanyDateType = FomatII_BackDate Then
             Lbl_Header5.Text = "From : " & FormatBackDate(ReportFilters.Item(0)) & " To : " & FormatBackDate(ReportFilters.Item(1))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -150,7 +150,7 @@ Partial Public Class ReportTransactionList
         While rsTrans.EOF = False
             ' Checked once per voucher, not per item. An abort returns before the closing steps at
             ' the end run.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Example: voucher 3 of 12 gives (3 / 12) * 100 = 25. The last voucher always gives
             ' 100, which keeps the value within the bar's 0-100 range.
             PrgressBar.Value = (CurIndex / rsTrans.RecordCount) * 100
@@ -210,7 +210,7 @@ Partial Public Class ReportTransactionList
                 If NewVchCode <> rsItemTemp.Fields("vchcode").Value Then
                     ' vchcntr is the voucher's ordinal within this report and goes into the Tag.
                     vchcntr = vchcntr + 1
-                    If GlobalVars.Comp_CompanyDateType = FomatII_BackDate Then
+                    If AppGlobals.Comp_CompanyDateType = FomatII_BackDate Then
                         Something(ColumnCount) = FormatBackDate(rsItemTemp.Fields("dated").Value)
                     Else
                         Something(ColumnCount) = Format(rsItemTemp.Fields("dated").Value, "dd-MM-yyyy")
@@ -636,8 +636,8 @@ Partial Public Class ReportTransactionList
         End While
         ' The run ends with reportAbort left True. The caller has to reset it to False before the
         ' next build, otherwise the loop stops at the first voucher.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' DoEvents lets the hidden progress bar and the filled list repaint before control
         ' returns.

@@ -21,8 +21,8 @@ Partial Public Class ReportTransactionList
         ' A second call with Refresh checked returns here, because ReportReload was set True by
         ' the first call. The abort flags and hidden progress bar match the end-of-run state.
         If RefreshReport.Checked = True And ReportReload Then
-            rsTmp.tmpentercnt = True
-            rsTmp.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -517,7 +517,7 @@ Partial Public Class ReportTransactionList
 
         ' Dates in the header and in the rows both follow Comp_CompanyDateType: BS dates go
         ' through FormatDateBS, and all others use dd-MM-yyyy.
-        If rsTmp.Comp_CompanyDateType = BSDATEBSMONTH Then
+        If AppGlobals.Comp_CompanyDateType = BSDATEBSMONTH Then
             Lbl_Header5.Text = "From : " & FormatDateBS(ReportFilters.Item(1)) & " To : " & FormatDateBS(ReportFilters.Item(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -536,7 +536,7 @@ Partial Public Class ReportTransactionList
         While rsTmpMast.EOF = False
             ' This is checked once per record. On abort, the rows already added stay in the list
             ' and the flags and progress bar at the end are left untouched.
-            If rsTmp.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' Progress is a percentage of RecordCount: row 5 of 20 sets 25, and the last row sets
@@ -560,7 +560,7 @@ Partial Public Class ReportTransactionList
                 End If
                 f(ColIndex) = CStr(SerialNo)
                 ColIndex = ColIndex + 1
-                If rsTmp.Comp_CompanyDateType = BSDATEBSMONTH Then
+                If AppGlobals.Comp_CompanyDateType = BSDATEBSMONTH Then
                     f(ColIndex) = FormatDateBS(rsTmpMast.Fields("dated").Value)
                 Else
                     f(ColIndex) = Format(rsTmpMast.Fields("dated").Value, "dd-MM-yyyy")
@@ -707,7 +707,7 @@ Partial Public Class ReportTransactionList
                     If ReportFilters.Item(14) = "Y" Then ColIndex = 1 'Approval Awaited Checkbox
                     f(ColIndex) = CStr(SerialNo)
 
-                    If rsTmp.Comp_CompanyDateType = BSDATEBSMONTH Then
+                    If AppGlobals.Comp_CompanyDateType = BSDATEBSMONTH Then
                         f(ColIndex + 1) = FormatDateBS(rsTmpMast.Fields("dated").Value)
                     Else
                         f(ColIndex + 1) = Format(rsTmpMast.Fields("dated").Value, "dd-MM-yyyy")
@@ -730,8 +730,8 @@ Partial Public Class ReportTransactionList
 
         ' This gives the same end state as the early return at the top: both flags set and the
         ' progress bar hidden.
-        rsTmp.tmpentercnt = True
-        rsTmp.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

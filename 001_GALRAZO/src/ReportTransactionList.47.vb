@@ -10,8 +10,8 @@ Partial Public Class ReportTransactionList
         ' A second call while the refresh box is ticked leaves the list as it is. It only raises
         ' the session flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentSession.tmpentercnt = True
-            CurrentSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -89,7 +89,7 @@ Partial Public Class ReportTransactionList
 
 
         Call ClearLabelsField(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
-        If CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
+        If AppGlobals.Comp_CompanyDateType = ConvertedDateType Then
             Lbl_Header5.Text = "From : " & ConvertDate(CDate(ReportFilters(0))) & " To : " & ConvertDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -99,7 +99,7 @@ Partial Public Class ReportTransactionList
         Dim localCount As Integer = 1
         Do While RsWork.EOF = False
             ' An abort leaves the rows loaded so far in the list.
-            If CurrentSession.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' rptLine starts at 1, so with 4 records the bar reads 25, 50, 75 and 100. An empty
@@ -138,7 +138,7 @@ Partial Public Class ReportTransactionList
                 ' and party fills slot 8 only when that column exists.
                 Header_Array(LineNo) = localCount
                 LineNo = LineNo + 1
-                If CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
+                If AppGlobals.Comp_CompanyDateType = ConvertedDateType Then
                     Header_Array(LineNo) = ConvertDate(CDate(RsWork.Fields("dated").Value))
                 Else
                     Header_Array(LineNo) = Format(RsWork.Fields("dated").Value, "dd-MM-yyyy")
@@ -180,7 +180,7 @@ Partial Public Class ReportTransactionList
             Else
                 If ReportFilters(10) = "Y" Then
                     Header_Array(0) = localCount
-                    If CurrentSession.Comp_CompanyDateType = ConvertedDateType Then
+                    If AppGlobals.Comp_CompanyDateType = ConvertedDateType Then
                         Header_Array(1) = ConvertDate(CDate(RsWork.Fields("dated").Value))
                     Else
                         Header_Array(1) = Format(RsWork.Fields("dated").Value, "dd-MM-yyyy")
@@ -215,8 +215,8 @@ Partial Public Class ReportTransactionList
 
         ' These are the same flags the early exit sets, so both paths leave the session in one
         ' state.
-        CurrentSession.tmpentercnt = True
-        CurrentSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

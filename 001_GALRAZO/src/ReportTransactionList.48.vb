@@ -63,8 +63,8 @@ Partial Public Class ReportTransactionList
         ' past this point. The same exit flags as the normal end are set so the caller sees a
         ' finished run.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -471,7 +471,7 @@ Partial Public Class ReportTransactionList
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
-        If GlobalVar.Comp_CompanyDateType = DateType_AD Then
+        If AppGlobals.Comp_CompanyDateType = DateType_AD Then
             ' AD-type companies use DisplayDate. Otherwise both ends of the range are shown as
             ' dd-MM-yyyy.
             Lbl_Header5.Text = "From : " & DisplayDate(CDate(ReportFilters(1))) & " To : " & DisplayDate(CDate(ReportFilters(2)))
@@ -539,7 +539,7 @@ Partial Public Class ReportTransactionList
             ' normal exits, so the caller must set it False before each run, or the loop stops
             ' before the first row. On abort the method returns at once, and rows already added
             ' stay in the grid.
-            If GlobalVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
 
@@ -575,7 +575,7 @@ Partial Public Class ReportTransactionList
             ' which adds a single marked row when filter 10 is "Y" and adds nothing to the totals.
             If rsHeader.Fields("cancelled").Value = 0 Then
                 If Not IsDBNull(rsHeader.Fields("Dated").Value) Then
-                    If GlobalVar.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         Col_List(AddRow) = DisplayDate(rsHeader.Fields("dated").Value)
                     Else
                         Col_List(AddRow) = Format(rsHeader.Fields("dated").Value, "dd-MM-yyyy")
@@ -1052,7 +1052,7 @@ Partial Public Class ReportTransactionList
                 ' A cancelled card gets one row with its date, number and the word "Cancelled" in
                 ' column 2, and only when filter 10 is "Y". It is not added to the footer totals.
                 If ReportFilters(10) = "Y" Then
-                    If GlobalVar.Comp_CompanyDateType = DateType_AD Then
+                    If AppGlobals.Comp_CompanyDateType = DateType_AD Then
                         Col_List(0) = DisplayDate(rsHeader.Fields("dated").Value)
                     Else
                         Col_List(0) = Format(rsHeader.Fields("dated").Value, "dd-MM-yyyy")
@@ -1084,8 +1084,8 @@ Partial Public Class ReportTransactionList
 
         ' These are the end-of-run flags the caller checks. reportAbort is left True, so it has to
         ' be cleared before the next run.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets the form process pending messages so the hidden progress bar and the finished grid
         ' are drawn before control returns.

@@ -17,8 +17,8 @@ Partial Public Class ReportTransactionList
         ' hides the progress bar and returns without rebuilding the list. Otherwise ReportReload
         ' is set so the next refresh-ticked call takes that path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gAppState.tmpentercnt = True
-            gAppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Return
@@ -79,7 +79,7 @@ Partial Public Class ReportTransactionList
             ' step with the checks in the row loop.
             If ReportFilters(5) = "Y" And gobjInventorySettings.udtInvJobCardDet.TagBom = True Then MastList.Columns.Add("Bom Name", 250, HorizontalAlignment.Left)
             If ReportFilters(6) = "Y" And gobjInventorySettings.udtInvJobCardDet.TagProcessBom = True Then MastList.Columns.Add("Process Bom Name", 250, HorizontalAlignment.Left)
-            If gAppState.Comp_CompanyDateType = AlternateDateType Then
+            If AppGlobals.Comp_CompanyDateType = AlternateDateType Then
                 Lbl_Header5.Text = "From : " & ToAlternateDate(ReportFilters(0)) & " To : " & ToAlternateDate(ReportFilters(1))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -120,10 +120,10 @@ Partial Public Class ReportTransactionList
             LastVchCode = 999999999999
             Dim MachineTypeStr As String
             While rs1.EOF = False
-                ' The loop exits at the first row if gAppState.reportAbort is still True from the
+                ' The loop exits at the first row if AppGlobals.reportAbort is still True from the
                 ' end of an earlier run, so the caller must clear it before calling. Leaving here
                 ' skips the cleanup at the end, so the progress bar stays visible.
-                If gAppState.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' MainLoop starts at 1 and is raised after the update, so the last row reaches
                 ' 100. With 3 rows the values are 33.33, 66.67 and 100, stored as 33, 67 and 100.
                 PrgressBar.Value = (MainLoop / rs1.RecordCount) * 100
@@ -151,7 +151,7 @@ Partial Public Class ReportTransactionList
                 ' branch, which adds a row only when filter 10 is "Y".
                 If rs1.Fields.Item("cancelled").Value = 0 Then
                     If IsDBNull(rs1.Fields.Item("Dated").Value) = False Then
-                        If gAppState.Comp_CompanyDateType = AlternateDateType Then
+                        If AppGlobals.Comp_CompanyDateType = AlternateDateType Then
                             RowValues(SubLoop) = ToAlternateDate(rs1.Fields.Item("dated").Value)
                         Else
                             RowValues(SubLoop) = Format(rs1.Fields.Item("dated").Value, "dd-MM-yyyy")
@@ -453,7 +453,7 @@ Partial Public Class ReportTransactionList
                     ' parameter block. "Cancelled" is written to cell 2, which is the party column
                     ' when that column is shown and the item column when it is not.
                     If ReportFilters(10) = "Y" Then
-                        If gAppState.Comp_CompanyDateType = AlternateDateType Then
+                        If AppGlobals.Comp_CompanyDateType = AlternateDateType Then
                             RowValues(0) = ToAlternateDate(rs1.Fields.Item("dated").Value)
                         Else
                             RowValues(0) = Format(rs1.Fields.Item("dated").Value, "dd-MM-yyyy")
@@ -539,8 +539,8 @@ Partial Public Class ReportTransactionList
             End While
             ' Normal completion sets the same flags as the early-return path, then hides the
             ' progress bar. DoEvents lets the form repaint before control returns.
-            gAppState.tmpentercnt = True
-            gAppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

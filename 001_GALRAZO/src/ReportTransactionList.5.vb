@@ -41,8 +41,8 @@ Partial Public Class ReportTransactionList
         ' checked, a second call only raises the abort flags and hides the progress bar; it does
         ' not rebuild the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            pubGlobal.tmpentercnt = True
-            pubGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -355,7 +355,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters(7) = "Y" Then
             ' Both captions show the same gstno value, which is master1.t10 of the party. Only the
             ' heading and width depend on the country.
-            If pubGlobal.Comp_Country <> "India" Then
+            If AppGlobals.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -630,7 +630,7 @@ Partial Public Class ReportTransactionList
         Lbl_Header4.Text = "Series Name : " & ReportFilters(0)
 
         ' The same date-type switch is used for the header and for every row's date cell.
-        If pubGlobal.Comp_CompanyDateType = ENGLISH_DATE Then
+        If AppGlobals.Comp_CompanyDateType = ENGLISH_DATE Then
             Lbl_Header5.Text = "From : " & funFormatDate(CDate(ReportFilters(1))) & " To : " & funFormatDate(CDate(ReportFilters(2)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -644,7 +644,7 @@ Partial Public Class ReportTransactionList
         ' path the progress bar stays visible and the closing flag updates are skipped.
         Do While rsVch.EOF = False
 
-            If pubGlobal.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             ' The percentage uses the row number before it is incremented, so the last row shows
@@ -677,7 +677,7 @@ Partial Public Class ReportTransactionList
                 ' blanks in those cells, so linecnt counts vouchers, not lines.
                 If dblcode <> rsVch.Fields("vchcode").Value Then
                     linecnt = linecnt + 1
-                    If pubGlobal.Comp_CompanyDateType = ENGLISH_DATE Then
+                    If AppGlobals.Comp_CompanyDateType = ENGLISH_DATE Then
                         udtLedStrSel(0) = funFormatDate(rsVch.Fields("dated").Value)
                     Else
                         udtLedStrSel(0) = Format(rsVch.Fields("dated").Value, "dd-MM-yyyy")
@@ -1077,7 +1077,7 @@ Partial Public Class ReportTransactionList
 
                 If ReportFilters(9) = "Y" Then
 
-                    If pubGlobal.Comp_CompanyDateType = ENGLISH_DATE Then
+                    If AppGlobals.Comp_CompanyDateType = ENGLISH_DATE Then
                         udtLedStrSel(0) = funFormatDate(rsVch.Fields("dated").Value)
                     Else
                         udtLedStrSel(0) = Format(rsVch.Fields("dated").Value, "dd-MM-yyyy")
@@ -1119,8 +1119,8 @@ Partial Public Class ReportTransactionList
 
         ' The same flags are raised as on the early exit at the top, so both ways out leave the
         ' shared state alike.
-        pubGlobal.tmpentercnt = True
-        pubGlobal.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         ' This lets the form repaint after the progress bar is hidden.

@@ -14,8 +14,8 @@ Partial Public Class ReportTransactionList
         Const Comp_ShowDateAs_Financial As String = CompanyDateTypeAD
         Dim entercnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            ReportStatus.tmpentercnt = True
-            ReportStatus.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before the method returns.
             Application.DoEvents()
@@ -111,10 +111,10 @@ Partial Public Class ReportTransactionList
         ' entercnt is the 1-based position of the current voucher and drives the progress bar.
         entercnt = 1
         Do While rs_main.EOF = False
-            ' This method sets ReportStatus.reportAbort to True on both of its exits and never
+            ' This method sets AppGlobals.reportAbort to True on both of its exits and never
             ' clears it. The caller must reset it to False before calling, or the loop stops at
             ' the first voucher.
-            If ReportStatus.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' RecordCount must be above zero here, which holds because the loop runs only on a
             ' current row. The fraction is rounded to an Integer when assigned. If the detail
             ' blocks that reset entercnt are off, three vouchers give 33, 67 and 100. The value
@@ -150,7 +150,7 @@ Partial Public Class ReportTransactionList
                 ' blank.
                 Dim tmpint As Double
                 ' The date-range header is written again for every open voucher.
-                If ReportStatus.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
+                If AppGlobals.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
                     Lbl_Header5.Text = "From : " & getDateText(ReportFilters(0)) & " To : " & getDateText(ReportFilters(1))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -181,7 +181,7 @@ Partial Public Class ReportTransactionList
                     ' it.
                     If tmpint <> rs1.Fields("vchcode").Value Then
                         tmpvoucher_cnt = tmpvoucher_cnt + 1
-                        If ReportStatus.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
+                        If AppGlobals.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
                             tmpstring(tmpval) = getDateText(rs1.Fields("dated").Value)
                         Else
                             tmpstring(tmpval) = Format(rs1.Fields("dated").Value, "dd-MM-yyyy")
@@ -697,7 +697,7 @@ Partial Public Class ReportTransactionList
                 If ReportFilters(8) = "Y" Then
                     tmpval = 0
                     ' Dates follow the same financial or dd-MM-yyyy choice used for item rows.
-                    If ReportStatus.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
+                    If AppGlobals.Comp_CompanyDateType = Comp_ShowDateAs_Financial Then
                         tmpstring(tmpval) = getDateText(rs_main.Fields("dated").Value)
                     Else
                         tmpstring(tmpval) = Format(rs_main.Fields("dated").Value, "dd-MM-yyyy")
@@ -725,8 +725,8 @@ Partial Public Class ReportTransactionList
         Loop
         ' The same end flags as the early exit are set. reportAbort stays True after this, so the
         ' next run must clear it.
-        ReportStatus.tmpentercnt = True
-        ReportStatus.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -40,8 +40,8 @@ Partial Public Class ReportTransactionList
         ' ReportReload is set True on every build and never cleared here. After the first build, a
         ' call with RefreshReport ticked therefore raises the abort flags instead of rebuilding.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gReportState.tmpentercnt = True
-            gReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -478,7 +478,7 @@ Partial Public Class ReportTransactionList
             Do While itmtrans.EOF = False
                 ' Leaving here keeps the rows already added and skips the closing block, so
                 ' tmpentercnt, the progress bar and the final DoEvents are left as they are.
-                If gReportState.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 ' cnt starts at 1, so with 4 vouchers the bar shows 25, 50, 75 and 100. With no
@@ -518,7 +518,7 @@ Partial Public Class ReportTransactionList
                     ' Header labels are rewritten with the same values for every non-cancelled
                     ' voucher.
                     Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
-                    If gReportState.Comp_CompanyDateType = FinancialDateType Then
+                    If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                         Lbl_Header5.Text = "From : " & FormatTallyDateFinancial(CDate(ReportFilters.Item(1))) & " To : " & FormatTallyDateFinancial(CDate(ReportFilters.Item(2)))
                     Else
 
@@ -554,7 +554,7 @@ Partial Public Class ReportTransactionList
                         If vchcodechk <> gen.Fields("vchcode").Value Then
                             cntr = cntr + 1
 
-                            If gReportState.Comp_CompanyDateType = FinancialDateType Then
+                            If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
                                 tempstr(gtcnt) = FormatTallyDateFinancial(CDate(gen.Fields("dated").Value))
                             Else
 
@@ -1016,7 +1016,7 @@ Partial Public Class ReportTransactionList
                     ' nothing to the totals, do not advance cntr, and their Tag stays Nothing.
                     If ReportFilters.Item(9) = "Y" Then
                         gtcnt = 0
-                        If gReportState.Comp_CompanyDateType = FinancialDateType Then
+                        If AppGlobals.Comp_CompanyDateType = FinancialDateType Then
 
                             tempstr(gtcnt) = FormatTallyDateFinancial(CDate(itmtrans.Fields("dated").Value))
                         Else
@@ -1048,8 +1048,8 @@ Partial Public Class ReportTransactionList
             ' reportAbort is left True after a full run, and the row loop tests it before every
             ' voucher, so it must be cleared before the next call or the loop stops on its first
             ' row.
-            gReportState.tmpentercnt = True
-            gReportState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         End If

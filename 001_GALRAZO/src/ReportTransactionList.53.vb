@@ -23,8 +23,8 @@ Partial Public Class ReportTransactionList
         ' hides the progress bar and raises reportAbort. It does not rebuild the list, and a loop
         ' still running stops at its abort check.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -77,7 +77,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(5) = "N" Then
             Str = Str & " and vchcode in (select vchcode from tran1 where (v40 <> 0 or approvalstatus=0) and vchtype=" & 6 & " )  "
         End If
-        Str = Str & " and dated >= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
+        Str = Str & " and dated >= " & SqlFormatter.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & SqlFormatter.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
         Str = Str & "  group by vchcode "
 
         Str = Str & " union all "
@@ -86,7 +86,7 @@ Partial Public Class ReportTransactionList
             Str = Str & " and (v40 <> 0 or approvalstatus=0) "
         End If
 
-        Str = Str & " and dated >= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
+        Str = Str & " and dated >= " & SqlFormatter.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & SqlFormatter.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
         Str = Str & "  group by vchcode ) as v  "
 
         If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
@@ -112,7 +112,7 @@ Partial Public Class ReportTransactionList
         If ReportFilters.Item(5) = "N" Then
             Str = Str & " and vchcode in (select vchcode from tran1 where (v40 <> 0 or approvalstatus=0) and vchtype=" & 6 & " )  "
         End If
-        Str = Str & " and dated >= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateFunctions.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
+        Str = Str & " and dated >= " & SqlFormatter.FromDateFormat4SQL(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & SqlFormatter.FromDateFormat4SQL(CDate(ReportFilters.Item(2)), 0, False) & " "
         Str = Str & "  order by dated,vchno,vchcode "
         If rs IsNot Nothing AndAlso rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
         rs = New Recordset
@@ -121,7 +121,7 @@ Partial Public Class ReportTransactionList
         Str_Mst = ""
         Call PleaseWait(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
-        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeNone Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeNone Then
             Lbl_Header5.Text = "From : " & Date2Str(ReportFilters.Item(1)) & " To : " & Date2Str(ReportFilters.Item(2))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -129,7 +129,7 @@ Partial Public Class ReportTransactionList
 
         tmpcnt = 1
         While rs.EOF = False
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 rs.Close()
                 Exit Sub
             End If
@@ -154,7 +154,7 @@ Partial Public Class ReportTransactionList
             ' relies on the ORDER BY keeping a voucher's rows adjacent.
             If D1 <> rs.Fields("vchcode").Value Then
                 NoOfVch = NoOfVch + 1
-                If GlobalVars.Comp_CompanyDateType = CompanyDateTypeNone Then
+                If AppGlobals.Comp_CompanyDateType = CompanyDateTypeNone Then
                     StrArr(0) = Date2Str(rs.Fields("dated").Value)
                 Else
                     StrArr(0) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -211,8 +211,8 @@ Partial Public Class ReportTransactionList
         rs.Close()
 
         ' These are the same flags as the early exit, so the caller sees the load as finished.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

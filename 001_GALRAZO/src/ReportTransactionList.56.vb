@@ -302,7 +302,7 @@ Partial Public Class ReportTransactionList
                 sql = sql & " and seriescode in (" & SerGrp & ") "
             End If
         Else
-            sql = sql & " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), MasterType.SaleSeries) & "  "
+            sql = sql & " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
         End If
         ' Both ends of the date range are inclusive. DateInPageFormat's output is pasted into the
         ' SQL as it stands, so it has to yield a literal that the database can compare against
@@ -337,7 +337,7 @@ Partial Public Class ReportTransactionList
                 sql = sql & " and seriescode in (" & SerGrp & ") "
             End If
         Else
-            sql = sql & " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), MasterType.SaleSeries) & "  "
+            sql = sql & " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
         End If
         sql = sql & " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
         sql = sql & "  group by vchcode) as v  "
@@ -384,7 +384,7 @@ Partial Public Class ReportTransactionList
                 Sql1 = Sql1 & " and seriescode in (" & SerGrp & ") "
             End If
         Else
-            Sql1 = Sql1 + " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), MasterType.SaleSeries) & "  "
+            Sql1 = Sql1 + " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
         End If
         Sql1 = Sql1 + " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
         ' Cancelled vouchers are appended from tran1 with the same sixteen columns in the same
@@ -429,7 +429,7 @@ Partial Public Class ReportTransactionList
                     Sql1 = Sql1 & " and seriescode in (" & SerGrp & ") "
                 End If
             Else
-                Sql1 = Sql1 + " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), MasterType.SaleSeries) & "  "
+                Sql1 = Sql1 + " and seriescode = " & masterSrv.MasterSeriesName2Code(ReportFilters.Item(0), eMasterType.SaleSeries) & "  "
             End If
             Sql1 = Sql1 + " and dated >= " & DateInPageFormat(CDate(ReportFilters.Item(1)), 0, False) & "  and dated <= " & DateInPageFormat(CDate(ReportFilters.Item(2)), 0, False) & " "
         End If

@@ -16,8 +16,8 @@ Partial Public Class ReportTransactionList
         ' later call only sets the flags and hides the progress bar, and returns before touching
         ' the list.
         If RefreshReport.Checked And ReportReload = True Then 'refresh click
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -297,11 +297,11 @@ Partial Public Class ReportTransactionList
 
         ' "ONE" passes False and "GROUP" passes True to BranchSeriesList. Any other group value
         ' adds no branch filter.
-        If SessionInfo.ReportBranchName <> "ALL" Then
-            If SessionInfo.ReportBranchGroup = "ONE" Then
-                branchFilter = branchFilter & " and seriescode in (" & BranchSeriesList(SessionInfo.ReportBranchName, False) & " ) "
-            ElseIf SessionInfo.ReportBranchGroup = "GROUP" Then
-                branchFilter = branchFilter & " and seriescode in (" & BranchSeriesList(SessionInfo.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                branchFilter = branchFilter & " and seriescode in (" & BranchSeriesList(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                branchFilter = branchFilter & " and seriescode in (" & BranchSeriesList(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -506,7 +506,7 @@ Partial Public Class ReportTransactionList
         masterrsv = DbQuery.RunSqlQueryReturn(SqlQuery, 1)
 
         Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
-        If SessionInfo.Comp_CompanyDateType = DateType_International Then
+        If AppGlobals.Comp_CompanyDateType = DateType_International Then
             Lbl_Header5.Text = "From : " & FormatDateInternational(CDate(ReportFilters(1))) & " To : " & FormatDateInternational(CDate(ReportFilters(2)))
         Else
             ' Non-international companies show the range as dd-MM-yyyy.
@@ -526,7 +526,7 @@ Partial Public Class ReportTransactionList
         While (masterrsv.EOF <> True)
 
             ' Checked once per row, so a cancel takes effect between rows.
-            If SessionInfo.reportAbort Then
+            If AppGlobals.reportAbort Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -654,7 +654,7 @@ Partial Public Class ReportTransactionList
                     End If
                     ts = ts + 1
                 End If
-                If SessionInfo.Comp_CompanyDateType = DateType_International Then
+                If AppGlobals.Comp_CompanyDateType = DateType_International Then
                     lvarray(ts) = FormatDateInternational(masterrsv.Fields("dated").Value)
                 Else
                     lvarray(ts) = Format(masterrsv.Fields("dated").Value, "dd-MM-yyyy")
@@ -902,8 +902,8 @@ Partial Public Class ReportTransactionList
 
         MastList.EndUpdate()
         ' This leaves the same end state as the refresh early exit at the top.
-        SessionInfo.tmpentercnt = True
-        SessionInfo.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

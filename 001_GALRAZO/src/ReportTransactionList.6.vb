@@ -20,8 +20,8 @@ Partial Public Class ReportTransactionList
                 ' When the refresh box is checked and this report was already loaded, the list is
                 ' left as it is and no query is run. The flags are set as on a normal finish.
                 If RefreshReport.Checked And ReportReload = True Then
-                    GlobalVars.tmpentercnt = True
-                    GlobalVars.reportAbort = True
+                    AppGlobals.tmpentercnt = True
+                    AppGlobals.reportAbort = True
                     PrgressBar.Visible = False
                     ' DoEvents lets the form repaint with the progress bar hidden before
                     ' returning.
@@ -67,7 +67,7 @@ Partial Public Class ReportTransactionList
                 ' or reordering a column here must be mirrored in every fill block, or values and
                 ' totals shift under the wrong heading.
                 If ReportFilters.Item(6) = "Y" Then
-                    If GlobalVars.Comp_Country <> "India" Then
+                    If AppGlobals.Comp_Country <> "India" Then
                         MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
                     Else
                         MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -166,7 +166,7 @@ Partial Public Class ReportTransactionList
                 Call SetLabelHeadingsOnReports(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
 
                 ''''Updating Header 5 with Fromdate and To Date'''
-                If GlobalVars.Comp_CompanyDateType = ENGLISH_CONSTANT Then
+                If AppGlobals.Comp_CompanyDateType = ENGLISH_CONSTANT Then
                     Lbl_Header5.Text = "From : " & ConvertDateToExternalRep(ReportFilters.Item(0)) & " To : " & ConvertDateToExternalRep(ReportFilters.Item(1))
                 Else
                     Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -179,7 +179,7 @@ Partial Public Class ReportTransactionList
                 TItem = 1
                 While Not Transact.EOF
                     ' Rows already added stay in the list when the run is aborted.
-                    If GlobalVars.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
 
                     PrgressBar.Value = CInt((TItem / Transact.RecordCount) * 100)
                     TItem = TItem + 1
@@ -209,7 +209,7 @@ Partial Public Class ReportTransactionList
                         If CurVchCode <> Transact.Fields("vchcode").Value Then
                             EntryCounter = EntryCounter + 1
 
-                            If GlobalVars.Comp_CompanyDateType = ENGLISH_CONSTANT Then
+                            If AppGlobals.Comp_CompanyDateType = ENGLISH_CONSTANT Then
                                 ArrFields(0) = ConvertDateToExternalRep(Transact.Fields("dated").Value)
                             Else
                                 ArrFields(0) = Format((Transact.Fields("dated").Value), "dd-MM-yyyy")
@@ -466,7 +466,7 @@ Partial Public Class ReportTransactionList
                     Else
                         '''''''''''''' Canceled Tammplate code Write from here
                         If ReportFilters.Item(8) = "Y" Then
-                            If GlobalVars.Comp_CompanyDateType = ENGLISH_CONSTANT Then
+                            If AppGlobals.Comp_CompanyDateType = ENGLISH_CONSTANT Then
                                 ArrFields(0) = ConvertDateToExternalRep(Transact.Fields("dated").Value)
                             Else
                                 ArrFields(0) = Format((Transact.Fields("dated").Value), "dd-MM-yyyy")
@@ -506,8 +506,8 @@ Partial Public Class ReportTransactionList
                 ' Both flags are left True, the same as on the early return at the top.
                 ' reportAbort must be cleared before the next run, or the loop exits at its first
                 ' row.
-                GlobalVars.tmpentercnt = True
-                GlobalVars.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 ' DoEvents lets the form repaint with the progress bar hidden before returning.
                 Application.DoEvents()

@@ -35,8 +35,8 @@ Partial Public Class ReportTransactionList
         ' With Refresh ticked and a load already started, this call only raises the abort flags
         ' that the row loop checks. It then jumps to the common exit without loading anything.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CurrentCompany.tmpentercnt = True
-            CurrentCompany.reportAbort = True
+            CompanyInfo.tmpentercnt = True
+            CompanyInfo.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             GoTo AllReadyCancelled
@@ -91,7 +91,7 @@ Partial Public Class ReportTransactionList
         ' The header reads TIN/ITPAN No. outside India and GST No. inside it. Either way the
         ' column shows master1.t10 of the party.
         If ReportFilters(6) = "Y" Then
-            If CurrentCompany.Comp_Country <> "India" Then
+            If CompanyInfo.Comp_Country <> "India" Then
                 MastList.Columns.Add("TIN/ITPAN No.", 120, HorizontalAlignment.Left)
             Else
                 MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
@@ -210,7 +210,7 @@ Partial Public Class ReportTransactionList
 
         ' Header dates and row dates follow the same rule: ChangeDateforDiffFormat for
         ' EngDateType, dd-MM-yyyy otherwise.
-        If CurrentCompany.Comp_CompanyDateType = EngDateType Then
+        If CompanyInfo.Comp_CompanyDateType = EngDateType Then
             Lbl_Header5.Text = "From : " & ChangeDateforDiffFormat(CDate(ReportFilters(0))) & " To : " & ChangeDateforDiffFormat(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -225,7 +225,7 @@ Partial Public Class ReportTransactionList
 
             ' Exit Sub returns without reaching AllReadyCancelled. On this path the progress bar
             ' and flags are left as they are.
-            If CurrentCompany.reportAbort Then
+            If CompanyInfo.reportAbort Then
                 Exit Sub
             End If
 
@@ -278,7 +278,7 @@ Partial Public Class ReportTransactionList
             If CurrentVchCode <> rs.Fields("vchcode").Value Then
                 VoucherCount = VoucherCount + 1
 
-                If CurrentCompany.Comp_CompanyDateType = EngDateType Then
+                If CompanyInfo.Comp_CompanyDateType = EngDateType Then
                     ListItem(TmpCnt) = ChangeDateforDiffFormat(CDate(rs.Fields("dated").Value))
                 Else
                     ListItem(TmpCnt) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -972,8 +972,8 @@ Partial Public Class ReportTransactionList
 ' Reached after the last row and from the Refresh cancel jump, but not from the abort Exit Sub.
 ' Both paths leave both flags True and the progress bar hidden.
 AllReadyCancelled:
-        CurrentCompany.tmpentercnt = True
-        CurrentCompany.reportAbort = True
+        CompanyInfo.tmpentercnt = True
+        CompanyInfo.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -12,8 +12,8 @@ Partial Public Class ReportTransactionList
         ' When refresh is checked and a load has already started, this call only stops it. The row
         ' loop checks reportAbort before each row and exits.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gblReportTransaction.tmpentercnt = True
-            gblReportTransaction.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -113,7 +113,7 @@ Partial Public Class ReportTransactionList
             RS = objLRMS.RunSqlQueryReturn(FltrStr, 1)
             Lbl_Header4.Text = "Series Name : " & ReportFilters.Item(0)
 
-            If gblReportTransaction.Comp_CompanyDateType = BS_DATE Then
+            If AppGlobals.Comp_CompanyDateType = BS_DATE Then
                 Lbl_Header5.Text = "From : " & CnvAdDateToBsDate(ReportFilters.Item(1)) & " To : " & CnvAdDateToBsDate(ReportFilters.Item(2))
             Else
                 Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(2)), "dd-MM-yyyy")
@@ -122,7 +122,7 @@ Partial Public Class ReportTransactionList
             PROGESS_COUNT = 1
 
             While RS.EOF <> True
-                If gblReportTransaction.reportAbort = True Then RS.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then RS.Close() : Exit Sub
                 ' Row 3 of 8 gives 37.5, which is stored as 38 in the integer Value. The last row
                 ' gives 100.
                 PrgressBar.Value = (PROGESS_COUNT / RS.RecordCount) * 100
@@ -154,10 +154,10 @@ Partial Public Class ReportTransactionList
                 RS.MoveNext()
             End While
             RS.Close()
-            gblReportTransaction.tmpentercnt = True
+            AppGlobals.tmpentercnt = True
             ' The flag is set on normal completion too, so a later refresh starts a new load
             ' rather than aborting.
-            gblReportTransaction.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If
@@ -169,7 +169,7 @@ Partial Public Class ReportTransactionList
         Dim p As Integer
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            gblReportTransaction.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -246,7 +246,7 @@ Partial Public Class ReportTransactionList
             p = 0
             PROGESS_COUNT = 1
             While rs.EOF <> True
-                If gblReportTransaction.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 PrgressBar.Value = (PROGESS_COUNT / rs.RecordCount) * 100
@@ -325,7 +325,7 @@ Partial Public Class ReportTransactionList
                 MastList.Items.Add(Linelst)
                 rs.MoveNext()
             End While
-            gblReportTransaction.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -55,49 +55,49 @@ Public Class ReportUDT
     ''' </summary>
     Public Function LoadReportUDt(ByVal Rep As udtReportUDT)
 
-        AppState.tmpentercnt = Rep.tmpentercnt
-        AppState.reportAbort = Rep.reportAbort
+        AppGlobals.tmpentercnt = Rep.tmpentercnt
+        AppGlobals.reportAbort = Rep.reportAbort
 
-        AppState.TempSelectedAccount = Rep.TempSelectedAccount
-        AppState.TempSelectedItem = Rep.TempSelectedItem
-        AppState.TempSelectedMC = Rep.TempSelectedMC
+        AppGlobals.TempSelectedAccount = Rep.TempSelectedAccount
+        AppGlobals.TempSelectedItem = Rep.TempSelectedItem
+        AppGlobals.TempSelectedMC = Rep.TempSelectedMC
 
-        AppState.Comp_BooksFrom = Rep.Comp_BooksFrom
-        AppState.Comp_FirstFYDate = Rep.Comp_FirstFYDate
-        AppState.Comp_FYBegin = Rep.Comp_FYBegin
-        AppState.Comp_FYBegin_Roman = Rep.Comp_FYBegin_Roman
-        AppState.Comp_BooksFrom_Roman = Rep.Comp_BooksFrom_Roman
-        AppState.Comp_CompanyDateType = Rep.Comp_CompanyDateType
-        AppState.Comp_Country = Rep.Comp_Country
-        AppState.Comp_GSTType = Rep.Comp_GSTType
-        AppState.Comp_EnableCess = Rep.Comp_EnableCess
-        AppState.Comp_EnableACess = Rep.Comp_EnableACess
-        AppState.Comp_UTState = Rep.Comp_UTState
-        AppState.Comp_NepaliCompany = Rep.Comp_NepaliCompany
-        AppState.CurrentCompOpen = Rep.CurrentCompOpen
-        AppState.LastCheckDate = Rep.LastCheckDate
-        AppState.Comp_EnableGST = Rep.Comp_EnableGST
-        AppState.CurrentEdition = Rep.CurrentEdition
-        AppState.Comp_GSTIN = Rep.Comp_GSTIN
-        AppState.Comp_Name = Rep.Comp_Name
-        AppState.Comp_State = Rep.Comp_State
-        AppState.Comp_Add1 = Rep.Comp_Add1
-        AppState.Comp_Add2 = Rep.Comp_Add2
-        AppState.Comp_Add3 = Rep.Comp_Add3
-        AppState.Comp_Add4 = Rep.Comp_Add4
+        AppGlobals.Comp_BooksFrom = Rep.Comp_BooksFrom
+        AppGlobals.Comp_FirstFYDate = Rep.Comp_FirstFYDate
+        AppGlobals.Comp_FYBegin = Rep.Comp_FYBegin
+        AppGlobals.Comp_FYBegin_Roman = Rep.Comp_FYBegin_Roman
+        AppGlobals.Comp_BooksFrom_Roman = Rep.Comp_BooksFrom_Roman
+        AppGlobals.Comp_CompanyDateType = Rep.Comp_CompanyDateType
+        AppGlobals.Comp_Country = Rep.Comp_Country
+        AppGlobals.Comp_GSTType = Rep.Comp_GSTType
+        AppGlobals.Comp_EnableCess = Rep.Comp_EnableCess
+        AppGlobals.Comp_EnableACess = Rep.Comp_EnableACess
+        AppGlobals.Comp_UTState = Rep.Comp_UTState
+        AppGlobals.Comp_NepaliCompany = Rep.Comp_NepaliCompany
+        AppGlobals.CurrentCompOpen = Rep.CurrentCompOpen
+        AppGlobals.LastCheckDate = Rep.LastCheckDate
+        AppGlobals.Comp_EnableGST = Rep.Comp_EnableGST
+        AppGlobals.CurrentEdition = Rep.CurrentEdition
+        AppGlobals.Comp_GSTIN = Rep.Comp_GSTIN
+        AppGlobals.Comp_Name = Rep.Comp_Name
+        AppGlobals.Comp_State = Rep.Comp_State
+        AppGlobals.Comp_Add1 = Rep.Comp_Add1
+        AppGlobals.Comp_Add2 = Rep.Comp_Add2
+        AppGlobals.Comp_Add3 = Rep.Comp_Add3
+        AppGlobals.Comp_Add4 = Rep.Comp_Add4
 
-        AppState.Comp_StateCode = Rep.Comp_StateCode
-        AppState.EwayEinvDet_Vchcode = Rep.EwayEinvDet_Vchcode
-        AppState.Comp_PAN = Rep.Comp_PAN
+        AppGlobals.Comp_StateCode = Rep.Comp_StateCode
+        AppGlobals.EwayEinvDet_Vchcode = Rep.EwayEinvDet_Vchcode
+        AppGlobals.Comp_PAN = Rep.Comp_PAN
         LastReportsColumns = Rep.LastReportsColumns
         LastOpenReportFormatName = Rep.LastOpenReportFormatName
         LastOpenReportID = Rep.LastOpenReportID
-        AppState.DateSettingRomanout = Rep.DateSettingRomanout
+        AppGlobals.DateSettingRomanout = Rep.DateSettingRomanout
 
-        AppState.ReportBranchName = Rep.ReportBranchName
-        AppState.ReportBranchGroup = Rep.ReportBranchGroup
+        AppGlobals.ReportBranchName = Rep.ReportBranchName
+        AppGlobals.ReportBranchGroup = Rep.ReportBranchGroup
 
-        AppState.UdtGenerateEwayCount = Rep.UdtGenerateEwayCount
+        AppGlobals.UdtGenerateEwayCount = Rep.UdtGenerateEwayCount
     End Function
     ''' <summary>
     ''' Fills only tmpentercnt, reportAbort and LastReportsColumns. Every other field keeps its
@@ -105,8 +105,8 @@ Public Class ReportUDT
     ''' sets the company and date fields in AppState to those defaults.
     ''' </summary>
     Public Function LoadReportUDt2() As udtReportUDT
-        LoadReportUDt2.tmpentercnt = AppState.tmpentercnt
-        LoadReportUDt2.reportAbort = AppState.reportAbort
+        LoadReportUDt2.tmpentercnt = AppGlobals.tmpentercnt
+        LoadReportUDt2.reportAbort = AppGlobals.reportAbort
 
         LoadReportUDt2.LastReportsColumns = LastReportsColumns
         Return LoadReportUDt2

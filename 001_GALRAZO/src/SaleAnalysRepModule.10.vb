@@ -6,8 +6,8 @@ Partial Public Class SaleAnalysRepModule
         ' With Refresh checked, any call after the first returns at once and leaves the list as
         ' built. ReportReload is ByRef and is set True below, so the caller keeps that state.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -37,7 +37,7 @@ Partial Public Class SaleAnalysRepModule
 
         ' wheretype is built once and reused in both the main and detail queries, so both see the
         ' same date range.
-        If GlobalVars.Comp_CompanyDateType = CDTAC Then
+        If AppGlobals.Comp_CompanyDateType = CDTAC Then
             wheretype = modMain.ADDFilters(ReportFilters(9), ReportFilters(10))
         Else
             wheretype = modMain.ADDFiltersByDate(ReportFilters(9), ReportFilters(10))
@@ -214,10 +214,10 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
             ' TempSelectedAccount is inserted as is, so it must already be a comma-separated list
             ' of codes.
-            SelectQuery = SelectQuery & " and v80 in (" & GlobalVars.TempSelectedAccount & ") "
+            SelectQuery = SelectQuery & " and v80 in (" & AppGlobals.TempSelectedAccount & ") "
 
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
-            SelectQuery = SelectQuery & " and v80 in (select mastercode from mastercategory where catecode=" & mastercode.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
+            SelectQuery = SelectQuery & " and v80 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
         End If
 
         If ReportFilters.Item(6) = "ONE" Then
@@ -230,7 +230,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters.Item(6) = "ALL" Then
             SelectQuery = SelectQuery & ""
         ElseIf ReportFilters.Item(6) = "SELECTED" Then
-            SelectQuery = SelectQuery & " and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+            SelectQuery = SelectQuery & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         ' The grouping keys (party, unit code, place, month) must match the columns selected
         ' above. Grouping makes one main row per combination, and each row triggers one detail
@@ -271,7 +271,7 @@ Partial Public Class SaleAnalysRepModule
         While rssalemain.EOF <> True
             ' The flag is checked once per main row, so a build that is under way can be stopped
             ' between parties.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -999,8 +999,8 @@ Partial Public Class SaleAnalysRepModule
         MastList.EndUpdate()
 
         ' The same flags are set here as in the early exit at the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

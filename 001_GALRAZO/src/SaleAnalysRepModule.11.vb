@@ -58,7 +58,7 @@ Partial Public Class SaleAnalysRepModule
         ToDate = ""
         For tmpCntr = 0 To 11
             If fromDate = MonthName(Month(DateAdd(DateInterval.Month, tmpCntr, TmpDate))) Then
-                If Common.servername = "Acc_Model" Then
+                If AppGlobals.servername = "Acc_Model" Then
                     ToDate = "(dated >= #" & DateAdd(DateInterval.Month, tmpCntr, TmpDate) & "# "
                 Else
                     ToDate = "(dated >= '" & DateAdd(DateInterval.Month, tmpCntr, TmpDate) & "' "
@@ -68,7 +68,7 @@ Partial Public Class SaleAnalysRepModule
         Next
         For tmpCntr = 0 To 11
             If fromDateMonth = MonthName(Month(DateAdd(DateInterval.Month, tmpCntr, TmpDate))) Then
-                If Common.servername = "Acc_Model" Then
+                If AppGlobals.servername = "Acc_Model" Then
                     ToDate = ToDate & " and dated" & " < #" & DateAdd(DateInterval.Month, tmpCntr + 1, TmpDate) & "# )"
                 Else
                     ToDate = ToDate & " and dated" & " < '" & DateAdd(DateInterval.Month, tmpCntr + 1, TmpDate) & "' )"
@@ -183,7 +183,7 @@ Partial Public Class SaleAnalysRepModule
 
         End If
         TmpQuery = "    select "
-        If Common.servername = "Acc_Model" Then
+        If AppGlobals.servername = "Acc_Model" Then
             ' The month column is aliased only on the non-Acc_Model path, so the loop reads it as
             ' Fields(0) rather than by name; it must stay the first item in the select list.
             TmpQuery = TmpQuery & "  month(dated), "

@@ -27,8 +27,8 @@ Partial Public Class SaleAnalysRepModule
 
 
         If RefreshReport.Checked = True And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -50,7 +50,7 @@ Partial Public Class SaleAnalysRepModule
         ReDim MonthNames(12)
         ReDim MonthNums(12)
 
-        FrmDate = AppState.Comp_BooksFrom
+        FrmDate = AppGlobals.Comp_BooksFrom
         For Cnt = 0 To 11
             MonthNames(Cnt) = VB.Mid(MonthName(Month(DateAdd(DateInterval.Month, Cnt, FrmDate))), 1, 3)
             MonthNums(Cnt) = Month(DateAdd(DateInterval.Month, Cnt, FrmDate))
@@ -62,12 +62,12 @@ Partial Public Class SaleAnalysRepModule
 
 
         If ReportFilters(11) = "Y" Then
-            If AppState.Comp_CompanyDateType = PanDateType Then
+            If AppGlobals.Comp_CompanyDateType = PanDateType Then
                 MastList.Columns.Add("PAN No.", 100, HorizontalAlignment.Left)
                 StrGrp = " T12 "
             Else
 
-                If AppState.Comp_GSTType <> "VAT" Then
+                If AppGlobals.Comp_GSTType <> "VAT" Then
                     MastList.Columns.Add("GST No.", 100, HorizontalAlignment.Left)
                     StrGrp = " T10 "
                 Else
@@ -177,7 +177,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             Query = Query & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            Query = Query & " and v1 in (" & AppState.TempSelectedAccount & ") "
+            Query = Query & " and v1 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Query = Query + " and v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ") "
         End If
@@ -189,7 +189,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(6) = "ALL" Then
             Query = Query & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            Query = Query & " and v2 in (" & AppState.TempSelectedMC & ") "
+            Query = Query & " and v2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         Query = Query & " group by dated,v1,vchcode,month(dated),vchtype order by v1 desc "
@@ -207,7 +207,7 @@ Partial Public Class SaleAnalysRepModule
         ReportRowCounter = 1
         If Rs1.RecordCount <> 0 Then
             Do While Not Rs1.EOF
-                If AppState.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
+                If AppGlobals.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
                 PrgressBar.Value = (ReportRowCounter / Rs1.RecordCount) * 100
                 ReportRowCounter = ReportRowCounter + 1
                 If LastParty = 999999999999999999 Or LastParty <> Rs1.Fields("partycode").Value Then
@@ -1014,8 +1014,8 @@ Partial Public Class SaleAnalysRepModule
 
         MastList.EndUpdate()
 
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         System.Windows.Forms.Application.DoEvents()

@@ -37,8 +37,8 @@ Partial Public Class SaleAnalysRepModule
         ' are set and the progress bar hidden, as at the normal end of a load.
         If RefreshReport.Checked = True And ReportReload = True Then
 
-            AppSession.tmpentercnt = True
-            AppSession.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -59,7 +59,7 @@ Partial Public Class SaleAnalysRepModule
         ReDim AryMonths(12)
         ReDim AryMonthCount(12)
 
-        MinDate = AppSession.Comp_BooksFrom
+        MinDate = AppGlobals.Comp_BooksFrom
 
         For mon As Integer = 0 To 11
             AryMonths(mon) = Mid(MonthName(Month(DateAdd(DateInterval.Month, mon, MinDate)), False), 1, 3)
@@ -145,7 +145,7 @@ Partial Public Class SaleAnalysRepModule
         While adoMasters.EOF = False
             ' Checked for every group and again for every month row, so a cancel stops the load
             ' part-way.
-            If AppSession.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -204,7 +204,7 @@ Partial Public Class SaleAnalysRepModule
                     End If
 
                     While adorst.EOF = False
-                        If AppSession.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             MastList.EndUpdate()
                             PrgressBar.Visible = False
                             Exit Sub
@@ -517,8 +517,8 @@ EmptyTable:
         MastList.EndUpdate()
 
         ' Both flags are left True after a normal load as well as after the early exit.
-        AppSession.tmpentercnt = True
-        AppSession.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
 
         PrgressBar.Visible = False
         Application.DoEvents()

@@ -11,8 +11,8 @@ Partial Public Class SaleAnalysRepModule
         Const BSDate As String = CompanyDateTypeAD
         Dim tmpcnt As Long
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -28,7 +28,7 @@ Partial Public Class SaleAnalysRepModule
         If ReportFilters.Item(2) = "Y" Then
             Lbl_Header4.Text = "Material Center : " & ReportFilters.Item(3)
         End If
-        If GlobalVars.Comp_CompanyDateType = BSDATE Then
+        If AppGlobals.Comp_CompanyDateType = BSDATE Then
             Lbl_Header5.Text = "From : " & ConvertDate(CDate(ReportFilters.Item(4))) & " To : " & ConvertDate(CDate(ReportFilters.Item(5)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(5)), "dd-MM-yyyy")
@@ -119,10 +119,10 @@ Partial Public Class SaleAnalysRepModule
         TmpQuery1 &= "(select T10 from master1 where code in (tran1.v1)) as gstin"
 
         TmpQuery1 &= " from tran1 where vchtype in (9,3) and v1 in (select code from master1 where mastertype=2 and " & _
-                    " parentgrp in (" & servis_master1.MasterName2Code(ReportFilters(0), 1) & "))" & _
+                    " parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(0), 1) & "))" & _
                     "  group by v1) as v order by pname"
         Dim AccGrpRS As Recordset = New Recordset
-        AccGrpRS = servis_query1.RunSqlQueryReturn(TmpQuery1, 1)
+        AccGrpRS = AppGlobals.RunSqlQueryReturn(TmpQuery1, 1)
         tmpcnt = 1
         Dim Salevch As Double
         Dim srtnvch As Double
@@ -140,7 +140,7 @@ Partial Public Class SaleAnalysRepModule
         Dim AccGrpListitm As ListViewItem
         avgprice = 0
         Do While Not AccGrpRS.EOF
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Sub
             End If
             PrgressBar.Value = (tmpcnt / AccGrpRS.RecordCount) * 100
@@ -160,97 +160,97 @@ Partial Public Class SaleAnalysRepModule
             Dim AccGrpTranQuery As String = ""
             AccGrpTranQuery = "select DISTINCT mastercode1 "
             AccGrpTranQuery &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode " & _
-                    " FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+                    " FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (9) "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " ) "
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as m ) as salevch"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as m ) as salevch"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as m) as salevch"
             End If
 
             AccGrpTranQuery &= ",(select count(vchcode) FROM (SELECT DISTINCT vchcode " & _
-                    " FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+                    " FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (3)  "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " ) "
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as v ) as srtnvch"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as v ) as srtnvch"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as v) as srtnvch"
             End If
 
-            AccGrpTranQuery &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+            AccGrpTranQuery &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (9)  "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " )"
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as saleqty"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as saleqty"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as saleqty"
             End If
 
-            AccGrpTranQuery &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+            AccGrpTranQuery &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (3) "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " ) "
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as srtnqty"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as srtnqty"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as srtnqty"
             End If
 
-            AccGrpTranQuery &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+            AccGrpTranQuery &= ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (9,3) "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " )"
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as nettsaleqty"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as nettsaleqty"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as nettsaleqty"
             End If
 
-            AccGrpTranQuery &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+            AccGrpTranQuery &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (9) "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " )"
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as saleamt"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as saleamt"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as saleamt"
             End If
 
-            AccGrpTranQuery &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+            AccGrpTranQuery &= ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                     " and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                     " and  vchtype in (3) "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             AccGrpTranQuery &= " )"
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as srtnamt"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as srtnamt"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as srtnamt"
             End If
 
 
             AccGrpTranQuery &= ",(select sum(actualamt) FROM gstsummary as g where g.partycode=t.v80" & _
-                               " and mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+                               " and mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                                " and  vchtype in (9,3) "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")) as nettsaleamt"
+                AccGrpTranQuery &= " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")) as nettsaleamt"
             ElseIf ReportFilters.Item(2) = "N" Then
                 AccGrpTranQuery &= ") as nettsaleamt"
             End If
 
             AccGrpTranQuery &= ",(select sum(igstamt + sgstamt + cgstamt) * -1  from gstsummary" & _
-                               " where  itemcode in ( " & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+                               " where  itemcode in ( " & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                                " and   vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                                " and vchtype = 9 "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
@@ -260,7 +260,7 @@ Partial Public Class SaleAnalysRepModule
 
 
             AccGrpTranQuery &= ",(select sum(igstamt + sgstamt + cgstamt)  from gstsummary" & _
-                               " where  itemcode in ( " & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+                               " where  itemcode in ( " & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                                " and   vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (" & AccGrpRS.Fields("v1").Value & ")" & _
                                " and vchtype = 3 "
             AccGrpTranQuery &= " and dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
@@ -270,16 +270,16 @@ Partial Public Class SaleAnalysRepModule
 
 
             AccGrpTranQuery &= " FROM tran2 as t " & _
-                               " WHERE t.mastercode1 in (" & servis_master1.MasterName2Code(ReportFilters(1), 6) & ")" & _
+                               " WHERE t.mastercode1 in (" & AppGlobals.MasterName2Code(ReportFilters(1), 6) & ")" & _
                                " and t.trantype=1 and t.vchtype in (9,3) " & _
                     " "
             AccGrpTranQuery &= " and t.dated >= " & SqlDate(CDate(ReportFilters.Item(4)), 0, False) & "  and t.dated <= " & SqlDate(CDate(ReportFilters.Item(5)), 0, False)
             If ReportFilters.Item(2) = "Y" Then
-                AccGrpTranQuery &= " and t.mastercode2 in (" & servis_master1.MasterName2Code(ReportFilters(3), 11) & ")"
+                AccGrpTranQuery &= " and t.mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11) & ")"
             End If
 
             Dim StkItmRs As Recordset = New Recordset
-            StkItmRs = servis_query1.RunSqlQueryReturn(AccGrpTranQuery, 1)
+            StkItmRs = AppGlobals.RunSqlQueryReturn(AccGrpTranQuery, 1)
 
             Do While Not StkItmRs.EOF
 
@@ -783,8 +783,8 @@ Partial Public Class SaleAnalysRepModule
 
             AccGrpRS.MoveNext()
         Loop
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -39,8 +39,8 @@ Partial Public Class SaleAnalysRepModule
         ' and hides the progress bar. ReportReload is ByRef, so the caller sees True after any
         ' call that gets past this check.
         If (RefreshReport.Checked = True) And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -135,7 +135,7 @@ Partial Public Class SaleAnalysRepModule
             Lbl_Header4.Text = "Item Category : " & ReportFilters(5)
         End If
 
-        If GlobalVar.Comp_CompanyDateType = CompanyDateARM Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateARM Then
             Lbl_Header5.Text = "From : " + FormatDate(ReportFilters(9)) + " To : " + FormatDate(ReportFilters(10))
         Else
             ' The date header format depends on the company date type. The query itself always
@@ -187,7 +187,7 @@ Partial Public Class SaleAnalysRepModule
             ' must be empty or end with a separator for the SQL to stay valid.
             tmpqrystring = tmpqrystring & " and pCode in (select code from master1 where mastertype=2 and parentgrp in (" & FindUnder(ReportFilters(1), False) & "-1))   "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            tmpqrystring = tmpqrystring & " and pCode in (" & GlobalVar.TempSelectedAccount & ")   "
+            tmpqrystring = tmpqrystring & " and pCode in (" & AppGlobals.TempSelectedAccount & ")   "
         End If
 
         If ReportFilters(3) = "ONE" Then ' ITEM NAME 
@@ -197,7 +197,7 @@ Partial Public Class SaleAnalysRepModule
             tmpqrystring = tmpqrystring & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & FindInHierarchy(ReportFilters(4)) & "-1))  "
 
         ElseIf ReportFilters(3) = "SELECTED" Then
-            tmpqrystring = tmpqrystring & " and mastercode1 in (" & GlobalVar.TempSelectedItem & ")  "
+            tmpqrystring = tmpqrystring & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
 
         ElseIf ReportFilters(3) = "CATEGORY" Then
             tmpqrystring = tmpqrystring & " and mastercode1 in (select mastercode from mastercategory where " & _
@@ -211,7 +211,7 @@ Partial Public Class SaleAnalysRepModule
             tmpqrystring = tmpqrystring & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & FindMCHierarchy(ReportFilters(7)) & "-1))    "
 
         ElseIf ReportFilters(6) = "SELECTED" Then
-            tmpqrystring = tmpqrystring & " and  mastercode2 in (" & GlobalVar.TempSelectedMC & ")    "
+            tmpqrystring = tmpqrystring & " and  mastercode2 in (" & AppGlobals.TempSelectedMC & ")    "
         End If
 
         ' Every non-aggregated column in the outer select must appear here. The alternate and sub
@@ -249,7 +249,7 @@ Partial Public Class SaleAnalysRepModule
         Do While tmprs.EOF = False
             ' reportAbort is a shared flag, so setting it elsewhere stops filling before the next
             ' row.
-            If GlobalVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 tmprs.Close()
                 PrgressBar.Visible = False
@@ -436,8 +436,8 @@ Partial Public Class SaleAnalysRepModule
         MastList.EndUpdate()
         tmprs.Close()
         ' Leaves the same flag state as the early-exit path at the top.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -10,8 +10,8 @@ Partial Public Class SaleAnalysRepModule
         ' This is the stop path. It sets the same flags and hides the bar as the normal ending
         ' does, then returns without touching the list.
         If RefreshReport.Checked = True And ReportReload = True Then
-            PubVar.tmpentercnt = True
-            PubVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -89,7 +89,7 @@ Partial Public Class SaleAnalysRepModule
         End If
         ' ReportFilters(9) and (10) are parsed as AD dates. For BS companies they are converted
         ' only for display.
-        If PubVar.Comp_CompanyDateType = CompanyDateType_BS Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateType_BS Then
             Lbl_Header5.Text = "From : " & pub_DateConvert_AD2BS(CDate(ReportFilters(9))) & " To : " & pub_DateConvert_AD2BS(CDate(ReportFilters(10)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(9)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy")
@@ -114,14 +114,14 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 ' The selected codes are spliced in as they stand, so the string must be a
                 ' non-empty, comma-separated list of codes.
-                tmpsql = tmpsql & " and  vchcode in (select vchcode  from tran1 where v1 in (" & PubVar.TempSelectedAccount & "))   "
+                tmpsql = tmpsql & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & "))   "
             End If
             If ReportFilters(3) = "ONE" Then
                 tmpsql = tmpsql & " and mastercode1 in (select code from master1 where  mastertype=6  and (name='" & Replace(CStr(ReportFilters(5)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(5)), "'", "''") & "') )  "
             ElseIf ReportFilters(3) = "GROUP" Then
                 tmpsql = tmpsql & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & GetItem_GroupCode(ReportFilters(4)) & "-1))  "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                tmpsql = tmpsql & " and mastercode1 in (" & PubVar.TempSelectedItem & ")  "
+                tmpsql = tmpsql & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
             End If
@@ -130,7 +130,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(6) = "GROUP" Then
                 tmpsql = tmpsql & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetMC_GroupCode(ReportFilters(7)) & "-1))    "
             ElseIf ReportFilters(6) = "SELECTED" Then
-                tmpsql = tmpsql & " and  mastercode2 in (" & PubVar.TempSelectedMC & ")    "
+                tmpsql = tmpsql & " and  mastercode2 in (" & AppGlobals.TempSelectedMC & ")    "
             End If
             ' Both ends of the date range are inclusive.
             tmpsql = tmpsql & " and dated >= " & _
@@ -144,7 +144,7 @@ Partial Public Class SaleAnalysRepModule
             ' Returning on abort skips the closing steps at the end, so the progress bar keeps its
             ' last value.
             Do While rsetsub.EOF = False
-                If PubVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 ' srno starts at 1, so the first row already shows progress and the last shows
@@ -170,11 +170,11 @@ Partial Public Class SaleAnalysRepModule
                 If IsDBNull(rsetsub.Fields("qty").Value) = False Then
                     ' The summed quantity is sign-flipped for display and totals. A stored sum of
                     ' -12 shows as 12.00.
-                    row(1) = gf.FormatNumber((rsetsub.Fields("qty").Value * -1), 2)
+                    row(1) = NumberToWords.FormatNumber((rsetsub.Fields("qty").Value * -1), 2)
                     ' Footer slots hold formatted strings and may be blank. A blank slot is set to
                     ' 0 before the row's value is added.
                     If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                    Throw_Total_Footer(1) = gf.FormatNumber(Throw_Total_Footer(1) + CDbl(rsetsub.Fields("qty").Value * -1), 2)
+                    Throw_Total_Footer(1) = NumberToWords.FormatNumber(Throw_Total_Footer(1) + CDbl(rsetsub.Fields("qty").Value * -1), 2)
                 End If
                 If IsDBNull(rsetsub.Fields("mainunit").Value) = False Then
                     row(2) = rsetsub.Fields("mainunit").Value
@@ -186,18 +186,18 @@ Partial Public Class SaleAnalysRepModule
                     ' Rate = Amt / flipped qty, kept with its decimals. A null or zero quantity
                     ' gives 0. For example, 1500 / 12 shows 125.00.
                     Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rsetsub.Fields("qty").Value)
-                    row(k1) = gf.FormatNumber(tmpval, 2)
+                    row(k1) = NumberToWords.FormatNumber(tmpval, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
                     ' The Price footer is the sum of the row rates, not total amount divided by
                     ' total quantity.
-                    Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
+                    Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
                     k1 = k1 + 1
                 End If
                 If ReportFilters(12) = "Y" Then
                     If IsDBNull(rsetsub.Fields("altqty").Value) = False Then
-                        row(k1) = gf.FormatNumber((rsetsub.Fields("altqty").Value * -1), 2)
+                        row(k1) = NumberToWords.FormatNumber((rsetsub.Fields("altqty").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                        Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + CDbl(rsetsub.Fields("altqty").Value * -1), 2)
+                        Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + CDbl(rsetsub.Fields("altqty").Value * -1), 2)
                     End If
                     ' k1 advances even when altqty is null, so the unit and later values stay
                     ' under their own headers.
@@ -209,16 +209,16 @@ Partial Public Class SaleAnalysRepModule
                 End If
                 If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
                     Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rsetsub.Fields("altqty").Value)
-                    row(k1) = gf.FormatNumber(tmpval, 2)
+                    row(k1) = NumberToWords.FormatNumber(tmpval, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                    Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
+                    Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
                     k1 = k1 + 1
                 End If
                 If ReportFilters(13) = "Y" Then
                     If IsDBNull(rsetsub.Fields("subqty").Value) = False Then
-                        row(k1) = gf.FormatNumber((rsetsub.Fields("subqty").Value * -1), 2)
+                        row(k1) = NumberToWords.FormatNumber((rsetsub.Fields("subqty").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                        Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + CDbl(rsetsub.Fields("subqty").Value * -1), 2)
+                        Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + CDbl(rsetsub.Fields("subqty").Value * -1), 2)
                     End If
                     k1 = k1 + 1
                     If IsDBNull(rsetsub.Fields("subunit").Value) = False Then
@@ -228,16 +228,16 @@ Partial Public Class SaleAnalysRepModule
                 End If
                 If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then
                     Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rsetsub.Fields("subqty").Value)
-                    row(k1) = gf.FormatNumber(tmpval, 2)
+                    row(k1) = NumberToWords.FormatNumber(tmpval, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                    Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
+                    Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
                     k1 = k1 + 1
                 End If
                 ' Amount goes in whatever slot k1 reached.
                 If IsDBNull(Amt) = False Then
-                    row(k1) = gf.FormatNumber(Amt, 2)
+                    row(k1) = NumberToWords.FormatNumber(Amt, 2)
                     If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                    Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + Amt, 2)
+                    Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + Amt, 2)
                 End If
                 lvt = New ListViewItem(row)
                 ' Tag is a ';'-separated drill-down string. The first field names the target
@@ -302,7 +302,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(0) = "SELECTED" Then
                 groupfiltr = " select v1,(select name from master1 where code = tran1.v1) as name     "
                 groupfiltr = groupfiltr & " from tran1 "
-                groupfiltr = groupfiltr & " where vchtype=9  and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and v1 in (" & PubVar.TempSelectedAccount & ") "
+                groupfiltr = groupfiltr & " where vchtype=9  and vchcode not in(select vchcode from tran1 as t where t.adjrectype in(25,8) and t.vchtype in(2,9)) and v1 in (" & AppGlobals.TempSelectedAccount & ") "
                 groupfiltr = groupfiltr & " group by v1 "
             End If
             Dim rset As New ADODB.Recordset
@@ -312,7 +312,7 @@ Partial Public Class SaleAnalysRepModule
             Dim TMPcode As String = "" : tmpSNO = 1000000000000000
             srno = 1
             Do While rset.EOF = False
-                If PubVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 PrgressBar.Value = (srno / rset.RecordCount) * 100
@@ -344,7 +344,7 @@ Partial Public Class SaleAnalysRepModule
                 ElseIf ReportFilters(3) = "GROUP" Then
                     tmpsql = tmpsql & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & GetItem_GroupCode(ReportFilters(4)) & "-1))  "
                 ElseIf ReportFilters(3) = "SELECTED" Then
-                    tmpsql = tmpsql & " and mastercode1 in (" & PubVar.TempSelectedItem & ")  "
+                    tmpsql = tmpsql & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
                 ElseIf ReportFilters(3) = "CATEGORY" Then
                     tmpsql = tmpsql & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSrv.MasterName2Code(ReportFilters(5), 121, 0) & "" & ")  "
                 End If
@@ -353,7 +353,7 @@ Partial Public Class SaleAnalysRepModule
                 ElseIf ReportFilters(6) = "GROUP" Then
                     tmpsql = tmpsql & " and mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetMC_GroupCode(ReportFilters(7)) & "-1))  "
                 ElseIf ReportFilters(6) = "SELECTED" Then
-                    tmpsql = tmpsql & " and mastercode2 in (" & PubVar.TempSelectedMC & ")  "
+                    tmpsql = tmpsql & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")  "
                 End If
                 tmpsql = tmpsql & " and dated >= " & _
                pub_CDateFromat(CDate(ReportFilters(9)), 0, False) & "  and dated <= " & _
@@ -376,9 +376,9 @@ Partial Public Class SaleAnalysRepModule
                         row(0) = rset5.Fields("itemname").Value
                     End If
                     If IsDBNull(rset5.Fields("qty").Value) = False Then
-                        row(1) = gf.FormatNumber((rset5.Fields("qty").Value * -1), 2)
+                        row(1) = NumberToWords.FormatNumber((rset5.Fields("qty").Value * -1), 2)
                         If Len(Trim(Throw_Total_Footer(1))) = 0 Then Throw_Total_Footer(1) = 0
-                        Throw_Total_Footer(1) = gf.FormatNumber(Throw_Total_Footer(1) + CDbl(rset5.Fields("qty").Value * -1), 2)
+                        Throw_Total_Footer(1) = NumberToWords.FormatNumber(Throw_Total_Footer(1) + CDbl(rset5.Fields("qty").Value * -1), 2)
                     End If
                     If IsDBNull(rset5.Fields("mainunit").Value) = False Then
                         row(2) = rset5.Fields("mainunit").Value
@@ -388,16 +388,16 @@ Partial Public Class SaleAnalysRepModule
                     k1 = 3
                     If ReportFilters(11) = "Y" Then
                         Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rset5.Fields("qty").Value)
-                        row(k1) = gf.FormatNumber(tmpval, 2)
+                        row(k1) = NumberToWords.FormatNumber(tmpval, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                        Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
+                        Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
                         k1 = k1 + 1
                     End If
                     If ReportFilters(12) = "Y" Then
                         If IsDBNull(rset5.Fields("altqty").Value) = False Then
-                            row(k1) = gf.FormatNumber((rset5.Fields("altqty").Value * -1), 2)
+                            row(k1) = NumberToWords.FormatNumber((rset5.Fields("altqty").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                            Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + CDbl(rset5.Fields("altqty").Value * -1), 2)
+                            Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + CDbl(rset5.Fields("altqty").Value * -1), 2)
                         End If
                         k1 = k1 + 1
                         If IsDBNull(rset5.Fields("altunit").Value) = False Then
@@ -407,16 +407,16 @@ Partial Public Class SaleAnalysRepModule
                     End If
                     If ReportFilters(11) = "Y" And ReportFilters(12) = "Y" Then
                         Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rset5.Fields("altqty").Value)
-                        row(k1) = gf.FormatNumber(tmpval, 2)
+                        row(k1) = NumberToWords.FormatNumber(tmpval, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                        Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
+                        Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
                         k1 = k1 + 1
                     End If
                     If ReportFilters(13) = "Y" Then
                         If IsDBNull(rset5.Fields("subqty").Value) = False Then
-                            row(k1) = gf.FormatNumber((rset5.Fields("subqty").Value * -1), 2)
+                            row(k1) = NumberToWords.FormatNumber((rset5.Fields("subqty").Value * -1), 2)
                             If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                            Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + CDbl(rset5.Fields("subqty").Value * -1), 2)
+                            Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + CDbl(rset5.Fields("subqty").Value * -1), 2)
                         End If
                         k1 = k1 + 1
                         If IsDBNull(rset5.Fields("subunit").Value) = False Then
@@ -426,15 +426,15 @@ Partial Public Class SaleAnalysRepModule
                     End If
                     If ReportFilters(13) = "Y" And ReportFilters(11) = "Y" Then
                         Dim tmpval As Double = RateFromQty_PartyItemWise(Amt, rset5.Fields("subqty").Value)
-                        row(k1) = gf.FormatNumber(tmpval, 2)
+                        row(k1) = NumberToWords.FormatNumber(tmpval, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                        Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
+                        Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + tmpval, 2)
                         k1 = k1 + 1
                     End If
                     If IsDBNull(Amt) = False Then
-                        row(k1) = gf.FormatNumber(Amt, 2)
+                        row(k1) = NumberToWords.FormatNumber(Amt, 2)
                         If Len(Trim(Throw_Total_Footer(k1))) = 0 Then Throw_Total_Footer(k1) = 0
-                        Throw_Total_Footer(k1) = gf.FormatNumber(Throw_Total_Footer(k1) + Amt, 2)
+                        Throw_Total_Footer(k1) = NumberToWords.FormatNumber(Throw_Total_Footer(k1) + Amt, 2)
                     End If
                     lvt = New ListViewItem(row)
                     ' In detailed mode every item row drills down to the single-party report.
@@ -458,8 +458,8 @@ Partial Public Class SaleAnalysRepModule
         End If
         ' This matches the state left by the stop path at the top. reportAbort stays True after
         ' the report finishes.
-        PubVar.tmpentercnt = True
-        PubVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -8,8 +8,8 @@ Partial Public Class SaleAnalysRepModule
         Dim reportCounter As Long
         '-- for back button press and data reload start
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -27,7 +27,7 @@ Partial Public Class SaleAnalysRepModule
         If ReportFilters(2) = "Y" Then
             Lbl_Header4.Text = "Material Center : " & ReportFilters(3)
         End If
-        If GlobalVar.Comp_CompanyDateType = AltDateType Then
+        If AppGlobals.Comp_CompanyDateType = AltDateType Then
             Lbl_Header5.Text = "From : " & ToAltDateText(CDate(ReportFilters(4))) & " To : " & ToAltDateText(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -74,7 +74,7 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         If ReportFilters(10) = "Y" Then '/Show GST Amount (Y/N)
-            If GlobalVar.Comp_GSTType <> "VAT" Then
+            If AppGlobals.Comp_GSTType <> "VAT" Then
                 If ReportFilters(6) = "Net Sale" Then
                     MastList.Columns.Add("GST Amt", 100, HorizontalAlignment.Right)
                 ElseIf ReportFilters(6) = "Sales And Sales Return" Then
@@ -138,7 +138,7 @@ Partial Public Class SaleAnalysRepModule
         Dim c As Integer
         reportCounter = 1
         Do While Not rs.EOF
-            If GlobalVar.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
+            If AppGlobals.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
             PrgressBar.Value = (reportCounter / rs.RecordCount) * 100
             reportCounter += 1
             SaleVch = 0 : SrtnVch = 0 : SaleQty = 0 : SrtnQty = 0 : NettQty = 0 : SaleAmt = 0 : SrtnAmt = 0 : NettAmt = 0 : SaleGSTAmt = 0 : SrtnGSTAmt = 0
@@ -610,7 +610,7 @@ Partial Public Class SaleAnalysRepModule
 
         Loop
         MastList.EndUpdate()
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 
 End Class

@@ -184,8 +184,8 @@ Partial Public Class SaleAnalysRepModule
         SQLstr = SQLstr & "  v8 as subqty, (select m.name from master1 as m where m.code=master1.v8) as subunit "
         ' The result of MasterName2Code goes straight into an IN list, so it must be a single code
         ' or a comma-separated list of codes.
-        SQLstr = SQLstr & "    from master1 where mastertype=6 and parentgrp in (" & cork.MasterName2Code(ReportFilters(0), 5, 0) & ") order by " & ReportFilters(7) & ""
-        rsItems = BKTxObject.RunSqlQueryReturn(SQLstr, 1)
+        SQLstr = SQLstr & "    from master1 where mastertype=6 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(0), 5, 0) & ") order by " & ReportFilters(7) & ""
+        rsItems = AppGlobals.RunSqlQueryReturn(SQLstr, 1)
 
         REM Added To for Progress.Bar
         ProgressIndex = 1
@@ -231,22 +231,22 @@ Partial Public Class SaleAnalysRepModule
             ' Vouchers are counted after DISTINCT vchcode, so a voucher holding this item on
             ' several lines counts once. The party group and dates are tested on tran1 inside the
             ' vchcode subquery. The location test appended next applies to tran2, outside it.
-            SQLstr1 = SQLstr1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)"
+            SQLstr1 = SQLstr1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)"
             ' Both date bounds are inclusive.
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " ) "
             ' The Y and N branches each supply the closing parentheses and the alias. The same
             ' pattern repeats for every figure below, so a change to one branch must be mirrored
             ' in the other.
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as m ) as salevch"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as m ) as salevch"
             End If
 
-            SQLstr1 = SQLstr1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3)  "
+            SQLstr1 = SQLstr1 & ",(select count(vchcode) FROM (SELECT DISTINCT vchcode  FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3)  "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as v ) as srtnvch"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as v ) as srtnvch"
             End If
@@ -254,35 +254,35 @@ Partial Public Class SaleAnalysRepModule
 
             ' v145, v146 and v147 feed the main, alt and sub quantity sums, and only trantype 1
             ' lines count toward them.
-            SQLstr1 = SQLstr1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)  "
+            SQLstr1 = SQLstr1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)  "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleqty"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as saleqty"
             End If
             If ReportFilters(13) = "Y" Then
-                SQLstr1 = SQLstr1 & ",(select sum(v146) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)  "
+                SQLstr1 = SQLstr1 & ",(select sum(v146) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)  "
                 SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
                 If ReportFilters(2) = "Y" Then
-                    SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as altsaleqty"
+                    SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as altsaleqty"
                 ElseIf ReportFilters(2) = "N" Then
                     SQLstr1 = SQLstr1 & ") as altsaleqty"
                 End If
             End If
             If ReportFilters(14) = "Y" Then
-                SQLstr1 = SQLstr1 & ",(select sum(v147) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)  "
+                SQLstr1 = SQLstr1 & ",(select sum(v147) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9  and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9)  "
                 SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
                 If ReportFilters(2) = "Y" Then
-                    SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as subsaleqty"
+                    SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as subsaleqty"
                 ElseIf ReportFilters(2) = "N" Then
                     SQLstr1 = SQLstr1 & ") as subsaleqty"
                 End If
             End If
-            SQLstr1 = SQLstr1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3) "
+            SQLstr1 = SQLstr1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " ) "
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnqty"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as srtnqty"
             End If
@@ -290,53 +290,53 @@ Partial Public Class SaleAnalysRepModule
             ' Net quantity is a single sum across vchtype 9 and 3, so it nets only through the
             ' signs stored in v145. For example, a sale stored as -10 and a return stored as 2 sum
             ' to -8, which shows as 8 once the sign is dropped below.
-            SQLstr1 = SQLstr1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9,3) "
+            SQLstr1 = SQLstr1 & ",(select sum(v145) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9,3) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleqty"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as nettsaleqty"
             End If
 
 
-            SQLstr1 = SQLstr1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9) "
+            SQLstr1 = SQLstr1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as saleamt"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as saleamt"
             End If
 
-            SQLstr1 = SQLstr1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3) "
+            SQLstr1 = SQLstr1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtnamt"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as srtnamt"
             End If
 
-            SQLstr1 = SQLstr1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9,3) "
+            SQLstr1 = SQLstr1 & ",(select sum(v3) FROM tran2  WHERE mastercode1 in (" & rsItems.Fields("code").Value & ") and trantype=1 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9,3) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as nettsaleamt"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as nettsaleamt"
             End If
 
             ' Tax is read from gstsummary by itemcode with no trantype test, unlike the tran2
             ' sums. The material center test still uses mastercode2, here on gstsummary.
-            SQLstr1 = SQLstr1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rsItems.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9) "
+            SQLstr1 = SQLstr1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rsItems.Fields("code").Value & ") and vchtype=9 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (9) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as salegstamt"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as salegstamt"
             End If
 
-            SQLstr1 = SQLstr1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rsItems.Fields("code").Value & ") " & " and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & cork.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3) "
+            SQLstr1 = SQLstr1 & ",(select sum(igstamt + cgstamt + sgstamt) FROM gstsummary  WHERE itemcode in (" & rsItems.Fields("code").Value & ") " & " and vchtype=3 and vchcode in (select vchcode from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AppGlobals.MasterName2Code(ReportFilters(1), 1, 0) & ")) and  vchtype in (3) "
             SQLstr1 = SQLstr1 & " and dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & " )"
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
+                SQLstr1 = SQLstr1 & " and mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")) as srtngstamt"
             ElseIf ReportFilters(2) = "N" Then
                 SQLstr1 = SQLstr1 & ") as srtngstamt"
             End If
@@ -348,11 +348,11 @@ Partial Public Class SaleAnalysRepModule
             SQLstr1 = SQLstr1 & " FROM tran2 as t  WHERE t.mastercode1 in (" & rsItems.Fields("code").Value & ") and t.trantype=1 and t.vchtype in (9,3)  "
             SQLstr1 = SQLstr1 & " and t.dated >= " & FromDate(CDate(ReportFilters(4)), 0, False) & "  and t.dated <= " & FromDate(CDate(ReportFilters(5)), 0, False) & ""
             If ReportFilters(2) = "Y" Then
-                SQLstr1 = SQLstr1 & " and t.mastercode2 in (" & cork.MasterName2Code(ReportFilters(3), 11, 0) & ")"
+                SQLstr1 = SQLstr1 & " and t.mastercode2 in (" & AppGlobals.MasterName2Code(ReportFilters(3), 11, 0) & ")"
             End If
 
             Dim rsSaleAmt As New ADODB.Recordset
-            rsSaleAmt = BKTxObject.RunSqlQueryReturn(SQLstr1, 1)
+            rsSaleAmt = AppGlobals.RunSqlQueryReturn(SQLstr1, 1)
 
             ' At most one row comes back, so this loop runs once or not at all.
             Do While Not rsSaleAmt.EOF

@@ -10,8 +10,8 @@ Partial Public Class SaleAnalysRepModule
         ' A second call while a load is running only raises the abort flags and returns, so the
         ' running loop can stop.
         If RefreshReport.Checked And ReportReload = True Then
-            SysVars.tmpentercnt = True
-            SysVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -72,7 +72,7 @@ Partial Public Class SaleAnalysRepModule
         End If
         ' The header follows the company date setting. Otherwise it uses a fixed day-month-year
         ' form.
-        If SysVars.Comp_CompanyDateType = MDY Then
+        If AppGlobals.Comp_CompanyDateType = MDY Then
             Lbl_Header3.Text = "From : " & _FD(ReportFilters.Item(3)) & " To : " & _FD(ReportFilters.Item(4))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(4)), "dd-MM-yyyy")
@@ -94,9 +94,9 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters.Item(0) = "GROUP" Then
                 Sql_Filters = Sql_Filters & "  mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetSubGroups(ReportFilters.Item(1)) & "-1)) and   "
             ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                ' SysVars.TempSelectedMC must already hold a non-empty, comma-separated list of
+                ' AppGlobals.TempSelectedMC must already hold a non-empty, comma-separated list of
                 ' codes.
-                Sql_Filters = Sql_Filters & "  mastercode2 in (" & SysVars.TempSelectedMC & ") and"
+                Sql_Filters = Sql_Filters & "  mastercode2 in (" & AppGlobals.TempSelectedMC & ") and"
             End If
             ' For ALL no party clause is added, so the date range follows "where" directly. Both
             ' bounds are inclusive.
@@ -111,7 +111,7 @@ Partial Public Class SaleAnalysRepModule
             i = 1
             Do While Not RsTemp1.EOF
                 ' Rows added so far stay in the list when the load is aborted.
-                If SysVars.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' Progress is a percentage of rows read. For example, row 3 of 12 gives 25.
                 PrgressBar.Value = (i / RsTemp1.RecordCount) * 100
                 i += 1
@@ -272,7 +272,7 @@ Partial Public Class SaleAnalysRepModule
                 ElseIf ReportFilters.Item(0) = "GROUP" Then
                     Sql_Filters = Sql_Filters & "  mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & GetSubGroups(ReportFilters.Item(1)) & "-1)) and "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    Sql_Filters = Sql_Filters & "  mastercode2 in (" & SysVars.TempSelectedMC & ") and "
+                    Sql_Filters = Sql_Filters & "  mastercode2 in (" & AppGlobals.TempSelectedMC & ") and "
                 End If
                 Sql_Filters = Sql_Filters & "  vchtype in (9,3) and trantype=1 "
                 Sql_Filters = Sql_Filters & " and dated >= " & _CDT(CDate(ReportFilters.Item(3)), 0, False) & "  and dated <= " & _CDT(CDate(ReportFilters.Item(4)), 0, False) & "  "
@@ -357,8 +357,8 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         ' A completed load leaves the same flags set as an aborted one and hides the progress bar.
-        SysVars.tmpentercnt = True
-        SysVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

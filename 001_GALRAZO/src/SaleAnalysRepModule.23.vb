@@ -100,7 +100,7 @@ Partial Public Class SaleAnalysRepModule
             ' gets a heading row.
             ItemCode = 1000000000000000
             rs = New ADODB.Recordset
-            rs = GRcn.RunSqlQueryReturn(qrystr, 1)
+            rs = AppGlobals.RunSqlQueryReturn(qrystr, 1)
             RecordCnt = 1
             While rs.EOF = False
                 ' The stop branch sets reportAbort, and this check picks it up on the next outer
@@ -157,7 +157,7 @@ Partial Public Class SaleAnalysRepModule
                 ' appear more than once under an item.
                 qrystr = qrystr & " group by tran1.v1 , tran2.v4,tran2.mastercode1 "
                 rs1 = New ADODB.Recordset
-                rs1 = GRcn.RunSqlQueryReturn(qrystr, 1)
+                rs1 = AppGlobals.RunSqlQueryReturn(qrystr, 1)
                 While rs1.EOF = False
                     RoWData(0) = "" '"Party Name"
                     RoWData(1) = "" '"qty"
@@ -275,7 +275,7 @@ Partial Public Class SaleAnalysRepModule
             ' Grouping by item and main unit means one item can fill several rows, one per unit.
             qrystr = qrystr & "  group by mastercode1 ,v4"
             rs = New ADODB.Recordset
-            rs = GRcn.RunSqlQueryReturn(qrystr, 1)
+            rs = AppGlobals.RunSqlQueryReturn(qrystr, 1)
             Dim PreItemName1 As String = ""
             RecordCnt = 1
             While rs.EOF = False

@@ -6,8 +6,8 @@ Partial Public Class SaleAnalysRepModule
         ' A second call while Refresh is checked only marks the report as finished and leaves the
         ' list untouched.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -63,7 +63,7 @@ Partial Public Class SaleAnalysRepModule
         Dim mycnt As Integer
         Lbl_Header2.Text = "Party Name : " & ReportFilters(0)
         Lbl_Header4.Text = "Item Name : " & ReportFilters(1)
-        If GlobalVar.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             Lbl_Header5.Text = "From : " & AD2BS(CDate(ReportFilters(5))) & " To : " & AD2BS(CDate(ReportFilters(6)))
         Else : Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
         End If
@@ -95,9 +95,9 @@ Partial Public Class SaleAnalysRepModule
         If ReportFilters(2) = "GROUP" Then
             Target_Query += "  mastercode2 in (select code from master1 where mastertype=11 and parentgrp in (" & ConvertToOREquallist$(ReportFilters(3)) & "-1)) and   "
         ElseIf ReportFilters(2) = "SELECTED" Then
-            ' GlobalVar.TempSelectedMC is inserted as it is, so it must already be a
+            ' AppGlobals.TempSelectedMC is inserted as it is, so it must already be a
             ' comma-separated list of codes.
-            Target_Query += "  mastercode2 in (" & GlobalVar.TempSelectedMC & ") and "
+            Target_Query += "  mastercode2 in (" & AppGlobals.TempSelectedMC & ") and "
         End If
         Target_Query += "  trantype=1  and vchtype in (9,3) "
 
@@ -110,7 +110,7 @@ Partial Public Class SaleAnalysRepModule
         ProgressCount = 1
         Do While Not MyTableS.EOF
             ' An abort leaves the rows added so far in the list.
-            If GlobalVar.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Example: at the 3rd of 12 records, the bar shows 25.
             PrgressBar.Value = (ProgressCount / MyTableS.RecordCount) * 100
             ProgressCount = ProgressCount + 1
@@ -140,7 +140,7 @@ Partial Public Class SaleAnalysRepModule
                 Qty = MyTableS.Fields("qty").Value * (-1)
             End If
             MyArr(0) = Trim(MyTableS.Fields("vchno").Value)
-            If GlobalVar.Comp_CompanyDateType = BSDate Then
+            If AppGlobals.Comp_CompanyDateType = BSDate Then
                 MyArr(1) = AD2BS(CDate(MyTableS.Fields("dated").Value))
             Else : MyArr(1) = Format(MyTableS.Fields("dated").Value, "dd-MM-yyyy")
             End If
@@ -207,8 +207,8 @@ Partial Public Class SaleAnalysRepModule
             MyTableS.MoveNext()
         Loop
         ' These are the same finishing steps as the early exit at the top.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

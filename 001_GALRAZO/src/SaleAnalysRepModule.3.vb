@@ -9,14 +9,14 @@ Partial Public Class SaleAnalysRepModule
     Public Sub loadSale_Analysis_ItemWise_Quaterly(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim ReportRowCounter As Long
         '*** COUNTRY SPECIFIC REPORT PART START ***
-        If CompInfo.Comp_CompanyDateType = NepaliDateSystem And CompInfo.Comp_Country = "Nepal" Then
+        If AppGlobals.Comp_CompanyDateType = NepaliDateSystem And AppGlobals.Comp_Country = "Nepal" Then
             loadSale_Analysis_ItemWise_Quaterly_Nepal(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
             Exit Sub
         End If
         '*** COUNTRY SPECIFIC REPORT PART END ***
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             '********** ABORT THE PRESENTLY RUNNING REPORT LOADING ***************
@@ -34,11 +34,11 @@ Partial Public Class SaleAnalysRepModule
             'Assign the Period Value to the Respective Labels as Header and Footer
             AssignPeriodLabels(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
             Dim BranchName As String = ""
-            If Not CompInfo.ReportBranchName = "ALL" Then 'Code to replace the Multiple Branch(s) if Branch(s) selected
-                If CompInfo.ReportBranchGroup = "ONE" Then
-                    BranchName = BranchName + " and seriescode in (" + GetBranchCodes(CompInfo.ReportBranchName, False) + " ) "
-                ElseIf CompInfo.ReportBranchGroup = "GROUP" Then
-                    BranchName = BranchName + " and seriescode in (" + GetBranchCodes(CompInfo.ReportBranchName, True) + " ) "
+            If Not AppGlobals.ReportBranchName = "ALL" Then 'Code to replace the Multiple Branch(s) if Branch(s) selected
+                If AppGlobals.ReportBranchGroup = "ONE" Then
+                    BranchName = BranchName + " and seriescode in (" + GetBranchCodes(AppGlobals.ReportBranchName, False) + " ) "
+                ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                    BranchName = BranchName + " and seriescode in (" + GetBranchCodes(AppGlobals.ReportBranchName, True) + " ) "
                 End If
             End If
 
@@ -46,7 +46,7 @@ Partial Public Class SaleAnalysRepModule
             Dim ReportMonth(12) As Object
             Dim FirstDate, LastDate As Date
             Dim i As Integer
-            FirstDate = CompInfo.Comp_BooksFrom
+            FirstDate = AppGlobals.Comp_BooksFrom
             '*** PERIOD NO/MONTH FILL START ***
             For i = 0 To 11
                 ReportPeriod(i) = Mid(MonthName(Month(DateAdd(DateInterval.Month, i, FirstDate))), 1, 3)
@@ -147,7 +147,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(0) = "ALL" Then
                 mq1 = mq1 + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                mq1 = mq1 + " and mastercode1 in (" + CompInfo.TempSelectedItem + ") "
+                mq1 = mq1 + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 mq1 = mq1 + " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
@@ -156,7 +156,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(3) = "GROUP" Then
                 mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & BankName & " -1 ) )) "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (" & CompInfo.TempSelectedAccount & " )) "
+                mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & " )) "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 mq1 = mq1 + " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
             End If
@@ -167,7 +167,7 @@ Partial Public Class SaleAnalysRepModule
             ElseIf ReportFilters(6) = "ALL" Then
                 mq1 = mq1 + ""
             ElseIf ReportFilters(6) = "SELECTED" Then
-                mq1 = mq1 + "  and mastercode2 in (" + CompInfo.TempSelectedMC + " ) "
+                mq1 = mq1 + "  and mastercode2 in (" + AppGlobals.TempSelectedMC + " ) "
             End If
 
             If AccountingModel = "Acc_Model" Then
@@ -196,7 +196,7 @@ Partial Public Class SaleAnalysRepModule
             ReportRowCounter = 1
             If Rs.RecordCount <> 0 Then
                 Do While Not Rs.EOF
-                    If CompInfo.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         MastList.EndUpdate()
                         PrgressBar.Visible = False
                         Exit Sub
@@ -739,8 +739,8 @@ Partial Public Class SaleAnalysRepModule
 
             Throw_Total_Footer = UpdateFooterTotals(MastList, Throw_Total_Footer)
             MastList.EndUpdate()
-            CompInfo.tmpentercnt = True
-            CompInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             '********** RUN THE REPORT NEW END ***************

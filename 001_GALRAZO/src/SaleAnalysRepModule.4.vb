@@ -6,7 +6,7 @@ Partial Public Class SaleAnalysRepModule
         Dim reportSrNo As Long
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
             Application.DoEvents() : Exit Sub
         End If
         ReportReload = True
@@ -102,7 +102,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(0) = "ALL" Then
             tmpstr1 = tmpstr1 & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            tmpstr1 = tmpstr1 & " and mastercode1 in (" & GlobalVars.TempSelectedItem & ") "
+            tmpstr1 = tmpstr1 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             tmpstr1 = tmpstr1 & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -114,7 +114,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(6) = "ALL" Then
             tmpstr1 = tmpstr1 & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            tmpstr1 = tmpstr1 & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+            tmpstr1 = tmpstr1 & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -122,7 +122,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(3) = "GROUP" Then
             tmpstr1 = tmpstr1 & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & ACGroupCode(ReportFilters(4), False) & " -1 )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            tmpstr1 = tmpstr1 & " and    V80 in (" & GlobalVars.TempSelectedAccount & ") "
+            tmpstr1 = tmpstr1 & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             tmpstr1 = tmpstr1 & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(ReportFilters(5), 101, 0) & ") "
         End If
@@ -141,7 +141,7 @@ Partial Public Class SaleAnalysRepModule
 
         If Rs.RecordCount > 0 Then
             Do While Not Rs.EOF
-                If GlobalVars.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
+                If AppGlobals.reportAbort = True Then MastList.EndUpdate() : PrgressBar.Visible = False : Exit Sub
                 PrgressBar.Value = (reportSrNo / Rs.RecordCount) * 100 : reportSrNo = reportSrNo + 1
                 Q1Qty = 0 : Q1Amt = 0 : Q2Qty = 0 : Q2Amt = 0 : Q3Qty = 0 : Q3Amt = 0 : Q4Qty = 0 : Q4Amt = 0
                 QTotalQty = 0 : QTotalAmt = 0 : indx = 0 : CSaleRtnQty = 0 : CSaleQty = 0 : CSaleRtnAmt = 0 : CSaleAmt = 0
@@ -173,7 +173,7 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(6) = "ALL" Then
                         tmpstr1 = tmpstr1 & ""
                     ElseIf ReportFilters(6) = "SELECTED" Then
-                        tmpstr1 = tmpstr1 & "  and mastercode2 in (" & GlobalVars.TempSelectedMC & ") "
+                        tmpstr1 = tmpstr1 & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                     End If
 
                     If ReportFilters(3) = "ONE" Then
@@ -181,7 +181,7 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(3) = "GROUP" Then
                         tmpstr1 = tmpstr1 & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & ACGroupCode(ReportFilters(4), False) & " -1 )) "
                     ElseIf ReportFilters(3) = "SELECTED" Then
-                        tmpstr1 = tmpstr1 & " and    V80 in (" & GlobalVars.TempSelectedAccount & ") "
+                        tmpstr1 = tmpstr1 & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
                         tmpstr1 = tmpstr1 & " and    V80 in (select mastercode from mastercategory where catecode=" & MasterServ.MasterName2Code(ReportFilters(5), 101, 0) & ") "
                     End If
@@ -295,7 +295,7 @@ Partial Public Class SaleAnalysRepModule
         End If
         MastList.EndUpdate()
 
-        GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
 

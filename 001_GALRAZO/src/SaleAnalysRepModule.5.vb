@@ -17,8 +17,8 @@ Partial Public Class SaleAnalysRepModule
         ' Once a load has run, a call with Refresh checked acts as a stop request instead of a
         ' reload. It sets the abort flag that the group loop checks and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            VarGen.tmpentercnt = True
-            VarGen.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden progress bar repaint before control returns.
             System.Windows.Forms.Application.DoEvents()
@@ -42,7 +42,7 @@ Partial Public Class SaleAnalysRepModule
             End If
             ' The header date format follows the company date type: AD dates go through
             ' convADDateToString, and others use dd-MM-yyyy.
-            If VarGen.Comp_CompanyDateType = ADDateType Then
+            If AppGlobals.Comp_CompanyDateType = ADDateType Then
                 Lbl_Header3.Text = "From : " & convADDateToString(ReportFilters(2)) & " To : " & convADDateToString(ReportFilters(3))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -141,7 +141,7 @@ Partial Public Class SaleAnalysRepModule
             Do Until MasterId.EOF = True
                 ' The stop branch has already hidden the progress bar and set the flags, so
                 ' leaving here needs no cleanup. Rows already added stay in the list.
-                If VarGen.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
 
@@ -756,8 +756,8 @@ Partial Public Class SaleAnalysRepModule
             Loop
             ' Leaves the same flag and progress-bar state as the stop branch at the top, so a
             ' finished load and a stopped load end alike.
-            VarGen.tmpentercnt = True
-            VarGen.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 

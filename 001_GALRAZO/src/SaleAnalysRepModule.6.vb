@@ -13,8 +13,8 @@ Partial Public Class SaleAnalysRepModule
         ' never clears it, so every later call with RefreshReport checked takes this path until
         ' ReportReload is reset elsewhere.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form handle the hidden progress bar before control returns.
             System.Windows.Forms.Application.DoEvents()
@@ -35,11 +35,11 @@ Partial Public Class SaleAnalysRepModule
         ' GrDbName stays empty for "ALL" and for any branch group other than ONE or GROUP, and in
         ' those cases no series filter is applied. The True argument asks BranchSeriesCodes for
         ' the group form.
-        If GlobalVars.ReportBranchName <> "ALL" Then
-            If GlobalVars.ReportBranchGroup = "ONE" Then
-                GrDbName = GrDbName & " and seriescode in (" & BranchSeriesCodes(GlobalVars.ReportBranchName, False) & " ) "
-            ElseIf GlobalVars.ReportBranchGroup = "GROUP" Then
-                GrDbName = GrDbName & " and seriescode in (" & BranchSeriesCodes(GlobalVars.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                GrDbName = GrDbName & " and seriescode in (" & BranchSeriesCodes(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                GrDbName = GrDbName & " and seriescode in (" & BranchSeriesCodes(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -49,7 +49,7 @@ Partial Public Class SaleAnalysRepModule
         Dim M1(12), M2(12) As Object
         Dim ITRcRd As System.DateTime
 
-        ITRcRd = GlobalVars.Comp_BooksFrom
+        ITRcRd = AppGlobals.Comp_BooksFrom
         For cntr As Integer = 0 To 11
             ' The month name comes from MonthName and is cut to its first three characters for the
             ' column header.
@@ -167,7 +167,7 @@ Partial Public Class SaleAnalysRepModule
             ' already being summed finishes first. This method sets reportAbort to True on every
             ' exit path and never to False, so it must be cleared before a load starts or the load
             ' stops at its first group.
-            If GlobalVars.reportAbort Then
+            If AppGlobals.reportAbort Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -724,10 +724,10 @@ Partial Public Class SaleAnalysRepModule
         MastList.EndUpdate()
 
         '-----------Its use for Backgroung Process will run when report is loading.
-        GlobalVars.tmpentercnt = True
+        AppGlobals.tmpentercnt = True
         ' reportAbort is raised at the end of a completed load as well, so the same flag also
         ' marks that no load is running.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

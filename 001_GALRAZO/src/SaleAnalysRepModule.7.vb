@@ -18,8 +18,8 @@ Partial Public Class SaleAnalysRepModule
         ' leaves the list as it is. The first call sets ReportReload so that the next one takes
         ' this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -40,7 +40,7 @@ Partial Public Class SaleAnalysRepModule
         ' 1 to 3. Only indexes 0 to 11 are filled.
         Dim shortmonthname(0 To 12)
         Dim monthnumber(0 To 12)
-        Dim monthrange As Date = GlobalVars.Comp_BooksFrom
+        Dim monthrange As Date = AppGlobals.Comp_BooksFrom
         For monthloop As Integer = 0 To 11
             shortmonthname(monthloop) = Mid(MonthName(Month(DateAdd(DateInterval.Month, monthloop, monthrange))), 1, 3)
             monthnumber(monthloop) = Month(DateAdd(DateInterval.Month, monthloop, monthrange))
@@ -136,7 +136,7 @@ Partial Public Class SaleAnalysRepModule
             ' reportAbort is set True at the end of every run, including the early return above.
             ' The caller therefore has to clear it before calling, or the build stops at the first
             ' group.
-            If GlobalVars.reportAbort Then Exit Do
+            If AppGlobals.reportAbort Then Exit Do
             ' Progress is the share of top-level groups reached. Example: the 3rd of 12 groups
             ' gives 25. RecordCount is at least 1 inside this loop, so the division is defined.
             PrgressBar.Value = (rsCnt / RS1.RecordCount) * 100
@@ -857,8 +857,8 @@ Partial Public Class SaleAnalysRepModule
 
         ' The flags are left set and the bar is hidden; DoEvents lets the form repaint before
         ' control returns.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -32,8 +32,8 @@ Partial Public Class SaleAnalysRepModule
         ' list untouched. Otherwise it flags the reload, so the next call made with the box ticked
         ' stops.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -141,7 +141,7 @@ Partial Public Class SaleAnalysRepModule
             Lbl_Header3.Text = "MC : Selected "
         End If
         If ReportFilters(9) = "Date-Wise" Then
-            If GlobalVars.Comp_CompanyDateType = Mints_DateType Then
+            If AppGlobals.Comp_CompanyDateType = Mints_DateType Then
                 Lbl_Header5.Text = "Date From : " + FormatCompanyDate(ReportFilters(11)) + " To : " + FormatCompanyDate(ReportFilters(13))
             Else
                 ' CDate parses the stored filter text with the current culture, so the date bounds
@@ -149,7 +149,7 @@ Partial Public Class SaleAnalysRepModule
                 Lbl_Header5.Text = "Date From : " + Format(CDate(ReportFilters(11)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(13)), "dd-MM-yyyy")
             End If
         Else
-            If GlobalVars.Comp_CompanyDateType = Mints_DateType Then
+            If AppGlobals.Comp_CompanyDateType = Mints_DateType Then
                 Lbl_Header5.Text = "Vch No. From : " + Format(ReportFilters(10), "") + " To : " + Format(ReportFilters(12), "")
             Else
                 ' An empty format string returns the voucher bound in its general string form.
@@ -176,7 +176,7 @@ Partial Public Class SaleAnalysRepModule
         While RstPartyWise.EOF <> True
             ' An abort leaves the rows added so far in the list, and the progress bar stays
             ' visible.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' TotalCnt starts at 1 and is bumped after use, so the first group shows 1/RecordCount
             ' of the bar. An empty RstPartyWise never enters the loop, so there is no division by
             ' zero here.
@@ -300,7 +300,7 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(0) = "SELECTED" Then
                         ' TempSelectedAccount is inserted into the IN list as it stands, so it
                         ' must hold comma-separated numeric codes.
-                        Qry = Qry + " and v80 in (" + GlobalVars.TempSelectedAccount + ") "
+                        Qry = Qry + " and v80 in (" + AppGlobals.TempSelectedAccount + ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         ' The category name is resolved to a code with master type 101. It is
                         ' concatenated as a number, so it needs no quoting.
@@ -317,7 +317,7 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(3) = "SELECTED" Then
                         ' TempSelectedItem is inserted as it stands and must be a comma-separated
                         ' code list.
-                        Qry = Qry + " and mastercode1 in (" + GlobalVars.TempSelectedItem + ")  "
+                        Qry = Qry + " and mastercode1 in (" + AppGlobals.TempSelectedItem + ")  "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
                         ' Item categories are resolved with master type 121.
                         Qry = Qry + " and mastercode1 in (select mastercode from mastercategory where catecode = " + CStr(MasterSrv.MasterName2Code(ReportFilters(5), 121, 0)) + ")"
@@ -334,7 +334,7 @@ Partial Public Class SaleAnalysRepModule
                     ElseIf ReportFilters(6) = "SELECTED" Then
                         ' TempSelectedMC is inserted as it stands and must be a comma-separated
                         ' code list.
-                        Qry = Qry + " and tran2.mastercode2 in (" + GlobalVars.TempSelectedMC + ")"
+                        Qry = Qry + " and tran2.mastercode2 in (" + AppGlobals.TempSelectedMC + ")"
                     End If
                     Qry = Qry + " group by v80 "
                     Rst = QueryExec.RunSqlQueryReturn(Qry, 1)
@@ -571,8 +571,8 @@ Partial Public Class SaleAnalysRepModule
         End While
         ' Both flags are set when the loop finishes, just as on the early exit, so the caller sees
         ' the same state either way.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         ' Lets pending window messages run, so the hidden progress bar is repainted before control
         ' returns.

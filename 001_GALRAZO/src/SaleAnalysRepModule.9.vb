@@ -1,7 +1,7 @@
 Partial Public Class SaleAnalysRepModule
     ''' <summary>
     ''' Fills MastList with one row per customer group and one column per month of the financial
-    ''' year, starting at AppState.Comp_BooksFrom. ReportFilters(3) = "Y" shows quantity and amount
+    ''' year, starting at AppGlobals.Comp_BooksFrom. ReportFilters(3) = "Y" shows quantity and amount
     ''' for each month, and "N" shows amount only; any other value adds only the name column. Footer
     ''' totals accumulate in Throw_Total_Footer, using the same indexes as the columns.
     ''' </summary>
@@ -12,8 +12,8 @@ Partial Public Class SaleAnalysRepModule
         ' ReportReload is ByRef and is only ever set to True here, so with Refresh ticked every
         ' call after the first one stops instead of loading, until the caller resets it.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the hidden bar and other pending messages be processed before control
             ' returns.
@@ -44,7 +44,7 @@ Partial Public Class SaleAnalysRepModule
         ReDim MonthNumber(12)
         ' Only the month part of this date is used. DateAdd clamps the day when the target month
         ' is shorter, so a start of 31 January still gives February for i = 1.
-        StartYear = AppState.Comp_BooksFrom
+        StartYear = AppGlobals.Comp_BooksFrom
         Dim i As Integer = 0
         Do While i <= 11
             ' Each caption is the first three letters of the month name in the current culture,
@@ -170,15 +170,15 @@ Partial Public Class SaleAnalysRepModule
         Else
             ' ReportFilters(5) must hold a group name that MasterName2Code resolves for master
             ' type 1.
-            ACGroupQuery = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & AppServices.Masters.MasterName2Code(ReportFilters(5), 1, 0) & " order by name"
+            ACGroupQuery = "select code, name from master1 where mastertype=1 and parentgrp<>0 and code=" & AppGlobals.Masters.MasterName2Code(ReportFilters(5), 1, 0) & " order by name"
         End If
         ACGroupRecordSet = New ADODB.Recordset
-        ACGroupRecordSet = AppServices.Query.RunSqlQueryReturn(ACGroupQuery, 1)
+        ACGroupRecordSet = AppGlobals.Query.RunSqlQueryReturn(ACGroupQuery, 1)
         ProgressStep = 1
         Do Until ACGroupRecordSet.EOF
             ' The stop path at the top has already hidden the bar and set the flags, so leaving
             ' here needs no further cleanup. Rows already added stay in the list.
-            If AppState.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (ProgressStep / (ACGroupRecordSet.RecordCount) * 100)
             ProgressStep = ProgressStep + 1
             Dim ACQuery As String
@@ -188,7 +188,7 @@ Partial Public Class SaleAnalysRepModule
             ACQuery = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (9,3)) and parentgrp in (" & ACGroupRecordSet("code").Value & ") order by code"
             Dim ACRecordSet As ADODB.Recordset
             ACRecordSet = New ADODB.Recordset
-            ACRecordSet = AppServices.Query.RunSqlQueryReturn(ACQuery, 1)
+            ACRecordSet = AppGlobals.Query.RunSqlQueryReturn(ACQuery, 1)
             ' A group with no matching accounts adds no row.
             If ACRecordSet.RecordCount > 0 Then
                     Dim sstr As String
@@ -215,14 +215,14 @@ Partial Public Class SaleAnalysRepModule
                     ' With group-wise filtering on, only vouchers whose v1 is the MC named in
                     ' ReportFilters(1), resolved as master type 11, are kept.
                     If ReportFilters(0) = "Y" Then 'Groupwise
-                        sstr = sstr & "  and v1 in (" & AppServices.Masters.MasterName2Code(ReportFilters(1), 11, 0) & ")"
+                        sstr = sstr & "  and v1 in (" & AppGlobals.Masters.MasterName2Code(ReportFilters(1), 11, 0) & ")"
                     End If
                     ' Grouping by vchcode yields one row per voucher. month(dated) and vchtype are
                     ' in the key so they can be selected alongside the correlated sums.
                     sstr = sstr & "  group by month(dated),vchcode,vchtype"
                     Dim rsrcs As ADODB.Recordset
                     rsrcs = New ADODB.Recordset
-                    rsrcs = AppServices.Query.RunSqlQueryReturn(sstr, 1)
+                    rsrcs = AppGlobals.Query.RunSqlQueryReturn(sstr, 1)
 
                     Dim Stitle_Str As String = ""
                     ' The sentinel marks that no row has been started for this group yet. It
@@ -237,7 +237,7 @@ Partial Public Class SaleAnalysRepModule
                     Dim VchStep As Integer = 1
                     If rsrcs.RecordCount <> 0 Then
                         Do While Not rsrcs.EOF
-                            If AppState.reportAbort = True Then Exit Sub
+                            If AppGlobals.reportAbort = True Then Exit Sub
                             ' From here the bar tracks the voucher rows, counting from 1 for each
                             ' group. Row 3 of 8 gives 3 / 8 * 100 = 37.5, which the Integer
                             ' Value property receives as 38.
@@ -645,7 +645,7 @@ Partial Public Class SaleAnalysRepModule
                             ' The Tag is one semicolon-separated string: report key, filters 0 to
                             ' 3, group name, then Y. A semicolon inside any of these values would
                             ' add a field and shift every field after it.
-                            mItem.Tag = "SalesPartyGroupWiseStandardMonthly2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & AppServices.Masters.MasterCode2Name(ACGroupRecordSet("code").Value) & ";" & "Y" & ";"
+                            mItem.Tag = "SalesPartyGroupWiseStandardMonthly2;" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";" & ReportFilters(3) & ";" & AppGlobals.Masters.MasterCode2Name(ACGroupRecordSet("code").Value) & ";" & "Y" & ";"
                             ' Stored after the item is built, so the next voucher with the same
                             ' group code continues this row instead of starting a new one.
                             Sitem_Code = ACGroupRecordSet("code").Value
@@ -661,12 +661,12 @@ Partial Public Class SaleAnalysRepModule
             ACGroupRecordSet.MoveNext()
 
         Loop
-        ' This method never sets AppState.reportAbort back to False, and both this ending and the
+        ' This method never sets AppGlobals.reportAbort back to False, and both this ending and the
         ' stop path at the top leave it True. The caller has to clear it before the next run.
         ' Otherwise the check inside the group loop leaves on the first group and no rows are
         ' added.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

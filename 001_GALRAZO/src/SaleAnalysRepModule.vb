@@ -470,8 +470,8 @@ Partial Public Class SaleAnalysRepModule
         ' flagged, the call only stops the current run and hides the progress bar. Otherwise it
         ' sets ReportReload, so the next such call takes this exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            globFuncjh.tmpentercnt = True
-            globFuncjh.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -621,13 +621,13 @@ Partial Public Class SaleAnalysRepModule
         End If
 
         If ReportFilters(9) = "Date-Wise" Then
-            If globFuncjh.Comp_CompanyDateType = CustomDateType Then
+            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                 Lbl_Header5.Text = "Date From : " & FormatCustomDate(CDate(ReportFilters(11))) & " To : " & FormatCustomDate(CDate(ReportFilters(13)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(13)), "dd-MM-yyyy")
             End If
         Else
-            If globFuncjh.Comp_CompanyDateType = CustomDateType Then
+            If AppGlobals.Comp_CompanyDateType = CustomDateType Then
                 Lbl_Header5.Text = "Vch No. From : " & ReportFilters(10) & " To : " & ReportFilters(12)
             Else
                 Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
@@ -675,9 +675,9 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' The selected item codes are inserted as given and must form a valid comma-separated
             ' code list.
-            strsql = strsql & " and mastercode1 in (" & globFuncjh.TempSelectedItem & ") "
+            strsql = strsql & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            strsql = strsql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & SysObj.MasterName2Code(ReportFilters(2), 121, 0) & ")"
+            strsql = strsql & " and mastercode1 in (select mastercode from mastercategory where catecode = " & AppGlobals.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
 
         If ReportFilters(3) = "ONE" Then
@@ -689,10 +689,10 @@ Partial Public Class SaleAnalysRepModule
             ' filter.
             strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & TempItemAccountGroup & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (" & globFuncjh.TempSelectedAccount & ")) "
+            strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
 
         ElseIf ReportFilters(3) = "CATEGORY" Then
-            strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & SysObj.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
+            strsql = strsql & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & AppGlobals.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
 
         If ReportFilters(6) = "ONE" Then
@@ -702,7 +702,7 @@ Partial Public Class SaleAnalysRepModule
         ElseIf ReportFilters(6) = "ALL" Then
             strsql = strsql & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            strsql = strsql & "  and mastercode2 in (" & globFuncjh.TempSelectedMC & ") "
+            strsql = strsql & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         ' One item can give a sale row and a return row, or more if v4 differs. Descending
@@ -722,7 +722,7 @@ Partial Public Class SaleAnalysRepModule
         Do While Not ReportRec.EOF
             ' Stopping here keeps the rows already added and skips the closing steps at the end,
             ' so the progress bar stays visible.
-            If globFuncjh.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 ReportRec.Close()
                 Exit Sub
             End If
@@ -1029,7 +1029,7 @@ Partial Public Class SaleAnalysRepModule
                 ' The Tag holds "DateVchItemTrans;", the item name, and then filters 3 through
                 ' Count-2, each followed by ";". Whatever reads the Tag depends on this order. For
                 ' example, with 21 filters it appends slots 3 to 19.
-                newListItem.Tag = "DateVchItemTrans;" & SysObj.MasterCode2Name(ReportRec.Fields("mastercode1").Value) & ";"
+                newListItem.Tag = "DateVchItemTrans;" & AppGlobals.MasterCode2Name(ReportRec.Fields("mastercode1").Value) & ";"
 
 
                 For Cnt2 As Integer = 3 To ReportFilters.Count - 2
@@ -1046,8 +1046,8 @@ Partial Public Class SaleAnalysRepModule
 
         ' reportAbort is left True when the run ends. A later run's loop will exit at its first
         ' record unless the flag is reset before then.
-        globFuncjh.tmpentercnt = True
-        globFuncjh.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -17,8 +17,8 @@ Partial Public Class SalePurchaseModule
         ' anything; it only raises the abort flag that the row loops check and hides the progress
         ' bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Processes pending window messages so the hidden progress bar is repainted before
             ' returning.
@@ -87,7 +87,7 @@ Partial Public Class SalePurchaseModule
             End If
 
             '2.Header 2 Date
-            If GlobalVars.Comp_CompanyDateType = newdate Then
+            If AppGlobals.Comp_CompanyDateType = newdate Then
                 Lbl_Header3.Text = "From : " & FormatDisplayDate(CDate(ReportFilters(0))) & " To : " & FormatDisplayDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -117,7 +117,7 @@ Partial Public Class SalePurchaseModule
                 ElseIf ReportFilters(2) = "SELECTED" Then
                     ' TempSelectedAccount goes into the IN list as it stands, so it must be a
                     ' non-empty, comma-separated list of codes.
-                    tmpQuery9 &= "  and v80 in (" & GlobalVars.TempSelectedAccount & ")"
+                    tmpQuery9 &= "  and v80 in (" & AppGlobals.TempSelectedAccount & ")"
                 End If
 
                 tmpQuery9 &= "   group by v80"
@@ -132,7 +132,7 @@ Partial Public Class SalePurchaseModule
 
                     ' Exit Sub skips the closing steps at the end, so on abort the progress bar
                     ' keeps its state and tmpentercnt is not set.
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Sub
                     End If
                     PrgressBar.Value = CInt(tmpcnt / gDataset8.RecordCount * 100)
@@ -195,7 +195,7 @@ Partial Public Class SalePurchaseModule
                         ElseIf ReportFilters(2) = "GROUP" Then
                             tmpQuery &= "  and v80 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                         ElseIf ReportFilters(2) = "SELECTED" Then
-                            tmpQuery &= "  and v80 in (" & GlobalVars.TempSelectedAccount & ")"
+                            tmpQuery &= "  and v80 in (" & AppGlobals.TempSelectedAccount & ")"
                         End If
 
                         tmpQuery &= "  ) as date1"
@@ -208,7 +208,7 @@ Partial Public Class SalePurchaseModule
                         ElseIf ReportFilters(2) = "GROUP" Then
                             tmpQuery &= "  and v80 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                         ElseIf ReportFilters(2) = "SELECTED" Then
-                            tmpQuery &= "  and v80 in (" & GlobalVars.TempSelectedAccount & ")"
+                            tmpQuery &= "  and v80 in (" & AppGlobals.TempSelectedAccount & ")"
                         End If
 
                         tmpQuery &= "   and dated >= " & PivotDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & PivotDate(CDate(ReportFilters(1)), 0, False) & "  ) as saleqty"
@@ -220,7 +220,7 @@ Partial Public Class SalePurchaseModule
                         ElseIf ReportFilters(2) = "GROUP" Then
                             tmpQuery &= "  and v80 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                         ElseIf ReportFilters(2) = "SELECTED" Then
-                            tmpQuery &= "  and v80 in (" & GlobalVars.TempSelectedAccount & ")"
+                            tmpQuery &= "  and v80 in (" & AppGlobals.TempSelectedAccount & ")"
                         End If
 
                         tmpQuery &= "   and dated >= " & PivotDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & PivotDate(CDate(ReportFilters(1)), 0, False) & "  ) as saleAmt"
@@ -232,7 +232,7 @@ Partial Public Class SalePurchaseModule
                         ElseIf ReportFilters(2) = "GROUP" Then
                             tmpQuery &= "  and v80 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                         ElseIf ReportFilters(2) = "SELECTED" Then
-                            tmpQuery &= "  and v80 in (" & GlobalVars.TempSelectedAccount & ")"
+                            tmpQuery &= "  and v80 in (" & AppGlobals.TempSelectedAccount & ")"
                         End If
 
                         tmpQuery &= "   and dated >= " & PivotDate(CDate(ReportFilters(0)), 0, False) & "  and dated <= " & PivotDate(CDate(ReportFilters(1)), 0, False) & "  ) as SaleVch"
@@ -244,7 +244,7 @@ Partial Public Class SalePurchaseModule
                         ElseIf ReportFilters(2) = "GROUP" Then
                             tmpQuery &= "  and v80 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                         ElseIf ReportFilters(2) = "SELECTED" Then
-                            tmpQuery &= "  and v80 in (" & GlobalVars.TempSelectedAccount & ")"
+                            tmpQuery &= "  and v80 in (" & AppGlobals.TempSelectedAccount & ")"
                         End If
 
 
@@ -260,7 +260,7 @@ Partial Public Class SalePurchaseModule
 
                     While gDataset3.EOF = False
 
-                        If GlobalVars.reportAbort = True Then
+                        If AppGlobals.reportAbort = True Then
                             Exit Sub
                         End If
 
@@ -438,7 +438,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(2) = "GROUP" Then
                         tmpQuery10 &= "  and  tran1.v1 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                     ElseIf ReportFilters(2) = "SELECTED" Then
-                        tmpQuery10 &= " and  tran1.v1 in (" & GlobalVars.TempSelectedAccount & ")"
+                        tmpQuery10 &= " and  tran1.v1 in (" & AppGlobals.TempSelectedAccount & ")"
                     End If
 
                     ' Grouping on the bill code keeps each bill separate until the outer query
@@ -478,7 +478,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(2) = "GROUP" Then
                         tmpQuery10 &= "  where  v.partycode1 in (select code from master1 where mastertype=2 and parentgrp in (" & GetStockGroupCodes(ReportFilters(3), False) & "-1))"
                     ElseIf ReportFilters(2) = "SELECTED" Then
-                        tmpQuery10 &= " where  v.partycode1 in (" & GlobalVars.TempSelectedAccount & ")"
+                        tmpQuery10 &= " where  v.partycode1 in (" & AppGlobals.TempSelectedAccount & ")"
                     End If
 
                     ' Same outer grouping and ordering as the Acc_Model query, so both layouts
@@ -492,7 +492,7 @@ Partial Public Class SalePurchaseModule
 
                 While gDataset12.EOF = False
 
-                    If GlobalVars.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         Exit Sub
                     End If
                     PrgressBar.Value = CInt(tmpcnt / gDataset12.RecordCount * 100)
@@ -620,8 +620,8 @@ Partial Public Class SalePurchaseModule
 
             ' Marks the run as finished. reportAbort is left True, so the next run depends on the
             ' caller clearing it.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 

@@ -8,8 +8,8 @@ Partial Public Class SalePurchaseModule
         ' same flag settings and hidden progress bar as a finished load, leaving the list
         ' untouched.
         If RefreshReport.Checked = True And (ReportReload) Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -50,7 +50,7 @@ Partial Public Class SalePurchaseModule
         Dim amt As Double = 0
         Dim gst As Double = 0
 
-        If GlobalVars.Comp_CompanyDateType = fy_year Then
+        If AppGlobals.Comp_CompanyDateType = fy_year Then
             Lbl_Header3.Text = "From : " & as400(CDate(ReportFilters(0))) & " To : " & as400(CDate(ReportFilters(1)))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -83,7 +83,7 @@ Partial Public Class SalePurchaseModule
             sno = 1
             While rs.EOF = False
                 ' Rows added so far stay in the list, and the progress bar stays visible.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     rs.Close()
                     Exit Sub
                 End If
@@ -118,7 +118,7 @@ Partial Public Class SalePurchaseModule
                 If (IsDBNull(rs.Fields("salegst").Value) = False) Then
                     gst = rs.Fields("salegst").Value * -1
                 End If
-                If GlobalVars.Comp_CompanyDateType = fy_year Then
+                If AppGlobals.Comp_CompanyDateType = fy_year Then
                     RowObj(ColCnt) = as400(CDate(rs.Fields("dated").Value))
                 Else
                     RowObj(ColCnt) = Format(rs.Fields("dated").Value, "dd-MM-yyyy")
@@ -202,7 +202,7 @@ Partial Public Class SalePurchaseModule
             rs = cn.RunSqlQueryReturn(SqlStr, 1)
             sno = 1
             While rs.EOF = False
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     rs.Close()
                     Exit Sub
                 End If
@@ -276,8 +276,8 @@ Partial Public Class SalePurchaseModule
 
         ' The method never sets reportAbort back to False. The caller must clear it before a load,
         ' or both loops stop at their first row.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

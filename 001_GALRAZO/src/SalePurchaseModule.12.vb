@@ -4,8 +4,8 @@ Partial Public Class SalePurchaseModule
         '9 SALES
         '3 SALES RETURN
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -120,13 +120,13 @@ Partial Public Class SalePurchaseModule
         End If
 
         If ReportFilters(9) = "Date-Wise" Then
-            If AppState.Comp_CompanyDateType = ENGLISH Then
+            If AppGlobals.Comp_CompanyDateType = ENGLISH Then
                 Lbl_Header5.Text = "Date From : " & FormatEnglishDate(CDate(ReportFilters(11))) & " To : " & FormatEnglishDate(CDate(ReportFilters(13)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(13)), "dd-MM-yyyy")
             End If
         Else
-            If AppState.Comp_CompanyDateType = ENGLISH Then
+            If AppGlobals.Comp_CompanyDateType = ENGLISH Then
                 Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
             Else
                 Lbl_Header5.Text = "Vch No. From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
@@ -147,7 +147,7 @@ Partial Public Class SalePurchaseModule
             ' valid IN list.
             item_str = "   mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & group_str & "-1))  "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            item_str = "   mastercode1 in (" & AppState.TempSelectedItem & ")  "
+            item_str = "   mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             item_str = "    mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ")"
 
@@ -197,7 +197,7 @@ Partial Public Class SalePurchaseModule
             ' This is checked once per account group. Nothing in this method sets reportAbort to
             ' False, and both exits set it True. It must therefore be False on entry, or the loop
             ' stops before the first group and the list stays empty.
-            If AppState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 Exit Do
             End If
             ' Progress is a share of RecordCount. With 4 groups the bar shows 25, 50, 75 and 100.
@@ -319,7 +319,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(0) = "ALL" Then
                         tmpQuery = tmpQuery & " "
                     ElseIf ReportFilters(0) = "SELECTED" Then
-                        tmpQuery = tmpQuery & " and v80 in (" & AppState.TempSelectedAccount & ") "
+                        tmpQuery = tmpQuery & " and v80 in (" & AppGlobals.TempSelectedAccount & ") "
                     ElseIf ReportFilters(0) = "CATEGORY" Then
                         tmpQuery = tmpQuery & " and v80 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & ")"
 
@@ -331,7 +331,7 @@ Partial Public Class SalePurchaseModule
                         Dim group_str As String = FillItemGroupString(ReportFilters(4))
                         tmpQuery = tmpQuery & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & group_str & "-1))  "
                     ElseIf ReportFilters(3) = "SELECTED" Then
-                        tmpQuery = tmpQuery & " and mastercode1 in (" & AppState.TempSelectedItem & ")  "
+                        tmpQuery = tmpQuery & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
                     ElseIf ReportFilters(3) = "CATEGORY" Then
                         tmpQuery = tmpQuery & " and mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(5), 121, 0) & ")"
 
@@ -350,7 +350,7 @@ Partial Public Class SalePurchaseModule
                     ElseIf ReportFilters(6) = "ALL" Then
                         tmpQuery = tmpQuery & ""
                     ElseIf ReportFilters(6) = "SELECTED" Then
-                        tmpQuery = tmpQuery & " and tran2.mastercode2 in (" & AppState.TempSelectedMC & ")"
+                        tmpQuery = tmpQuery & " and tran2.mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
                     End If
                     ' Grouping by v80 and v4 gives one row per party per unit. Each carries the party's
                     ' sums, so only the first is read.
@@ -633,8 +633,8 @@ Partial Public Class SalePurchaseModule
 
         MastList.EndUpdate()
         ' Both flags end True here, as in the early exit.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -35,8 +35,8 @@ Partial Public Class SalePurchaseModule
         If RefreshReport.Checked = True And ReportReload = True Then
 
 
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 
@@ -140,7 +140,7 @@ Partial Public Class SalePurchaseModule
             End If
 
             If ReportFilters(7) = "Date-Wise" Then
-                If SessionInfo.Comp_CompanyDateType = AltCalendarType Then
+                If AppGlobals.Comp_CompanyDateType = AltCalendarType Then
                     Lbl_Header5.Text = "Date From : " & ToAltCalendarDate(CDate(ReportFilters(10))) & " To : " & ToAltCalendarDate(CDate(ReportFilters(11)))
                 Else
                     Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy")
@@ -197,7 +197,7 @@ Partial Public Class SalePurchaseModule
             ElseIf ReportFilters(1) = "SELECTED" Then
                 ' TempSelectedItem must be a non-empty, comma-separated list of codes, or the SQL
                 ' becomes "in ()".
-                ItemStr = "  mastercode1 in (" & SessionInfo.TempSelectedItem & ")  "
+                ItemStr = "  mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
             ElseIf ReportFilters(1) = "CATEGORY" Then
                 ItemStr = "  mastercode1 in (select mastercode from mastercategory where catecode = " & objMasterService.MasterName2Code(CStr(ReportFilters(3)), 121, 0) & ")"
             ElseIf ReportFilters(1) = "ALL" Then
@@ -284,7 +284,7 @@ Partial Public Class SalePurchaseModule
                 Dim tempstr As String = TreePlanGp(ReportFilters(2))
                 sql1 = sql1 & " and mastercode1 in (select code from master1 where mastertype=6 and parentgrp in (" & tempstr & "-1))  "
             ElseIf ReportFilters(1) = "SELECTED" Then
-                sql1 = sql1 & " and mastercode1 in (" & SessionInfo.TempSelectedItem & ")  "
+                sql1 = sql1 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ")  "
             ElseIf ReportFilters(1) = "CATEGORY" Then
                 sql1 = sql1 & " and mastercode1 in (select mastercode from mastercategory where catecode = " & objMasterService.MasterName2Code(CStr(ReportFilters(3)), 121, 0) & ")"
             ElseIf ReportFilters(1) = "ALL" Then
@@ -302,7 +302,7 @@ Partial Public Class SalePurchaseModule
                 sql1 = sql1 & ""
             ElseIf ReportFilters(4) = "SELECTED" Then
                 ' TempSelectedMC must be a non-empty, comma-separated list of codes.
-                sql1 = sql1 & " and mastercode2 in (" & SessionInfo.TempSelectedMC & ")"
+                sql1 = sql1 & " and mastercode2 in (" & AppGlobals.TempSelectedMC & ")"
             End If
 
 
@@ -320,7 +320,7 @@ Partial Public Class SalePurchaseModule
                 ' The loop exits here when a stop is requested. This method never sets reportAbort
                 ' back to False, so the caller must clear it before a new load, or the load stops
                 ' at the first row.
-                If SessionInfo.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
 
                 ' The counter starts at 1 and is used before it is incremented, so the last row
                 ' reaches 100. With 12 rows, the first row gives 8.33, which becomes 8. This
@@ -631,8 +631,8 @@ ni1:
 
             ' At the end these match the stop branch. reportAbort is left True, and the progress
             ' bar is hidden.
-            SessionInfo.tmpentercnt = True
-            SessionInfo.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
 

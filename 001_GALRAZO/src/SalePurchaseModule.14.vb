@@ -197,7 +197,7 @@ Partial Public Class SalePurchaseModule
         ' Each account group whose parentgrp is not 0 gives at most one list row, in name order.
         SelectMasters = "select code, name from master1 where mastertype=1 and parentgrp<>0 order by name"
         Dim dt_groups1 As New ADODB.Recordset
-        dt_groups1 = Database_Module.QueryExecutor.RunSqlQueryReturn(SelectMasters, 1)
+        dt_groups1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SelectMasters, 1)
 
         ' Progress is counter divided by RecordCount times 100. The counter starts at 1, so the
         ' last group gives 100. Example: the 3rd of 8 groups gives 37.5, which becomes 38 when
@@ -218,7 +218,7 @@ Partial Public Class SalePurchaseModule
             ' line of vchtype 9 or 3.
             groups1Code = "select code from master1 where mastertype=2 and code in(select v150 from tran2 as t where t.trantype=1 and t.vchtype in (9,3)) and parentgrp in (" & dt_groups1.Fields("code").Value & ")"
             Dim dts As New ADODB.Recordset
-            dts = Database_Module.QueryExecutor.RunSqlQueryReturn(groups1Code, 1)
+            dts = AppGlobals.QueryExecutor.RunSqlQueryReturn(groups1Code, 1)
             ' A group with no such items adds no row.
             If dts.RecordCount > 0 Then
                 ' The month figures are gathered across all items of the group and start from zero.
@@ -288,7 +288,7 @@ Partial Public Class SalePurchaseModule
                     ' branch below does not flush figures that are still being gathered for the group.
                     If finalCode <> 0 Then finalCode = dts.Fields("code").Value
                     Dim dtSold As New ADODB.Recordset
-                    dtSold = Database_Module.QueryExecutor.RunSqlQueryReturn(SelectCommand, 1)
+                    dtSold = AppGlobals.QueryExecutor.RunSqlQueryReturn(SelectCommand, 1)
                     Do While dtSold.EOF = False
 
                         If Common_Procedures.CurrentSession.reportAbort = True Then
@@ -331,221 +331,221 @@ Partial Public Class SalePurchaseModule
                             ' remaining passes do nothing.
                             For i As Integer = 0 To UBound(MonthColumnHead)
                                 If MastList.Columns(num).Text = "April Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(AprQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(AprQty, 2)
                                     ' Footer slots are strings. An empty slot is seeded with 0
                                     ' before the first addition, and every total is stored back
                                     ' formatted to 2 decimals.
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AprQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AprQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "April Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(AprAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(AprAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AprAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AprAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "May Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(MayQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(MayQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MayQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MayQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "May Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(MayAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(MayAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MayAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MayAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "June Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(JunQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(JunQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JunQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JunQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "June Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(JunAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(JunAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JunAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JunAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "July Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(JulQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(JulQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JulQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JulQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "July Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(JulAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(JulAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JulAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JulAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "August Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(AugQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(AugQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AugQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AugQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "August Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(AugAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(AugAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AugAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AugAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "September Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(SepQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(SepQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + SepQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + SepQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "September Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(SepAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(SepAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + SepAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + SepAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "October Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(OctQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(OctQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + OctQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + OctQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "October Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(OctAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(OctAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + OctAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + OctAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "November Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(NovQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(NovQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + NovQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + NovQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "November Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(NovAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(NovAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + NovAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + NovAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "December Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(DecQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(DecQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + DecQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + DecQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "December Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(DecAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(DecAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + DecAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + DecAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "January Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(JanQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(JanQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JanQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JanQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "January Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(JanAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(JanAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JanAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JanAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "February Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(FebQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(FebQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + FebQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + FebQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "February Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(FebAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(FebAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + FebAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + FebAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
                                 If MastList.Columns(num).Text = "March Qty." Then
-                                    AL(num) = Format_Procedures.FormatValue(MarQty, 2)
+                                    AL(num) = NumberToWords.FormatValue(MarQty, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MarQty, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MarQty, 2)
                                     num = num + 1
                                 End If
                                 If ReportFilters.Item(2) = "Y" Then
                                     If MastList.Columns(num).Text = "March Amt." Then
-                                        AL(num) = Format_Procedures.FormatValue(MarAmt, 2)
+                                        AL(num) = NumberToWords.FormatValue(MarAmt, 2)
                                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                             Throw_Total_Footer(num) = 0
                                         End If
-                                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MarAmt, 2)
+                                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MarAmt, 2)
                                         num = num + 1
                                     End If
                                 End If
@@ -556,19 +556,19 @@ Partial Public Class SalePurchaseModule
                             totalqty = AprQty + MayQty + JunQty + JulQty + AugQty + SepQty + OctQty + NovQty + DecQty + JanQty + FebQty + MarQty
                             totalamt = AprAmt + MayAmt + JunAmt + JulAmt + AugAmt + SepAmt + OctAmt + NovAmt + DecAmt + JanAmt + FebAmt + MarAmt
 
-                            AL(num) = Format_Procedures.FormatValue(totalqty, 2)
+                            AL(num) = NumberToWords.FormatValue(totalqty, 2)
                             If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                 Throw_Total_Footer(num) = 0
                             End If
-                            Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + totalqty, 2)
+                            Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + totalqty, 2)
                             num = num + 1
 
                             If ReportFilters.Item(2) = "Y" Then
-                                AL(num) = Format_Procedures.FormatValue(totalamt, 2)
+                                AL(num) = NumberToWords.FormatValue(totalamt, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + totalamt, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + totalamt, 2)
                                 num = num + 1
                             End If
                             Common_Procedures.FormatListRow(MastList, AL, 0, 1, 1, 1, dts.Fields("code").Value)
@@ -667,7 +667,7 @@ Partial Public Class SalePurchaseModule
                         SelectCommand1 = SelectCommand1 & "   group by v80"
 
                         Dim dtSold1 As New ADODB.Recordset
-                        dtSold1 = Database_Module.QueryExecutor.RunSqlQueryReturn(SelectCommand1, 1)
+                        dtSold1 = AppGlobals.QueryExecutor.RunSqlQueryReturn(SelectCommand1, 1)
 
                         Do While dtSold1.EOF = False And InStr(doneMonths, ";" & dtSold.Fields(0).Value & ";") = 0
                             qty1 = 0
@@ -828,218 +828,218 @@ Partial Public Class SalePurchaseModule
                         ' at.
                         For i As Integer = 0 To UBound(MonthColumnHead)
                             If MastList.Columns(num).Text = "April Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(AprQty, 2)
+                                AL(num) = NumberToWords.FormatValue(AprQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AprQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AprQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "April Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(AprAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(AprAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AprAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AprAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "May Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(MayQty, 2)
+                                AL(num) = NumberToWords.FormatValue(MayQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MayQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MayQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "May Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(MayAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(MayAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MayAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MayAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "June Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(JunQty, 2)
+                                AL(num) = NumberToWords.FormatValue(JunQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JunQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JunQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "June Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(JunAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(JunAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JunAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JunAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "July Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(JulQty, 2)
+                                AL(num) = NumberToWords.FormatValue(JulQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JulQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JulQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "July Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(JulAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(JulAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JulAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JulAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "August Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(AugQty, 2)
+                                AL(num) = NumberToWords.FormatValue(AugQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AugQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AugQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "August Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(AugAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(AugAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + AugAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + AugAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "September Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(SepQty, 2)
+                                AL(num) = NumberToWords.FormatValue(SepQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + SepQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + SepQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "September Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(SepAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(SepAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + SepAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + SepAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "October Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(OctQty, 2)
+                                AL(num) = NumberToWords.FormatValue(OctQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + OctQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + OctQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "October Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(OctAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(OctAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + OctAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + OctAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "November Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(NovQty, 2)
+                                AL(num) = NumberToWords.FormatValue(NovQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + NovQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + NovQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "November Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(NovAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(NovAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + NovAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + NovAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "December Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(DecQty, 2)
+                                AL(num) = NumberToWords.FormatValue(DecQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + DecQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + DecQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "December Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(DecAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(DecAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + DecAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + DecAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "January Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(JanQty, 2)
+                                AL(num) = NumberToWords.FormatValue(JanQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JanQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JanQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "January Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(JanAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(JanAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + JanAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + JanAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "February Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(FebQty, 2)
+                                AL(num) = NumberToWords.FormatValue(FebQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + FebQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + FebQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "February Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(FebAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(FebAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + FebAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + FebAmt, 2)
                                     num = num + 1
                                 End If
                             End If
                             If MastList.Columns(num).Text = "March Qty." Then
-                                AL(num) = Format_Procedures.FormatValue(MarQty, 2)
+                                AL(num) = NumberToWords.FormatValue(MarQty, 2)
                                 If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                     Throw_Total_Footer(num) = 0
                                 End If
-                                Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MarQty, 2)
+                                Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MarQty, 2)
                                 num = num + 1
                             End If
                             If ReportFilters.Item(2) = "Y" Then
                                 If MastList.Columns(num).Text = "March Amt." Then
-                                    AL(num) = Format_Procedures.FormatValue(MarAmt, 2)
+                                    AL(num) = NumberToWords.FormatValue(MarAmt, 2)
                                     If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                         Throw_Total_Footer(num) = 0
                                     End If
-                                    Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + MarAmt, 2)
+                                    Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + MarAmt, 2)
                                     num = num + 1
                                 End If
                             End If
@@ -1048,19 +1048,19 @@ Partial Public Class SalePurchaseModule
                         totalqty = AprQty + MayQty + JunQty + JulQty + AugQty + SepQty + OctQty + NovQty + DecQty + JanQty + FebQty + MarQty
                         totalamt = AprAmt + MayAmt + JunAmt + JulAmt + AugAmt + SepAmt + OctAmt + NovAmt + DecAmt + JanAmt + FebAmt + MarAmt
 
-                        AL(num) = Format_Procedures.FormatValue(totalqty, 2)
+                        AL(num) = NumberToWords.FormatValue(totalqty, 2)
                         If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                             Throw_Total_Footer(num) = 0
                         End If
-                        Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + totalqty, 2)
+                        Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + totalqty, 2)
                         num = num + 1
 
                         If ReportFilters.Item(2) = "Y" Then
-                            AL(num) = Format_Procedures.FormatValue(totalamt, 2)
+                            AL(num) = NumberToWords.FormatValue(totalamt, 2)
                             If Len(Trim(Throw_Total_Footer(num))) = 0 Then
                                 Throw_Total_Footer(num) = 0
                             End If
-                            Throw_Total_Footer(num) = Format_Procedures.FormatValue(Throw_Total_Footer(num) + totalamt, 2)
+                            Throw_Total_Footer(num) = NumberToWords.FormatValue(Throw_Total_Footer(num) + totalamt, 2)
                             num = num + 1
                         End If
 

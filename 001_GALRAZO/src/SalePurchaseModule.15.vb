@@ -21,8 +21,8 @@ Partial Public Class SalePurchaseModule
         ' end-of-run flags are set and the progress bar hidden. ReportReload is ByRef and is set
         ' True below, so every later call with refresh checked returns here.
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -45,7 +45,7 @@ Partial Public Class SalePurchaseModule
         Dim BetWeenDate As String = ""
         ' The resulting clause limits the first query to the period between ReportFilters(0) and
         ' ReportFilters(1), in the company's date type.
-        If AppState.Comp_CompanyDateType = BSDate Then
+        If AppGlobals.Comp_CompanyDateType = BSDate Then
             BetWeenDate = BetweenDateBS(ReportFilters(0), ReportFilters(1))
         Else
             BetWeenDate = BetweenDateAD(ReportFilters(0), ReportFilters(1))
@@ -241,7 +241,7 @@ Partial Public Class SalePurchaseModule
             ' True. The caller must clear it before each run, or the loop stops at the first
             ' record. Leaving here skips the cleanup at the end, so the progress bar stays visible
             ' and the current account gets no row.
-            If AppState.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
 
             ' Percentage of records read. For example, the 3rd of 12 records gives 25.
             ' ReportRowCount starts at 1 so the first record already counts.
@@ -954,8 +954,8 @@ Partial Public Class SalePurchaseModule
         End If
         ' Same end state as the refresh shortcut at the top. DoEvents processes pending window
         ' messages, so the hidden progress bar and new rows are painted before returning.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

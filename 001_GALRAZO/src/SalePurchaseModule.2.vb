@@ -18,8 +18,8 @@ Partial Public Class SalePurchaseModule
         ' the flags and hides the progress bar. Nothing reloads until the caller clears
         ' ReportReload.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -39,11 +39,11 @@ Partial Public Class SalePurchaseModule
         ' modes they handle.
         Call FillHeadingFooter(Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, Throw_Total_Footer)
         Dim branchfilter As String = ""
-        If GlobalVar.ReportBranchName <> "ALL" Then
-            If GlobalVar.ReportBranchGroup = "ONE" Then
-                branchfilter = branchfilter + " and t2.seriescode in (" & BranchNameToBranchCode4WhereUse(GlobalVar.ReportBranchName, False) & " ) "
-            ElseIf GlobalVar.ReportBranchGroup = "GROUP" Then
-                branchfilter = branchfilter + " and t2.seriescode in (" & BranchNameToBranchCode4WhereUse(GlobalVar.ReportBranchName, True) & " ) "
+        If AppGlobals.ReportBranchName <> "ALL" Then
+            If AppGlobals.ReportBranchGroup = "ONE" Then
+                branchfilter = branchfilter + " and t2.seriescode in (" & BranchNameToBranchCode4WhereUse(AppGlobals.ReportBranchName, False) & " ) "
+            ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                branchfilter = branchfilter + " and t2.seriescode in (" & BranchNameToBranchCode4WhereUse(AppGlobals.ReportBranchName, True) & " ) "
             End If
         End If
 
@@ -78,10 +78,10 @@ Partial Public Class SalePurchaseModule
             If ReportFilters(17) = "Y" Then
                 ' Only the heading changes with the company date type and tax type. The value is
                 ' always the IGST, CGST and SGST sum from GSTSummary.
-                If GlobalVar.Comp_CompanyDateType = CompDateIN Then
+                If AppGlobals.Comp_CompanyDateType = CompDateIN Then
                     MastList.Columns.Add("Vat Amt.", 100, HorizontalAlignment.Left)
                 Else
-                    If GlobalVar.Comp_GSTType = "VAT" Then
+                    If AppGlobals.Comp_GSTType = "VAT" Then
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
                     Else
                         MastList.Columns.Add("GST Amt.", 100, HorizontalAlignment.Left)
@@ -99,10 +99,10 @@ Partial Public Class SalePurchaseModule
                 MastList.Columns.Add("Avg Price", 120, HorizontalAlignment.Right)
             End If
             If ReportFilters(17) = "Y" Then
-                If GlobalVar.Comp_CompanyDateType = CompDateIN Then
+                If AppGlobals.Comp_CompanyDateType = CompDateIN Then
                     MastList.Columns.Add("Vat Amt.", 100, HorizontalAlignment.Left)
                 Else
-                    If GlobalVar.Comp_GSTType = "VAT" Then
+                    If AppGlobals.Comp_GSTType = "VAT" Then
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
                     Else
                         MastList.Columns.Add("GST Amt.", 100, HorizontalAlignment.Left)
@@ -120,10 +120,10 @@ Partial Public Class SalePurchaseModule
                 MastList.Columns.Add("Avg Price", 120, HorizontalAlignment.Right)
             End If
             If ReportFilters(17) = "Y" Then
-                If GlobalVar.Comp_CompanyDateType = CompDateIN Then
+                If AppGlobals.Comp_CompanyDateType = CompDateIN Then
                     MastList.Columns.Add("Vat Amt.", 100, HorizontalAlignment.Left)
                 Else
-                    If GlobalVar.Comp_GSTType = "VAT" Then
+                    If AppGlobals.Comp_GSTType = "VAT" Then
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
                     Else
                         MastList.Columns.Add("GST Amt.", 100, HorizontalAlignment.Left)
@@ -145,10 +145,10 @@ Partial Public Class SalePurchaseModule
                 MastList.Columns.Add("Avg Price", 120, HorizontalAlignment.Right)
             End If
             If ReportFilters(17) = "Y" Then
-                If GlobalVar.Comp_CompanyDateType = CompDateIN Then
+                If AppGlobals.Comp_CompanyDateType = CompDateIN Then
                     MastList.Columns.Add("Vat Amt.", 100, HorizontalAlignment.Left)
                 Else
-                    If GlobalVar.Comp_GSTType = "VAT" Then
+                    If AppGlobals.Comp_GSTType = "VAT" Then
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
                     Else
                         MastList.Columns.Add("GST Amt.", 100, HorizontalAlignment.Left)
@@ -203,7 +203,7 @@ Partial Public Class SalePurchaseModule
         End If
 
         If ReportFilters(9) = "Date-Wise" Then
-            If GlobalVar.Comp_CompanyDateType = CompDateIN Then
+            If AppGlobals.Comp_CompanyDateType = CompDateIN Then
                 Lbl_Header5.Text = "Date From : " & FormatDisplayDate(CDate(ReportFilters(11))) & " To : " & FormatDisplayDate(CDate(ReportFilters(13)))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(13)), "dd-MM-yyyy")
@@ -211,7 +211,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(9) = "Voucher-Wise" Then
             Lbl_Header5.Text = "Vch No. From : " & Trim(ReportFilters(10)) & " To : " & Trim(ReportFilters(12))
         ElseIf ReportFilters(9) = "Load Sheet-Wise" Then
-            If GlobalVar.Comp_CompanyDateType = CompDateIN Then
+            If AppGlobals.Comp_CompanyDateType = CompDateIN Then
                 Lbl_Header5.Text = "Load Sheet From : " & FormatDisplayDate(CDate(ReportFilters(10))) & " To : " & FormatDisplayDate(CDate(ReportFilters(12)))
             Else
                 Lbl_Header5.Text = "Load Sheet From : " & Format(ReportFilters(10), "") & " To : " & Format(ReportFilters(12), "")
@@ -272,7 +272,7 @@ Partial Public Class SalePurchaseModule
             MCmastercode2 = ""
             mcwhr = ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            mcwhr = "  and t.mastercode2 in (" & GlobalVar.TempSelectedMC & ") "
+            mcwhr = "  and t.mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
             MCmastercode = ""
             MCmastercode2 = ""
         ElseIf ReportFilters(6) = "GROUP" Then
@@ -385,7 +385,7 @@ Partial Public Class SalePurchaseModule
             ' a range "1" to "9" also takes "10" to "89". The range is also held to one year
             ' starting at Comp_BooksFrom_Roman: from that date inclusive to the same date a year
             ' later exclusive.
-            sSql = sSql & " and ltrim(t2.vchno) >='" & SqlQuote(ReportFilters(10)) & "'  and  ltrim(t2.vchno) <='" & SqlQuote(ReportFilters(12)) & "' and t2.dated >= " & FormatDateTime(GlobalVar.Comp_BooksFrom_Roman, DateFormat.GeneralDate, False) & " and  t2.dated <  " & FormatDateTime(DateAdd(DateInterval.Year, 1, GlobalVar.Comp_BooksFrom_Roman), DateFormat.GeneralDate, False) & ""
+            sSql = sSql & " and ltrim(t2.vchno) >='" & SqlQuote(ReportFilters(10)) & "'  and  ltrim(t2.vchno) <='" & SqlQuote(ReportFilters(12)) & "' and t2.dated >= " & FormatDateTime(AppGlobals.Comp_BooksFrom_Roman, DateFormat.GeneralDate, False) & " and  t2.dated <  " & FormatDateTime(DateAdd(DateInterval.Year, 1, AppGlobals.Comp_BooksFrom_Roman), DateFormat.GeneralDate, False) & ""
 
         End If
         If ReportFilters(0) = "ONE" Then
@@ -395,7 +395,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "ALL" Then
             sSql = sSql & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sSql = sSql & " and t2.mastercode1 in (" & GlobalVar.TempSelectedItem & ") "
+            sSql = sSql & " and t2.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -410,7 +410,7 @@ Partial Public Class SalePurchaseModule
             ' subquery filters follow the same pattern.
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AccountGrpCode1 & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVar.TempSelectedAccount & ")) "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
@@ -421,7 +421,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(6) = "ALL" Then
             sSql = sSql & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            sSql = sSql & "  and t2.mastercode2 in (" & GlobalVar.TempSelectedMC & ") "
+            sSql = sSql & "  and t2.mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         sSql = sSql & ") AS v"
         sSql = sSql & " LEFT JOIN "
@@ -440,7 +440,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(9) = "Load Sheet-Wise" Then
             sSql = sSql & " and ltrim(t2.vchno) >='" & qrysheatfrom & "'  and  ltrim(t2.vchno) <='" & qrysheatto & "' "
         Else
-            sSql = sSql & " and ltrim(t2.vchno) >='" & SqlQuote(ReportFilters(10)) & "'  and  ltrim(t2.vchno) <='" & SqlQuote(ReportFilters(12)) & "' and t2.dated >= " & FormatDateTime(GlobalVar.Comp_BooksFrom_Roman, DateFormat.GeneralDate, False) & " and  t2.dated <  " & FormatDateTime(DateAdd(DateInterval.Year, 1, GlobalVar.Comp_BooksFrom_Roman), DateFormat.GeneralDate, False)
+            sSql = sSql & " and ltrim(t2.vchno) >='" & SqlQuote(ReportFilters(10)) & "'  and  ltrim(t2.vchno) <='" & SqlQuote(ReportFilters(12)) & "' and t2.dated >= " & FormatDateTime(AppGlobals.Comp_BooksFrom_Roman, DateFormat.GeneralDate, False) & " and  t2.dated <  " & FormatDateTime(DateAdd(DateInterval.Year, 1, AppGlobals.Comp_BooksFrom_Roman), DateFormat.GeneralDate, False)
 
         End If
         If ReportFilters(0) = "ONE" Then
@@ -450,7 +450,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "ALL" Then
             sSql = sSql & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sSql = sSql & " and t2.mastercode1 in (" & GlobalVar.TempSelectedItem & ") "
+            sSql = sSql & " and t2.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -459,7 +459,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "GROUP" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AccountGrpCode1 & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVar.TempSelectedAccount & ")) "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
@@ -470,7 +470,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(6) = "ALL" Then
             sSql = sSql & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            sSql = sSql & "  and t2.mastercode2 in (" & GlobalVar.TempSelectedMC & ") "
+            sSql = sSql & "  and t2.mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         sSql = sSql & "    GROUP BY mastercode1 ) AS salescnt ON salescnt.mastercode1 = v.mastercode1)"
 
@@ -483,7 +483,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(9) = "Load Sheet-Wise" Then
             sSql = sSql & " and ltrim(t2.vchno) >='" & qrysheatfrom & "'  and  ltrim(t2.vchno) <='" & qrysheatto & "' "
         Else
-            sSql = sSql & " and ltrim(t2.vchno) >='" & SqlQuote(ReportFilters(10)) & "'  and  ltrim(t2.vchno) <='" & SqlQuote(ReportFilters(12)) & "' and t2.dated >= " & FormatDateTime(GlobalVar.Comp_BooksFrom_Roman, DateFormat.GeneralDate, False) & " and  t2.dated <  " & FormatDateTime(DateAdd(DateInterval.Year, 1, GlobalVar.Comp_BooksFrom_Roman), DateFormat.GeneralDate, False) & ""
+            sSql = sSql & " and ltrim(t2.vchno) >='" & SqlQuote(ReportFilters(10)) & "'  and  ltrim(t2.vchno) <='" & SqlQuote(ReportFilters(12)) & "' and t2.dated >= " & FormatDateTime(AppGlobals.Comp_BooksFrom_Roman, DateFormat.GeneralDate, False) & " and  t2.dated <  " & FormatDateTime(DateAdd(DateInterval.Year, 1, AppGlobals.Comp_BooksFrom_Roman), DateFormat.GeneralDate, False) & ""
 
         End If
         If ReportFilters(0) = "ONE" Then
@@ -493,7 +493,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(0) = "ALL" Then
             sSql = sSql & ""
         ElseIf ReportFilters(0) = "SELECTED" Then
-            sSql = sSql & " and t2.mastercode1 in (" & GlobalVar.TempSelectedItem & ") "
+            sSql = sSql & " and t2.mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             sSql = sSql & " and t2.mastercode1 in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters(2), 121, 0) & ")"
         End If
@@ -502,7 +502,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(3) = "GROUP" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select code from master1 where mastertype=2 and parentgrp in (" & AccountGrpCode1 & " -1 ) )) "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVar.TempSelectedAccount & ")) "
+            sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             sSql = sSql & " and  t2.vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & MasterSvc.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
         End If
@@ -513,7 +513,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(6) = "ALL" Then
             sSql = sSql & ""
         ElseIf ReportFilters(6) = "SELECTED" Then
-            sSql = sSql & "  and t2.mastercode2 in (" & GlobalVar.TempSelectedMC & ") "
+            sSql = sSql & "  and t2.mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         sSql = sSql & " GROUP BY mastercode1"
         sSql = sSql & " ) AS returns ON returns.mastercode1 = v.mastercode1"
@@ -531,7 +531,7 @@ Partial Public Class SalePurchaseModule
         cntr = 1
         Do While Not rsCount.EOF
             ' This is checked once per row. Stopping here keeps the rows already added.
-            If GlobalVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -912,8 +912,8 @@ skipnextstep:
 
         ' The same flags and progress-bar state as the early exit at 21 to 24 are set on normal
         ' completion.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class SalePurchaseModule
         ' the abort flags and hides the bar. Any other call sets ReportReload so that the next
         ' checked call takes this exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVariables.tmpentercnt = True
-            GlobalVariables.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' Lets the hidden progress bar repaint before returning.
             Application.DoEvents()
@@ -56,7 +56,7 @@ Partial Public Class SalePurchaseModule
             MastList.Columns.Add("Price", 100, HorizontalAlignment.Right)
             MastList.Columns.Add("Amount", 100, HorizontalAlignment.Right)
         End If
-        If GlobalVariables.Comp_GSTType <> "VAT" Then
+        If AppGlobals.Comp_GSTType <> "VAT" Then
             MastList.Columns.Add("GST amt", 140, HorizontalAlignment.Left)
         Else
             MastList.Columns.Add("Vat amt ", 140, HorizontalAlignment.Left)
@@ -114,7 +114,7 @@ Partial Public Class SalePurchaseModule
             Lbl_Header3.Text = "MC : " & "Selected "
         End If
         If ReportFilters(7) = "Date-Wise" Then
-            If GlobalVariables.Comp_CompanyDateType = BRITISHDATE Then
+            If AppGlobals.Comp_CompanyDateType = BRITISHDATE Then
                 Lbl_Header5.Text = "Date From : " & GetDateStringInBritishFormat(ReportFilters(10)) & " To : " & GetDateStringInBritishFormat(ReportFilters(11))
             Else
                 Lbl_Header5.Text = "Date From : " & Format(CDate(ReportFilters(10)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(11)), "dd-MM-yyyy")
@@ -122,7 +122,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(7) = "Voucher-Wise" Then
             Lbl_Header5.Text = "Vch No. From : " & Trim(ReportFilters(8)) & " To : " & Trim(ReportFilters(9))
         ElseIf ReportFilters(7) = "Load Sheet-Wise" Then
-            If GlobalVariables.Comp_CompanyDateType = BRITISHDATE Then
+            If AppGlobals.Comp_CompanyDateType = BRITISHDATE Then
                 Lbl_Header5.Text = "Load Sheet From : " & GetDateStringInBritishFormat(ReportFilters(8)) & " To : " & GetDateStringInBritishFormat(ReportFilters(9))
             Else
                 Lbl_Header5.Text = "Load Sheet From : " & Format(ReportFilters(8), "") & " To : " & Format(ReportFilters(9), "")
@@ -204,7 +204,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(1) = "SELECTED" Then
             ' TempSelectedAccount is inserted unquoted and must be a comma list of codes. An empty
             ' value leaves in () and the query fails.
-            Str1 = Str1 & " and  vchcode in (select vchcode  from tran1 where v1 in (" & GlobalVariables.TempSelectedAccount & ")) "
+            Str1 = Str1 & " and  vchcode in (select vchcode  from tran1 where v1 in (" & AppGlobals.TempSelectedAccount & ")) "
         ElseIf ReportFilters(1) = "CATEGORY" Then
             Str1 = Str1 & " and  vchcode in (select vchcode  from tran1 where v1 in (select mastercode from mastercategory where catecode=" & ObjMasterService.MasterName2Code(CStr(ReportFilters(3)), 101, 0) & ")) "
         End If
@@ -216,7 +216,7 @@ Partial Public Class SalePurchaseModule
         ElseIf ReportFilters(4) = "ALL" Then
             Str1 = Str1 & ""
         ElseIf ReportFilters(4) = "SELECTED" Then
-            Str1 = Str1 & "  and mastercode2 in (" & GlobalVariables.TempSelectedMC & ") "
+            Str1 = Str1 & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
         End If
         ' v4, v7 and v10 are grouped because the unit subqueries read them. One voucher gives
         ' several rows when its lines for this item use different units.
@@ -228,10 +228,10 @@ Partial Public Class SalePurchaseModule
         MastList.BeginUpdate()
         While RS.EOF = False
 
-            ' GlobalVariables.reportAbort is set True on every exit of this method, so the caller
+            ' AppGlobals.reportAbort is set True on every exit of this method, so the caller
             ' must clear it before the next run. Otherwise the loop stops at the first row. Rows
             ' already added stay in the list.
-            If GlobalVariables.reportAbort Then
+            If AppGlobals.reportAbort Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -467,7 +467,7 @@ Partial Public Class SalePurchaseModule
 
             ' The display format must follow the company date setting, as in the header built
             ' above.
-            If GlobalVariables.Comp_CompanyDateType = BRITISHDATE Then
+            If AppGlobals.Comp_CompanyDateType = BRITISHDATE Then
                 ColumnValue(Column) = GetDateStringInBritishFormat(RS("dated").Value)
             Else
                 ColumnValue(Column) = Format(RS("dated").Value, "dd-MM-yyyy")
@@ -536,8 +536,8 @@ Partial Public Class SalePurchaseModule
         MastList.EndUpdate()
         ' The end state matches the early-exit path at the top: the flags are set and the progress
         ' bar is hidden.
-        GlobalVariables.tmpentercnt = True
-        GlobalVariables.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

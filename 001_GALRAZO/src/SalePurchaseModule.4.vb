@@ -24,7 +24,7 @@ Partial Public Class SalePurchaseModule
 
         ' The Nepali variant takes over only when the company uses BS dates and the country is
         ' Nepal. A BS company elsewhere is handled here, with BS column titles.
-        If (Common.Comp_CompanyDateType = Comp_CompanyDateType_BS And Common.Comp_Country = "Nepal") Then
+        If (AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_BS And AppGlobals.Comp_Country = "Nepal") Then
 
 
             loadSalesItemWiseStandardMonthly_Nepal(LableHading, PrgressBar, MastList, ReportFilters, Throw_Total_Footer, Lbl_Header2, Lbl_Header3, Lbl_Header4, Lbl_Header5, Lbl_Footer1, Lbl_Footer2, Lbl_Footer3, Lbl_Footer4, SelectedMaster, RefreshReport, ReportReload)
@@ -36,8 +36,8 @@ Partial Public Class SalePurchaseModule
             ' Instead of rebuilding, it raises the abort flag, hides the progress bar and lets
             ' pending UI messages run.
             If RefreshReport.Checked = True And ReportReload = True Then
-                Common.tmpentercnt = True
-                Common.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
                 Application.DoEvents()
 
@@ -62,11 +62,11 @@ Partial Public Class SalePurchaseModule
                 ' Branch filter; "ALL" adds nothing. ONE and GROUP differ only in the flag passed
                 ' to GetSingleFieldValue.
                 Dim tranbSeriesCode As String = ""
-                If Common.ReportBranchName <> "ALL" Then
-                    If Common.ReportBranchGroup = "ONE" Then
-                        tranbSeriesCode = tranbSeriesCode & " and seriescode in (" & GetSingleFieldValue(Common.ReportBranchName, False) & " ) "
-                    ElseIf Common.ReportBranchGroup = "GROUP" Then
-                        tranbSeriesCode = tranbSeriesCode & " and seriescode in (" & GetSingleFieldValue(Common.ReportBranchName, True) & " ) "
+                If AppGlobals.ReportBranchName <> "ALL" Then
+                    If AppGlobals.ReportBranchGroup = "ONE" Then
+                        tranbSeriesCode = tranbSeriesCode & " and seriescode in (" & GetSingleFieldValue(AppGlobals.ReportBranchName, False) & " ) "
+                    ElseIf AppGlobals.ReportBranchGroup = "GROUP" Then
+                        tranbSeriesCode = tranbSeriesCode & " and seriescode in (" & GetSingleFieldValue(AppGlobals.ReportBranchName, True) & " ) "
                     End If
                 End If
 
@@ -84,7 +84,7 @@ Partial Public Class SalePurchaseModule
                 Dim ColArray() As String
 
                 ' Date clause for the query; a BS company builds it with GetQueryDateBS.
-                If Common.Comp_CompanyDateType = Comp_CompanyDateType_BS Then
+                If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_BS Then
                     valtestStr = GetQueryDateBS(ReportFilters(9), ReportFilters(10))
 
 
@@ -109,7 +109,7 @@ Partial Public Class SalePurchaseModule
                 ' At most 12 months with two entries each makes 24 entries, so the 25 slots (0 to
                 ' 24) always suffice. Unused slots stay Nothing.
                 Dim ArrayMonthsNames(24) As String
-                If Common.Comp_CompanyDateType = Comp_CompanyDateType_BS Then
+                If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_BS Then
 
                     ' The year runs from month 4 to month 3, so a range that starts at 4 or later
                     ' and ends before 4 wraps round. For 10 to 2 the columns are 10, 11, 12, 1, 2.
@@ -436,7 +436,7 @@ Partial Public Class SalePurchaseModule
                     strTRAN2 = strTRAN2 & ""
 
                 ElseIf ReportFilters(0) = "SELECTED" Then
-                    strTRAN2 = strTRAN2 & " and mastercode1 in (" & Common.TempSelectedItem & ") "
+                    strTRAN2 = strTRAN2 & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
                 ElseIf ReportFilters(0) = "CATEGORY" Then
                     strTRAN2 = strTRAN2 & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & MasterServiceObj.MasterName2Code(ReportFilters(2), 121, 0) & ")"
 
@@ -458,7 +458,7 @@ Partial Public Class SalePurchaseModule
 
                 ElseIf ReportFilters(3) = "SELECTED" Then
                     strTRAN2 = strTRAN2 & " and  vchcode in (select vchcode  from tran1 where " & _
-                            "v1 in (" & Common.TempSelectedAccount & ")) "
+                            "v1 in (" & AppGlobals.TempSelectedAccount & ")) "
                 ElseIf ReportFilters(3) = "CATEGORY" Then
                     strTRAN2 = strTRAN2 & " and  vchcode in (select vchcode  from tran1 where " & _
                                                   "v1 in (select mastercode from mastercategory where catecode=" & MasterServiceObj.MasterName2Code(ReportFilters(5), 101, 0) & ")) "
@@ -473,7 +473,7 @@ Partial Public Class SalePurchaseModule
                 ElseIf ReportFilters(6) = "ALL" Then
                     strTRAN2 = strTRAN2 & ""
                 ElseIf ReportFilters(6) = "SELECTED" Then
-                    strTRAN2 = strTRAN2 & "  and mastercode2 in (" & Common.TempSelectedMC & ") "
+                    strTRAN2 = strTRAN2 & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                 End If
 
                 ' Grouping also by cost centre and the three unit codes means one item can return
@@ -515,10 +515,10 @@ Partial Public Class SalePurchaseModule
                     tmpMonthItem = ReportstockRS.Fields("TranMonth").Value & "_" & ReportstockRS.Fields("mastercode1").Value
                     pcc = 0
 
-                    ' The loop stops at the next record once Common.reportAbort is set. The flag
+                    ' The loop stops at the next record once AppGlobals.reportAbort is set. The flag
                     ' is left True when a run ends, so the caller must clear it before another
                     ' run, or the loop exits on the first record.
-                    If Common.reportAbort Then
+                    If AppGlobals.reportAbort Then
                         MastList.EndUpdate()
                         PrgressBar.Visible = False
                         Exit Sub
@@ -592,7 +592,7 @@ Partial Public Class SalePurchaseModule
                         ' change nothing.
                         For aa As Integer = 0 To UBound(ArrayMonthsNames)
 
-                            If Common.Comp_CompanyDateType = Comp_CompanyDateType_BS Then
+                            If AppGlobals.Comp_CompanyDateType = Comp_CompanyDateType_BS Then
                                 ' The title must equal GetBSMonthName's text plus " Qty." or "
                                 ' Amt.". An Amt. check always follows its Qty. check because the
                                 ' amount column was added right after the quantity column.
@@ -1491,8 +1491,8 @@ Partial Public Class SalePurchaseModule
                 MastList.EndUpdate()
 
                 ' Both flags are set True on completion, the same values the stop branch sets.
-                Common.tmpentercnt = True
-                Common.reportAbort = True
+                AppGlobals.tmpentercnt = True
+                AppGlobals.reportAbort = True
                 PrgressBar.Visible = False
 
 

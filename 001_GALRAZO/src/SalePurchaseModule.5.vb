@@ -3,8 +3,8 @@ Partial Public Class SalePurchaseModule
     Public Sub loadSalesItemWiseStandardMonthly_Nepal(ByRef LableHading As Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         Dim icnt As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            RptGlobals.tmpentercnt = True
-            RptGlobals.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -186,7 +186,7 @@ Partial Public Class SalePurchaseModule
             ElseIf ReportFilters(0) = "ALL" Then
                 SSQL = SSQL + ""
             ElseIf ReportFilters(0) = "SELECTED" Then
-                SSQL = SSQL & " and mastercode1 in (" & RptGlobals.TempSelectedItem & ") "
+                SSQL = SSQL & " and mastercode1 in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf ReportFilters(0) = "CATEGORY" Then
                 SSQL = SSQL & " and mastercode1 in (select mastercode from mastercategory where  catecode = " & objMasterService.MasterName2Code(ReportFilters(2), 121, 0) & ")"
             End If
@@ -198,14 +198,14 @@ Partial Public Class SalePurchaseModule
             ElseIf ReportFilters(6) = "ALL" Then
                 SSQL = SSQL + ""
             ElseIf ReportFilters(6) = "SELECTED" Then
-                SSQL = SSQL & "  and mastercode2 in (" & RptGlobals.TempSelectedMC & ") "
+                SSQL = SSQL & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
             End If
             If ReportFilters(3) = "ONE" Then
                 SSQL = SSQL & " and V80 =" & objMasterService.MasterName2Code(ReportFilters(5), 2, 0) & " "
             ElseIf ReportFilters(3) = "GROUP" Then
                 SSQL = SSQL & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & XchangeGroup(ReportFilters(4), False) & " -1 )) "
             ElseIf ReportFilters(3) = "SELECTED" Then
-                SSQL = SSQL & " and    V80 in (" & RptGlobals.TempSelectedAccount & ") "
+                SSQL = SSQL & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
             ElseIf ReportFilters(3) = "CATEGORY" Then
                 SSQL = SSQL & " and    V80 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(5), 101, 0) & ") "
             End If
@@ -226,7 +226,7 @@ Partial Public Class SalePurchaseModule
             PrgressBar.Visible = True
             If RS.RecordCount > 0 Then
                 While (RS.EOF <> True)
-                    If RptGlobals.reportAbort = True Then
+                    If AppGlobals.reportAbort = True Then
                         MastList.EndUpdate()
                         PrgressBar.Visible = False
                         Exit Sub
@@ -292,14 +292,14 @@ Partial Public Class SalePurchaseModule
                             ElseIf ReportFilters(6) = "ALL" Then
                                 SSQL = SSQL + ""
                             ElseIf ReportFilters(6) = "SELECTED" Then
-                                SSQL = SSQL & "  and mastercode2 in (" & RptGlobals.TempSelectedMC & ") "
+                                SSQL = SSQL & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                             End If
                             If ReportFilters(3) = "ONE" Then
                                 SSQL = SSQL & " and V80 =" & objMasterService.MasterName2Code(ReportFilters(5), 2, 0) & " "
                             ElseIf ReportFilters(3) = "GROUP" Then
                                 SSQL = SSQL & " and   V80 in (select code from master1 where mastertype=2 and parentgrp in (" & XchangeGroup(ReportFilters(4), False) & " -1 )) "
                             ElseIf ReportFilters(3) = "SELECTED" Then
-                                SSQL = SSQL & " and    V80 in (" & RptGlobals.TempSelectedAccount & ") "
+                                SSQL = SSQL & " and    V80 in (" & AppGlobals.TempSelectedAccount & ") "
                             ElseIf ReportFilters(3) = "CATEGORY" Then
                                 SSQL = SSQL & " and    V80 in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters(5), 101, 0) & ") "
                             End If
@@ -669,8 +669,8 @@ Partial Public Class SalePurchaseModule
 
         MastList.EndUpdate()
 
-        RptGlobals.tmpentercnt = True
-        RptGlobals.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -14,8 +14,8 @@ Partial Public Class SalePurchaseModule
         ' (abort flag set, bar hidden) instead of rebuilding it. ReportReload is ByRef, so setting
         ' it below marks the report as loaded for the caller.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -41,10 +41,10 @@ Partial Public Class SalePurchaseModule
             If ReportFilters(9) = "Y" Then
                 ' This three-way tax heading choice is repeated in all four modes. Keep them in
                 ' step.
-                If AppState.Comp_CompanyDateType = ADCode Then
+                If AppGlobals.Comp_CompanyDateType = ADCode Then
                     MastList.Columns.Add("Vat Amt", 100, HorizontalAlignment.Right)
                 Else
-                    If AppState.Comp_GSTType <> "VAT" Then
+                    If AppGlobals.Comp_GSTType <> "VAT" Then
                         MastList.Columns.Add("GST Amt", 100, HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
@@ -60,10 +60,10 @@ Partial Public Class SalePurchaseModule
                 MastList.Columns.Add("Sale Return Amt", 100, HorizontalAlignment.Right)
             End If
             If ReportFilters(9) = "Y" Then
-                If AppState.Comp_CompanyDateType = ADCode Then
+                If AppGlobals.Comp_CompanyDateType = ADCode Then
                     MastList.Columns.Add("Vat Amt", 100, HorizontalAlignment.Right)
                 Else
-                    If AppState.Comp_GSTType <> "VAT" Then
+                    If AppGlobals.Comp_GSTType <> "VAT" Then
                         MastList.Columns.Add("GST Amt", 100, HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
@@ -79,10 +79,10 @@ Partial Public Class SalePurchaseModule
                 MastList.Columns.Add("Nett Amt", 100, HorizontalAlignment.Right)
             End If
             If ReportFilters(9) = "Y" Then
-                If AppState.Comp_CompanyDateType = ADCode Then
+                If AppGlobals.Comp_CompanyDateType = ADCode Then
                     MastList.Columns.Add("Vat Amt", 100, HorizontalAlignment.Right)
                 Else
-                    If AppState.Comp_GSTType <> "VAT" Then
+                    If AppGlobals.Comp_GSTType <> "VAT" Then
                         MastList.Columns.Add("GST Amt", 100, HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
@@ -102,10 +102,10 @@ Partial Public Class SalePurchaseModule
                 MastList.Columns.Add("Nett Sales Amt", 100, HorizontalAlignment.Right)
             End If
             If ReportFilters(9) = "Y" Then
-                If AppState.Comp_CompanyDateType = ADCode Then
+                If AppGlobals.Comp_CompanyDateType = ADCode Then
                     MastList.Columns.Add("Vat Amt", 100, HorizontalAlignment.Right)
                 Else
-                    If AppState.Comp_GSTType <> "VAT" Then
+                    If AppGlobals.Comp_GSTType <> "VAT" Then
                         MastList.Columns.Add("GST Amt", 100, HorizontalAlignment.Right)
                     Else
                         MastList.Columns.Add("TRN/TIN Amt", 100, HorizontalAlignment.Left)
@@ -148,7 +148,7 @@ Partial Public Class SalePurchaseModule
         Dim tmpSubTotalVch As Double = 0
 
 
-        If (AppState.Comp_CompanyDateType = ADCode) Then
+        If (AppGlobals.Comp_CompanyDateType = ADCode) Then
             ' Companies using ADCode get their own date format in the header. All others get
             ' dd-MM-yyyy.
             Lbl_Header3.Text = "From : " & FormatCompanyDate(CDate(ReportFilters(2))) & " To : " & FormatCompanyDate(CDate(ReportFilters(3)))
@@ -216,7 +216,7 @@ Partial Public Class SalePurchaseModule
         While (Not recsetss.EOF)
             ' This sub sets the shared abort flag at its end and on the early exit. The flag must
             ' therefore be cleared before the next run, or the loop stops before the first row.
-            If (AppState.reportAbort = True) Then
+            If (AppGlobals.reportAbort = True) Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -498,8 +498,8 @@ Partial Public Class SalePurchaseModule
         Throw_Total_Footer = OpusFooterTotal(MastList, Throw_Total_Footer)
         MastList.EndUpdate()
 
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -16,8 +16,8 @@ Partial Public Class SalePurchaseModule
         ' With refresh checked and a load already under way, this call only stops it. It sets
         ' reportAbort, which the loops below check before each account and each result row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -101,7 +101,7 @@ Partial Public Class SalePurchaseModule
         Dim zerogst As Integer = 0
         Dim tmprate As Double = 0, HsnOld As Double = -9.9999
 
-        If GlobalVar.Comp_CompanyDateType = englishDate Then
+        If AppGlobals.Comp_CompanyDateType = englishDate Then
             Lbl_Header3.Text = "From : " & ConvertDateTimeIntoString(ReportFilters(2)) & " To : " & ConvertDateTimeIntoString(ReportFilters(3))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -117,7 +117,7 @@ Partial Public Class SalePurchaseModule
         mRs = dbExe.RunSqlQueryReturn(strsql, 1)
         tmpcnt = 1
         Do While Not mRs.EOF
-            If GlobalVar.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 mRs.Close()
                 Exit Sub
             End If
@@ -210,7 +210,7 @@ Partial Public Class SalePurchaseModule
             mRs1 = New ADODB.Recordset
             mRs1 = dbExe.RunSqlQueryReturn(strsql, 1)
             Do While Not mRs1.EOF
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     mRs1.Close()
                     mRs.Close()
                     Exit Sub
@@ -477,8 +477,8 @@ Partial Public Class SalePurchaseModule
 
         ' Finishing leaves the same flags and hidden progress bar as the stop branch at the top.
         ' The early exits inside the loops skip these lines.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Windows.Forms.Application.DoEvents()
     End Sub

@@ -15,8 +15,8 @@ Partial Public Class SerialNoRepModule
         ' raises the abort flags and hides the progress bar. Otherwise the flag is set, so the
         ' next such call takes this branch.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -238,7 +238,7 @@ Partial Public Class SerialNoRepModule
         If ReportFilters.Item(0) = "CATEGORY" Then Lbl_Header4.Text = "Category Name : " & ReportFilters.Item(2)
         ' English-date companies use FormatDateEnglish, and all others use a fixed day-month-year
         ' layout.
-        If GlobalVars.Comp_CompanyDateType = CompanyDateTypeEnglish Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeEnglish Then
             Lbl_Header5.Text = "Report As On : " & FormatDateEnglish(CDate(ReportFilters.Item(3)))
         Else
             Lbl_Header5.Text = "Report As On : " & Format(CDate(ReportFilters.Item(3)), "dd-MM-yyyy")
@@ -666,7 +666,7 @@ Partial Public Class SerialNoRepModule
             ' mccode, and type 121 matches the category lookup.
             sq = sq & " and itemcode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & " "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            sq = sq & " and itemcode in ( " & GlobalVars.TempSelectedItem & ") "
+            sq = sq & " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
             sq = sq & " and itemcode in (select mastercode from mastercategory where  catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
         End If
@@ -679,7 +679,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters.Item(4) = "ONE" Then
             sq = sq & " and MCCode = " & MasterSvc.MasterName2Code(ReportFilters.Item(6), 11, 0) & " "
         ElseIf ReportFilters.Item(4) = "SELECTED" Then
-            sq = sq & " and MCCode in ( " & GlobalVars.TempSelectedMC & ") "
+            sq = sq & " and MCCode in ( " & AppGlobals.TempSelectedMC & ") "
         End If
         ' There is one row per item, serial and mccode. Adding bin or supplier to the grouping
         ' splits a serial across several rows when it has more than one bin or supplier.
@@ -719,7 +719,7 @@ Partial Public Class SerialNoRepModule
         ' BeginUpdate suspends redrawing while rows are added, and EndUpdate below repaints once.
         MastList.BeginUpdate()
         Do While Not RS.EOF
-            If GlobalVars.reportAbort Then MastList.EndUpdate() : PrgressBar.Visible = False : RS.Close() : Exit Sub
+            If AppGlobals.reportAbort Then MastList.EndUpdate() : PrgressBar.Visible = False : RS.Close() : Exit Sub
             ' RowCounter starts at 1 and is incremented after use. For example, with 50 rows the
             ' bar reads 2 on the first row and 100 on the last. An empty result never enters the
             ' loop.
@@ -1108,7 +1108,7 @@ Partial Public Class SerialNoRepModule
                 End If
                 ' The Tag is a semicolon-joined, position-based record used to open the serial's
                 ' history. Its field order is fixed, and it ends with a trailing ";".
-                Mitem.Tag = "ItemSerialNoHis" & ";" & GlobalVars.Comp_BooksFrom_Roman & ";" & _
+                Mitem.Tag = "ItemSerialNoHis" & ";" & AppGlobals.Comp_BooksFrom_Roman & ";" & _
                             ReportFilters.Item(3) & ";" & _
                             "Y" & ";" & _
                             RS.Fields("iName").Value & ";" & _
@@ -1139,8 +1139,8 @@ Partial Public Class SerialNoRepModule
         Throw_Total_Footer = CalcTotalFooter(MastList, Throw_Total_Footer)
         ' Both flags are left set after a full load, matching the state set by the early exit at
         ' the top.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -19,8 +19,8 @@ Partial Public Class SerialNoRepModule
         ' marks the report as finished and aborted, hides the progress bar and returns without
         ' rebuilding. ReportReload is set just below, so the next such call takes this path.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -474,7 +474,7 @@ Partial Public Class SerialNoRepModule
 
         ' ReportFilters(4) selects the mccode filter: ALL adds nothing, GROUP uses the groups in
         ' ReportFilters(5), ONE uses the name in ReportFilters(6), and SELECTED uses the code list
-        ' in AppState.TempSelectedMC. Any other value adds no mccode filter.
+        ' in AppGlobals.TempSelectedMC. Any other value adds no mccode filter.
         If ReportFilters(4) = "ALL" Then
             SQLString = SQLString & ""
         ElseIf ReportFilters(4) = "GROUP" Then
@@ -485,9 +485,9 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters(4) = "ONE" Then
             SQLString = SQLString & " and MCCode = " & MasterData.MasterName2Code(ReportFilters(6), 11, 0) & " "
         ElseIf ReportFilters(4) = "SELECTED" Then
-            ' AppState.TempSelectedMC is placed inside the IN list as it stands, so it must be a
+            ' AppGlobals.TempSelectedMC is placed inside the IN list as it stands, so it must be a
             ' non-empty, comma-separated list of codes.
-            SQLString = SQLString & " and MCCode in ( " & AppState.TempSelectedMC & ") "
+            SQLString = SQLString & " and MCCode in ( " & AppGlobals.TempSelectedMC & ") "
         End If
 
         ' Every non-aggregated column in the select list must appear here. mccode and bincode are
@@ -510,11 +510,11 @@ Partial Public Class SerialNoRepModule
         If rs.RecordCount > 0 Then
 
             Do While rs.EOF = False
-                ' AppState.reportAbort must be False on entry for any row to be added. This method
+                ' AppGlobals.reportAbort must be False on entry for any row to be added. This method
                 ' sets it to True on both of its exits and never resets it, so the caller has to
                 ' clear it before each new load; while the loop runs, setting it to True elsewhere
                 ' stops the load after the current row.
-                If AppState.reportAbort = True Then rs.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then rs.Close() : Exit Sub
                 ' RowCounter is counted from 1 before the increment, so the bar runs from 1/N to
                 ' 100 percent. Example: with 50 rows, row 25 sets 50. RecordCount is known to be
                 ' above zero inside this block, so the division cannot be by zero.
@@ -546,7 +546,7 @@ Partial Public Class SerialNoRepModule
 
                 ' Voucher dates follow the company date setting. The warranty date below is always
                 ' formatted dd-MM-yyyy.
-                If AppState.Comp_CompanyDateType = SystemDateType Then
+                If AppGlobals.Comp_CompanyDateType = SystemDateType Then
                     tmpLine(i) = getdatefrom((rs.Fields("Dat").Value))
                 Else
                     tmpLine(i) = Format((rs.Fields("Dat").Value), "dd-MM-yyyy")
@@ -1233,8 +1233,8 @@ Partial Public Class SerialNoRepModule
 
         ' These are the same end-of-load flags as the early return at the top. Setting reportAbort
         ' here means the next load will stop at once unless the caller clears it.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

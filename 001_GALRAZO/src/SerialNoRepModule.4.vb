@@ -16,7 +16,7 @@ Partial Public Class SerialNoRepModule
         ' A call made while auto-refresh is checked and the report is already loaded stops the
         ' run. It flags an abort and returns without reloading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
         End If
@@ -105,13 +105,13 @@ Partial Public Class SerialNoRepModule
             Lbl_Header4.Text = "All MC"
         End If
 
-        If GlobalVar.Comp_CompanyDateType = GREGORIAN_DATE Then
+        If AppGlobals.Comp_CompanyDateType = GREGORIAN_DATE Then
             Lbl_Header3.Text = "From : " & Date_Rsource(ReportFilters.Item(6)) & " To : " & Date_Rsource(ReportFilters.Item(7))
         Else
             Lbl_Header3.Text = "From : " & VB.Format(CDate(ReportFilters.Item(6)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy")
         End If
 
-        If GlobalVar.Comp_CompanyDateType = GREGORIAN_DATE Then
+        If AppGlobals.Comp_CompanyDateType = GREGORIAN_DATE Then
             Lbl_Header5.Text = "Serial Status as on : " & Date_Rsource(ReportFilters.Item(8))
         Else
             Lbl_Header5.Text = "Serial Status as on : " & VB.Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy")
@@ -125,7 +125,7 @@ Partial Public Class SerialNoRepModule
         tmpSql = tmpSql & " where " & StockFlag & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) "
 
 
-        tmpSql = tmpSql & " and dated >= " & CommFuns.FB_HashSign(CDate(ReportFilters.Item(6)), 0, False) & " and dated <= " & CommFuns.FB_HashSign(CDate(ReportFilters.Item(7)), 0, False) & " "
+        tmpSql = tmpSql & " and dated >= " & SqlFormatter.FB_HashSign(CDate(ReportFilters.Item(6)), 0, False) & " and dated <= " & SqlFormatter.FB_HashSign(CDate(ReportFilters.Item(7)), 0, False) & " "
 
         ''ITEM
         If ReportFilters.Item(0) = "ALL" Then
@@ -137,7 +137,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters.Item(0) = "ONE" Then
             tmpSql = tmpSql & " and ItemCode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 6, 0) & " "
         ElseIf ReportFilters.Item(0) = "SELECTED" Then
-            tmpSql = tmpSql & " and ItemCode in ( " & GlobalVar.TempSelectedItem & ") "
+            tmpSql = tmpSql & " and ItemCode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters.Item(0) = "CATEGORY" Then
             tmpSql = tmpSql & " and ItemCode in (select mastercode from mastercategory where catecode = " & MasterSvc.MasterName2Code(ReportFilters.Item(2), 121, 0) & ")"
         End If
@@ -149,7 +149,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters.Item(3) = "ONE" Then
             tmpSql = tmpSql & " and MCCode = " & MasterSvc.MasterName2Code(ReportFilters.Item(5), 11, 0) & " "
         ElseIf ReportFilters.Item(3) = "SELECTED" Then
-            tmpSql = tmpSql & " and MCCode in ( " & GlobalVar.TempSelectedMC & ") "
+            tmpSql = tmpSql & " and MCCode in ( " & AppGlobals.TempSelectedMC & ") "
         End If
 
         ' One row per item, location and serial, ordered by name then serial, drives the per-date
@@ -157,13 +157,13 @@ Partial Public Class SerialNoRepModule
         tmpSql = tmpSql & "group by ItemCode,mccode,SerialNo ) as A order by Iname,SerialNo"
 
         rsTemp = New ADODB.Recordset
-        rsTemp = DbaseConn.RunSqlQueryReturn(tmpSql, 1)
+        rsTemp = AppGlobals.RunSqlQueryReturn(tmpSql, 1)
         days = 0
         ' -1 matches no item code, so the first row always shows its item name.
         ItemCode = -1
         tmpentercnt = 1
         While Not rsTemp.EOF
-            If GlobalVar.reportAbort Then
+            If AppGlobals.reportAbort Then
                 rsTemp.Close()
                 Exit Sub
             End If
@@ -183,12 +183,12 @@ Partial Public Class SerialNoRepModule
 
             ' Apostrophes in the serial are doubled so it stays inside the quoted literal.
             Spname = Spname & "where " & StockFlag & " and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)) and mccode=" & rsTemp.Fields("mccode").Value & " and ItemCode=" & rsTemp.Fields("ItemCode").Value & " and SerialNo='" & Replace(rsTemp.Fields("SerialNo").Value & "", "'", "''") & "'  "
-            Spname = Spname & " and dated >= " & CommFuns.FB_HashSign(CDate(ReportFilters.Item(6)), 0, False) & " and dated <= " & CommFuns.FB_HashSign(CDate(ReportFilters.Item(7)), 0, False) & " "
+            Spname = Spname & " and dated >= " & SqlFormatter.FB_HashSign(CDate(ReportFilters.Item(6)), 0, False) & " and dated <= " & SqlFormatter.FB_HashSign(CDate(ReportFilters.Item(7)), 0, False) & " "
 
             Spname = Spname & " group by Dated, ItemCode, SerialNo order by SerialNo,Dated"
 
             Dim rsTemp1 As ADODB.Recordset
-            rsTemp1 = New ADODB.Recordset : rsTemp1 = DbaseConn.RunSqlQueryReturn(Spname, 1)
+            rsTemp1 = New ADODB.Recordset : rsTemp1 = AppGlobals.RunSqlQueryReturn(Spname, 1)
 
             Dim ColCount As Integer = 0
 
@@ -232,7 +232,7 @@ Partial Public Class SerialNoRepModule
                     amt = MasterSvc.ItemSerialNoCosting(rsTemp.Fields("itemcode").Value, rsTemp.Fields("mccode").Value, CDate(ReportFilters.Item(7)), 0, rsTemp.Fields("serialno").Value, 0)
                     ItemCode = rsTemp.Fields("ItemCode").Value
                     RowValue(ColCount) = rsTemp.Fields("SerialNo").Value : ColCount = ColCount + 1
-                    If GlobalVar.Comp_CompanyDateType = GREGORIAN_DATE Then
+                    If AppGlobals.Comp_CompanyDateType = GREGORIAN_DATE Then
                         RowValue(ColCount) = Trim(Date_Rsource(rsTemp1.Fields("dated").Value))
                     Else
                         RowValue(ColCount) = Trim(VB.Format(rsTemp1.Fields("dated").Value, "dd-MM-yyyy"))
@@ -277,7 +277,7 @@ Partial Public Class SerialNoRepModule
         rsTemp.Close()
         ' Footer totals are replaced by totals recomputed from the list contents.
         Throw_Total_Footer = BalanceColummTotal(MastList, Throw_Total_Footer)
-        GlobalVar.tmpentercnt = True : GlobalVar.reportAbort = True : PrgressBar.Visible = False
+        AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
 

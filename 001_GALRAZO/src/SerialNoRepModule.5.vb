@@ -8,7 +8,7 @@ Partial Public Class SerialNoRepModule
     ''' name. 4 to 13 are "Y"/"N" switches for location, main qty, alt qty, sub qty, MRP, sale
     ''' prices, descriptions, value, bin and supplier. Throw_Total_Footer slot n belongs to column
     ''' n, so it needs a slot for every column index that can carry a quantity.
-    ''' GlobalVars.reportAbort must be False on entry: the loop stops at its first row while it is
+    ''' AppGlobals.reportAbort must be False on entry: the loop stops at its first row while it is
     ''' True, and this method only ever sets it to True.
     ''' </summary>
     Public Sub loadItemSerialNoDuplicate(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
@@ -20,8 +20,8 @@ Partial Public Class SerialNoRepModule
         ' stays as it was. ReportReload is set to True on every full run just below, so the caller
         ' has to clear it before a ticked refresh can load again.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -354,7 +354,7 @@ Partial Public Class SerialNoRepModule
         ' ReportFilters(3) must be text that CDate can read. It is converted again for each date
         ' test in the query, and a value it cannot read raises an exception here, before any SQL
         ' is built.
-        If GlobalVars.Comp_CompanyDateType = CompDtTypeCurrDt Then
+        If AppGlobals.Comp_CompanyDateType = CompDtTypeCurrDt Then
             Lbl_Header5.Text = "Report as on : " & FormatDisplayDate(CDate(ReportFilters(3)))
         Else
             Lbl_Header5.Text = "Report as on : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy")
@@ -495,13 +495,13 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters(0) = "ONE" Then
             ' The item and category names are turned into codes by MasterServ.MasterName2Code, and
             ' the code is inserted as text into the query.
-            sql = sql & " and its1.itemcode = " & MasterServ.MasterName2Code(ReportFilters(2), Codesel.Item, 0) & " "
+            sql = sql & " and its1.itemcode = " & MasterServ.MasterName2Code(ReportFilters(2), eMasterType.Item, 0) & " "
         ElseIf ReportFilters(0) = "SELECTED" Then
             ' TempSelectedItem is inserted between the parentheses as it is, so it must hold a
             ' comma-separated list of item codes.
-            sql = sql & " and its1.itemcode in ( " & GlobalVars.TempSelectedItem & ") "
+            sql = sql & " and its1.itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
-            sql = sql & " and its1.itemcode in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), Codesel.ItemCategory, 0) & ")"
+            sql = sql & " and its1.itemcode in (select mastercode from mastercategory where  catecode = " & MasterServ.MasterName2Code(ReportFilters(2), eMasterType.ItemCategory, 0) & ")"
 
         End If
 
@@ -514,7 +514,7 @@ Partial Public Class SerialNoRepModule
         ' those per-serial totals.
         sql = sql & " left join ItemSerialNumer as its3 on (its3.serialno = rpt.serialno)   and (rpt.serialno is not null) "
 
-        sql = sql & "and (its3.ItemCode = rpt.itemCode)  and  its3.dated <= " & funclib.funcDateValue(CDate(ReportFilters(3)), 0, False) & "  "
+        sql = sql & "and (its3.ItemCode = rpt.itemCode)  and  its3.dated <= " & SqlFormatter.funcDateValue(CDate(ReportFilters(3)), 0, False) & "  "
 
         sql = sql & "    where "
         sql = sql & "  "
@@ -561,7 +561,7 @@ Partial Public Class SerialNoRepModule
             ' Checked once per row. Returning here skips the footer totals and the final flag
             ' reset, after repainting is resumed, the progress bar hidden and the recordset
             ' closed. Rows already added stay in the list.
-            If GlobalVars.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 rsserialno.Close()
@@ -1971,8 +1971,8 @@ Partial Public Class SerialNoRepModule
         MastList.EndUpdate()
         ' This is the same end state as the early exit at the top. reportAbort is left True, so
         ' the next load must clear it first, or its loop stops at the first row.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 

@@ -14,7 +14,7 @@ Partial Public Class SerialNoRepModule
         ' When refresh is ticked and the report is already loaded, the list is kept as it is. The
         ' end-of-run flags are still set and the progress bar is hidden.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : GoTo LastLine
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : GoTo LastLine
         End If
         ' Marks the report as loaded, so the next call with refresh ticked returns at once.
         ReportReload = True
@@ -86,7 +86,7 @@ Partial Public Class SerialNoRepModule
         End If
         ' The as-on date in the header follows the company's date type. Only the non-AD branch
         ' uses a fixed dd-MM-yyyy pattern.
-        If GlobalVars.Comp_CompanyDateType = DateType_Ad Then
+        If AppGlobals.Comp_CompanyDateType = DateType_Ad Then
             Lbl_Header5.Text = "Report as on : " & VB6ADDateFormater(CDate(ReportFilters(6)))
         Else
             Lbl_Header5.Text = "Report as on : " & VB.Format(CDate(ReportFilters(6)), "dd-MM-yyyy")
@@ -138,7 +138,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters(3) = "ONE" Then
             Qry += " and itemcode = " & objMaster.MasterName2Code(ReportFilters(5), 6, 0) & " "
         ElseIf ReportFilters(3) = "SELECTED" Then
-            Qry += " and itemcode in ( " & GlobalVars.TempSelectedItem & ") "
+            Qry += " and itemcode in ( " & AppGlobals.TempSelectedItem & ") "
         ElseIf ReportFilters(3) = "CATEGORY" Then
             Qry += " and itemcode in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(5), 121, 0) & ")"
         End If
@@ -147,7 +147,7 @@ Partial Public Class SerialNoRepModule
         ElseIf ReportFilters(0) = "GROUP" Then
             Qry += " and  supplier in (select code from master1 where parentgrp in (" & GroupAllGrpCode(ReportFilters(1), False) & " -1) )"
         ElseIf ReportFilters(0) = "SELECTED" Then
-            Qry += " and supplier in (" & GlobalVars.TempSelectedAccount & ") "
+            Qry += " and supplier in (" & AppGlobals.TempSelectedAccount & ") "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Qry += " and supplier in (select mastercode from mastercategory where  catecode = " & objMaster.MasterName2Code(ReportFilters(2), 101, 0) & ")"
         End If
@@ -162,7 +162,7 @@ Partial Public Class SerialNoRepModule
         While Not ReportRecordSet.EOF
             ' Cancelling is checked once per row and leaves the rows added so far in the list. As
             ' an example of the progress value, row 50 of 200 gives 25.
-            If GlobalVars.reportAbort = True Then ReportRecordSet.Close() : Exit Sub Else PrgressBar.Value = (tmpInvCheck / ReportRecordSet.RecordCount) * 100 : tmpInvCheck += 1
+            If AppGlobals.reportAbort = True Then ReportRecordSet.Close() : Exit Sub Else PrgressBar.Value = (tmpInvCheck / ReportRecordSet.RecordCount) * 100 : tmpInvCheck += 1
             ' RowData is reused for every row, so cells from the previous row are cleared. Columns
             ' not filled for this row then stay blank.
             RowData(0) = "" : RowData(1) = "" : RowData(2) = ""
@@ -345,8 +345,8 @@ nextrec:    ReportRecordSet.MoveNext()
         ReportRecordSet.Close()
         ' These are the same flags set on the early-return path, so every completed call leaves
         ' them in the same state.
-        GlobalVars.tmpentercnt = True
-        GlobalVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
 LastLine:
     End Sub
 End Class

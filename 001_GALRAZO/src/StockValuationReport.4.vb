@@ -44,7 +44,7 @@ Partial Module StockValuationReport
         If filters(3) = "GROUP" Then
             godownCond = " in (select code from master1 where mastertype=11 and parentgrp in (" & GetParent_2(filters(4)) & "-1)) "
         ElseIf filters(3) = "SELECTED" Then
-            godownCond = " in (" & ReportControl.TempSelectedMC & ") "
+            godownCond = " in (" & AppGlobals.TempSelectedMC & ") "
         End If
 
         Dim mainqty As Double
@@ -116,7 +116,7 @@ Partial Module StockValuationReport
             While Not mRS.EOF
                 ' Only this branch checks the abort flag. Exiting here leaves the return value
                 ' unassigned, so the caller gets Nothing.
-                If ReportControl.reportAbort = True Then Exit Function
+                If AppGlobals.reportAbort = True Then Exit Function
                 avgrate = 0
 
                 If Not IsDBNull(mRS.Fields("mainqty").Value) Then
@@ -177,7 +177,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & " order by dated desc "
                         Dim VRS As Recordset = New Recordset
@@ -228,7 +228,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & " order by dated desc "
                         Dim VRS As Recordset = New Recordset
@@ -267,7 +267,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & "   union all"
                         tranStr = tranStr & " select  v145,v151,vchcode from tran2 where rectype<>16 and mastercode1=" & mRS.Fields("code").Value & " and vchtype=2 and " & stDated & " and " & stDated1 & ""
@@ -278,7 +278,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & "   ) as v order by vchcode desc"
                         Dim VRS As Recordset = New Recordset
@@ -321,7 +321,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "GROUP" Then
                             tranStr = tranStr & " and parentgrp in (" & GetParent_2(filters(4)) & "- 1 ) "
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & " and code in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & " and code in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         Dim VRS As Recordset = New Recordset
                         VRS = AppGlobals.QueryExecutor.RunSqlQueryReturn(tranStr, 1)
@@ -455,7 +455,7 @@ Partial Module StockValuationReport
             pstrQuery = pstrQuery & " from master1  "
             pstrQuery = pstrQuery & " where mastertype=6 and b18=-1"
             ' Item scope comes from filters(0). ONE and CATEGORY look up the code from the name in
-            ' filters(2); GROUP uses filters(1); SELECTED uses ReportControl.TempSelectedItem.
+            ' filters(2); GROUP uses filters(1); SELECTED uses AppGlobals.TempSelectedItem.
             If filters(0) = "ONE" Then
                 pstrQuery = pstrQuery & " and code = " & AppGlobals.MasterData.MasterName2Code(filters(2), 6, 0) & " "
             ElseIf filters(0) = "GROUP" Then
@@ -463,7 +463,7 @@ Partial Module StockValuationReport
             ElseIf filters(0) = "ALL" Then
                 pstrQuery = pstrQuery & " and code in (select code from master1 where mastertype=6 ) "
             ElseIf filters(0) = "SELECTED" Then
-                pstrQuery = pstrQuery & " and code in (" & ReportControl.TempSelectedItem & ") "
+                pstrQuery = pstrQuery & " and code in (" & AppGlobals.TempSelectedItem & ") "
             ElseIf filters(0) = "CATEGORY" Then
                 pstrQuery = pstrQuery & " and code in (select mastercode from mastercategory where  catecode = " & AppGlobals.MasterData.MasterName2Code(filters(2), 121, 0) & ")"
             End If
@@ -525,7 +525,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & " order by dated desc "
                         Dim VRS As Recordset = New Recordset
@@ -573,7 +573,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & " order by dated desc "
                         Dim VRS As Recordset = New Recordset
@@ -609,7 +609,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "ALL" Then
                             tranStr = tranStr & ""
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & "  and mastercode2 in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & "  and mastercode2 in (" & AppGlobals.TempSelectedMC & ") "
                         End If
                         tranStr = tranStr & "   union all"
                         tranStr = tranStr & " select  v145,v151,vchcode from tran2 where rectype<>16 and mastercode1=" & mRS.Fields("code").Value & " and vchtype=2 and " & stDated & " and " & stDated1 & ""
@@ -655,7 +655,7 @@ Partial Module StockValuationReport
                         ElseIf filters(3) = "GROUP" Then
                             tranStr = tranStr & " and parentgrp in (" & GetParent_2(filters(4)) & "- 1 ) "
                         ElseIf filters(3) = "SELECTED" Then
-                            tranStr = tranStr & " and code in (" & ReportControl.TempSelectedMC & ") "
+                            tranStr = tranStr & " and code in (" & AppGlobals.TempSelectedMC & ") "
                         End If
 
                         Dim VRS As Recordset = New Recordset

@@ -124,15 +124,14 @@ Partial Module StockValuationReport
     Public Const gLangFIN As String = CompanyDateTypeAD
 
 #Region "Report helpers"
-    ' The names the inventory reports call their helpers by, here and through the aliases LGF,
-    ' temp_module and Tool_ReportModule. Each hands on to the one helper that does the step:
-    ' AppGlobals' ClearReportLabels, ApplyListViewStyle, LoadColumnWidths, FillListValues,
+    ' The names the inventory reports call their helpers by. Each hands on to the one helper that
+    ' does the step: AppGlobals' ClearReportLabels, ApplyListViewStyle, LoadColumnWidths, FillListValues,
     ' ShowListTotal, GetBranchSeriesCodes and GetSubGroupCodes, or the group and month helpers
     ' below.
 
     ''' <summary>
     ''' The report globals of AppGlobals as the report files reach them through this module
-    ''' (StockValuationReport.ReportOptions, ReportState, LGF.ReportVars). Each property reads, and
+    ''' (StockValuationReport.ReportOptions, ReportState, StockValuationReport.ReportVars). Each property reads, and
     ''' the stop flags also write, the AppGlobals field itself, so a stop set here is the one every
     ''' report loop checks and the company values are the ones the open company set.
     ''' </summary>

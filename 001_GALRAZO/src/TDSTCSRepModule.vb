@@ -62,8 +62,8 @@ Public Class TDSTCSRepModule
         ' touching the grid. It still sets the finish flags and hides the progress bar. Otherwise
         ' ReportReload is set True, so the next call with the box ticked takes this early exit.
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form process pending messages, so the hidden bar is repainted
             ' before the method returns.
@@ -116,7 +116,7 @@ Public Class TDSTCSRepModule
         Dim Rs = New ADODB.Recordset
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
-        ' This loop does not check co.reportAbort, so it runs to the last record.
+        ' This loop does not check AppGlobals.reportAbort, so it runs to the last record.
         While (Rs.EOF = False)
             ' Progress is the 1-based row number over RecordCount as a percentage. Row 3 of 4 sets
             ' 75 and the last row sets 100. Storing into the Integer Value property rounds, so row
@@ -222,8 +222,8 @@ Public Class TDSTCSRepModule
 
         End While
         ' Both flags are set True on every exit path of each loader, including the early return.
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -235,8 +235,8 @@ Public Class TDSTCSRepModule
     Sub loadForm26QAnnexure(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -285,10 +285,10 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            ' The loop stops as soon as co.reportAbort is True. Every loader sets it True on its
+            ' The loop stops as soon as AppGlobals.reportAbort is True. Every loader sets it True on its
             ' way out, so it has to be cleared before a load starts or no rows are added. Leaving
             ' here keeps the rows already added in the grid.
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -382,8 +382,8 @@ Public Class TDSTCSRepModule
 
         End While
 
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -395,8 +395,8 @@ Public Class TDSTCSRepModule
     Sub loadTDSDeductionNS(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -443,13 +443,13 @@ Public Class TDSTCSRepModule
         ' category that returns after another shows its name again.
         Dim partycode2
 
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header4.Text = "From : " & convertBackDate(CDate(ReportFilters(3))) & " To : " & convertBackDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
         End If
 
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             ' The status date in ReportFilters(5) is only shown in the header. The query below
             ' does not use it.
             Lbl_Header5.Text = "Status On : " & convertBackDate(CDate(ReportFilters(5)))
@@ -482,7 +482,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then
+            If AppGlobals.reportAbort Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -746,8 +746,8 @@ Public Class TDSTCSRepModule
         End While
 
         MastList.EndUpdate()
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -758,8 +758,8 @@ Public Class TDSTCSRepModule
     Sub loadAuditReport(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -792,7 +792,7 @@ Public Class TDSTCSRepModule
         Dim yy As Object = 2
 
         ' Date_Mode_1 headers go through convertBackDate. Any other mode uses dd-MM-yyyy.
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header4.Text = "From : " & convertBackDate(CDate(ReportFilters(0))) & " To : " & convertBackDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -810,7 +810,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -890,8 +890,8 @@ Public Class TDSTCSRepModule
 
         End While
 
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -901,8 +901,8 @@ Public Class TDSTCSRepModule
     ''' </summary>
     Sub loadForm27EQ(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -938,8 +938,8 @@ Public Class TDSTCSRepModule
         Lbl_Header4.Text = "For the Quarter : " & ReportFilters(0)
         Dim strsql = ""
 
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -949,8 +949,8 @@ Public Class TDSTCSRepModule
     ''' </summary>
     Sub loadForm27EQAnnexure(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -988,7 +988,7 @@ Public Class TDSTCSRepModule
         Lbl_Header4.Text = "For the Quarter : " & ReportFilters(0)
         Dim strsql = ""
 
-        If co.reportAbort Then Exit Sub
+        If AppGlobals.reportAbort Then Exit Sub
 
         MProp(0) = ("")
         MProp(1) = ("")
@@ -1014,8 +1014,8 @@ Public Class TDSTCSRepModule
         JJ = JJ + 1
         MProp(0) = JJ
 
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -1027,8 +1027,8 @@ Public Class TDSTCSRepModule
     Sub loadTCSCollectionDetails(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1067,13 +1067,13 @@ Public Class TDSTCSRepModule
         Dim MItem As ListViewItem
         Dim JJ As Object = 0
 
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header4.Text = "From : " & convertBackDate(CDate(ReportFilters(3))) & " To : " & convertBackDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
         End If
 
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header5.Text = "Status As On : " & convertBackDate(CDate(ReportFilters(5)))
         Else
             Lbl_Header5.Text = "Status As On : " & Format(CDate(ReportFilters(5)), "dd-MM-yyyy")
@@ -1097,7 +1097,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -1168,8 +1168,8 @@ Public Class TDSTCSRepModule
             Rs.MoveNext()
 
         End While
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -1181,8 +1181,8 @@ Public Class TDSTCSRepModule
     Sub loadRecieptsEligibleForTCS(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1211,7 +1211,7 @@ Public Class TDSTCSRepModule
         Dim MItem As ListViewItem
         Dim JJ As Object = 0
 
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header4.Text = "From : " & convertBackDate(CDate(ReportFilters(0))) & " To : " & convertBackDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -1228,7 +1228,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -1305,8 +1305,8 @@ Public Class TDSTCSRepModule
             Rs.MoveNext()
 
         End While
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -1314,8 +1314,8 @@ Public Class TDSTCSRepModule
     Sub loadTDSDeductionS(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1353,7 +1353,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -1383,8 +1383,8 @@ Public Class TDSTCSRepModule
             Rs.MoveNext()
         End While
 
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
 
         Application.DoEvents()
@@ -1398,8 +1398,8 @@ Public Class TDSTCSRepModule
     Sub loadRecieptsEligibleForTCS3(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1425,7 +1425,7 @@ Public Class TDSTCSRepModule
         Dim MItem As ListViewItem
         Dim JJ As Object = 0
 
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header4.Text = "From : " & convertBackDate(CDate(ReportFilters(0))) & " To : " & convertBackDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header4.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -1440,7 +1440,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -1474,8 +1474,8 @@ Public Class TDSTCSRepModule
             Rs.MoveNext()
 
         End While
-        co.tmpentercnt = True
-        co.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -1487,8 +1487,8 @@ Public Class TDSTCSRepModule
     Sub loadTDSOnPayment(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1519,7 +1519,7 @@ Public Class TDSTCSRepModule
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header4.Text = "Category Name : " & ReportFilters(2)
         End If
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header5.Text = "From : " & convertBackDate(CDate(ReportFilters(3))) & " To : " & convertBackDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -1528,7 +1528,7 @@ Public Class TDSTCSRepModule
         ' The full-year range runs from the company's books-from date to the latest dated row in
         ' tran2. With an empty tran2 the loop below never runs and Bookto keeps Date's default of
         ' 1 January 0001, so the FYAmt range matches no rows.
-        Dim booksfrom As Date : booksfrom = co.Comp_BooksFrom
+        Dim booksfrom As Date : booksfrom = AppGlobals.Comp_BooksFrom
         Dim StrSQLQuery As String
         ' Only the newest dated value is needed, and top 1 with descending order returns it.
         StrSQLQuery = " select top 1 dated from tran2 order by dated desc "
@@ -1577,9 +1577,9 @@ Public Class TDSTCSRepModule
             ' its alias.
             strsql = strsql & " and mastercode1 in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )   "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            ' co.TempSelectedAccount is spliced as is into the in-list, so it must already be a
+            ' AppGlobals.TempSelectedAccount is spliced as is into the in-list, so it must already be a
             ' comma-separated code list.
-            strsql = strsql & " and mastercode1 in (" & co.TempSelectedAccount & ")   "
+            strsql = strsql & " and mastercode1 in (" & AppGlobals.TempSelectedAccount & ")   "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             ' Category codes come from MasterName2Code with type 101 for the name in
             ' ReportFilters(2).
@@ -1593,7 +1593,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -1679,7 +1679,7 @@ Public Class TDSTCSRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         FillUserControl24("TDSOnPayment", MastList)
-        co.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -1689,8 +1689,8 @@ Public Class TDSTCSRepModule
     ''' </summary>
     Sub loadTDSOnPurchase(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1707,7 +1707,7 @@ Public Class TDSTCSRepModule
         MastList.FullRowSelect = True
         FillUserControl24("TDSOnPurchase", MastList)
 
-        co.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -1715,8 +1715,8 @@ Public Class TDSTCSRepModule
     Sub loadTDSOnPayment2(ByRef LableHading As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpcntr As Long
         If RefreshReport.Checked = True And ReportReload = True Then
-            co.tmpentercnt = True
-            co.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -1741,7 +1741,7 @@ Public Class TDSTCSRepModule
         ElseIf ReportFilters(0) = "CATEGORY" Then
             Lbl_Header4.Text = "Category Name : " & ReportFilters(2)
         End If
-        If co.Comp_CompanyDateType = Date_Mode_1 Then
+        If AppGlobals.Comp_CompanyDateType = Date_Mode_1 Then
             Lbl_Header5.Text = "From : " & convertBackDate(CDate(ReportFilters(3))) & " To : " & convertBackDate(CDate(ReportFilters(4)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(3)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(4)), "dd-MM-yyyy")
@@ -1761,7 +1761,7 @@ Public Class TDSTCSRepModule
         ElseIf ReportFilters(0) = "ONE" Then
             strsql = strsql & " and mastercode1 in (select code from master1 where  mastertype=2  and (name='" & Replace(CStr(ReportFilters(2)), "'", "''") & "' or alias='" & Replace(CStr(ReportFilters(2)), "'", "''") & "') )   "
         ElseIf ReportFilters(0) = "SELECTED" Then
-            strsql = strsql & " and mastercode1 in (" & co.TempSelectedAccount & ")   "
+            strsql = strsql & " and mastercode1 in (" & AppGlobals.TempSelectedAccount & ")   "
         ElseIf ReportFilters(0) = "CATEGORY" Then
             strsql = strsql & " and mastercode1 in(select mastercode from mastercategory where catecode in (" & MasterSvc.MasterName2Code(ReportFilters(2), 101, 0) & "))   "
         End If
@@ -1773,7 +1773,7 @@ Public Class TDSTCSRepModule
         Rs = ExecQuery.RunSqlQueryReturn(strsql, 1)
         tmpcntr = 1
         While (Rs.EOF = False)
-            If co.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = (tmpcntr / Rs.RecordCount) * 100
             tmpcntr = tmpcntr + 1
 
@@ -1804,7 +1804,7 @@ Public Class TDSTCSRepModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         FillUserControl24("TDSOnPayment2", MastList)
-        co.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -525,7 +525,7 @@ Partial Public Class UserControl
         Dim DetailsValue As ValueType
         Dim Names() As String
 
-        cmd.ActiveConnection = Database.CompanyConnection
+        cmd.ActiveConnection = DatabaseHandles.CompanyConnection
         cmd.CommandText = "SELECT * FROM UserControl WHERE Name = ?"
         cmd.Parameters.Append(cmd.CreateParameter("Name", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 50, UserName))
         rs.Open(cmd)

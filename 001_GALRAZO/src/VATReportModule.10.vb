@@ -14,8 +14,8 @@ Partial Public Class VATReportModule
         ' When RefreshReport is checked and a load has already run, nothing reloads. Setting
         ' reportAbort makes a loop still in progress stop at its next row check.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -57,7 +57,7 @@ Partial Public Class VATReportModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         ' Uses the same date rule as each row below, so the header and row dates share one format.
-        If GlobalVars.Comp_CompanyDateType = MiladiDate And GlobalVars.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = MiladiDate And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header2.Text = "From : " & DateToString(CDate(ReportFilters(0))) & " To : " & DateToString(CDate(ReportFilters(1)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -77,7 +77,7 @@ Partial Public Class VATReportModule
         Do While Not ADORec.EOF
             ' Leaving here skips the progress bar cleanup at the end. The early exit at the top of
             ' this method hides the bar instead.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Progress counts fetched rows, not listed ones. With 200 rows, the 50th gives 25 and
             ' the last gives 100.
             PrgressBar.Value = (Entries / ADORec.RecordCount) * 100
@@ -108,7 +108,7 @@ Partial Public Class VATReportModule
             If Not IsDBNull(ADORec.Fields("Itemtax_rate").Value) Then ItemTaxRate = ADORec.Fields("Itemtax_rate").Value
             If ItemTaxRate <> ADORec.Fields("taxrate").Value And ADORec.Fields("localinterstate").Value = 0 Then
 
-                If GlobalVars.Comp_CompanyDateType = MiladiDate And GlobalVars.DateSettingRomanout = False Then
+                If AppGlobals.Comp_CompanyDateType = MiladiDate And AppGlobals.DateSettingRomanout = False Then
                     SFields(FieldCnt) = DateToString(CDate(ADORec.Fields("dated").Value))
                 Else
                     SFields(FieldCnt) = Format(CDate(ADORec.Fields("dated").Value), "dd-MM-yyyy")
@@ -160,7 +160,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
         ' reportAbort is left True after a normal finish. It must be cleared before the next load,
         ' or the loop exits on its first row.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -176,8 +176,8 @@ Partial Public Class VATReportModule
         ' Same early-exit rule as the local report: a checked RefreshReport with a load already
         ' done stops any running loop instead of reloading.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -213,7 +213,7 @@ Partial Public Class VATReportModule
         MastList.View = View.Details
         MastList.GridLines = True
         MastList.FullRowSelect = True
-        If GlobalVars.Comp_CompanyDateType = MiladiDate And GlobalVars.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = MiladiDate And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header2.Text = "From : " & DateToString(CDate(ReportFilters(0))) & " To : " & DateToString(CDate(ReportFilters(1)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -229,7 +229,7 @@ Partial Public Class VATReportModule
         ADORec = SqlConnectionclass.RunSqlQueryReturn(SSQL, 1)
         Entries = 1
         Do While Not ADORec.EOF
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Progress again counts every fetched row, including local rows that this report
             ' skips.
             PrgressBar.Value = (Entries / ADORec.RecordCount) * 100
@@ -255,7 +255,7 @@ Partial Public Class VATReportModule
             ' Only interstate rows whose Cgstper and taxrate differ are listed.
             If ADORec.Fields("Cgstper").Value <> ADORec.Fields("taxrate").Value And ADORec.Fields("localinterstate").Value = 1 Then
 
-                If GlobalVars.Comp_CompanyDateType = MiladiDate And GlobalVars.DateSettingRomanout = False Then
+                If AppGlobals.Comp_CompanyDateType = MiladiDate And AppGlobals.DateSettingRomanout = False Then
                     SFields(FieldCnt) = DateToString(CDate(ADORec.Fields("dated").Value))
                 Else
                     SFields(FieldCnt) = Format(CDate(ADORec.Fields("dated").Value), "dd-MM-yyyy")
@@ -302,7 +302,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
         ' As in the local report, the flag stays True afterwards and must be cleared before the
         ' next load.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -32,7 +32,7 @@ Partial Public Class VATReportModule
         ' later call with Refresh checked only raises the abort flag, hides the bar and returns,
         ' leaving the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -66,7 +66,7 @@ Partial Public Class VATReportModule
 
         ' Header dates go through M_Date only for the calendar company date type when
         ' DateSettingRomanout is False. Otherwise they use dd-MM-yyyy.
-        If GlobalVars.Comp_CompanyDateType = calenderformate And GlobalVars.DateSettingRomanout = False Then Lbl_Header2.Text = "From : " & M_Date(CDate(ReportFilters(0))) & " To : " & M_Date(CDate(ReportFilters(1))) Else Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
+        If AppGlobals.Comp_CompanyDateType = calenderformate And AppGlobals.DateSettingRomanout = False Then Lbl_Header2.Text = "From : " & M_Date(CDate(ReportFilters(0))) & " To : " & M_Date(CDate(ReportFilters(1))) Else Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
         Dim SqlQuery As String = " select * from (select dated,vchno,vchcode,vchtype,seriescode,(select name from master1 as m where m.code=GSTSummary.vchtype) as nametype,"
         SqlQuery += " ActualAmt, CGSTAmt,(select name from master1 as m where m.code=GSTSummary.itemcode ) as item_name,taxrate , cgstper,"
         ' Exportrate and Localrate come from the master row whose code is the item's v40 value.
@@ -82,7 +82,7 @@ Partial Public Class VATReportModule
         While Not CitReader.EOF
             ' The abort flag is checked once per row. Leaving here keeps the rows already added
             ' and leaves the bar visible.
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' tmprowindex starts at 1, so with 50 records the bar reads 2 on the first row and 100
             ' on the last. An empty result never enters the loop, so a RecordCount of 0 is never
             ' divided by.
@@ -102,7 +102,7 @@ Partial Public Class VATReportModule
             ' Localrate 12 is listed because 6 differs from 12. A null Localrate counts as 0, so
             ' such a row is listed whenever taxrate is not 0.
             If Cgstper <> Comparevatpercent Or LocalRate <> Comparevatpercent Then
-                If GlobalVars.Comp_CompanyDateType = calenderformate And GlobalVars.DateSettingRomanout = False Then SubItem(rptcols) = M_Date(CDate(CitReader.Fields("dated").Value)) Else SubItem(rptcols) = Format(CDate(CitReader.Fields("dated").Value), "dd-MM-yyyy")
+                If AppGlobals.Comp_CompanyDateType = calenderformate And AppGlobals.DateSettingRomanout = False Then SubItem(rptcols) = M_Date(CDate(CitReader.Fields("dated").Value)) Else SubItem(rptcols) = Format(CDate(CitReader.Fields("dated").Value), "dd-MM-yyyy")
                 rptcols = rptcols + 1
 
                 SubItem(rptcols) = VchFunctions.Vchtype2LongName(CitReader.Fields("vchtype").Value)
@@ -138,7 +138,7 @@ Partial Public Class VATReportModule
         End While
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
         ' The same flag is set both when a load is stopped and when it finishes.
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
@@ -164,7 +164,7 @@ Partial Public Class VATReportModule
                                ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -192,7 +192,7 @@ Partial Public Class VATReportModule
                                 ByRef RefreshReport As CheckBox,
                                ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -219,7 +219,7 @@ Partial Public Class VATReportModule
                                 ByRef RefreshReport As CheckBox,
                                ByRef ReportReload As Boolean)
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True : GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

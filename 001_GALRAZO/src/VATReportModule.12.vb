@@ -15,7 +15,7 @@ Partial Public Class VATReportModule
         ' A second call with Refresh ticked, after a load has already run, does not rebuild the
         ' grid. It only raises the abort and done flags and hides the progress bar.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True : AppVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         End If
         ' The flag is set before loading, so the guard above will stop the next refresh call even
         ' if this load is aborted.
@@ -53,7 +53,7 @@ Partial Public Class VATReportModule
 
         ' Dates are shown converted to BS only when the company date type is ADBS and the Romanout
         ' setting is off. Otherwise they use dd-MM-yyyy.
-        If AppVars.Comp_CompanyDateType = ADBS And AppVars.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = ADBS And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header2.Text = "From : " & ConvertADToBS(CType(ReportFilters.Item(0), Date)) & " To : " & ConvertADToBS(CType(ReportFilters.Item(1), Date))
         Else
             Lbl_Header2.Text = "From : " & Format(CType(ReportFilters.Item(0), Date), "dd-MM-yyyy") & " To : " & Format(CType(ReportFilters.Item(1), Date), "dd-MM-yyyy")
@@ -81,7 +81,7 @@ Partial Public Class VATReportModule
             Do Until Rs_Bil.EOF()
                 ' An abort exits straight away, so the rows added so far stay in the grid and the
                 ' progress bar is not hidden.
-                If AppVars.reportAbort = True Then Rs_Bil.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then Rs_Bil.Close() : Exit Sub
                 ' Percent done is the record position over the record count. For example, record 3
                 ' of 12 gives 25.
                 PrgressBar.Value = CInt((advcnt / Rs_Bil.RecordCount) * 100)
@@ -99,7 +99,7 @@ Partial Public Class VATReportModule
                 ItemTaxRate = 0
                 If Not IsDBNull(Rs_Bil.Fields("Itemtax_rate").Value) Then ItemTaxRate = Rs_Bil.Fields("Itemtax_rate").Value
                 If ItemTaxRate <> Rs_Bil.Fields("taxrate").Value And Rs_Bil.Fields("localinterstate").Value = 0 Then
-                    If AppVars.Comp_CompanyDateType = ADBS And AppVars.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = ADBS And AppGlobals.DateSettingRomanout = False Then
                         tot_row(advc_total) = ConvertADToBS(CType(Rs_Bil.Fields("dated").Value, Date))
                     Else
                         tot_row(advc_total) = Format(CType(Rs_Bil.Fields("dated").Value, Date), "dd-MM-yyyy")
@@ -159,7 +159,7 @@ Partial Public Class VATReportModule
             advcnt = 1
 
             Do Until Rs_Bil.EOF()
-                If AppVars.reportAbort = True Then Rs_Bil.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then Rs_Bil.Close() : Exit Sub
                 PrgressBar.Value = CInt((advcnt / Rs_Bil.RecordCount) * 100)
                 advcnt = advcnt + 1
                 tot_row(0) = "" : tot_row(1) = "" : tot_row(2) = "" : tot_row(3) = "" : tot_row(4) = ""
@@ -171,7 +171,7 @@ Partial Public Class VATReportModule
                 ' that fills the Item Tax Rate column. Only rows with localinterstate = 1 are
                 ' considered.
                 If Rs_Bil.Fields("Cgstper").Value <> Rs_Bil.Fields("taxrate").Value And Rs_Bil.Fields("localinterstate").Value = 1 Then
-                    If AppVars.Comp_CompanyDateType = ADBS And AppVars.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = ADBS And AppGlobals.DateSettingRomanout = False Then
                         tot_row(advc_total) = ConvertADToBS(CType(Rs_Bil.Fields("dated").Value, Date))
                     Else
                         tot_row(advc_total) = Format(CType(Rs_Bil.Fields("dated").Value, Date), "dd-MM-yyyy")
@@ -228,7 +228,7 @@ Partial Public Class VATReportModule
             Dim ItemTaxRate1 As Double
             Dim Cgstpert As Double
             Do Until Rs_Bil.EOF()
-                If AppVars.reportAbort = True Then Rs_Bil.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then Rs_Bil.Close() : Exit Sub
                 PrgressBar.Value = CInt((advcnt / Rs_Bil.RecordCount) * 100)
                 advcnt = advcnt + 1
                 tot_row(0) = "" : tot_row(1) = "" : tot_row(2) = "" : tot_row(3) = "" : tot_row(4) = ""
@@ -246,7 +246,7 @@ Partial Public Class VATReportModule
                 ' Localrate (read as 0) still list the row, since 0 <> 13.
                 If Cgstpert <> ItemTaxRate1 Or locttaxrt <> ItemTaxRate1 Then
 
-                    If AppVars.Comp_CompanyDateType = ADBS And AppVars.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = ADBS And AppGlobals.DateSettingRomanout = False Then
                         tot_row(advc_total) = ConvertADToBS(CType(Rs_Bil.Fields("dated").Value, Date))
                     Else
                         tot_row(advc_total) = Format(CType(Rs_Bil.Fields("dated").Value, Date), "dd-MM-yyyy")
@@ -287,7 +287,7 @@ Partial Public Class VATReportModule
         End If
 
         ' reportAbort is left True after a full load, just as it is on the early-exit path above.
-        MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : AppVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
 
 
     End Sub
@@ -299,7 +299,7 @@ Partial Public Class VATReportModule
 
         ' This is the same refresh guard as the purchase report. It stops before any loader runs.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True : AppVars.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents() : Exit Sub
         End If
 
         If ReportFilters.Item(2) = "Local" Then

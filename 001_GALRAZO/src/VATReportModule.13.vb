@@ -18,8 +18,8 @@ Partial Public Class VATReportModule
         Dim pub_rptSrno As Long
         '//---Check Report is ready to refresh
         If RefreshReport.Checked = True And ReportReload = True Then
-            pub.tmpentercnt = True
-            pub.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             ' DoEvents lets the form repaint the hidden bar before control returns.
             Application.DoEvents()
@@ -51,7 +51,7 @@ Partial Public Class VATReportModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        If pub.Comp_CompanyDateType = DsplyDateFrmt And pub.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = DsplyDateFrmt And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header5.Text = "From : " + DateToString(CDate(ReportFilters(0))) + " To : " + DateToString(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters(0)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -97,7 +97,7 @@ Partial Public Class VATReportModule
                 ' True, so the caller must clear it before each run or the loop stops on the first
                 ' record. An abort keeps the rows already added and skips the clean-up at the end,
                 ' leaving the progress bar visible.
-                If pub.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     RS.Close()
                     Exit Sub
                 End If
@@ -188,13 +188,13 @@ Partial Public Class VATReportModule
 
                     ' Uses the same date-format test as the header, so the rows and the From/To
                     ' line always agree.
-                    If pub.Comp_CompanyDateType = DsplyDateFrmt And pub.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = DsplyDateFrmt And AppGlobals.DateSettingRomanout = False Then
                         Cell_Data(0) = DateToString(RS.Fields("dated").Value)
                     Else
                         Cell_Data(0) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
-                    Cell_Data(1) = gCommon.Vchtype2ShortName(RS.Fields("vchtype").Value)
+                    Cell_Data(1) = AppGlobals.Vchtype2ShortName(RS.Fields("vchtype").Value)
                     Cell_Data(2) = Trim(RS.Fields("vchno").Value)
                     Cell_Data(3) = "Account "
                     ' Every amount is shown without its sign, so a listed voucher whose totals
@@ -277,8 +277,8 @@ Partial Public Class VATReportModule
         RS.Close()
         ' A finished run also sets reportAbort to True, which is why the flag has to be cleared
         ' before the next load.
-        pub.tmpentercnt = True
-        pub.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -297,8 +297,8 @@ Partial Public Class VATReportModule
         Dim pub_rptSrno As Long
         '//---Check Report is ready to refresh
         If RefreshReport.Checked = True And ReportReload = True Then
-            pub.tmpentercnt = True
-            pub.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -324,7 +324,7 @@ Partial Public Class VATReportModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
 
-        If pub.Comp_CompanyDateType = DsplyDateFrmt And pub.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = DsplyDateFrmt And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header5.Text = "From : " + DateToString(CDate(ReportFilters(0))) + " To : " + DateToString(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "From : " + Format(CDate(ReportFilters(0)), "dd-MM-yyyy") + " To : " + Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -357,7 +357,7 @@ Partial Public Class VATReportModule
 
         If RS.RecordCount > 0 Then
             Do While RS.EOF = False
-                If pub.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     RS.Close()
                     Exit Sub
                 End If
@@ -430,13 +430,13 @@ Partial Public Class VATReportModule
 
                 If TamtAmt <> 0 Then
 
-                    If pub.Comp_CompanyDateType = DsplyDateFrmt And pub.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = DsplyDateFrmt And AppGlobals.DateSettingRomanout = False Then
                         Cell_Data(0) = DateToString(RS.Fields("dated").Value)
                     Else
                         Cell_Data(0) = Format(RS.Fields("dated").Value, "dd-MM-yyyy")
                     End If
 
-                    Cell_Data(1) = gCommon.Vchtype2ShortName(RS.Fields("vchtype").Value)
+                    Cell_Data(1) = AppGlobals.Vchtype2ShortName(RS.Fields("vchtype").Value)
                     Cell_Data(2) = Trim(RS.Fields("vchno").Value)
                     Cell_Data(3) = "Account "
                     Cell_Data(4) = ReturnAmountWithCurrencyFormat(VATAccAmt, Comp.CurrencyDecimalPlace)
@@ -508,8 +508,8 @@ Partial Public Class VATReportModule
             Loop
         End If
         RS.Close()
-        pub.tmpentercnt = True
-        pub.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 
@@ -523,8 +523,8 @@ Partial Public Class VATReportModule
 
         '//---Check Report is ready to refresh
         If RefreshReport.Checked = True And ReportReload = True Then
-            pub.tmpentercnt = True
-            pub.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub

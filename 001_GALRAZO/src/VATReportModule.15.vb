@@ -22,8 +22,8 @@ Partial Public Class VATReportModule
         ' When the refresh box is checked and a load has already run, this call only raises the
         ' abort flags and hides the progress bar. The list keeps its current rows.
         If RefreshReport.Checked And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
 
@@ -76,15 +76,15 @@ Partial Public Class VATReportModule
             MastList.FullRowSelect = True
             MastList.BeginUpdate()
 
-            Lbl_Header2.Text = "TaxPayer's Name: " & GlobalVars.Comp_Name
-            If GlobalVars.Comp_CompanyDateType = CmpDateType_AD And Not GlobalVars.DateSettingRomanout Then
+            Lbl_Header2.Text = "TaxPayer's Name: " & AppGlobals.Comp_Name
+            If AppGlobals.Comp_CompanyDateType = CmpDateType_AD And Not AppGlobals.DateSettingRomanout Then
                 Lbl_Header3.Text = "TaxPeriod:  From: " & GetDateString(ReportFilters(0)) & " To : " & GetDateString(ReportFilters(1))
             Else
                 Lbl_Header3.Text = "TaxPeriod:  From: " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
 
             End If
 
-            Lbl_Header5.Text = "TaxPayer's No.: " & GlobalVars.Comp_PAN
+            Lbl_Header5.Text = "TaxPayer's No.: " & AppGlobals.Comp_PAN
 
             If ReportFilters(4) <> "Y" Then
                 TmpstrQuery = " SELECT  gs.dated, gs.vchcode , gs.seriescode , gs.vchtype ,  gs.vchno  as billno ,  gs.TaxCat ,"
@@ -131,7 +131,7 @@ Partial Public Class VATReportModule
             End If
 
             subRecordSet = New ADODB.Recordset
-            subRecordSet = RecalcBalance.RunSqlQueryReturn(TmpstrQuery, 1)
+            subRecordSet = AppGlobals.RunSqlQueryReturn(TmpstrQuery, 1)
 
             Dim NetPurAmount As Double
             Dim TaxAmt As Double
@@ -149,7 +149,7 @@ Partial Public Class VATReportModule
 
                 ' The loop stops on the first record if reportAbort is already True on entry. This
                 ' method never sets it to False, so the caller must clear it before a load.
-                If GlobalVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     MastList.EndUpdate()
                     PrgressBar.Visible = False
                     Exit Sub
@@ -237,7 +237,7 @@ Partial Public Class VATReportModule
 
                 ColoumNo = 0
 
-                If GlobalVars.Comp_CompanyDateType = CmpDateType_AD And Not GlobalVars.DateSettingRomanout Then
+                If AppGlobals.Comp_CompanyDateType = CmpDateType_AD And Not AppGlobals.DateSettingRomanout Then
                     RowData(ColoumNo) = GetDateString(subRecordSet.Fields("dated").Value)
                 Else
                     RowData(ColoumNo) = Format(CDate(subRecordSet.Fields("dated").Value), "dd-MM-yyyy")
@@ -343,7 +343,7 @@ Partial Public Class VATReportModule
             LoadListColumnsFromDataBase("VATRegister_SaleReturnBillWise", MastList)
             ' The abort flag stays raised after a full load, which is why the caller must clear it
             ' before the next one.
-            GlobalVars.reportAbort = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         End If

@@ -125,7 +125,7 @@ Partial Public Class VATReportModule
             sql = sql & " order by dated,vchcode,vchno"
         End If
         rs = New Recordset
-        rs = cnCheck.RunSqlQueryReturn(sql, 1)
+        rs = AppGlobals.RunSqlQueryReturn(sql, 1)
         rscnt = 1
         Dim sumPur1, sumPur2, sumImp1, sumImp2, TaxableAmt As Double
         Dim IAmt, SAmt As Double
@@ -250,44 +250,44 @@ Partial Public Class VATReportModule
                 ' Cnt, so each total lands under its own column. Running totals are rounded to 2
                 ' places on every row.
                 If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-                Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + CDbl(rs.Fields("Qty").Value), 2)
+                Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + CDbl(rs.Fields("Qty").Value), 2)
                 Cnt += 1
                 DispArr(Cnt) = rs.Fields("unit").Value
                 Cnt += 1
             End If
             ' From this point the column order must match the headers added after the optional
             ' item columns.
-            DispArr(Cnt) = gf.db2(TotalTaxableAmt, cnCyririx.CurrencyDecimalPlace)
+            DispArr(Cnt) = NumberToWords.db2(TotalTaxableAmt, cnCyririx.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + TotalTaxableAmt, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + TotalTaxableAmt, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(sumPur1, 2)
+            DispArr(Cnt) = NumberToWords.db2(sumPur1, 2)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + sumPur1, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + sumPur1, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(sumPur2, cnCyririx.CurrencyDecimalPlace)
+            DispArr(Cnt) = NumberToWords.db2(sumPur2, cnCyririx.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + sumPur2, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + sumPur2, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(nonImamont, cnCyririx.CurrencyDecimalPlace)
+            DispArr(Cnt) = NumberToWords.db2(nonImamont, cnCyririx.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + nonImamont, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + nonImamont, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(sumImp2, cnCyririx.CurrencyDecimalPlace)
+            DispArr(Cnt) = NumberToWords.db2(sumImp2, cnCyririx.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + sumImp2, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + sumImp2, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(sumImp1, cnCyririx.CurrencyDecimalPlace)
+            DispArr(Cnt) = NumberToWords.db2(sumImp1, cnCyririx.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + sumImp1, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + sumImp1, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(AssetTaxableAmt, 2)
+            DispArr(Cnt) = NumberToWords.db2(AssetTaxableAmt, 2)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + AssetTaxableAmt, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + AssetTaxableAmt, 2)
             Cnt += 1
-            DispArr(Cnt) = gf.db2(Importamont, cnCyririx.CurrencyDecimalPlace)
+            DispArr(Cnt) = NumberToWords.db2(Importamont, cnCyririx.CurrencyDecimalPlace)
             If Len(Trim(Throw_Total_Footer(Cnt))) = 0 Then Throw_Total_Footer(Cnt) = 0
-            Throw_Total_Footer(Cnt) = gf.db2(CDbl(Throw_Total_Footer(Cnt)) + Importamont, 2)
+            Throw_Total_Footer(Cnt) = NumberToWords.db2(CDbl(Throw_Total_Footer(Cnt)) + Importamont, 2)
             Cnt += 1
             Call VbAddItemInLVM(MastList, DispArr, rs.Fields("Vchcode").Value, 1, 1, 1, 0)
             ITM = New ListViewItem(DispArr)

@@ -9,8 +9,8 @@ Partial Public Class VATReportModule
         ' progress bar. ReportReload is ByRef, so setting it here tells the caller that a load has
         ' started.
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -73,10 +73,10 @@ Partial Public Class VATReportModule
 
 
 
-        Lbl_Header2.Text = "TaxPayer's Name: " & GlobalVars.Comp_Name
+        Lbl_Header2.Text = "TaxPayer's Name: " & AppGlobals.Comp_Name
         ' Dates use the same rule in the header and in the rows. DateGet is used for English
         ' company dates unless DateSettingRomanout is set, and dd-MM-yyyy is used otherwise.
-        If GlobalVars.Comp_CompanyDateType = CompanyDateEngType And Not GlobalVars.DateSettingRomanout Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateEngType And Not AppGlobals.DateSettingRomanout Then
             Lbl_Header3.Text = "TaxPeriod:  From: " & DateGet(ReportFilters(0)) & " To : " & DateGet(ReportFilters(1))
         Else
             Lbl_Header3.Text = "TaxPeriod:  From: " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -87,7 +87,7 @@ Partial Public Class VATReportModule
         If ReportFilters(2) = "Y" Then VchForSQL = "9,3"
 
 
-        Lbl_Header5.Text = "TaxPayer's No.: " & GlobalVars.Comp_PAN
+        Lbl_Header5.Text = "TaxPayer's No.: " & AppGlobals.Comp_PAN
 
 
         Dim RS As Recordset, tmpentercnt As Long
@@ -138,7 +138,7 @@ Partial Public Class VATReportModule
 
 
         RS = New Recordset
-        RS = AcMain.RunSqlQueryReturn(SQLQuery, 1)
+        RS = AppGlobals.RunSqlQueryReturn(SQLQuery, 1)
         tmpentercnt = 1
         NonVatSales = 0
         VatSales = 0
@@ -153,7 +153,7 @@ Partial Public Class VATReportModule
 
             ' This is checked on every row, so a refresh request can stop a long fill part way
             ' through. The method sets this flag again when it finishes.
-            If GlobalVars.reportAbort Then
+            If AppGlobals.reportAbort Then
                 MastList.EndUpdate()
                 PrgressBar.Visible = False
                 Exit Sub
@@ -246,7 +246,7 @@ Partial Public Class VATReportModule
             ' index, so any change to the heading order has to be made here too.
             ColCount = 0
 
-            If GlobalVars.Comp_CompanyDateType = CompanyDateEngType And Not GlobalVars.DateSettingRomanout Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateEngType And Not AppGlobals.DateSettingRomanout Then
                 FieldValues(ColCount) = DateGet(RS.Fields("dated").Value)
             Else
                 FieldValues(ColCount) = Format(CDate(RS.Fields("dated").Value), "dd-MM-yyyy")
@@ -257,7 +257,7 @@ Partial Public Class VATReportModule
             ColCount = ColCount + 1
 
             If ReportFilters(2) = "Y" Then
-                FieldValues(ColCount) = AcGen.Vchtype2ShortName(RS.Fields("vchtype").Value)
+                FieldValues(ColCount) = AppGlobals.Vchtype2ShortName(RS.Fields("vchtype").Value)
                 ColCount = ColCount + 1
             End If
 
@@ -345,7 +345,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
 
         Call RefreshListView("VATRegister_SaleBillWise", MastList)
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
 
@@ -357,8 +357,8 @@ Partial Public Class VATReportModule
     Public Sub LoadVATSummaries_TaxRateWiseSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
 
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -373,8 +373,8 @@ Partial Public Class VATReportModule
     ''' </summary>
     Public Sub LoadVATSummaries_ItemWisePurchaseImportSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -385,8 +385,8 @@ Partial Public Class VATReportModule
     End Sub
     Public Sub LoadVATSummaries_ItemWiseSaleExportSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -397,8 +397,8 @@ Partial Public Class VATReportModule
     End Sub
     Public Sub LoadVATSummaries_PartyWisePurchaseImportSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -410,8 +410,8 @@ Partial Public Class VATReportModule
     End Sub
     Public Sub LoadVATSummaries_PartyWiseSaleExportSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -423,8 +423,8 @@ Partial Public Class VATReportModule
     End Sub
     Public Sub LoadVATSummaries_ItemWisePurchaseSummary(ByRef LableHading As System.Windows.Forms.Label, ByRef PrgressBar As System.Windows.Forms.ProgressBar, ByRef MastList As System.Windows.Forms.ListView, ByRef ReportFilters As System.Collections.ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As System.Windows.Forms.Label, ByRef Lbl_Header3 As System.Windows.Forms.Label, ByRef Lbl_Header4 As System.Windows.Forms.Label, ByRef Lbl_Header5 As System.Windows.Forms.Label, ByRef Lbl_Footer1 As System.Windows.Forms.Label, ByRef Lbl_Footer2 As System.Windows.Forms.Label, ByRef Lbl_Footer3 As System.Windows.Forms.Label, ByRef Lbl_Footer4 As System.Windows.Forms.Label, ByRef SelectedMaster() As String, ByRef RefreshReport As System.Windows.Forms.CheckBox, ByRef ReportReload As Boolean)
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
             Exit Sub

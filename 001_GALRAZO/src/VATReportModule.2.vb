@@ -14,8 +14,8 @@ Partial Public Class VATReportModule
         ' If the report is already loaded and Refresh is ticked, this entry only raises the abort
         ' flags and leaves the list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            CompanyDateSetting.tmpentercnt = True
-            CompanyDateSetting.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -107,7 +107,7 @@ Partial Public Class VATReportModule
         If IsDBNull(rs_op.Fields("op").Value) = False Then OPBal = rs_op.Fields("op").Value
         Dim m As Integer = 0
 
-        If CompanyDateSetting.Comp_CompanyDateType = RomanDateType And Not CompanyDateSetting.DateSettingRomanout Then
+        If AppGlobals.Comp_CompanyDateType = RomanDateType And Not AppGlobals.DateSettingRomanout Then
             Lbl_Header2.Text = "From : " & TDate2Date(ReportFilters(1)) & " To " & TDate2Date(ReportFilters(2))
         Else
             Lbl_Header2.Text = "From : " & Format(ReportFilters(1), "dd-MM-yyyy") & " To " & Format(ReportFilters(2), "dd-MM-yyyy")
@@ -351,7 +351,7 @@ Partial Public Class VATReportModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         SetGridHeaderSettings("Annaxure13_OnEnter1", MastList)
-        CompanyDateSetting.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -76,7 +76,7 @@ Partial Public Class VATReportModule
         StrSql += " group by STPTCode,taxrate,localinterstate order by STPTCode  "
 
         Dim mrs As Recordset = New Recordset
-        mrs = objExecute.RunSqlQueryReturn(StrSql, 1)
+        mrs = AppGlobals.RunSqlQueryReturn(StrSql, 1)
 
         Dim liArray As ListViewItem
         tmpcnt = 1

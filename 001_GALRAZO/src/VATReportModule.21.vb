@@ -7,8 +7,8 @@ Partial Public Class VATReportModule
         ' When refresh is ticked and a load has already run, the call only sets the abort flags
         ' and hides the progress bar, leaving the current list as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -51,7 +51,7 @@ Partial Public Class VATReportModule
         MastList.FullRowSelect = True
 
 
-        If GlobalVar.Comp_CompanyDateType = xVATCompanyDateType And GlobalVar.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = xVATCompanyDateType And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header2.Text = "From : " & Date_ConvertToERPDateFormat(CDate(ReportFilters(0))) & " To : " & Date_ConvertToERPDateFormat(CDate(ReportFilters(1)))
         Else
             Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -80,7 +80,7 @@ Partial Public Class VATReportModule
         cnt = 1
         While Not outRecordSet.EOF
             ' Once reportAbort is set, the loop stops mid-list with the rows added so far.
-            If GlobalVar.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             ' This is a percentage of rows read. For example, row 3 of 12 gives 25.
             PrgressBar.Value = (cnt / outRecordSet.RecordCount) * 100
             cnt = cnt + 1
@@ -189,8 +189,8 @@ Partial Public Class VATReportModule
             outRecordSet.MoveNext()
         End While
         ' This is the same cleanup as the early exit. It leaves reportAbort set after a full load.
-        GlobalVar.tmpentercnt = True
-        GlobalVar.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -15,8 +15,8 @@ Partial Public Class VATReportModule
         ' A second call while a load is running takes this branch. It sets reportAbort, which the
         ' record loop checks on every row.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -54,7 +54,7 @@ Partial Public Class VATReportModule
             MastList.GridLines = True
             MastList.FullRowSelect = True
 
-            If GlobalVar.Comp_CompanyDateType = gCFullDisplay And Not GlobalVar.DateSettingRomanout Then
+            If AppGlobals.Comp_CompanyDateType = gCFullDisplay And Not AppGlobals.DateSettingRomanout Then
                 Lbl_Header2.Text = "From : " & FormatFullDisplayDate(CDate(ReportFilters(0))) & " To : " & FormatFullDisplayDate(CDate(ReportFilters(1)))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -80,13 +80,13 @@ Partial Public Class VATReportModule
             Qry = Qry & " group by STPTCode order by STPTCode  "
 
             Dim RSSql As ADODB.Recordset = New ADODB.Recordset
-            RSSql = GSTExecute.RunSqlQueryReturn(Qry, 1)
+            RSSql = AppGlobals.RunSqlQueryReturn(Qry, 1)
             i = 1
 
             Do Until RSSql.EOF = True
                 ' Leaves the sub at once, keeping the rows added so far and skipping the closing
                 ' steps at the end.
-                If GlobalVar.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Sub
                 End If
                 ' Gives a percentage. For example, record 25 of 200 gives 12.5.
@@ -207,8 +207,8 @@ Partial Public Class VATReportModule
 
             Loop
             ' Leaves the same flags as the stop branch, so the report ends in the stopped state.
-            GlobalVar.tmpentercnt = True
-            GlobalVar.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -12,8 +12,8 @@ Partial Public Class VATReportModule
         ' A second call with Refresh checked after a load only stops the running load and hides
         ' the progress bar; otherwise the report is rebuilt and ReportReload is set.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -62,7 +62,7 @@ Partial Public Class VATReportModule
             End If
 
             ' The date format follows the company date setting, and the rows use the same rule.
-            If objGlobal.Comp_CompanyDateType = ADINBEFORE And Not objGlobal.DateSettingRomanout = True Then
+            If AppGlobals.Comp_CompanyDateType = ADINBEFORE And Not AppGlobals.DateSettingRomanout = True Then
                 Lbl_Header3.Text = "From : " & funGetDateBlank(ReportFilters(0)) & " To : " & funGetDateBlank(ReportFilters(1))
             Else
                 Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -91,14 +91,14 @@ Partial Public Class VATReportModule
             ' type pair.
             SQLQuery = SQLQuery & " group by VchCode,VchNo,Dated,SeriesCode,vchtype,PartyCode,STPTCode "
             RSreport = New ADODB.Recordset
-            RSreport = objRptHandler.RunSqlQueryReturn(SQLQuery, 1)
+            RSreport = AppGlobals.RunSqlQueryReturn(SQLQuery, 1)
             RecordCnt = 1
 
             While RSreport.EOF = False
 
                 ' Leaves the sub at once, so the progress bar stays visible and the rows loaded so
                 ' far stay in the list.
-                If objGlobal.reportAbort = True Then RSreport.Close() : Exit Sub
+                If AppGlobals.reportAbort = True Then RSreport.Close() : Exit Sub
                 ' Percentage of rows read so far, for example the 3rd of 12 rows gives 25.
                 PrgressBar.Value = (RecordCnt / RSreport.RecordCount) * 100
                 RecordCnt = RecordCnt + 1
@@ -131,7 +131,7 @@ Partial Public Class VATReportModule
                 amt3 = 0
                 amt4 = 0
 
-                If objGlobal.Comp_CompanyDateType = ADINBEFORE And Not objGlobal.DateSettingRomanout = True Then
+                If AppGlobals.Comp_CompanyDateType = ADINBEFORE And Not AppGlobals.DateSettingRomanout = True Then
                     strHeadArr(i) = funGetDateBlank(RSreport.Fields("dated").Value)
 
                 Else
@@ -241,8 +241,8 @@ Partial Public Class VATReportModule
 
             ' The same end state is set after a full load as on the refresh branch, so reportAbort
             ' is left True.
-            objGlobal.tmpentercnt = True
-            objGlobal.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

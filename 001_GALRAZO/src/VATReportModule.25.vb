@@ -14,8 +14,8 @@ Partial Public Class VATReportModule
         ' A refresh request on a report that has already loaded only raises the abort flags and
         ' returns, so a second call stops the current load instead of starting another one.
         If RefreshReport.Checked = True And ReportReload = True Then
-            gbl.tmpentercnt = True
-            gbl.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -63,7 +63,7 @@ Partial Public Class VATReportModule
         Dim STax_Tot_TaxAmt, STax_Tot_VatAmt, STax_Tot_rTaxAmt, STax_Tot_rVatAmt, STax_Tot_NetTaxAmt, STax_Tot_NetVatAmt As Double
 
 
-        If gbl.Comp_CompanyDateType = gbEnglishMonthStart And gbl.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = gbEnglishMonthStart And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header5.Text = "From : " & FormatCompanyDate(ReportFilters.Item(0)) & " To : " & FormatCompanyDate(ReportFilters.Item(1))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters.Item(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters.Item(1)), "dd-MM-yyyy")
@@ -84,7 +84,7 @@ Partial Public Class VATReportModule
         Do While Not rsEntry.EOF
             ' The abort flag is checked only in this loop; the purchase and sale loops run to the
             ' end once they start.
-            If gbl.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 rsEntry.Close()
                 Exit Sub
             End If
@@ -422,8 +422,8 @@ Partial Public Class VATReportModule
 
         ' Finishing sets the same flags and hides the progress bar exactly as the early-exit path
         ' does, so the caller sees a completed load and a stopped load the same way.
-        gbl.tmpentercnt = True
-        gbl.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

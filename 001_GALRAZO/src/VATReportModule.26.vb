@@ -75,7 +75,7 @@ Partial Public Class VATReportModule
         Sql &= " group by dated,vchno,vchcode,vchtype,seriescode,taxrate,partycode"
 
         Dim rsRegn As New Recordset
-        rsRegn = ZalvelioAppDb.RunSqlQueryReturn(Sql, 1)
+        rsRegn = AppGlobals.RunSqlQueryReturn(Sql, 1)
 
         RowIndex = 1
         Dim BillAmt As Double = 0
@@ -128,7 +128,7 @@ Partial Public Class VATReportModule
             End If
             lLabels(1) = Trim(rsRegn.Fields("vchno").Value)
             lLabels(2) = rsRegn.Fields("party").Value
-            lLabels(3) = AppFunctions.Vchtype2ShortName(rsRegn.Fields("vchtype").Value)
+            lLabels(3) = AppGlobals.Vchtype2ShortName(rsRegn.Fields("vchtype").Value)
             ' Bill amount is positive for types 2 and 9 and negative for 3 and 10. Purchase and
             ' VAT amounts below are positive for 2 and 10 and negative for 3 and 9. For example, a
             ' type 10 voucher with a bill of 1000 and tax of 50 shows -1,000.00 and 50.00.

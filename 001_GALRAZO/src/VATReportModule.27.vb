@@ -19,8 +19,8 @@ Partial Public Class VATReportModule
         ' the progress bar and returns without touching the list. DoEvents lets the form repaint
         ' before control goes back to the caller.
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVariables.tmpentercnt = True
-            AppVariables.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -143,7 +143,7 @@ Partial Public Class VATReportModule
         ' DateSettingRomanout is False; every other setting shows dd-MM-yyyy. ReportFilters(0) and
         ' (1) are the from- and to-dates and must convert with CDate, here and in every query
         ' below.
-        If AppVariables.Comp_CompanyDateType = Date_English And AppVariables.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = Date_English And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header5.Text = "From : " & FormatEnglishDate(CDate(ReportFilters(0))) & " To : " & FormatEnglishDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header5.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -163,7 +163,7 @@ Partial Public Class VATReportModule
         Do While RSSUM.EOF = False
             ' Leaving here keeps the rows already added in the list and leaves the progress bar
             ' visible.
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             ' Progress is the share of rows read so far: with one row, 1 / 1 * 100 = 100. tmpcntr
             ' is restarted at 1 before each query, so the bar restarts for every section.
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
@@ -209,7 +209,7 @@ Partial Public Class VATReportModule
         RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
             tmpcntr = tmpcntr + 1
             For I = 0 To 15
@@ -415,7 +415,7 @@ Partial Public Class VATReportModule
         RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
             tmpcntr = tmpcntr + 1
             For I = 0 To 15
@@ -497,7 +497,7 @@ Partial Public Class VATReportModule
         RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
             tmpcntr = tmpcntr + 1
             For I = 0 To 15
@@ -538,7 +538,7 @@ Partial Public Class VATReportModule
         RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
             tmpcntr = tmpcntr + 1
             For I = 0 To 15
@@ -580,7 +580,7 @@ Partial Public Class VATReportModule
         RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
             tmpcntr = tmpcntr + 1
             For I = 0 To 15
@@ -659,7 +659,7 @@ Partial Public Class VATReportModule
         RSSUM = objExecuteQuery.RunSqlQueryReturn(Strsql, 1)
         tmpcntr = 1
         Do While RSSUM.EOF = False
-            If AppVariables.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
             PrgressBar.Value = (tmpcntr / RSSUM.RecordCount) * 100
             tmpcntr = tmpcntr + 1
             For I = 0 To 15
@@ -687,8 +687,8 @@ Partial Public Class VATReportModule
         Loop
         ' Normal completion sets the same flags and hides the bar exactly as the stop path does,
         ' so both ways out leave the shared state alike.
-        AppVariables.tmpentercnt = True
-        AppVariables.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -18,7 +18,7 @@ Partial Public Class VATReportModule
         ' abort, hides the progress bar and returns. In every other case it sets ReportReload,
         ' which is ByRef, so a later call with RefreshReport checked returns early.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalData.tmpentercnt = True : GlobalData.reportAbort = True : PrgressBar.Visible = False
+            AppGlobals.tmpentercnt = True : AppGlobals.reportAbort = True : PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
         Else
@@ -71,13 +71,13 @@ Partial Public Class VATReportModule
         End If
 
         If ReportFilters.Item(1) = ReportFilters.Item(2) Then
-            If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                 Lbl_Header2.Text = "Report as Shown of : " & ReportFilters.Item(1) & " Month "
             Else
                 Lbl_Header2.Text = "Report as Shown of : " & ReportFilters.Item(1) & " Month "
             End If
         Else
-            If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                 Lbl_Header2.Text = "From : " & ReportFilters.Item(1) & " To : " & ReportFilters.Item(2)
             Else
                 Lbl_Header2.Text = "From : " & ReportFilters.Item(1) & " To : " & ReportFilters.Item(2)
@@ -87,7 +87,7 @@ Partial Public Class VATReportModule
         ' This one test chooses both the SQL date condition and the dates passed to
         ' VATSummaryPeriod. The same test later picks the month numbering and the month labels, so
         ' all of them must change together.
-        If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
             VatPostingCondition = IndDateCondition(ReportFilters.Item(1), ReportFilters.Item(2))
             ConvertedFromDate = IndToEngDate(ReportFilters.Item(1))
             ConvertedToDate = IndToEngDate(ReportFilters.Item(2))
@@ -183,7 +183,7 @@ Partial Public Class VATReportModule
         Do While VATRegisterMast.EOF = False
             ' An abort here returns before any row is added, so the list keeps only its column
             ' headers and the progress bar stays visible.
-            If GlobalData.reportAbort = True Then VATRegisterMast.Close() : Exit Sub
+            If AppGlobals.reportAbort = True Then VATRegisterMast.Close() : Exit Sub
             ' VCounter starts at 1, so with 50 records the first row sets the bar to 2 and the
             ' last to 100.
             PrgressBar.Value = (VCounter / VATRegisterMast.RecordCount) * 100
@@ -251,7 +251,7 @@ Partial Public Class VATReportModule
 
             ' The same date-mode test as the period condition decides how a date maps to a month
             ' number, so the month slots agree with the month labels chosen below.
-            If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                 TRn = IndMonthNo(VATRegisterMast.Fields("dated").Value)
             Else
                 TRn = Month(VATRegisterMast.Fields("dated").Value)
@@ -371,84 +371,84 @@ Partial Public Class VATReportModule
                 ' Reset for every token so an unmatched token adds no row.
                 Dim TIndex As Integer = -1
                 If VatCompanies(Tqw) = "4" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(4)
                     Else
                         Values(0) = EngMonth(4, False)
                     End If
                     TIndex = 0
                 ElseIf VatCompanies(Tqw) = "5" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(5)
                     Else
                         Values(0) = EngMonth(5, False)
                     End If
                     TIndex = 1
                 ElseIf VatCompanies(Tqw) = "6" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(6)
                     Else
                         Values(0) = EngMonth(6, False)
                     End If
                     TIndex = 2
                 ElseIf VatCompanies(Tqw) = "7" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(7)
                     Else
                         Values(0) = EngMonth(7, False)
                     End If
                     TIndex = 3
                 ElseIf VatCompanies(Tqw) = "8" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(8)
                     Else
                         Values(0) = EngMonth(8, False)
                     End If
                     TIndex = 4
                 ElseIf VatCompanies(Tqw) = "9" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(9)
                     Else
                         Values(0) = EngMonth(9, False)
                     End If
                     TIndex = 5
                 ElseIf VatCompanies(Tqw) = "10" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(10)
                     Else
                         Values(0) = EngMonth(10, False)
                     End If
                     TIndex = 6
                 ElseIf VatCompanies(Tqw) = "11" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(11)
                     Else
                         Values(0) = EngMonth(11, False)
                     End If
                     TIndex = 7
                 ElseIf VatCompanies(Tqw) = "12" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(12)
                     Else
                         Values(0) = EngMonth(12, False)
                     End If
                     TIndex = 8
                 ElseIf VatCompanies(Tqw) = "1" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(1)
                     Else
                         Values(0) = EngMonth(1, False)
                     End If
                     TIndex = 9
                 ElseIf VatCompanies(Tqw) = "2" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(2)
                     Else
                         Values(0) = EngMonth(2, False)
                     End If
                     TIndex = 10
                 ElseIf VatCompanies(Tqw) = "3" Then
-                    If GlobalData.Comp_CompanyDateType = CompanyDateTypeInternational And GlobalData.DateSettingRomanout = False Then
+                    If AppGlobals.Comp_CompanyDateType = CompanyDateTypeInternational And AppGlobals.DateSettingRomanout = False Then
                         Values(0) = IndMonth(3)
                     Else
                         Values(0) = EngMonth(3, False)
@@ -511,6 +511,6 @@ Partial Public Class VATReportModule
         MastList.View = View.Details : MastList.GridLines = True : MastList.FullRowSelect = True
         FormatListView("VATReports_MonthlyVATRegister", MastList)
         ' reportAbort ends True here, the same as after the early return at the top.
-        GlobalData.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
+        AppGlobals.reportAbort = True : PrgressBar.Visible = False : Application.DoEvents()
     End Sub
 End Class

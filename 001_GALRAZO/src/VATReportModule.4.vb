@@ -4,8 +4,8 @@ Partial Public Class VATReportModule
     Public Sub LoadVATandBal(ByRef LableHading As Label, ByRef Lable11 As Label, ByRef PrgressBar As ProgressBar, ByRef MastList As ListView, ByRef ReportFilters As ArrayList, ByRef Throw_Total_Footer() As String, ByRef Lbl_Header2 As Label, ByRef Lbl_Header3 As Label, ByRef Lbl_Header4 As Label, ByRef Lbl_Header5 As Label, ByRef Lbl_Footer1 As Label, ByRef Lbl_Footer2 As Label, ByRef Lbl_Footer3 As Label, ByRef Lbl_Footer4 As Label, ByRef SelectedMaster() As String, ByRef RefreshReport As CheckBox, ByRef ReportReload As Boolean)
         Dim tmpLen As Long
         If RefreshReport.Checked And ReportReload Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -26,7 +26,7 @@ Partial Public Class VATReportModule
         Lbl_Header2.Text = "Account Name : " & ReportFilters(0)
         ' Calendar conversion applies only when the company date type is com and
         ' DateSettingRomanout is False. Otherwise dates print as dd-MM-yyyy.
-        If GlobalVars.Comp_CompanyDateType = com And GlobalVars.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = com And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header3.Text = "From : " & ConvertInCalendarDate(ReportFilters(1)) & " To : " & ConvertInCalendarDate(ReportFilters(2))
         Else
             Lbl_Header3.Text = "From : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(2)), "dd-MM-yyyy")
@@ -88,7 +88,7 @@ Partial Public Class VATReportModule
             ' The caller must clear reportAbort before calling. This method leaves it True on both
             ' exit paths, and a True flag here returns before any row is added. That return also
             ' skips hiding the progress bar.
-            If GlobalVars.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             ' This is the share of rows read so far. With one row of a one-row result, 1 / 1 * 100
             ' gives 100.
             PrgressBar.Value = ((tmpLen / dtr3.RecordCount) * 100)
@@ -128,7 +128,7 @@ Partial Public Class VATReportModule
         dtr3 = objExecuteQuery.RunSqlQueryReturn(psql, 1)
         tmpLen = 1
         While Not dtr3.EOF
-            If GlobalVars.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = ((tmpLen / dtr3.RecordCount) * 100)
             tmpLen += 1
             If IsDBNull(dtr3.Fields("taxable").Value) = False Then
@@ -202,7 +202,7 @@ Partial Public Class VATReportModule
         dtr3 = objExecuteQuery.RunSqlQueryReturn(ssql, 1)
         tmpLen = 1
         While Not dtr3.EOF
-            If GlobalVars.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = ((tmpLen / dtr3.RecordCount) * 100)
             tmpLen += 1
             If IsDBNull(dtr3.Fields("taxable").Value) = False Then
@@ -235,7 +235,7 @@ Partial Public Class VATReportModule
         dtr3 = objExecuteQuery.RunSqlQueryReturn(sRetSql, 1)
         tmpLen = 1
         While Not dtr3.EOF
-            If GlobalVars.reportAbort Then Exit Sub
+            If AppGlobals.reportAbort Then Exit Sub
             PrgressBar.Value = ((tmpLen / dtr3.RecordCount) * 100)
             tmpLen += 1
             If IsDBNull(dtr3.Fields("taxable").Value) = False Then
@@ -340,7 +340,7 @@ Partial Public Class VATReportModule
         MastList.GridLines = True
         MastList.FullRowSelect = True
         flxbnkstmt("VATandBal", MastList)
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

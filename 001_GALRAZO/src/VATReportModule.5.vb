@@ -26,8 +26,8 @@ Partial Public Class VATReportModule
             ' A second run while the refresh box is checked and a load is already marked only
             ' raises the abort flag, which the running loop checks on each row. No report is built
             ' on this path.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -77,7 +77,7 @@ Partial Public Class VATReportModule
         Dim ID(12) As Integer
         ' The period filter is written in one of two date forms, chosen by the company date
         ' settings.
-        If GlobalVars.Comp_CompanyDateType = DateTypeEnglish And GlobalVars.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = DateTypeEnglish And AppGlobals.DateSettingRomanout = False Then
             Dated = ChangeDateFormatWithComma(ReportFilters.Item(0), ReportFilters.Item(1))
         Else
             Dated = ChangeDateFormatWithoutComma(ReportFilters.Item(0), ReportFilters.Item(1))
@@ -130,7 +130,7 @@ Partial Public Class VATReportModule
         sno = 1
         Do While Not rs.EOF
             ''................... CHECK USER WANTS TO STOP REPROT
-            If GlobalVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
 
             ''................... PROGRESS BAR 
             PrgressBar.Value = sno / rs.RecordCount * 100
@@ -515,7 +515,7 @@ Partial Public Class VATReportModule
         AltRows("VATReports_VAT_Return", MastList)
 
         ' Progress Bar -------------------------------------
-        GlobalVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -7,8 +7,8 @@ Partial Public Class VATReportModule
         ' The same end flags are set as after a full load. Otherwise ReportReload is set, so the
         ' next checked-refresh call takes this exit.
         If (RefreshReport.Checked = True And ReportReload = True) Then
-            SysVars.tmpentercnt = True
-            SysVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -51,7 +51,7 @@ Partial Public Class VATReportModule
 
         ' The period text follows the company date setting. Other settings fall back to a fixed
         ' dd-MM-yyyy layout.
-        If SysVars.Comp_CompanyDateType = ADEnglish And SysVars.DateSettingRomanout = False Then
+        If AppGlobals.Comp_CompanyDateType = ADEnglish And AppGlobals.DateSettingRomanout = False Then
             Lbl_Header2.Text = "From : " & ShowDate(CDate(ReportFilters(0))) & " To : " & ShowDate(CDate(ReportFilters(1)))
         Else
             Lbl_Header2.Text = "From : " & Format$(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format$(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -95,7 +95,7 @@ Partial Public Class VATReportModule
 
         ReportRowNo = 1
         While rs.EOF <> True
-            If SysVars.reportAbort = True Then Exit Sub
+            If AppGlobals.reportAbort = True Then Exit Sub
 
             ' Percent done. For example, row 5 of 20 gives 5 / 20 * 100 = 25. The counter starts
             ' at 1, so the first row already shows 5.
@@ -137,7 +137,7 @@ Partial Public Class VATReportModule
             rs1 = cmd.RunSqlQueryReturn(SqlQuery, 1)
 
             While rs1.EOF <> True
-                If SysVars.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 RowPuchAmt = 0
 
                 If IsDBNull(rs1.Fields("puchamt").Value) = False Then
@@ -178,7 +178,7 @@ Partial Public Class VATReportModule
             Dim rs11 As New ADODB.Recordset
             rs11 = cmd.RunSqlQueryReturn(SqlQuery, 1)
             While rs11.EOF <> True
-                If SysVars.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
 
                 PurchasesOpeningValue = rs11.Fields("opn").Value
                 rs11.MoveNext()
@@ -195,7 +195,7 @@ Partial Public Class VATReportModule
             Dim rs12 As New ADODB.Recordset
             rs12 = cmd.RunSqlQueryReturn(SqlQuery, 1)
             While rs12.EOF <> True
-                If SysVars.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
 
                 PurchasesVATAddTaxRCM = rs12.Fields("opn").Value
                 rs12.MoveNext()
@@ -308,8 +308,8 @@ Partial Public Class VATReportModule
         MastList.Items.Add(Item)
         ' Setting reportAbort stops any loop still checking it. These are the same end flags used
         ' by the early exit.
-        SysVars.tmpentercnt = True
-        SysVars.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub

@@ -27,8 +27,8 @@ Partial Public Class VATReportModule
         ' A call made while a reload is already flagged and refresh is checked only sets the
         ' finish flags and hides the progress bar; the list is left as it is.
         If RefreshReport.Checked = True And ReportReload = True Then
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -66,7 +66,7 @@ Partial Public Class VATReportModule
             MastList.FullRowSelect = True
             ' With the solar Arabic calendar and Roman dates switched off, the header uses
             ' MastDate. In every other case it uses dd-MM-yyyy.
-            If GlobalVars.Comp_CompanyDateType = CompanyDateSloarArabic And GlobalVars.DateSettingRomanout = False Then
+            If AppGlobals.Comp_CompanyDateType = CompanyDateSloarArabic And AppGlobals.DateSettingRomanout = False Then
                 Lbl_Header2.Text = "From : " & MastDate(ReportFilters(0)) & " To : " & MastDate(ReportFilters(1))
             Else
                 Lbl_Header2.Text = "From : " & Format(CDate(ReportFilters(0)), "dd-MM-yyyy") & " To : " & Format(CDate(ReportFilters(1)), "dd-MM-yyyy")
@@ -102,7 +102,7 @@ Partial Public Class VATReportModule
 
                 ' An abort leaves the rows added so far and skips the pooled row and the finish
                 ' flags.
-                If GlobalVars.reportAbort = True Then Exit Sub
+                If AppGlobals.reportAbort = True Then Exit Sub
                 ' Percent of parties done. For example, the 3rd of 4 gives 75.
                 PrgressBar.Value = (loop1 / Rs.RecordCount) * 100
                 loop1 = loop1 + 1
@@ -142,7 +142,7 @@ Partial Public Class VATReportModule
                 Rs1 = QueryExec.RunSqlQueryReturn(sqlstr, 1)
                 Dim saleamt10l As Double = 0, puchamt10lt As Double = 0
                 While Rs1.EOF = False
-                    If GlobalVars.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     saleamt10l = 0
                     puchamt10lt = 0
                     ' A NULL sum leaves the amount at 0.
@@ -192,7 +192,7 @@ Partial Public Class VATReportModule
                 Rs2 = QueryExec.RunSqlQueryReturn(sqlstr, 1)
                 ' The aggregate returns a single row, so the loop just keeps its value.
                 While Rs2.EOF = False
-                    If GlobalVars.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     opnbal = Rs2("opn").Value
                     Rs2.MoveNext()
                 End While
@@ -205,7 +205,7 @@ Partial Public Class VATReportModule
 
                 Rs3 = QueryExec.RunSqlQueryReturn(sqlstr, 1)
                 While Rs3.EOF = False
-                    If GlobalVars.reportAbort = True Then Exit Sub
+                    If AppGlobals.reportAbort = True Then Exit Sub
                     clsbal = Rs3("opn").Value
                     Rs3.MoveNext()
                 End While
@@ -405,8 +405,8 @@ Partial Public Class VATReportModule
             newitem.Tag = "Annaxure13_OnEnter2;" & partycodes & ";" & ReportFilters(0) & ";" & ReportFilters(1) & ";" & ReportFilters(2) & ";"
             MastList.Items.Add(newitem)
             ' A normal finish sets the same flags as the early exit.
-            GlobalVars.tmpentercnt = True
-            GlobalVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         End If

@@ -18,12 +18,12 @@ Partial Public Class MixReport
         Dim i As Long
         Dim AppStartUp As ConfigurationInfo.udtAccountConfiguration = AppGlobals.AccountSettings
         ' With RefreshReport checked and a report already loaded, this call does not rebuild. It
-        ' raises AppState.reportAbort and tmpentercnt, hides the bar, and then falls through to
+        ' raises AppGlobals.reportAbort and tmpentercnt, hides the bar, and then falls through to
         ' EndReport, which repeats the same steps. ReportReload is not cleared here, so a rebuild
         ' needs the caller to set it False or uncheck RefreshReport first.
         If RefreshReport.Checked And ReportReload Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             System.Windows.Forms.Application.DoEvents()
         Else
@@ -108,12 +108,12 @@ Partial Public Class MixReport
                 ' last bill row printed. Every real key contains "@@@@@", so this start value
                 ' never matches, and the first bill always prints its figures.
                 EndDate = "99999999999.99"
-                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                     Lbl_Header5.Text = "Report Date As On : " & ADDateToAC(ReportFilters.Item(9))
                 Else
                     Lbl_Header5.Text = "Report Date As On : " & Microsoft.VisualBasic.Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
                 End If
-                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                     Lbl_Header4.Text = "Date From : " & ADDateToAC(ReportFilters.Item(7)) & " To : " & ADDateToAC(ReportFilters.Item(8))
                 Else
                     Lbl_Header4.Text = "Date From : " & VB.Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy") & " To : " & VB.Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy")
@@ -190,9 +190,9 @@ Partial Public Class MixReport
                 While Not mstrClsRs.EOF
 
                     ' Only this single-account loop checks the abort flag. EndReport leaves
-                    ' AppState.reportAbort True, so it has to be cleared before a run, or this
+                    ' AppGlobals.reportAbort True, so it has to be cleared before a run, or this
                     ' loop stops at its first row.
-                    If AppState.reportAbort Then GoTo EndReport
+                    If AppGlobals.reportAbort Then GoTo EndReport
                     PrgressBar.Value = (i / mstrClsRs.RecordCount) * 100
                     i = i + 1
                     ' mm is shared across rows, so every cell is cleared first. Otherwise text
@@ -255,7 +255,7 @@ Partial Public Class MixReport
                             If EndDate <> mstrClsRs.Fields("refno").Value & "@@@@@" & Strmulcurr & "@@@@@" & mstrClsRs.Fields("refcode").Value Then
                                 mm(0) = mstrClsRs.Fields("refno").Value
                                 mm(1) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
-                                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                     mm(2) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                 Else
                                     mm(2) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -286,7 +286,7 @@ Partial Public Class MixReport
                                 End If
                                 Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("pending").Value), 2))
                                 intJ = intJ + 1
-                                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                     mm(intJ) = ADDateToAC(mstrClsRs.Fields("duedate").Value)
                                 Else
                                     mm(intJ) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -473,7 +473,7 @@ Partial Public Class MixReport
 
                                     mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast.Fields("vchtype").Value)
                                     intJ = intJ + 1
-                                    If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                    If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(intJ) = ADDateToAC(clsRsMast.Fields("dated").Value)
                                     Else
                                         mm(intJ) = Microsoft.VisualBasic.Format(clsRsMast.Fields("dated").Value, "dd-MM-yyyy")
@@ -518,7 +518,7 @@ Partial Public Class MixReport
                                 If EndDate <> mstrClsRs.Fields("refno").Value & "@@@@@" & Strmulcurr & "@@@@@" & mstrClsRs.Fields("refcode").Value Then
                                     mm(0) = mstrClsRs.Fields("refno").Value
                                     mm(1) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
-                                    If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                    If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(2) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                     Else
                                         mm(2) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -544,7 +544,7 @@ Partial Public Class MixReport
                                     End If
                                     Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(mstrClsRs.Fields("pending").Value), 2))
                                     intJ = intJ + 1
-                                    If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                    If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(intJ) = ADDateToAC(mstrClsRs.Fields("duedate").Value)
                                     Else
                                         mm(intJ) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("duedate").Value, "dd-MM-yyyy")
@@ -705,7 +705,7 @@ Partial Public Class MixReport
 
                                         mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast.Fields("vchtype").Value)
                                         intJ = intJ + 1
-                                        If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                        If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                             mm(intJ) = ADDateToAC(clsRsMast.Fields("dated").Value)
                                         Else
                                             mm(intJ) = Microsoft.VisualBasic.Format(clsRsMast.Fields("dated").Value, "dd-MM-yyyy")
@@ -827,7 +827,7 @@ Partial Public Class MixReport
                         If dayDiff >= ReportFilters.Item(11) Then
                             mm(0) = clsRsData.Fields("refno").Value
                             mm(1) = objMasterService.Vchtype2ShortName(clsRsData.Fields("vchtype").Value)
-                            If AppState.Comp_CompanyDateType = strCDT_AD Then
+                            If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                 mm(2) = ADDateToAC(clsRsData.Fields("dated").Value)
                             Else
                                 mm(2) = Microsoft.VisualBasic.Format(clsRsData.Fields("dated").Value, "dd-MM-yyyy")
@@ -858,7 +858,7 @@ Partial Public Class MixReport
                             End If
                             Throw_Total_Footer(intJ) = CStr(FormatAmt(CDbl(Throw_Total_Footer(intJ)) + CDbl(clsRsData.Fields("pending").Value * -1), 2))
                             intJ = intJ + 1
-                            If AppState.Comp_CompanyDateType = strCDT_AD Then
+                            If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                 mm(intJ) = ADDateToAC(clsRsData.Fields("duedate").Value)
                             Else
                                 mm(intJ) = Microsoft.VisualBasic.Format(clsRsData.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1149,7 +1149,7 @@ Partial Public Class MixReport
 
                             mm(0) = Trim(clsRsData1.Fields("vchno").Value)
                             mm(1) = objMasterService.Vchtype2ShortName(clsRsData1.Fields("vchtype").Value)
-                            If AppState.Comp_CompanyDateType = strCDT_AD Then
+                            If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                 mm(2) = ADDateToAC(clsRsData1.Fields("dated").Value)
                             Else
                                 mm(2) = Microsoft.VisualBasic.Format(clsRsData1.Fields("dated").Value, "dd-MM-yyyy")
@@ -1264,12 +1264,12 @@ Partial Public Class MixReport
                 Dim StartDate As Double
                 StartDate = 0
 
-                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                     Lbl_Header5.Text = "Report Date As On : " & ADDateToAC(ReportFilters.Item(9))
                 Else
                     Lbl_Header5.Text = "Report Date As On : " & Microsoft.VisualBasic.Format(CDate(ReportFilters.Item(9)), "dd-MM-yyyy")
                 End If
-                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                     Lbl_Header4.Text = "Date From : " & ADDateToAC(ReportFilters.Item(7)) & " To : " & ADDateToAC(ReportFilters.Item(8))
                 Else
                     Lbl_Header4.Text = "Date From : " & Microsoft.VisualBasic.Format(CDate(ReportFilters.Item(7)), "dd-MM-yyyy") & " To : " & Microsoft.VisualBasic.Format(CDate(ReportFilters.Item(8)), "dd-MM-yyyy")
@@ -1303,9 +1303,9 @@ Partial Public Class MixReport
                     ' evaluates as 4.
                     strCriteria = strCriteria & " where mastercode in (select code from master1 where mastertype=2 and parentgrp in (" & GroupNameToCode(ReportFilters.Item(1), False) & "-1)) "
                 ElseIf ReportFilters.Item(0) = "SELECTED" Then
-                    ' AppState.TempSelectedAccount is inserted as is. It must be a non-empty,
+                    ' AppGlobals.TempSelectedAccount is inserted as is. It must be a non-empty,
                     ' comma-separated list of codes; an empty value gives "in ()".
-                    strCriteria = strCriteria & " where mastercode in (" & AppState.TempSelectedAccount & ") "
+                    strCriteria = strCriteria & " where mastercode in (" & AppGlobals.TempSelectedAccount & ") "
                 ElseIf ReportFilters.Item(0) = "CATEGORY" Then
                     strCriteria = strCriteria & " where mastercode in (select mastercode from mastercategory where catecode=" & objMasterService.MasterName2Code(ReportFilters.Item(2), 101, 0) & ") "
                 End If
@@ -1432,7 +1432,7 @@ Partial Public Class MixReport
                                         mm(0) = clsRsData.Fields("pname").Value
                                         mm(1) = mstrClsRs.Fields("refno").Value
                                         mm(2) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
-                                        If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                        If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                             mm(3) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                         Else
                                             mm(3) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1620,7 +1620,7 @@ Partial Public Class MixReport
                                             End If
                                             mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast1.Fields("vchtype").Value)
                                             intJ = intJ + 1
-                                            If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                            If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                                 mm(intJ) = ADDateToAC(clsRsMast1.Fields("dated").Value)
                                             Else
                                                 mm(intJ) = Microsoft.VisualBasic.Format(clsRsMast1.Fields("dated").Value, "dd-MM-yyyy")
@@ -1660,7 +1660,7 @@ Partial Public Class MixReport
                                             mm(0) = clsRsData.Fields("pname").Value
                                             mm(1) = mstrClsRs.Fields("refno").Value
                                             mm(2) = objMasterService.Vchtype2ShortName(mstrClsRs.Fields("vchtype").Value)
-                                            If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                            If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                                 mm(3) = ADDateToAC(mstrClsRs.Fields("dated").Value)
                                             Else
                                                 mm(3) = Microsoft.VisualBasic.Format(mstrClsRs.Fields("dated").Value, "dd-MM-yyyy")
@@ -1842,7 +1842,7 @@ Partial Public Class MixReport
                                                 End If
                                                 mm(intJ) = objMasterService.Vchtype2ShortName(clsRsMast1.Fields("vchtype").Value)
                                                 intJ = intJ + 1
-                                                If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                                If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                                     mm(intJ) = ADDateToAC(clsRsMast1.Fields("dated").Value)
                                                 Else
                                                     mm(intJ) = Microsoft.VisualBasic.Format(clsRsMast1.Fields("dated").Value, "dd-MM-yyyy")
@@ -2065,7 +2065,7 @@ Partial Public Class MixReport
                                     ' The Account cell stays blank on payable rows.
                                     mm(1) = clsrsdata1.Fields("refno").Value
                                     mm(2) = objMasterService.Vchtype2ShortName(clsrsdata1.Fields("vchtype").Value)
-                                    If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                    If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(3) = ADDateToAC(clsrsdata1.Fields("dated").Value)
                                     Else
                                         mm(3) = Microsoft.VisualBasic.Format(clsrsdata1.Fields("dated").Value, "dd-MM-yyyy")
@@ -2405,7 +2405,7 @@ Partial Public Class MixReport
                                     mm(0) = ""
                                     mm(1) = Trim(clsRsData1.Fields("vchno").Value)
                                     mm(2) = objMasterService.Vchtype2ShortName(clsRsData1.Fields("vchtype").Value)
-                                    If AppState.Comp_CompanyDateType = strCDT_AD Then
+                                    If AppGlobals.Comp_CompanyDateType = strCDT_AD Then
                                         mm(3) = ADDateToAC(clsRsData1.Fields("dated").Value)
                                     Else
                                         mm(3) = Microsoft.VisualBasic.Format(clsRsData1.Fields("dated").Value, "dd-MM-yyyy")
@@ -2441,8 +2441,8 @@ Partial Public Class MixReport
 ' the stop path at the top. It sets the flags, hides the bar, and calls DoEvents so the form can
 ' repaint.
 EndReport:
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         System.Windows.Forms.Application.DoEvents()
     End Sub

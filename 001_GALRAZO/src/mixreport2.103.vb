@@ -22,8 +22,8 @@ Partial Public Class MixReport2
         Dim C As MasterConfig.udtMasterItemGrp
         '*******************For Refresh***********************
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppVars.tmpentercnt = True
-            AppVars.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
         Else
@@ -450,9 +450,9 @@ Partial Public Class MixReport2
             op = 0
             op2 = 0
             Do While Not aa.EOF
-                ' This flag is checked before each record. Once AppVars.reportAbort is True the
+                ' This flag is checked before each record. Once AppGlobals.reportAbort is True the
                 ' loop stops, and rows already added stay in the list.
-                If AppVars.reportAbort = True Then
+                If AppGlobals.reportAbort = True Then
                     Exit Do
                 End If
                 ' Progress is the share of records read so far, scaled to 0..100. The bar's range
@@ -508,13 +508,13 @@ Partial Public Class MixReport2
                         ' Dates use GetDateString when the company date type is DDMMMYY. Otherwise
                         ' they use the fixed pattern dd-MM-yyyy: a two-digit day and month and a
                         ' four-digit year.
-                        If AppVars.Comp_CompanyDateType = DDMMMYY Then
+                        If AppGlobals.Comp_CompanyDateType = DDMMMYY Then
                             ile(k) = GetDateString(aa.Fields("dated").Value)
                         Else
                             ile(k) = Format$(aa.Fields("dated").Value, "dd-MM-yyyy")
                         End If
                         k = k + 1
-                        If AppVars.Comp_CompanyDateType = DDMMMYY Then
+                        If AppGlobals.Comp_CompanyDateType = DDMMMYY Then
                             ile(k) = GetDateString(aa.Fields("duedate").Value)
                         Else
                             ile(k) = Format$(aa.Fields("duedate").Value, "dd-MM-yyyy")
@@ -1160,7 +1160,7 @@ Partial Public Class MixReport2
         ' The abort flag is left True after the list is filled, so a row loop that starts while it
         ' is still True stops at its first check. DoEvents lets the hidden progress bar and the
         ' finished list repaint.
-        AppVars.reportAbort = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -13,8 +13,8 @@ Partial Public Class OutStandRepModule
 
         'code added on 12-08-13 for aborting the reports
         If RefreshReport.Checked = True And ReportReload = True Then
-            AppState.tmpentercnt = True
-            AppState.reportAbort = True
+            AppGlobals.tmpentercnt = True
+            AppGlobals.reportAbort = True
             PrgressBar.Visible = False
             Application.DoEvents()
             Exit Sub
@@ -66,7 +66,7 @@ Partial Public Class OutStandRepModule
 
         ' The company date type decides between the company's own date format and a fixed
         ' dd-MM-yyyy.
-        If AppState.Comp_CompanyDateType = currentX Then
+        If AppGlobals.Comp_CompanyDateType = currentX Then
 
             Lbl_Header5.Text = "Report Date As On : " & FormatCompanyDate((CDate(ReportFilters.Item(4))))
 
@@ -76,7 +76,7 @@ Partial Public Class OutStandRepModule
         End If
 
 
-        If AppState.Comp_CompanyDateType = currentX Then
+        If AppGlobals.Comp_CompanyDateType = currentX Then
 
             Lbl_Header4.Text = "From : " & FormatCompanyDate((CDate(ReportFilters.Item(2)))) & " To : " & FormatCompanyDate((CDate(ReportFilters.Item(3))))
 
@@ -351,7 +351,7 @@ Partial Public Class OutStandRepModule
         SpRs_AccEntry = QueryRunner.RunSqlQueryReturn(temp_query, 1)
         RowCnt = 1
         Do While Not SpRs_AccEntry.EOF
-            If AppState.reportAbort = True Then
+            If AppGlobals.reportAbort = True Then
                 ' Stopping here leaves the rows already added in the list and skips the layout,
                 ' resize and progress-bar steps at the end.
                 SpRs_AccEntry.Close()
@@ -410,8 +410,8 @@ Partial Public Class OutStandRepModule
         Call ResizeListView("SalesmanReceivables", MastList)
         ' Load finished. The progress bar is hidden and DoEvents lets the form repaint before
         ' returning.
-        AppState.tmpentercnt = True
-        AppState.reportAbort = True
+        AppGlobals.tmpentercnt = True
+        AppGlobals.reportAbort = True
         PrgressBar.Visible = False
         Application.DoEvents()
 

@@ -5,7 +5,7 @@ Partial Public Class CreateCompDB
 
     ''' <summary>
     ''' Replaces the contents of each listed table in the current company database
-    ''' (Database.Connection2) with the rows of the same table in the Access file at DBConn. Each
+    ''' (DatabaseHandles.Connection2) with the rows of the same table in the Access file at DBConn. Each
     ''' table is handled in turn with its own read, clear and insert, and no transaction spans them.
     ''' If any step throws, the tables before it already hold the copied rows and the tables after
     ''' it keep their old rows. DBConn is used as a file path, both in a Jet connection string and
@@ -53,12 +53,12 @@ Partial Public Class CreateCompDB
 
 
         ' Clears Master1 first so the INSERT ... SELECT below does not add to rows already there.
-        Database.Connection2.Execute("delete from Master1")
+        DatabaseHandles.Connection2.Execute("delete from Master1")
         ' Jet reads the source table directly through the bracketed external-database reference,
         ' with the password and the file path given inside the brackets. Any "]" is stripped from
         ' the path because it would end the bracketed reference early, so a path that really
         ' contains "]" no longer names that file.
-        Database.Connection2.Execute("insert into Master1 select * from  [MS Access;PWD=DB_PASSWORD;DATABASE=" & Replace(DBConn, "]", "") & "].master1 ")
+        DatabaseHandles.Connection2.Execute("insert into Master1 select * from  [MS Access;PWD=DB_PASSWORD;DATABASE=" & Replace(DBConn, "]", "") & "].master1 ")
         ' Each DataTable receives one source table from Fill and is passed once to Update. The
         ' adapter inserts exactly the rows held here, so nothing else may add to or change these
         ' tables in between.
@@ -121,12 +121,12 @@ Partial Public Class CreateCompDB
         ' Runs only after the source rows are held in memory. It also removes the rows the bulk
         ' INSERT above just placed in Master1, so Master1 ends up holding only what the adapter
         ' inserts below. An empty source table leaves Master1 empty.
-        Database.Connection2.Execute("Delete From Master1")
+        DatabaseHandles.Connection2.Execute("Delete From Master1")
 
 
         ' The target side needs an OleDbConnection for the adapter, so one is built from the ADODB
         ' connection's string. Connection2 itself stays in use for the Execute calls.
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             ' No rows are read through this SELECT. The command builder uses it only to learn the
             ' target table's columns and generate the INSERT, so it must name exactly one table.
@@ -169,12 +169,12 @@ Partial Public Class CreateCompDB
             End If
         End Try
         ' An empty MasterMiscInfo in the source still clears the target's table.
-        Database.Connection2.Execute("Delete From MasterMiscInfo")
+        DatabaseHandles.Connection2.Execute("Delete From MasterMiscInfo")
 
 
         ' Each table gets its own connection and command builder, because a builder's INSERT is
         ' tied to the single table named in its SELECT.
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterMiscInfo")
             myInsertCommand.Connection = myConnection
@@ -206,10 +206,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From GridSetting")
+        DatabaseHandles.Connection2.Execute("Delete From GridSetting")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             ' This column list must stay the same as the source query's, so that every INSERT
             ' parameter finds a DataTable column of the same name.
@@ -239,10 +239,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From SeriesConfig")
+        DatabaseHandles.Connection2.Execute("Delete From SeriesConfig")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From SeriesConfig")
             myInsertCommand.Connection = myConnection
@@ -271,10 +271,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From SeriesConfig2")
+        DatabaseHandles.Connection2.Execute("Delete From SeriesConfig2")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From SeriesConfig2")
             myInsertCommand.Connection = myConnection
@@ -302,10 +302,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From AccBudgetTarget")
+        DatabaseHandles.Connection2.Execute("Delete From AccBudgetTarget")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From AccBudgetTarget")
             myInsertCommand.Connection = myConnection
@@ -333,10 +333,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterHelp")
+        DatabaseHandles.Connection2.Execute("Delete From MasterHelp")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterHelp")
             myInsertCommand.Connection = myConnection
@@ -368,10 +368,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From ParameterConfig")
+        DatabaseHandles.Connection2.Execute("Delete From ParameterConfig")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             ' The WHERE clause affects only the schema read by the command builder. It does not
             ' limit what Update inserts, which is every row in parconfdt.
@@ -403,10 +403,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From PreDefineParameter")
+        DatabaseHandles.Connection2.Execute("Delete From PreDefineParameter")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From PreDefineParameter where ItemGrpCode=0")
             myInsertCommand.Connection = myConnection
@@ -437,10 +437,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterOpening")
+        DatabaseHandles.Connection2.Execute("Delete From MasterOpening")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             ' The filter here only shapes the schema lookup and plays no part in which rows are
             ' inserted.
@@ -470,10 +470,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MultiCurrency")
+        DatabaseHandles.Connection2.Execute("Delete From MultiCurrency")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MultiCurrency")
             myInsertCommand.Connection = myConnection
@@ -501,10 +501,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From ItemCriticalLevel")
+        DatabaseHandles.Connection2.Execute("Delete From ItemCriticalLevel")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From ItemCriticalLevel")
             myInsertCommand.Connection = myConnection
@@ -532,10 +532,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From DisStructure")
+        DatabaseHandles.Connection2.Execute("Delete From DisStructure")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From DisStructure")
             myInsertCommand.Connection = myConnection
@@ -563,10 +563,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterOptional")
+        DatabaseHandles.Connection2.Execute("Delete From MasterOptional")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterOptional")
             myInsertCommand.Connection = myConnection
@@ -594,10 +594,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterSTPTMultiTax")
+        DatabaseHandles.Connection2.Execute("Delete From MasterSTPTMultiTax")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterSTPTMultiTax")
             myInsertCommand.Connection = myConnection
@@ -625,10 +625,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From TaxCateChangeTax")
+        DatabaseHandles.Connection2.Execute("Delete From TaxCateChangeTax")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From TaxCateChangeTax")
             myInsertCommand.Connection = myConnection
@@ -657,10 +657,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterOpnItem")
+        DatabaseHandles.Connection2.Execute("Delete From MasterOpnItem")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterOpnItem")
             myInsertCommand.Connection = myConnection
@@ -688,10 +688,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterBinItem")
+        DatabaseHandles.Connection2.Execute("Delete From MasterBinItem")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterBinItem")
             myInsertCommand.Connection = myConnection
@@ -721,10 +721,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From ItemSerialNumer")
+        DatabaseHandles.Connection2.Execute("Delete From ItemSerialNumer")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From ItemSerialNumer where Vchcode=0")
             myInsertCommand.Connection = myConnection
@@ -755,10 +755,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From BatchDetails")
+        DatabaseHandles.Connection2.Execute("Delete From BatchDetails")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From BatchDetails where Vchcode=0")
             myInsertCommand.Connection = myConnection
@@ -789,10 +789,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From ItemMRPWiseDetails")
+        DatabaseHandles.Connection2.Execute("Delete From ItemMRPWiseDetails")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From ItemMRPWiseDetails where Vchcode=0")
             myInsertCommand.Connection = myConnection
@@ -822,10 +822,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From ItemParameterDetails")
+        DatabaseHandles.Connection2.Execute("Delete From ItemParameterDetails")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From ItemParameterDetails where Vchcode=0")
             myInsertCommand.Connection = myConnection
@@ -853,10 +853,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterMultiAlias")
+        DatabaseHandles.Connection2.Execute("Delete From MasterMultiAlias")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterMultiAlias")
             myInsertCommand.Connection = myConnection
@@ -884,10 +884,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterCategory")
+        DatabaseHandles.Connection2.Execute("Delete From MasterCategory")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterCategory")
             myInsertCommand.Connection = myConnection
@@ -917,10 +917,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From CostCenterDetails")
+        DatabaseHandles.Connection2.Execute("Delete From CostCenterDetails")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From CostCenterDetails")
             myInsertCommand.Connection = myConnection
@@ -948,10 +948,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From BankRCOpn")
+        DatabaseHandles.Connection2.Execute("Delete From BankRCOpn")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From BankRCOpn")
             myInsertCommand.Connection = myConnection
@@ -979,10 +979,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MutiPriceList")
+        DatabaseHandles.Connection2.Execute("Delete From MutiPriceList")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MutiPriceList")
             myInsertCommand.Connection = myConnection
@@ -1012,10 +1012,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterSerialNumer")
+        DatabaseHandles.Connection2.Execute("Delete From MasterSerialNumer")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterSerialNumer")
             myInsertCommand.Connection = myConnection
@@ -1043,10 +1043,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From SerialNumerStructure")
+        DatabaseHandles.Connection2.Execute("Delete From SerialNumerStructure")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From SerialNumerStructure")
             myInsertCommand.Connection = myConnection
@@ -1074,10 +1074,10 @@ Partial Public Class CreateCompDB
                 myDataConnection.Dispose()
             End If
         End Try
-        Database.Connection2.Execute("Delete From MasterTDSConfig")
+        DatabaseHandles.Connection2.Execute("Delete From MasterTDSConfig")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From MasterTDSConfig")
             myInsertCommand.Connection = myConnection
@@ -1110,10 +1110,10 @@ Partial Public Class CreateCompDB
         End Try
         ' Clears all Config rows in the target. An empty source Config leaves the target with
         ' none.
-        Database.Connection2.Execute("Delete From Config")
+        DatabaseHandles.Connection2.Execute("Delete From Config")
 
 
-        myConnection = New OleDbConnection(Database.Connection2.ConnectionString)
+        myConnection = New OleDbConnection(DatabaseHandles.Connection2.ConnectionString)
         Try
             myInsertCommand = New OleDbCommand("Select * From Config")
             myInsertCommand.Connection = myConnection

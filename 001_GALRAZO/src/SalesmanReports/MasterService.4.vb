@@ -226,7 +226,7 @@ Partial Public Class MasterService
         If BackupRecordset.State = 1 Then BackupRecordset.Close()
         ' The newest row dated on or before VchDated overrides v22. This query differs from the
         ' sale one only in VchType 1 against 0.
-        BackupRecordset.Open("SELECT top 1 *   FROM DateWisePriceStracture where VchType = 1 and  Dated <= " & DateFormatter.FormatDateLiteral(VchDated, 0, False) & " and ItemCode = " & ItemCode & "   and  Type =1 order by Dated desc", BackupConnection, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        BackupRecordset.Open("SELECT top 1 *   FROM DateWisePriceStracture where VchType = 1 and  Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and ItemCode = " & ItemCode & "   and  Type =1 order by Dated desc", BackupConnection, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If BackupRecordset.RecordCount > 0 Then
             If Not IsDBNull(BackupRecordset.Fields("v3").Value) Then
                 GetItemMinimumPurchasePrice = BackupRecordset.Fields("v3").Value
@@ -250,7 +250,7 @@ Partial Public Class MasterService
         If BackupRecordset.State = 1 Then BackupRecordset.Close()
         ' The newest row dated on or before VchDated overrides v28, and only a non-null v3
         ' replaces it.
-        BackupRecordset.Open("SELECT top 1 *   FROM DateWisePriceStracture where VchType = 0 and  Dated <= " & DateFormatter.FormatDateLiteral(VchDated, 0, False) & " and ItemCode = " & ItemCode & "   and  Type =1 order by Dated desc", BackupConnection, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+        BackupRecordset.Open("SELECT top 1 *   FROM DateWisePriceStracture where VchType = 0 and  Dated <= " & SqlFormatter.FormatDateLiteral(VchDated, 0, False) & " and ItemCode = " & ItemCode & "   and  Type =1 order by Dated desc", BackupConnection, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
         If BackupRecordset.RecordCount > 0 Then
             If Not IsDBNull(BackupRecordset.Fields("v3").Value) Then
                 GetItemMinimumSalePrice = BackupRecordset.Fields("v3").Value

@@ -23,18 +23,18 @@ Partial Public Class MasterService
         Dim qrystr As String = ""
         Dim AcccountBalType As Double
         Dim ismulticurrency As Boolean
-        ismulticurrency = AppContext.AccountConfig.MultiCurrency
+        ismulticurrency = AppGlobals.AccountConfig.MultiCurrency
         Dim AccountCurrentBalanceTillDate As Boolean
-        AccountCurrentBalanceTillDate = AppContext.AccountConfig.AccountCurrentBalanceTillDate
+        AccountCurrentBalanceTillDate = AppGlobals.AccountConfig.AccountCurrentBalanceTillDate
         Dim CountryName As String
-        Dim TCSRequiredInBill As Boolean = AppContext.TdsTcsSettings.EnableTCS
-        Dim TDSRequired As Boolean = AppContext.TdsTcsSettings.EnableTDS
+        Dim TCSRequiredInBill As Boolean = AppGlobals.TdsTcsSettings.EnableTCS
+        Dim TDSRequired As Boolean = AppGlobals.TdsTcsSettings.EnableTDS
         Dim GstinNumber As String = ""
         Dim ItpanNumber As String = ""
         Dim IsPartyGst As Boolean = False
         Dim IsCashParty As Boolean = False
 
-        CountryName = MasterCode2Name(AppContext.CompanyInfo2.Country)
+        CountryName = MasterCode2Name(AppGlobals.CompanyInfo2.Country)
         Dim Old_Item_val As Double = 0
         '------------------Get old Item Value if total bill amount forgroup---------
         Dim rstate As New ADODB.Recordset
@@ -43,7 +43,7 @@ Partial Public Class MasterService
         ' Old_Item_val stays 0.
         If VchCode <> 0 Then
             qrystr = "select round(sum(v8),9) as TranAmt from tran2 where mastercode1=" & MasterCode & " and vchcode=" & VchCode & ""
-            rstate = AppContext.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+            rstate = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
             If rstate.RecordCount > 0 Then
                 ' SUM over no matching rows gives NULL rather than no row, so this check is what
                 ' keeps Old_Item_val at 0 for a voucher that has no lines for this party.
@@ -56,7 +56,7 @@ Partial Public Class MasterService
         ' If the party row is missing, AcccountBalType stays 0 and IsCashParty stays False. The
         ' account is then treated as single-currency, non-cash, with an empty tax number.
         qrystr = "SELECT B6,t10,t12,defgrp FROM master1 where code= " & MasterCode & ""
-        rstate = AppContext.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+        rstate = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
         If rstate.RecordCount > 0 Then
             If rstate("B6").Value = 0 Then
                 AcccountBalType = 0
@@ -100,32 +100,32 @@ Partial Public Class MasterService
                     ' Ledger rows are grouped by date and only the latest date's sum of balamt2 is
                     ' kept. The result is that one day's figure, not a total of every row in
                     ' range.
-                    qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
+                    qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
                 End If
                 If Not AccountCurrentBalanceTillDate = True Then
                     ' Without the till-date setting, the cut-off is booksdate plus one year,
                     ' exclusive. The whole year is therefore counted, whatever RepDate is.
-                    qrystr = "  select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] < " & DateFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & "  group by date  order by date desc"
+                    qrystr = "  select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] < " & SqlFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & "  group by date  order by date desc"
                 End If
             Else
                 If AccountCurrentBalanceTillDate = True Then
                     ' For a cash party outside FY1, rows before booksdate are dropped, so only
                     ' this year's ledger dates count.
-                    qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and  [date] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
+                    qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and  [date] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
                 End If
                 If Not AccountCurrentBalanceTillDate = True Then
                     ' This case has a lower bound only, so entries after RepDate are included.
-                    qrystr = "  select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
+                    qrystr = "  select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
                 End If
             End If
         Else
             If AccountCurrentBalanceTillDate = True Then
-                qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
+                qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
             Else
-                qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] < " & DateFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
+                qrystr = "   select top 1 date,sum(balamt2) as AccBalance from TB_AccountLedger where mastercode1=" & MasterCode & " and  [date] < " & SqlFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " group by date  order by date desc"
             End If
         End If
-        rstate = AppContext.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
+        rstate = AppGlobals.QueryExecutor2.RunSqlQueryReturn(qrystr, 1)
         If rstate.RecordCount > 0 Then
             If Not IsDBNull(rstate("AccBalance").Value) Then
                 ' Negative means Dr and positive means Cr in the text below. For example, a latest
@@ -148,26 +148,26 @@ Partial Public Class MasterService
                         ' with movements of -100 gives -400, printed as 400 Dr. UNION ALL matters
                         ' here: a plain UNION would merge the two rows whenever both totals are
                         ' equal and drop one of them.
-                        qrystr = "  select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where   (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
+                        qrystr = "  select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where   (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
                     End If
                     If AccountCurrentBalanceTillDate = False Then
-                        qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where  (  t3 not like  'PDC'  or  t3 is null ) and  [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] < " & DateFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " ) as v"
+                        qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where  (  t3 not like  'PDC'  or  t3 is null ) and  [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] < " & SqlFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " ) as v"
                     End If
                 Else
                     If AccountCurrentBalanceTillDate = True Then
                         ' Outside FY1 a cash party's currency balance starts at booksdate with no
                         ' multicurrency opening balance, so it covers movements only.
-                        qrystr = "  select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and  [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
+                        qrystr = "  select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and  [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
                     End If
                     If AccountCurrentBalanceTillDate = False Then
-                        qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & ") as v"
+                        qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (Select sum(v3) as AccCurrBal from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & ") as v"
                     End If
                 End If
             Else
                 If AccountCurrentBalanceTillDate = True Then
-                    qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where  (  t3 not like  'PDC'  or  t3 is null ) and  [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
+                    qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where  (  t3 not like  'PDC'  or  t3 is null ) and  [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and  [Mastercode1]  =  " & MasterCode & " and  [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & ") as v"
                 Else
-                    qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where  (  t3 not like  'PDC'  or  t3 is null ) and  [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] < " & DateFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " ) as v"
+                    qrystr = " select sum(AccCurrBal) as AccCurrBalance  from  (select  sum(Opbal*-1)  as AccCurrBal from multicurrency where code=  " & MasterCode & " and currency = " & CurrencyCode & "  union all   Select sum(v3) as AccCurrBal from tran2 where  (  t3 not like  'PDC'  or  t3 is null ) and  [vchcode] in (select vchcode from tran1 where vchcode <> " & VchCode & " and v23=" & CurrencyCode & ")  and [Mastercode1]  =  " & MasterCode & " and  [dated] < " & SqlFormatter.FormatDate(Format(DateAdd(DateInterval.Year, 1, booksdate), "dd-MMM-yyyy"), 0, False) & " ) as v"
                 End If
             End If
             ' rstt is reused for every query here, and ADO refuses to Open a recordset that is
@@ -176,12 +176,12 @@ Partial Public Class MasterService
             rstt.Open(qrystr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             If rstt.RecordCount > 0 Then
                 If Not IsDBNull(rstt("AccCurrBalance").Value) Then
-                    tmpAccBalance.AccountCurrencyBalance = NumberFormatter.FormatAmount2(rstt("AccCurrBalance").Value + tmpAccBalance.AccountCurrencyBalance, 2)
+                    tmpAccBalance.AccountCurrencyBalance = NumberToWords.FormatAmount2(rstt("AccCurrBalance").Value + tmpAccBalance.AccountCurrencyBalance, 2)
                 End If
             End If
         Else
             ' A single-currency account shows the same figure for both balances.
-            tmpAccBalance.AccountCurrencyBalance = NumberFormatter.FormatAmount2(tmpAccBalance.AccountBalance, 2)
+            tmpAccBalance.AccountCurrencyBalance = NumberToWords.FormatAmount2(tmpAccBalance.AccountBalance, 2)
         End If
 
         '---------------------Get Gross Purchase Value-------------------
@@ -193,26 +193,26 @@ Partial Public Class MasterService
                         ' party's. The inner lookup only accepts the party if its mastertype is 2;
                         ' otherwise it yields NULL, nothing matches, and the total stays 0. The
                         ' t12 <> '' test keeps blank-coded accounts out.
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
                     End If
                 Else
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
                     End If
                 End If
             Else
                 If AccountCurrentBalanceTillDate = True Then
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and [vchcode] <> " & VchCode & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and [vchcode] <> " & VchCode & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and [vchcode] <> " & VchCode & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=2 and [vchcode] <> " & VchCode & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
                 Else
                     If IsPartyGst = True Then
@@ -229,7 +229,7 @@ Partial Public Class MasterService
             rstt.Open(qrystr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             If rstt.RecordCount > 0 Then
                 If Not IsDBNull(rstt.Fields("PValue").Value) Then
-                    tmpAccBalance.NetPurchaseBalance = NumberFormatter.FormatAmount2(rstt.Fields("PValue").Value, 2)
+                    tmpAccBalance.NetPurchaseBalance = NumberToWords.FormatAmount2(rstt.Fields("PValue").Value, 2)
                 End If
             End If
         End If
@@ -240,26 +240,26 @@ Partial Public Class MasterService
                     If IsPartyGst = True Then
                         ' The same t12 grouping and mastertype 2 rule as the purchase total
                         ' applies, here for sales.
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
                     End If
                 Else
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
+                        qrystr = "select sum(v8) as PValue from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and  [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")"
                     End If
                 End If
             Else
                 If AccountCurrentBalanceTillDate = True Then
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and [vchcode] <> " & VchCode & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv "
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and [vchcode] <> " & VchCode & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv "
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and [vchcode] <> " & VchCode & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=9 and [vchcode] <> " & VchCode & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
                 Else
                     If IsPartyGst = True Then
@@ -274,34 +274,34 @@ Partial Public Class MasterService
             rstt.Open(qrystr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             If rstt.RecordCount > 0 Then
                 If Not IsDBNull(rstt.Fields("PValue").Value) Then
-                    tmpAccBalance.NetSaleBalance = NumberFormatter.FormatAmount2(rstt.Fields("PValue").Value, 2)
+                    tmpAccBalance.NetSaleBalance = NumberToWords.FormatAmount2(rstt.Fields("PValue").Value, 2)
                 End If
             End If
             '-----------Get Gross Receipt Value--------------------
             If IsCashParty = True Then
                 If AccountCurrentBalanceTillDate = True Then
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
                 Else
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & DateFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] >= " & SqlFormatter.FormatDate(Format(booksdate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
                 End If
 
             Else
                 If AccountCurrentBalanceTillDate = True Then
                     If IsPartyGst = True Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (select m1.code from master1 as m1 where m1.t12 = (select m2.t12 from master1 as m2 where m2.code=" & MasterCode & " and m2.mastertype=2) and t12 <>'')) as pv"
                     End If
                     If IsPartyGst = False Then
-                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] <= " & DateFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
+                        qrystr = "select sum(v8) as PValue from (select v8 from tran2 where (  t3 not like  'PDC'  or  t3 is null ) and   vchtype=14 and [vchcode] <> " & VchCode & " and [dated] <= " & SqlFormatter.FormatDate(Format(RepDate, "dd-MMM-yyyy"), 0, False) & " and mastercode1 in (" & MasterCode & ")) as pv"
                     End If
 
                 Else
@@ -317,7 +317,7 @@ Partial Public Class MasterService
             rstt.Open(qrystr, DatabaseHandles.Connection2, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             If rstt.RecordCount > 0 Then
                 If Not IsDBNull(rstt.Fields("PValue").Value) Then
-                    tmpAccBalance.ReceiptBalance = NumberFormatter.FormatAmount2(rstt.Fields("PValue").Value, 2)
+                    tmpAccBalance.ReceiptBalance = NumberToWords.FormatAmount2(rstt.Fields("PValue").Value, 2)
                 End If
             End If
         End If
@@ -334,36 +334,36 @@ Partial Public Class MasterService
         'Now we have Account Balance, write the text
         If ismulticurrency = True Then
             If tmpAccBalance.AccountBalance < 0 Then
-                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.AccountBalance * -1, 2) & " Dr "
+                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.AccountBalance * -1, 2) & " Dr "
             Else
-                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.AccountBalance, 2) & " Cr "
+                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.AccountBalance, 2) & " Cr "
             End If
             ' The currency part is added only for accounts with a non-zero B6, even when
             ' multi-currency is switched on.
             If AcccountBalType = 1 Then
                 If tmpAccBalance.AccountCurrencyBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & ", " & CompanyCurrency & " " & NumberFormatter.FormatAmount2(tmpAccBalance.AccountCurrencyBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & ", " & CompanyCurrency & " " & NumberToWords.FormatAmount2(tmpAccBalance.AccountCurrencyBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & ", " & CompanyCurrency & " " & NumberFormatter.FormatAmount2(tmpAccBalance.AccountCurrencyBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & ", " & CompanyCurrency & " " & NumberToWords.FormatAmount2(tmpAccBalance.AccountCurrencyBalance, 2) & " Cr "
                 End If
             End If
             If TCSRequiredInBill = True Then
                 If tmpAccBalance.NetSaleBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetSaleBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetSaleBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetSaleBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetSaleBalance, 2) & " Cr "
                 End If
                 If tmpAccBalance.ReceiptBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.ReceiptBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.ReceiptBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.ReceiptBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.ReceiptBalance, 2) & " Cr "
                 End If
             End If
             If TDSRequired = True Then
                 If tmpAccBalance.NetPurchaseBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetPurchaseBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetPurchaseBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetPurchaseBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetPurchaseBalance, 2) & " Cr "
                 End If
             End If
             ' The tax label always comes after the closing bracket, so the registration number
@@ -372,27 +372,27 @@ Partial Public Class MasterService
         Else
             ' Single-currency setup: this is the same text as above without the currency part.
             If tmpAccBalance.AccountBalance < 0 Then
-                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.AccountBalance * -1, 2) & " Dr "
+                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.AccountBalance * -1, 2) & " Dr "
             Else
-                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.AccountBalance, 2) & " Cr "
+                tmpAccBalance.AccountBalanceString = "(Cur Bal : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.AccountBalance, 2) & " Cr "
             End If
             If TCSRequiredInBill = True Then
                 If tmpAccBalance.NetSaleBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetSaleBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetSaleBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetSaleBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Sale : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetSaleBalance, 2) & " Cr "
                 End If
                 If tmpAccBalance.ReceiptBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.ReceiptBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.ReceiptBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.ReceiptBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Gross Receipt : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.ReceiptBalance, 2) & " Cr "
                 End If
             End If
             If TDSRequired = True Then
                 If tmpAccBalance.NetPurchaseBalance < 0 Then
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetPurchaseBalance * -1, 2) & " Dr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetPurchaseBalance * -1, 2) & " Dr "
                 Else
-                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberFormatter.FormatAmount2(tmpAccBalance.NetPurchaseBalance, 2) & " Cr "
+                    tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & " , Nett Purc. : Rs. " & NumberToWords.FormatAmount2(tmpAccBalance.NetPurchaseBalance, 2) & " Cr "
                 End If
             End If
             tmpAccBalance.AccountBalanceString = tmpAccBalance.AccountBalanceString & ")" & GST & ""
