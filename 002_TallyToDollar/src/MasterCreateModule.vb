@@ -102,33 +102,33 @@ Module MasterCreateModule
         Last_Master_Created = 0
  
         Select Case P_MasterType
-            Case MasTerType.Account_Group
+            Case MasterConfig.eMasterType.Account_Group
                 AddAccountGroup(RS)
-            Case MasTerType.Account
+            Case MasterConfig.eMasterType.Account
                 AddAccountMastrer(RS, Skip_MastOpng)
-            Case MasTerType.Item_Group
+            Case MasterConfig.eMasterType.Item_Group
                 AddItemGroup(RS)
-            Case MasTerType.Item
+            Case MasterConfig.eMasterType.Item
                 AddItemMaster(RS)
-            Case MasTerType.Item_Unit
+            Case MasterConfig.eMasterType.Item_Unit
                 AddItemUnit(RS)
-            Case MasTerType.Bill_Sundry
+            Case MasterConfig.eMasterType.Bill_Sundry
                 AddBillSundry(RS)
-            Case MasTerType.Material_Center_Group
+            Case MasterConfig.eMasterType.Material_Center_Group
                 AddMaterialCenterGroup(RS)
-            Case MasTerType.Material_Center
+            Case MasterConfig.eMasterType.Material_Center
                 AddMaterialCenter(RS)
             ' Purchase and sale types share one handler, which picks the save call from the
             ' record's MasterType.
-            Case MasTerType.Purchase_Type, MasTerType.Sale_Type
+            Case MasterConfig.eMasterType.Purchase_Type, MasterConfig.eMasterType.Sale_Type
                 AddSaleType(RS)
-            Case MasTerType.Item_BOM
+            Case MasterConfig.eMasterType.Item_BOM
                 AddBomMaster(RS)
-            Case MasTerType.SalesMan
+            Case MasterConfig.eMasterType.SalesMan
                 AddSalesMan(RS)
-            Case MasTerType.Tax_Category
+            Case MasterConfig.eMasterType.Tax_Category
                 AddTaxCategory(RS)
-            Case MasTerType.Voucher_Type
+            Case MasterConfig.eMasterType.Voucher_Type
                 AddVoucherType(RS)
         End Select
 
@@ -153,14 +153,14 @@ Module MasterCreateModule
         Dim Parent_GrpCode As Long
         Dim Parent_GrpName As String
         Dim UdtAccGrp As New MasterConfig.udtMasterAccGrp
-        If ModifyExistingMaster = True Then UdtAccGrp.MasterCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasTerType.Account_Group)
+        If ModifyExistingMaster = True Then UdtAccGrp.MasterCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Account_Group)
         ' Codes 1 to 4999 are always left alone. In modify mode, a match at 5000 or above stays in
         ' MasterCode so the save goes to that record. Otherwise MasterCode stays 0, and the check
         ' below skips the same 1 to 4999 range. The other handlers follow the same rule.
         If UdtAccGrp.MasterCode > 0 And UdtAccGrp.MasterCode < 5000 Then Exit Sub
         If ModifyExistingMaster = False Then
             Dim MstCode As Long
-            MstCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasTerType.Account_Group)
+            MstCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Account_Group)
             If MstCode > 0 And MstCode < 5000 Then Exit Sub
         End If
         UdtAccGrp.Name = Left(xml.GetAttrValue("NAME"), 50)
@@ -194,7 +194,7 @@ Module MasterCreateModule
         End Select
 
         Parent_GrpCode = 0
-        Parent_GrpCode = DollarMasterName2Code(Parent_GrpName, MasTerType.Account_Group)
+        Parent_GrpCode = DollarMasterName2Code(Parent_GrpName, MasterConfig.eMasterType.Account_Group)
         If Parent_GrpCode = 0 Then  '---------Primary Account Group
             UdtAccGrp.PrimaryGrp = True
             UdtAccGrp.UnderGrp = 0
@@ -229,11 +229,11 @@ Module MasterCreateModule
         On Error Resume Next
         Dim UdtGrp As New MasterConfig.udtMasterUnit
         Dim Ack As String
-        If ModifyExistingMaster = True Then UdtGrp.MasterCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasTerType.Item_Unit)
+        If ModifyExistingMaster = True Then UdtGrp.MasterCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Item_Unit)
         If UdtGrp.MasterCode > 0 And UdtGrp.MasterCode < 5000 Then Exit Sub
         If ModifyExistingMaster = False Then
             Dim MstCode As Long
-            MstCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasTerType.Item_Unit)
+            MstCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Item_Unit)
             If MstCode > 0 And MstCode < 5000 Then Exit Sub
         End If
         UdtGrp.Name = Xml.GetAttrValue("NAME")
@@ -267,13 +267,13 @@ Module MasterCreateModule
         Udt_Bom.BOMParam5 = ""
         ' Each referenced source code is resolved with CreateMasterAuto. It returns an existing
         ' master by name, creates one from the source row, or gives 0 when there is no reference.
-        Udt_Bom.ItemProduce = CreateMasterAuto(P_RS.Fields("CM1").Value, MasTerType.Item)
-        Udt_Bom.Unit = CreateMasterAuto(P_RS.Fields("CM2").Value, MasTerType.Item_Unit)
-        Udt_Bom.DefaultMCGenerate = CreateMasterAuto(P_RS.Fields("CM3").Value, MasTerType.Material_Center)
+        Udt_Bom.ItemProduce = CreateMasterAuto(P_RS.Fields("CM1").Value, MasterConfig.eMasterType.Item)
+        Udt_Bom.Unit = CreateMasterAuto(P_RS.Fields("CM2").Value, MasterConfig.eMasterType.Item_Unit)
+        Udt_Bom.DefaultMCGenerate = CreateMasterAuto(P_RS.Fields("CM3").Value, MasterConfig.eMasterType.Material_Center)
         ' When no material centre resolves, the fixed code 201 is used, for generate and consume
         ' alike.
         If Udt_Bom.DefaultMCGenerate = 0 Then Udt_Bom.DefaultMCGenerate = 201
-        Udt_Bom.DefaultMCConsume = CreateMasterAuto(P_RS.Fields("CM4").Value, MasTerType.Material_Center)
+        Udt_Bom.DefaultMCConsume = CreateMasterAuto(P_RS.Fields("CM4").Value, MasterConfig.eMasterType.Material_Center)
         If Udt_Bom.DefaultMCConsume = 0 Then Udt_Bom.DefaultMCConsume = 201
         Udt_Bom.Qty = P_RS.Fields("D1").Value
         Udt_Bom.MarkupStructure = 530
@@ -294,9 +294,9 @@ Module MasterCreateModule
                 ReDim Preserve Udt_Bom.udtMasterBOMRawConsumedDetails(xc + 1)
                 Udt_Bom.udtMasterBOMRawConsumedDetails(xc).SrNo = xc + 1
                 Udt_Bom.udtMasterBOMRawConsumedDetails(xc).Type = 1
-                Udt_Bom.udtMasterBOMRawConsumedDetails(xc).MasterCode = CreateMasterAuto(BomOpn.Fields("CM1").Value, MasTerType.Item)
+                Udt_Bom.udtMasterBOMRawConsumedDetails(xc).MasterCode = CreateMasterAuto(BomOpn.Fields("CM1").Value, MasterConfig.eMasterType.Item)
                 Udt_Bom.udtMasterBOMRawConsumedDetails(xc).Qty = BomOpn.Fields("D1").Value
-                Udt_Bom.udtMasterBOMRawConsumedDetails(xc).Unit = CreateMasterAuto(BomOpn.Fields("CM2").Value, MasTerType.Item_Unit)
+                Udt_Bom.udtMasterBOMRawConsumedDetails(xc).Unit = CreateMasterAuto(BomOpn.Fields("CM2").Value, MasterConfig.eMasterType.Item_Unit)
                 Udt_Bom.udtMasterBOMRawConsumedDetails(xc).YesNo = False
                 Udt_Bom.udtMasterBOMRawConsumedDetails(xc).SubBom = 0
                 Udt_Bom.udtMasterBOMRawConsumedDetails(xc).ParamYesNo = False
@@ -330,9 +330,9 @@ Module MasterCreateModule
                 ReDim Preserve Udt_Bom.udtMasterBOMByProductDetails(xc + 1)
                 Udt_Bom.udtMasterBOMByProductDetails(xc).SrNo = xc + 1
                 Udt_Bom.udtMasterBOMByProductDetails(xc).Type = 2
-                Udt_Bom.udtMasterBOMByProductDetails(xc).MasterCode = CreateMasterAuto(BomOpn.Fields("CM1").Value, MasTerType.Item)
+                Udt_Bom.udtMasterBOMByProductDetails(xc).MasterCode = CreateMasterAuto(BomOpn.Fields("CM1").Value, MasterConfig.eMasterType.Item)
                 Udt_Bom.udtMasterBOMByProductDetails(xc).Qty = BomOpn.Fields("D1").Value
-                Udt_Bom.udtMasterBOMByProductDetails(xc).Unit = CreateMasterAuto(BomOpn.Fields("CM2").Value, MasTerType.Item_Unit)
+                Udt_Bom.udtMasterBOMByProductDetails(xc).Unit = CreateMasterAuto(BomOpn.Fields("CM2").Value, MasterConfig.eMasterType.Item_Unit)
                 Udt_Bom.udtMasterBOMByProductDetails(xc).YesNo = False
                 Udt_Bom.udtMasterBOMByProductDetails(xc).SubBom = 0
                 Udt_Bom.udtMasterBOMByProductDetails(xc).ParamYesNo = False
@@ -378,49 +378,49 @@ Module MasterCreateModule
         RsGST = New ADODB.Recordset
 
 
-        If ModifyExistingMaster = True Or DummyItem = True Then UdtGrp.MasterCode = DollarMasterName2Code(XML.GetAttrValue("NAME"), MasTerType.Item)
+        If ModifyExistingMaster = True Or DummyItem = True Then UdtGrp.MasterCode = DollarMasterName2Code(XML.GetAttrValue("NAME"), MasterConfig.eMasterType.Item)
         If UdtGrp.MasterCode > 0 And UdtGrp.MasterCode < 5000 Then Exit Sub
         ' DummyItem is always True, so the lookup always runs. Outside modify mode any existing
         ' item is skipped whatever its code, while modify mode updates items coded 5000 or above.
         If ModifyExistingMaster = False And UdtGrp.MasterCode > 0 Then Exit Sub
         If ModifyExistingMaster = False Then
-            MstCode = DollarMasterName2Code(XML.GetAttrValue("NAME"), MasTerType.Item)
+            MstCode = DollarMasterName2Code(XML.GetAttrValue("NAME"), MasterConfig.eMasterType.Item)
             If MstCode > 0 And MstCode < 5000 Then Exit Sub
         End If
         UdtGrp.Name = XML.GetAttrValue("NAME")
         UdtGrp.PrintName = XML.GetAttrValue("NAME")
         UdtGrp.AliasName = ""
         UdtGrp.External = True
-        UdtGrp.UnderGrp = DollarMasterName2Code(XML.GetChildContent("PARENT"), MasTerType.Item_Group)
+        UdtGrp.UnderGrp = DollarMasterName2Code(XML.GetChildContent("PARENT"), MasterConfig.eMasterType.Item_Group)
 
         ' The parent fallback order is the exported parent, then the group named General. Only
         ' when PARENT is empty is a PRIMARY group looked up, and created first if missing. A
         ' non-empty parent that resolves nowhere leaves 0, and the item is logged as Item Group
         ' Not Found.
-        If UdtGrp.UnderGrp = 0 Then UdtGrp.UnderGrp = DollarMasterName2Code("General", MasTerType.Item_Group)
+        If UdtGrp.UnderGrp = 0 Then UdtGrp.UnderGrp = DollarMasterName2Code("General", MasterConfig.eMasterType.Item_Group)
         If UdtGrp.UnderGrp = 0 Then  '---------Primary Item Group
             Dim SubGrp As String
             SubGrp = ""
             SubGrp = XML.GetChildContent("PARENT")
             If SubGrp.Length = 0 Then  '---------Primary Item Group
-                UdtGrp.UnderGrp = DollarMasterName2Code("PRIMARY", MasTerType.Item_Group)
+                UdtGrp.UnderGrp = DollarMasterName2Code("PRIMARY", MasterConfig.eMasterType.Item_Group)
                 If UdtGrp.UnderGrp = 0 Then
                     MastrCxml = New Chilkat_v9_5_0.ChilkatXml
                     MastrCxml.Tag = "GROUP"
                     MastrCxml.AddAttribute("NAME", "PRIMARY")
                     ' InitMasterUdt resets and then sets Last_Master_Created, so it must be read
                     ' right after this call.
-                    InitMasterUdt(MasTerType.Item_Group, MastrCxml, False)
+                    InitMasterUdt(MasterConfig.eMasterType.Item_Group, MastrCxml, False)
                     UdtGrp.UnderGrp = Last_Master_Created
                 End If
             End If
         End If
         ' A missing base unit falls back to the unit named N.A. The alternate unit falls back to
         ' the main unit, and the sub unit always equals the alternate.
-        UdtGrp.MainUnit = DollarMasterName2Code(XML.GetChildContent("BASEUNITS"), MasTerType.Item_Unit)
-        If UdtGrp.MainUnit = 0 Then UdtGrp.MainUnit = DollarMasterName2Code("N.A.", MasTerType.Item_Unit)
+        UdtGrp.MainUnit = DollarMasterName2Code(XML.GetChildContent("BASEUNITS"), MasterConfig.eMasterType.Item_Unit)
+        If UdtGrp.MainUnit = 0 Then UdtGrp.MainUnit = DollarMasterName2Code("N.A.", MasterConfig.eMasterType.Item_Unit)
         'SubUnit , AltUnit 
-        UdtGrp.AltUnit = DollarMasterName2Code(XML.GetChildContent("ADDITIONALUNITS"), MasTerType.Item_Unit)
+        UdtGrp.AltUnit = DollarMasterName2Code(XML.GetChildContent("ADDITIONALUNITS"), MasterConfig.eMasterType.Item_Unit)
         If UdtGrp.AltUnit = 0 Then UdtGrp.AltUnit = UdtGrp.MainUnit
         UdtGrp.SubUnit = UdtGrp.AltUnit
        
@@ -460,7 +460,7 @@ Module MasterCreateModule
         If RSTaxCat.RecordCount = 0 Then
             Ack = "Item Tax Category Not Configured , Please Configure Tax rate " & GstRate
         Else
-            UdtGrp.TaxCategory = DollarMasterName2Code(RSTaxCat.Fields("C2").Value, MasTerType.Tax_Category)
+            UdtGrp.TaxCategory = DollarMasterName2Code(RSTaxCat.Fields("C2").Value, MasterConfig.eMasterType.Tax_Category)
             If UdtGrp.TaxCategory = 0 Then
                 Ack = "Item Tax Category Not Found  ( Name : " & RSTaxCat.Fields("C2").Value & " ) "
             Else
@@ -793,7 +793,7 @@ Module MasterCreateModule
             UdtMCGrp.UnderGrp = 0
         Else
             UdtMCGrp.PrimaryGrp = False
-            UdtMCGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, MasTerType.Material_Center_Group)
+            UdtMCGrp.UnderGrp = CreateMasterAuto(P_RS.Fields("ParentGrp").Value, MasterConfig.eMasterType.Material_Center_Group)
         End If
         Ack = C_MC.SetMCGrpMaster(UdtMCGrp, DollarUserName)
         SaveLog("MC Group", UdtMCGrp.Name, Ack)
@@ -805,11 +805,11 @@ Module MasterCreateModule
         Dim MstCode As Long
         Dim UdtGrp As New MasterConfig.udtMasterMC
         RS = New ADODB.Recordset
-        If ModifyExistingMaster = True Then UdtGrp.MasterCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasTerType.Material_Center)
+        If ModifyExistingMaster = True Then UdtGrp.MasterCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Material_Center)
 
         If UdtGrp.MasterCode > 0 And UdtGrp.MasterCode < 5000 Then Exit Sub
         If ModifyExistingMaster = False Then
-            MstCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasTerType.Material_Center)
+            MstCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Material_Center)
             If MstCode > 0 And MstCode < 5000 Then Exit Sub
         End If
         UdtGrp.Name = Xml.GetAttrValue("NAME")
@@ -819,9 +819,9 @@ Module MasterCreateModule
         UdtGrp.StockAccount = DollarMasterName2Code("Stock", 2)
         ' The parent fallback order is the exported parent, then Stores, then General. If none is
         ' found, the centre is logged and not saved.
-        UdtGrp.Group = DollarMasterName2Code(Xml.GetChildContent("PARENT"), MasTerType.Material_Center_Group)
-        If UdtGrp.Group = 0 Then UdtGrp.Group = DollarMasterName2Code("Stores", MasTerType.Material_Center_Group)
-        If UdtGrp.Group = 0 Then UdtGrp.Group = DollarMasterName2Code("General", MasTerType.Material_Center_Group)
+        UdtGrp.Group = DollarMasterName2Code(Xml.GetChildContent("PARENT"), MasterConfig.eMasterType.Material_Center_Group)
+        If UdtGrp.Group = 0 Then UdtGrp.Group = DollarMasterName2Code("Stores", MasterConfig.eMasterType.Material_Center_Group)
+        If UdtGrp.Group = 0 Then UdtGrp.Group = DollarMasterName2Code("General", MasterConfig.eMasterType.Material_Center_Group)
         If UdtGrp.Group = 0 Then
             Ack = "Parent Group Not Found In Tally / 'General' Group Not Found In Dollar"
             SaveLog("Material Centre", UdtGrp.Name, Ack)
@@ -847,9 +847,9 @@ Module MasterCreateModule
         UdtSalesMan.Name = P_RS.Fields("Name").Value
         UdtSalesMan.AliasName = P_RS.Fields("Alias").Value
         UdtSalesMan.PrintName = P_RS.Fields("PrintName").Value
-        UdtSalesMan.SalesManCreditAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, MasTerType.Account)
-        UdtSalesMan.SalesManDebitSaleAmt = CreateMasterAuto(P_RS.Fields("CM2").Value, MasTerType.Account)
-        UdtSalesMan.SalesManDebitPurAmt = CreateMasterAuto(P_RS.Fields("CM4").Value, MasTerType.Account)
+        UdtSalesMan.SalesManCreditAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, MasterConfig.eMasterType.Account)
+        UdtSalesMan.SalesManDebitSaleAmt = CreateMasterAuto(P_RS.Fields("CM2").Value, MasterConfig.eMasterType.Account)
+        UdtSalesMan.SalesManDebitPurAmt = CreateMasterAuto(P_RS.Fields("CM4").Value, MasterConfig.eMasterType.Account)
         UdtSalesMan.SalesManType = C_MS.MasterName2Code("Salesman1", 117, 0)
         UdtSalesMan.Commision = P_RS.Fields("D1").Value
         ' I1 0 gives mode 0, both 1 and 4 give 1, 2 gives 2, and 3 gives 3. Any other value leaves
@@ -910,7 +910,7 @@ Module MasterCreateModule
         RSADD = New ADODB.Recordset
         Dim MstCode As Long
         Dim MstOpnBal As Boolean = False
-        If ModifyExistingMaster = True Then UdtGrp.MasterCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasTerType.Account)
+        If ModifyExistingMaster = True Then UdtGrp.MasterCode = DollarMasterName2Code(Xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Account)
         ' MasterCode can only be set in modify mode, so the stored account is reloaded only then.
         ' Loading replaces the whole structure, so it must come before any field is filled.
         ' MstOpnBal then stops the stored opening balance and bill references from being
@@ -922,7 +922,7 @@ Module MasterCreateModule
         UdtGrp.Name = Left(Xml.GetAttrValue("NAME"), 50)
         UdtGrp.AliasName = ""
         UdtGrp.PrintName = Left(Xml.GetAttrValue("NAME"), 50)
-        UdtGrp.UnderGrp = DollarMasterName2Code(Xml.GetChildContent("PARENT"), MasTerType.Account_Group)
+        UdtGrp.UnderGrp = DollarMasterName2Code(Xml.GetChildContent("PARENT"), MasterConfig.eMasterType.Account_Group)
         If UdtGrp.UnderGrp = 0 Then  '---------Primary Account Group
             Dim SubGrp As String
             SubGrp = ""
@@ -930,12 +930,12 @@ Module MasterCreateModule
             ' With an empty PARENT, the account goes under a PRIMARY group, which is created first
             ' when missing.
             If SubGrp.Length = 0 Then
-                UdtGrp.UnderGrp = DollarMasterName2Code("PRIMARY", MasTerType.Account_Group)
+                UdtGrp.UnderGrp = DollarMasterName2Code("PRIMARY", MasterConfig.eMasterType.Account_Group)
                 If UdtGrp.UnderGrp = 0 Then
                     MastrCxml = New Chilkat_v9_5_0.ChilkatXml
                     MastrCxml.Tag = "GROUP"
                     MastrCxml.AddAttribute("NAME", "PRIMARY")
-                    InitMasterUdt(MasTerType.Account_Group, MastrCxml, False)
+                    InitMasterUdt(MasterConfig.eMasterType.Account_Group, MastrCxml, False)
                     UdtGrp.UnderGrp = Last_Master_Created
                 End If
             End If
@@ -995,35 +995,35 @@ Module MasterCreateModule
         UdtGrp.MobileNo = Xml.GetChildContent("CONTACTDETAILS.LIST|PHONENUMBER")
         UdtGrp.ITPan = Xml.GetChildContent("INCOMETAXNUMBER") 'Pan
 
-        UdtGrp.CountryName = C_MS.MasterName2Code(Xml.GetChildContent("COUNTRYOFRESIDENCE"), MasTerType.Countries, 0)
-        If UdtGrp.CountryName = 0 Then UdtGrp.CountryName = C_MS.MasterName2Code("INDIA", MasTerType.Countries, 0)
+        UdtGrp.CountryName = C_MS.MasterName2Code(Xml.GetChildContent("COUNTRYOFRESIDENCE"), MasterConfig.eMasterType.Countries, 0)
+        If UdtGrp.CountryName = 0 Then UdtGrp.CountryName = C_MS.MasterName2Code("INDIA", MasterConfig.eMasterType.Countries, 0)
         TempState = Xml.GetChildContent("PRIORSTATENAME")
-        UdtGrp.StateName = C_MS.MasterName2Code(Xml.GetChildContent("PRIORSTATENAME"), MasTerType.States, 0)
+        UdtGrp.StateName = C_MS.MasterName2Code(Xml.GetChildContent("PRIORSTATENAME"), MasterConfig.eMasterType.States, 0)
 
         ' An unresolved state name is retried under a second spelling for these five names.
         ' Anything still unresolved falls back to Delhi, and an unknown country already fell back
         ' to INDIA.
         If UdtGrp.StateName = 0 And TempState = "Andaman & Nicobar Islands" Then
             TempState = "Andaman and Nicobar Islands"
-            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasTerType.States, 0)
+            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasterConfig.eMasterType.States, 0)
         End If
         If UdtGrp.StateName = 0 And TempState = "Dadra & Nagar Haveli" Then
             TempState = "Dadra and Nagar Haveli"
-            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasTerType.States, 0)
+            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasterConfig.eMasterType.States, 0)
         End If
         If UdtGrp.StateName = 0 And TempState = "Daman & Diu" Then
             TempState = "Daman and Diu"
-            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasTerType.States, 0)
+            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasterConfig.eMasterType.States, 0)
         End If
         If UdtGrp.StateName = 0 And TempState = "Orissa" Then
             TempState = "Odisha"
-            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasTerType.States, 0)
+            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasterConfig.eMasterType.States, 0)
         End If
         If UdtGrp.StateName = 0 And TempState = "Jammu & Kashmir" Then
             TempState = "Jammu And Kashmir"
-            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasTerType.States, 0)
+            UdtGrp.StateName = C_MS.MasterName2Code(TempState, MasterConfig.eMasterType.States, 0)
         End If
-        If UdtGrp.StateName = 0 Then UdtGrp.StateName = C_MS.MasterName2Code("Delhi", MasTerType.States, 0)
+        If UdtGrp.StateName = 0 Then UdtGrp.StateName = C_MS.MasterName2Code("Delhi", MasterConfig.eMasterType.States, 0)
         UdtGrp.PinCode = Xml.GetChildContent("PINCODE")
         ' The alternate address repeats the primary one field for field.
         UdtGrp.AddAlt1 = UdtGrp.Add1
@@ -1107,7 +1107,7 @@ L0:
                 UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).DueDate = UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).Dated
                 UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).MultiCur = 0
                 UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).MiltiCurrAmt = 0
-                UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).RefGrp = C_MS.MasterName2Code("Default", MasTerType.Bill_Reference_Group, 0)
+                UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).RefGrp = C_MS.MasterName2Code("Default", MasterConfig.eMasterType.Bill_Reference_Group, 0)
                 UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).Narration = ""
                 UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).RefCode = 0
                 UdtGrp.OpnInfoMultiCurr(0).AccRef(kk).AccountRow = 0
@@ -1165,15 +1165,15 @@ L2:
         Dim ParentGrpCode As Long
         Dim UdtItemGrp As New MasterConfig.udtMasterItemGrp
         Dim MstCode As Long
-        If ModifyExistingMaster = True Then UdtItemGrp.MasterCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasTerType.Item_Group)
+        If ModifyExistingMaster = True Then UdtItemGrp.MasterCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Item_Group)
         If UdtItemGrp.MasterCode > 0 And UdtItemGrp.MasterCode < 5000 Then Exit Sub
         If ModifyExistingMaster = False Then
-            MstCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasTerType.Item_Group)
+            MstCode = DollarMasterName2Code(xml.GetAttrValue("NAME"), MasterConfig.eMasterType.Item_Group)
             If MstCode > 0 And MstCode < 5000 Then Exit Sub
         End If
         UdtItemGrp.Name = Left(xml.GetAttrValue("NAME"), 50)
         UdtItemGrp.AliasName = ""
-        ParentGrpCode = DollarMasterName2Code(xml.GetChildContent("PARENT"), MasTerType.Item_Group)
+        ParentGrpCode = DollarMasterName2Code(xml.GetChildContent("PARENT"), MasterConfig.eMasterType.Item_Group)
         If ParentGrpCode = 0 Then  '---------Primary Item Group
             UdtItemGrp.PrimaryGrp = True
             UdtItemGrp.UnderGrp = 0
@@ -1199,10 +1199,10 @@ L2:
         UdtTyp.SGST = P_RS.Fields("D4").Value
         UdtTyp.IGST = P_RS.Fields("D1").Value
         UdtTyp.Region = P_RS.Fields("I1").Value
-        UdtTyp.GoodsAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, MasTerType.Account)
-        UdtTyp.TaxAccCGST = CreateMasterAuto(P_RS.Fields("CM7").Value, MasTerType.Account)
-        UdtTyp.TaxAccSGST = CreateMasterAuto(P_RS.Fields("CM8").Value, MasTerType.Account)
-        UdtTyp.TaxAccIGST = CreateMasterAuto(P_RS.Fields("CM10").Value, MasTerType.Account)
+        UdtTyp.GoodsAcc = CreateMasterAuto(P_RS.Fields("CM1").Value, MasterConfig.eMasterType.Account)
+        UdtTyp.TaxAccCGST = CreateMasterAuto(P_RS.Fields("CM7").Value, MasterConfig.eMasterType.Account)
+        UdtTyp.TaxAccSGST = CreateMasterAuto(P_RS.Fields("CM8").Value, MasterConfig.eMasterType.Account)
+        UdtTyp.TaxAccIGST = CreateMasterAuto(P_RS.Fields("CM10").Value, MasterConfig.eMasterType.Account)
         ' The heading takes the last 30 characters of C1 and the description the first 50, so a
         ' short C1 fills both in full.
         UdtTyp.InvHeading = Right(P_RS.Fields("C1").Value, 30)

@@ -109,7 +109,7 @@ Module StartModule
     ''' program and shows them in FrmErrorList. Returns False when the file could not be read.
     ''' </summary>
     Public Function ImportMasters(ByVal TallyXmlFile As String) As Boolean
-        Dim Kinds() As Integer = {MasTerType.Account_Group, MasTerType.Item_Unit, MasTerType.Item_Group, MasTerType.Material_Center, MasTerType.Account, MasTerType.Item, MasTerType.Voucher_Type}
+        Dim Kinds() As Integer = {MasterConfig.eMasterType.Account_Group, MasterConfig.eMasterType.Item_Unit, MasterConfig.eMasterType.Item_Group, MasterConfig.eMasterType.Material_Center, MasterConfig.eMasterType.Account, MasterConfig.eMasterType.Item, MasterConfig.eMasterType.Voucher_Type}
         Dim Tags() As String = {"GROUP", "UNIT", "STOCKGROUP", "GODOWN", "LEDGER", "STOCKITEM", "VOUCHERTYPE"}
         Dim K As Integer, I As Integer
         ReDim UDT_LogArray(0)
