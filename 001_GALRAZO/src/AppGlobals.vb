@@ -1301,7 +1301,7 @@ Public Module AppGlobals
         End Get
     End Property
     Public Const Comp_CompDateType_AD As String = CompanyDateTypeAD
-    ''' <summary>NumberToWords.FormatAmount as MixReport.104 reaches it through this module.</summary>
+    ''' <summary>NumberToWords.FormatAmount as MixReport.loadonclickItemWiseGrpDateRangeSaleAnalysis reaches it through this module.</summary>
     Public Function xformatnumber(ByVal amount As Double, ByVal decimals As Double) As String
         Return NumberToWords.FormatAmount(amount, decimals)
     End Function
@@ -1310,7 +1310,7 @@ Public Module AppGlobals
             Return InventorySettings
         End Get
     End Property
-    ''' <summary>The row counter MixReport.95 steps its progress bar by.</summary>
+    ''' <summary>The row counter MixReport.loadPurchasePartyGroupWiseColumnarAutoconfigured steps its progress bar by.</summary>
     Public ReportSerialNo As Long
     ''' <summary>
     ''' The report flags and company values of this module as an object, the way the report files
@@ -1318,13 +1318,13 @@ Public Module AppGlobals
     ''' </summary>
     Friend ReadOnly Session As New StockValuationReport.ReportOptions
     Friend ReadOnly gv As StockValuationReport.ReportOptions = Session
-    ''' <summary>InventorySettings as MixReport.28 reaches it (AppGlobals.Trinity).</summary>
+    ''' <summary>InventorySettings as MixReport.OpenJobCardAndWorkOrderStatements reaches it (AppGlobals.Trinity).</summary>
     Public ReadOnly Property Trinity As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
         Get
             Return InventorySettings
         End Get
     End Property
-    ''' <summary>InventorySettings as MixReport.3 reaches it (AppGlobals.StockMaintains).</summary>
+    ''' <summary>InventorySettings as MixReport.loadStockStatusHSNCode_Wise reaches it (AppGlobals.StockMaintains).</summary>
     Public ReadOnly Property StockMaintains As GALRAZO.ConfigurationInfo.udtInventoryConfiguration
         Get
             Return InventorySettings
@@ -1333,16 +1333,16 @@ Public Module AppGlobals
     ''' <summary>MasterData as the stock reports reach it (AppGlobals.MasterServicex, AppGlobals.StockValuation).</summary>
     Public MasterServicex As GALRAZO.MasterService = MasterData
     Public StockValuation As GALRAZO.MasterService = MasterData
-    ''' <summary>QueryExecutor as MixReport.4, .54 and .67 reach it (AppGlobals.rsDBTmp, Gbl.gQueryExecuteService, AppGlobals.mydb).</summary>
+    ''' <summary>QueryExecutor as MixReport.loadStockStatusHSNCode_Wise1, loadOnClickSalesAnalysis and loadPurchaseOnePartyAllItemGroups reach it (AppGlobals.rsDBTmp, Gbl.gQueryExecuteService, AppGlobals.mydb).</summary>
     Public rsDBTmp As GALRAZO.ExecuteQuery = QueryExecutor
     Public gQueryExecuteService As GALRAZO.ExecuteQuery = QueryExecutor
     Public mydb As GALRAZO.ExecuteQuery = QueryExecutor
-    ''' <summary>Configuration as MixReport.5 reaches it (AppGlobals.ObjVchSerCon).</summary>
+    ''' <summary>Configuration as MixReport.LoadPackingRegister reaches it (AppGlobals.ObjVchSerCon).</summary>
     Public ObjVchSerCon As GALRAZO.ConfigurationInfo = Configuration
     Public Function SaveDate(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)
     End Function
-    ''' <summary>The parameter captions of the item group the sales quotation report (MixReport2.81) lists.</summary>
+    ''' <summary>The parameter captions of the item group the sales quotation report (MixReport2.loadSalesQuotationdet) lists.</summary>
     Public parameter_BL As GALRAZO.ConfigurationInfo.udtInvParameterSetting
     ' The date type MixReport2 compares Comp_CompanyDateType with.
     Public Const RealDateType As String = CompanyDateTypeAD

@@ -1057,7 +1057,7 @@ Partial Public Class ChallanRepModule
     Private Enum EnumMasterSeriesCode
         NotExists = 0
     End Enum
-    ''' <summary>The rectype of a purchase challan return line (as ChallanRepModule.24 writes it, 25).</summary>
+    ''' <summary>The rectype of a purchase challan return line (as ChallanRepModule.loadPurcReturnChallandet writes it, 25).</summary>
     Private Enum EnumRecType
         Purchase_Challan_Return = 25
     End Enum

@@ -75,12 +75,12 @@ Public Class MasterConfig
         MasterTestCertificate = GlobalConstant.ConstMasterTestCertificate
         PaymentReminder = GlobalConstant.ConstMasterPaymentReminder
         Bill_Reference_Group = 115
-        ''' <summary>The names the stock journal report passes (MixReport.169): its item category and
+        ''' <summary>The names the stock journal report passes (MixReport.StockJournalParm): its item category and
         ''' group, the material centre of a line, and the process master ("Cutting Process").</summary>
         ItemCate = Category
         ItemGrp = ItemGroup
         MachineName = Material_Center
-        ''' <summary>The material centre as the indent-wise statement (MixReport2.95) passes it.</summary>
+        ''' <summary>The material centre as the indent-wise statement (MixReport2.loadIndentwiseStatementReportParadet) passes it.</summary>
         Machine = Material_Center
         Member = ProcessMaster
     End Enum

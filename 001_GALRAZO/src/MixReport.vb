@@ -1386,7 +1386,7 @@ Partial Public Class MixReport
         Return Period
     End Function
     ''' <summary>
-    ''' The tag fields the party transaction drill-down reads, as MixReport.64 writes them: the
+    ''' The tag fields the party transaction drill-down reads, as MixReport.loadSalesPartyGroupWiseStandardMonthly2 writes them: the
     ''' master field shown (4: Name, or Alias with ShowAlias) and the unit (3: Main).
     ''' </summary>
     Private Function getMastName(ByVal Field As Integer, ByVal ShowAlias As Boolean) As String
@@ -1431,7 +1431,7 @@ Partial Public Class MixReport
         Loop
         Return Total
     End Function
-    ' MixReport.27 reaches BlankIfNull through Math1, another name for this report.
+    ' MixReport.loadPendingStockTransferReportdet reaches BlankIfNull through Math1, another name for this report.
     Private ReadOnly Property Math1 As MixReport
         Get
             Return Me

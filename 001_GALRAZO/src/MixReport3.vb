@@ -1146,7 +1146,7 @@ Partial Public Class MixReport3
             Return DatabaseHandles.ActiveModel
         End Get
     End Property
-    ' The item group loader as MixReport3.8 calls it.
+    ' The item group loader as MixReport3.loadClAutoConfigured1 calls it.
     Private Function LoadItemGrpMaster(ByVal GroupCode As Long) As MasterConfig.udtMasterItemGrp
         Return AppGlobals.MasterSettings.LoadItemGrpMaster(GroupCode)
     End Function
@@ -1155,7 +1155,7 @@ Partial Public Class MixReport3
         Comp = MasterConfig.EnumGrpCategory.DefaultConfig
     End Enum
     ''' <summary>
-    ''' The master lookups and costing MixReport3.8 reaches through ap, which passes only the
+    ''' The master lookups and costing MixReport3.loadClAutoConfigured1 reaches through ap, which passes only the
     ''' parameters its report groups by; a parameter left out is not filtered on.
     ''' </summary>
     Private ReadOnly ap As New ParameterCosting
@@ -1182,7 +1182,7 @@ Partial Public Class MixReport3
             Return AppGlobals.MasterData.ItemParamCostingValueWithoutMC(ItemCode, Dated, qty, Param1, Param2, Param3, Param4, Param5)
         End Function
     End Class
-    ' MixReport3.10 declares g, h, i and f as these: g the services and settings, h the figure
+    ' MixReport3.loadQueryOnBarCode declares g, h, i and f as these: g the services and settings, h the figure
     ' format, f the SQL date, i the report steps and the report's own state.
     Private NotInheritable Class ReportServices
         Public ReadOnly [as] As MasterService = AppGlobals.MasterData

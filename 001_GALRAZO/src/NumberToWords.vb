@@ -753,7 +753,7 @@ Module NumberToWords
     Public Function frmtCurrency(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function
-    ' The names part M2's reports (MixReport2.61-.122) call FormatAmount by.
+    ' The names MixReport2's pending job work, order, quotation and returnable reports call FormatAmount by.
     Public Function GetDecimalStringCurrency(ByVal amount As Double, ByVal decimals As Double) As String
         Return FormatAmount(amount, decimals)
     End Function

@@ -334,7 +334,7 @@ Partial Public Class PurAnalysRepModule
     Private Function GetAcGroups(ByVal GroupNames As String, ByVal IsGroup As Boolean) As String
         Return GroupCodeWithUnderGroup(GroupNames)
     End Function
-    ' PurAnalysRepModule.7, .8 and .13 call these helpers through other names for this report
+    ' PurAnalysRepModule.loadPurchaseItemGroupWiseStandardQuarterly, loadPurchasePartyWiseStandardDateVoucherWise and loadPurchasePartyGroupWiseStandardQuarterly call these helpers through other names for this report
     ' (den21net, DenGlobals, DenConfig, DenFormat, PSERVICE, MainModule, frmFmtGrid).
     Private ReadOnly Property den21net As PurAnalysRepModule
         Get
@@ -379,7 +379,7 @@ Partial Public Class PurAnalysRepModule
     End Property
     ''' <summary>The row counter the quarterly item group report steps its progress bar by.</summary>
     Private MasterCount As Long
-    ''' <summary>The query runner and the master lookups, as DenGlobals and PurAnalysRepModule.8 reach them.</summary>
+    ''' <summary>The query runner and the master lookups, as DenGlobals and PurAnalysRepModule.loadPurchasePartyWiseStandardDateVoucherWise reach them.</summary>
     Private ReadOnly Property DenTran As GALRAZO.ExecuteQuery
         Get
             Return QueryExecutor

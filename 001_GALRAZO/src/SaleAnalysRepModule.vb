@@ -393,7 +393,7 @@ Partial Public Class SaleAnalysRepModule
     Private Function GetBranchCodes(ByVal BranchName As String, ByVal IsGroup As Boolean) As String
         Return GetBranchSeriesCodes(BranchName, IsGroup)
     End Function
-    ' SaleAnalysRepModule.10 calls these helpers through modMain, another name for this report.
+    ' SaleAnalysRepModule.loadSale_Analysis_PartyWise_Month calls these helpers through modMain, another name for this report.
     Private ReadOnly Property modMain As SaleAnalysRepModule
         Get
             Return Me
@@ -443,7 +443,7 @@ Partial Public Class SaleAnalysRepModule
         Return "dated >= " & FormatDateLiteral(FirstDay, 0, False) & " and dated <= " & FormatDateLiteral(LastDay, 0, False)
     End Function
 
-    ''' <summary>NumberToWords.FormatAmount as SaleAnalysRepModule.9 reaches it (NumberFormat.treatcurvalue).</summary>
+    ''' <summary>NumberToWords.FormatAmount as SaleAnalysRepModule.loadSalesPartyGroupWiseStandardMonthly1 reaches it (NumberFormat.treatcurvalue).</summary>
     Private NotInheritable Class NumberFormat
         Public Shared Function treatcurvalue(ByVal amount As Double, ByVal decimals As Double) As String
             Return FormatAmount(amount, decimals)

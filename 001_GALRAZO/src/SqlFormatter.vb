@@ -949,7 +949,7 @@ ErrorHandler:
     Public Function pub_GetDate(ByVal value As Date) As String
         Return FormatCompanyDate(value)
     End Function
-    ' The names part M2's reports (MixReport2.61-.122) call FormatDateLiteral by.
+    ' The names MixReport2's pending job work, order, quotation and returnable reports call FormatDateLiteral by.
     Public Function dateDBformat(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)
     End Function
@@ -1061,7 +1061,7 @@ ErrorHandler:
     Public Function FromDateStore(ByVal value As Date, Optional ByVal style As Integer = 0, Optional ByVal includeTime As Boolean = False) As String
         Return FormatDateLiteral(value, style, includeTime)
     End Function
-    ' The names part M2's reports call FormatCompanyDate by.
+    ' The names those reports call FormatCompanyDate by.
     Public Function ENG2DMY(ByVal value As Date) As String
         Return FormatCompanyDate(value)
     End Function

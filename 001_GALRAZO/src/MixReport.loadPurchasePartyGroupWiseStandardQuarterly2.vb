@@ -1637,7 +1637,7 @@ EndLn:
     End Enum
 #End Region
 
-#Region "The one-letter names MixReport.115 and MixReport.166 reach their helpers by"
+#Region "The one-letter names MixReport.LoadLedgerAccWiseOneParty and MixReport.GDeliverynote_Pending reach their helpers by"
     ' Each of those reports declares g, h, i and f as one of these: g (and e) the services,
     ' settings and database model, h the figure format, f the SQL date, i the report steps and
     ' the report's own state.
@@ -1706,7 +1706,7 @@ EndLn:
     End Class
     ''' <summary>
     ''' The account groups of the balance sheet the ledger counts opening balances for, by their
-    ''' fixed codes (the codes MixReport.172 lists in the same order).
+    ''' fixed codes (the codes MixReport.LoadReconcilationLedger lists in the same order).
     ''' </summary>
     Private NotInheritable Class TB_Enum
         Public Enum BS

@@ -288,7 +288,7 @@ Partial Public Class MixReport2
     End Sub
 #End Region
 
-#Region "Names the report files from MixReport2.30 on reach shared things by"
+#Region "Names the report files of MixReport2 reach shared things by"
     ' Each hands on to the one instance, helper or setting that does the work: AppGlobals'
     ' MasterData, MasterSettings, QueryExecutor and ClearReportLabels, NumberToWords.FormatAmount,
     ' SqlFormatter's FormatDateLiteral and BSDate.

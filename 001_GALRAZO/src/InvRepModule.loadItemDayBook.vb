@@ -103,7 +103,7 @@ Partial Public Class InvRepModule
             MaterialCentre = If(MaterialCentre = "", MasterServ.MasterCode2Name(rs.Fields("mastercode2").Value), "ALL")
             rs.MoveNext()
         End While
-        ' The movement before From is in the opening, valued the day before From, as the item ledger (InvRepModule.16) opens.
+        ' The movement before From is in the opening, valued the day before From, as the item ledger (InvRepModule.loadItemWise) opens.
         rs = AccountingVoucherUDT.RunParamQuery("select sum(v145) as v1,sum(v146) as v2,sum(v147) as v3 from tran2 where " & vchview & " and type<>4 and vchcode not in(select vchcode from tran2 as t where t.adjrectype in(25,8) and t.vchtype in(9,2)or t.SeriesCode in (1289,1290,1291,1374,1375,1485,1486,1487,1488,1489,1490,1491)) and vchcode in (select vchcode from tran1 where v40 <> 0) and trantype<>0 and mastercode1 = ? and dated < ?", New Object() {MasterServ.MasterName2Code(ReportFilters(0), 6, 0), CDate(ReportFilters(1))})
         If Not IsDBNull(rs.Fields("v1").Value) Then
             tmpdailybal1 = tmpdailybal1 + rs.Fields("v1").Value : tmpaltdailybal1 = tmpaltdailybal1 + rs.Fields("v2").Value : tmpsubdailybal1 = tmpsubdailybal1 + rs.Fields("v3").Value

@@ -3,7 +3,7 @@ Imports ADODB
 Partial Public Class MasterService
 
     ' The voucher types the stock balances sum over, under the names the bin and batch balances
-    ' use; each value is the one the same query's literal copy (MasterService.17) gives.
+    ' use; each value is the one the same query's literal copy (MasterService.GetParameterStk_Balance) gives.
     Public Enum eVchType
         Purchase = 2
         DeliveryChallan = 3
