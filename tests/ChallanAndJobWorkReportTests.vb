@@ -18,7 +18,7 @@ Imports GALRAZO
 ''' JCP/1 and JT/1, quotations SQ/1 and PQ/1, work order WO/1 and production PD/1, as noted below.
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
-Public Class GReportsCompany
+Public Class ChallanCompany
     Implements IDisposable
     Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
 
@@ -128,8 +128,8 @@ Public Class GReportsCompany
     End Sub
 End Class
 
-Public Class PartGTests
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class ChallanAndJobWorkReportTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -138,7 +138,7 @@ Public Class PartGTests
     Private Footer() As String
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -523,20 +523,20 @@ Public Class PartGTests
 End Class
 
 ''' <summary>
-''' Production reports on GReportsCompany with, in June 2024, job card JC/1 (27-Jun) of 3 Shirt for
+''' Production reports on ChallanCompany with, in June 2024, job card JC/1 (27-Jun) of 3 Shirt for
 ''' Ram Traders through Stitching with one parameter line, before any status is given. Job cards,
 ''' their reference rows (OpenJobCardRef) and the entries that work them (Tran1.JCrdVchcode, JobCard)
 ''' are kept by screens outside this project, so they are put in here.
 ''' </summary>
-Public Class PartGTestsJobCards
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class JobCardTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AccountingVoucherUDT.RunParamQuery("INSERT INTO Tran1 (VchCode, VchType, Dated, VchNo, V1, V5, V8, V10) SELECT MAX(VchCode) + 1, 42, ?, 'JC/1', ?, ?, ?, 3 FROM Tran1",
@@ -590,15 +590,15 @@ End Class
 ''' PCR/1 (3, T-3), of which JW/2 clears 2 of the first and RRI/1 1 of the second; each case takes
 ''' them out again.
 ''' </summary>
-Public Class PartGTestsJobWork
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class JobWorkStatementTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -707,18 +707,18 @@ Public Class PartGTestsJobWork
 End Class
 
 ''' <summary>
-''' Production reports on a company of their own (GReportsCompany again), so that what a case adds
-''' changes no figure of PartGTests.
+''' Production reports on a company of their own (ChallanCompany again), so that what a case adds
+''' changes no figure of ChallanAndJobWorkReportTests.
 ''' </summary>
-Public Class PartGTestsProduction
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class ProductionReportTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -743,13 +743,13 @@ Public Class PartGTestsProduction
 End Class
 
 ''' <summary>
-''' GReportsCompany plus labour charges and a job card, kept by screens outside this project and so
+''' ChallanCompany plus labour charges and a job card, kept by screens outside this project and so
 ''' inserted: on production PD/1, worker Ramesh on 2 Shirt at 50 in Stitching and a line of 1 at
 ''' 30 in Washing with no worker, neither with a unit; job card JC/1 (27-Jun, 3 Shirt) with
 ''' reference 121, against which PD/1 was made and its job card marked done.
 ''' </summary>
-Public Class GJobCardCompany
-    Inherits GReportsCompany
+Public Class JobCardCompany
+    Inherits ChallanCompany
 
     Public Sub New()
         For Each M As Object() In {New Object() {"Ramesh", 210}, New Object() {"Washing", MasterConfig.eMasterType.ProcessMaster}}
@@ -769,8 +769,8 @@ Public Class GJobCardCompany
     End Sub
 End Class
 
-Public Class PartGJobCardTests
-    Implements IClassFixture(Of GJobCardCompany)
+Public Class LabourAndLinkedJobCardTests
+    Implements IClassFixture(Of JobCardCompany)
 
     Private ReadOnly Runner As New ReportRunner()
 
@@ -791,20 +791,20 @@ Public Class PartGJobCardTests
 End Class
 
 ''' <summary>
-''' The quotation registers on GReportsCompany with the item parameters of Garments, its own
+''' The quotation registers on ChallanCompany with the item parameters of Garments, its own
 ''' parameter configuration (one parameter, Fit, put in as the configuration screen keeps it), and
 ''' a purchase quotation PQ/2 and a sale quotation SQ/2 of 12-Jun, each of 3 pieces at 650 with one
 ''' parameter line (Fit Slim), saved through InventryVoucherUDT.
 ''' </summary>
-Public Class PartGTestsQuotations
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class QuotationRegisterTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -849,19 +849,19 @@ Public Class PartGTestsQuotations
 End Class
 
 ''' <summary>
-''' The sale analysis reports on GReportsCompany's June sales: S/1 to Ram Traders (5 Shirt at 600
+''' The sale analysis reports on ChallanCompany's June sales: S/1 to Ram Traders (5 Shirt at 600
 ''' and 2 Trouser at 1,000, GST 12%, with 100 of packing charges) and SR/1 (1 Shirt back at 600).
 ''' The items have no alternate unit.
 ''' </summary>
-Public Class PartGTestsSaleAnalysis
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class ItemAndGroupWiseSaleTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -903,12 +903,12 @@ Public Class PartGTestsSaleAnalysis
 End Class
 
 ''' <summary>
-''' GReportsCompany plus two sales saved through InventryVoucherUDT: S/2 to Shyam and Sons, the
+''' ChallanCompany plus two sales saved through InventryVoucherUDT: S/2 to Shyam and Sons, the
 ''' other party of Local Debtors, on 18-Jun (3 Shirt at 500 in Pcs and 1 Shirt at 4,000 in Box) and
 ''' S/3 to Ram Traders on 5-Jul (2 Trouser at 900), a month without returns after June's SR/1.
 ''' </summary>
-Public Class GSalesCompany
-    Inherits GReportsCompany
+Public Class PartySalesCompany
+    Inherits ChallanCompany
 
     Public Sub New()
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, SALE, "S/2", #6/18/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 500.0}, New Object() {Co.Code("Shirt"), 1.0, 4000.0}}, Nothing)
@@ -919,16 +919,16 @@ Public Class GSalesCompany
     End Sub
 End Class
 
-''' <summary>The party-wise sale reports on GSalesCompany: two parties of one group, two units of one party, two months of one party.</summary>
-Public Class PartGTestsPartySales
-    Implements IClassFixture(Of GSalesCompany), IDisposable
+''' <summary>The party-wise sale reports on PartySalesCompany: two parties of one group, two units of one party, two months of one party.</summary>
+Public Class PartySalesTests
+    Implements IClassFixture(Of PartySalesCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GSalesCompany)
+    Public Sub New(ByVal Fixture As PartySalesCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -999,12 +999,12 @@ End Class
 ''' on 13-Jun (2 Trouser at 1000, reference 32, nothing adjusted), of the same item and material
 ''' centre as SC/1 just before it.
 ''' </summary>
-Public Class PartGTestsSaleChallans
-    Implements IClassFixture(Of GReportsCompany)
+Public Class SaleChallanStatementTests
+    Implements IClassFixture(Of ChallanCompany)
 
-    Private ReadOnly Fixture As GReportsCompany
+    Private ReadOnly Fixture As ChallanCompany
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Me.Fixture = Fixture
     End Sub
 
@@ -1030,17 +1030,17 @@ Public Class PartGTestsSaleChallans
 End Class
 
 ''' <summary>
-''' Challan statements on a GReportsCompany of their own, with the references that a case adds:
+''' Challan statements on a ChallanCompany of their own, with the references that a case adds:
 ''' DN/2's 2 Trouser fully taken by S/1, and a second reference of PCR/2 (1 Trouser at 800).
 ''' </summary>
-Public Class PartGTestsChallanLines
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class ChallanLinesTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
-    Private ReadOnly Fixture As GReportsCompany
+    Private ReadOnly Fixture As ChallanCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Me.Fixture = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -1069,12 +1069,12 @@ Public Class PartGTestsChallanLines
 End Class
 
 ''' <summary>
-''' The internal challan reports of GReportsCompany (IC/1, 19-Jun, 2 Shirt at 450 from Main Store
+''' The internal challan reports of ChallanCompany (IC/1, 19-Jun, 2 Shirt at 450 from Main Store
 ''' to Shop, job J71, 1 back by ICI/1 on 24-Jun) with every column they can add, on a company of
 ''' their own, as the cases change its job lines.
 ''' </summary>
-Public Class PartGTestsInternalChallans
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class InternalChallansTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
@@ -1084,7 +1084,7 @@ Public Class PartGTestsInternalChallans
     ' The registers' filters, with the job columns.
     Private ReadOnly Registers() As Object = {0, "--All Series--", 1, "ALL", 4, "ALL", 7, "ALL", 10, "ALL", 13, F, 14, T, 15, "Name", 16, "All", 17, "Y", 18, "Y", 19, "Y", 20, "N", 21, "N", 22, "ALL"}
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -1146,13 +1146,13 @@ End Class
 ''' and Sons on 23-Jun of 2 Trouser at 800, saved without a material centre as a company keeping
 ''' none saves it.
 ''' </summary>
-Public Class PartGTestsNrgpReceipt
-    Implements IClassFixture(Of GReportsCompany), IDisposable
+Public Class NrgpReceiptTests
+    Implements IClassFixture(Of ChallanCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -1175,15 +1175,15 @@ Public Class PartGTestsNrgpReceipt
 End Class
 
 ''' <summary>
-''' The RGP statement on GReportsCompany with RGP/1, a challan to Ram Traders on 16-Jun of 2 Shirt
+''' The RGP statement on ChallanCompany with RGP/1, a challan to Ram Traders on 16-Jun of 2 Shirt
 ''' (1,000), of which S/1 took 3, one more than was sent.
 ''' </summary>
-Public Class PartGTestsRgpOverTaken
-    Implements IClassFixture(Of GReportsCompany)
+Public Class RgpOverTakenTests
+    Implements IClassFixture(Of ChallanCompany)
 
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         Fixture.Challan(MATERIAL_ISSUE, "RGP/1", #6/16/2024#, Co.Code("Ram Traders"), 12, {New Object() {Co.Code("Shirt"), 2.0, 500.0}})
@@ -1200,17 +1200,17 @@ Public Class PartGTestsRgpOverTaken
 End Class
 
 ''' <summary>
-''' Challan reports on GReportsCompany: a company with six item parameters, the job worker's
+''' Challan reports on ChallanCompany: a company with six item parameters, the job worker's
 ''' ledger from a date after his issue and return, and lines kept without a material centre.
 ''' </summary>
-Public Class PartGTestsChallanMends
-    Implements IClassFixture(Of GReportsCompany)
+Public Class ChallanMendsTests
+    Implements IClassFixture(Of ChallanCompany)
 
-    Private ReadOnly Fixture As GReportsCompany
+    Private ReadOnly Fixture As ChallanCompany
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As GReportsCompany)
+    Public Sub New(ByVal Fixture As ChallanCompany)
         Me.Fixture = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub

@@ -9,7 +9,7 @@ Imports GALRAZO
 ''' 1-Apr-2024), the batch (Shirt B-1 from Shyam and Sons, on P/1 and S/1) and serial numbers (Trouser T-1, T-2 on P/1, T-1 on S/1)
 ''' the voucher screen keeps, and the vouchers' approval mark. Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
-Public Class PartFCompany
+Public Class CostedStockCompany
     Implements IDisposable
     Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
 
@@ -66,8 +66,8 @@ Public Class PartFCompany
     End Sub
 End Class
 
-Public Class PartFTests
-    Implements IClassFixture(Of PartFCompany), IDisposable
+Public Class InventoryReportTests
+    Implements IClassFixture(Of CostedStockCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -75,7 +75,7 @@ Public Class PartFTests
     Private Footer() As String
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -338,7 +338,7 @@ End Class
 ''' (5th) 10 Bolt out of Main Store at 8; gate passes in GPI/1 from Shyam and Sons and GPI/2 from
 ''' Ram Traders, out GPO/1 to Ram Traders.
 ''' </summary>
-Public Class PartFStoresTests
+Public Class TwoStoresStockTests
     Private ReadOnly Runner As New ReportRunner()
 
     <Fact>
@@ -423,12 +423,12 @@ Public Class PartFStoresTests
     End Sub
 End Class
 
-Public Class PartFTestsBatchCosting
-    Implements IClassFixture(Of PartFCompany)
+Public Class BatchCostingTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Co = Fixture.Co
     End Sub
 
@@ -444,18 +444,18 @@ Public Class PartFTestsBatchCosting
 End Class
 
 ''' <summary>
-''' Serial-number reports on PartFCompany plus, as the voucher screen keeps them, serial T-1 also
+''' Serial-number reports on CostedStockCompany plus, as the voucher screen keeps them, serial T-1 also
 ''' under Shirt on P/1 (MRP 999, first sale price 1,200) and Trouser's T-1 taken in again on MR/1
 ''' (18th); item Jacket kept by serial, bought 2.5 on P/2 (20th) with serials J-1 and J-2 and moved
 ''' 1 to Shop on ST/2 (21st) with J-1; item Cap kept by batch, bought 2.5 on P/3 (20th) with no batch.
 ''' </summary>
-Public Class PartFTestsSerialReports
-    Implements IClassFixture(Of PartFCompany)
+Public Class SerialNumberReportTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -509,7 +509,7 @@ End Class
 ''' Main Store P/1 (5th) 10 Nut at 60 and P/2 (10th) 5 Nut at 70, out S/1 (20th) 12 Nut at 80 and
 ''' S/2 (21st) 5 Bolt at 12, and out of Shop S/3 (22nd) 1 Nut at 80.
 ''' </summary>
-Public Class PartFStockValuationTests
+Public Class StockValuationTests
     Private ReadOnly Runner As New ReportRunner()
 
     <Fact>
@@ -567,11 +567,11 @@ Public Class PartFStockValuationTests
     End Sub
 End Class
 
-''' <summary>Supplier batch stock with the location filter on (ReportFilters 7 and 8), on PartFCompany.</summary>
-Public Class PartFTestsSupplierBatchByLocation
-    Implements IClassFixture(Of PartFCompany)
+''' <summary>Supplier batch stock with the location filter on (ReportFilters 7 and 8), on CostedStockCompany.</summary>
+Public Class SupplierBatchByLocationTests
+    Implements IClassFixture(Of CostedStockCompany)
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
     End Sub
 
     <Fact>
@@ -583,16 +583,16 @@ Public Class PartFTestsSupplierBatchByLocation
 End Class
 
 ''' <summary>
-''' On-account batch entries on PartFCompany plus item Cap, kept by batch, bought 2.5 on P/3
+''' On-account batch entries on CostedStockCompany plus item Cap, kept by batch, bought 2.5 on P/3
 ''' (20th) and sold 1.5 on S/7 (22nd), neither line with a batch.
 ''' </summary>
-Public Class PartFOnAccountBatchTests
-    Implements IClassFixture(Of PartFCompany)
+Public Class OnAccountBatchTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -613,11 +613,11 @@ Public Class PartFOnAccountBatchTests
     End Sub
 End Class
 
-''' <summary>Item wise bin wise stock (InvRepModule.loadItemWiseBinWise) on PartFCompany.</summary>
-Public Class PartFItemWiseBinWiseTests
-    Implements IClassFixture(Of PartFCompany)
+''' <summary>Item wise bin wise stock (InvRepModule.loadItemWiseBinWise) on CostedStockCompany.</summary>
+Public Class ItemWiseBinWiseTests
+    Implements IClassFixture(Of CostedStockCompany)
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
     End Sub
 
     <Fact>
@@ -629,13 +629,13 @@ Public Class PartFItemWiseBinWiseTests
     End Sub
 End Class
 
-''' <summary>Inventory reports with an item column other than the name, or a unit other than the main, on PartFCompany.</summary>
-Public Class PartFOtherColumnsTests
-    Implements IClassFixture(Of PartFCompany)
+''' <summary>Inventory reports with an item column other than the name, or a unit other than the main, on CostedStockCompany.</summary>
+Public Class InventoryOtherColumnsTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
     End Sub
@@ -657,18 +657,18 @@ Public Class PartFOtherColumnsTests
 End Class
 
 ''' <summary>
-''' Reports on PartFCompany plus, saved through the item master, item Belt with no unit (opening 3
+''' Reports on CostedStockCompany plus, saved through the item master, item Belt with no unit (opening 3
 ''' in Main Store at 100), and through InventryVoucherUDT a physical stock taking PS/1 (20th: Shirt
 ''' 2, Trouser 1) and a job work transfer JW/1 with Ram Traders (21st: Shirt 1 generated, Shirt 2
 ''' and Trouser 1 consumed).
 ''' </summary>
-Public Class PartFTestsItemWithoutUnitAndStockVouchers
-    Implements IClassFixture(Of PartFCompany)
+Public Class ItemWithoutUnitAndStockVouchersTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Runner As New ReportRunner()
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -704,16 +704,16 @@ Public Class PartFTestsItemWithoutUnitAndStockVouchers
 End Class
 
 ''' <summary>
-''' Bin and group stock on PartFCompany plus bin Rack A holding Shirt of P/1, 6 in Main Store and
+''' Bin and group stock on CostedStockCompany plus bin Rack A holding Shirt of P/1, 6 in Main Store and
 ''' 4 in Shop (at 450), put in as the bin screens outside this project keep them.
 ''' </summary>
-Public Class PartFBinAndGroupStockTests
-    Implements IClassFixture(Of PartFCompany)
+Public Class BinAndGroupStockTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -747,13 +747,13 @@ Public Class PartFBinAndGroupStockTests
     End Sub
 End Class
 
-''' <summary>The stock journal register of all series with location, price and the 20 optional fields on, on PartFCompany.</summary>
-Public Class PartFStockJournalOptionalFieldsTests
-    Implements IClassFixture(Of PartFCompany)
+''' <summary>The stock journal register of all series with location, price and the 20 optional fields on, on CostedStockCompany.</summary>
+Public Class StockJournalOptionalFieldsTests
+    Implements IClassFixture(Of CostedStockCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartFCompany)
+    Public Sub New(ByVal Fixture As CostedStockCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub

@@ -2,20 +2,20 @@ Imports GALRAZO
 
 ''' <summary>
 ''' The MixReport reports of part L, run as a report window runs them, on part K's company
-''' (PartKCompany: VoucherFixture's June 2024 vouchers and what part K adds to them).
+''' (MixReportCompany: VoucherFixture's June 2024 vouchers and what part K adds to them).
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
-Public Class PartLTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class MixReportRegisterLedgerAndGstTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
     Private VchCodeArg As Long
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = "" : AppGlobals.TempSelectedAccount = ""
@@ -407,13 +407,13 @@ End Class
 ''' Bills Receivable and Bills Payable for one account with the adjustment rows and narration
 ''' shown, ledger balance off, on part K's company.
 ''' </summary>
-Public Class PartLBillAdjustmentTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class BillAdjustmentTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -441,12 +441,12 @@ Public Class PartLBillAdjustmentTests
     End Sub
 End Class
 
-''' <summary>Group-wise sale analysis of a day with only a sale return, on PartKCompany.</summary>
-Public Class PartLNettSalesTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>Group-wise sale analysis of a day with only a sale return, on MixReportCompany.</summary>
+Public Class NettSalesTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -465,14 +465,14 @@ End Class
 ''' The one-party ledger's reconcile filter, the point ledgers and item versus parameter, on part
 ''' K's company.
 ''' </summary>
-Public Class PartLLedgerAndPointTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class LedgerAndPointTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -526,16 +526,16 @@ Public Class PartLLedgerAndPointTests
     End Sub
 End Class
 
-''' <summary>More MixReport reports of part L, each on its own PartKCompany.</summary>
-Public Class PartLLedgerAndColumnarTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+''' <summary>More MixReport reports of part L, each on its own MixReportCompany.</summary>
+Public Class LedgerAndColumnarTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private ReadOnly R As New ReportRunner()
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -596,15 +596,15 @@ End Class
 ''' bought 5 Shirt and 2 Trouser (S/1) and sent 1 Shirt back (SR/1), Gita Stores 2 Shirt (S/2),
 ''' all from Main Store; both are Local Debtors.
 ''' </summary>
-Public Class PartLColumnarSalesAndBinTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class ColumnarSalesAndBinTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private ReadOnly R As New ReportRunner()
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -656,15 +656,15 @@ End Class
 ''' Stock by centre for one item, the GST payable row, the group closing stock's footer and the
 ''' bundle ledger of one centre, on part K's company.
 ''' </summary>
-Public Class PartLStockByCentreTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class StockByCentreTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private ReadOnly R As New ReportRunner()
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -715,12 +715,12 @@ End Class
 ''' <summary>
 ''' The bank's entries of all kinds, on part K's company: each amount counts once in the footer.
 ''' </summary>
-Public Class PartLBankEntriesFooterTests
-    Implements IClassFixture(Of PartKCompany)
+Public Class BankEntriesFooterTests
+    Implements IClassFixture(Of MixReportCompany)
 
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
     End Sub
 
     <Fact>
@@ -734,13 +734,13 @@ End Class
 ''' <summary>
 ''' The group opening stock valued by the latest purchases, on part K's company with one more sale.
 ''' </summary>
-Public Class PartLGroupOpeningStockValueTests
-    Implements IClassFixture(Of PartKCompany)
+Public Class GroupOpeningStockValueTests
+    Implements IClassFixture(Of MixReportCompany)
 
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
     End Sub
 
@@ -765,14 +765,14 @@ End Class
 ''' A bank opening without a second account, the group closing stock of one centre, before a
 ''' bundle and of an item without stock, and the stock status of moved items only, on part K's company.
 ''' </summary>
-Public Class PartLOpeningsAndStockFiltersTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class OpeningsAndStockFiltersTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-    Private ReadOnly Fx As PartKCompany
+    Private ReadOnly Fx As MixReportCompany
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Fx = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = ""
@@ -828,13 +828,13 @@ End Class
 ''' <summary>
 ''' Bill-wise profitability and the payables of all accounts, on part K's company.
 ''' </summary>
-Public Class PartLBillProfitAndPayablesTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class BillProfitAndPayablesTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -867,10 +867,10 @@ End Class
 ''' 2 Blue Kurta by Stitching, SJ/1 makes 2 Shirt and 1 Kurta.
 ''' </summary>
 Public Class ProductionVarianceInAllUnitsTests
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -889,11 +889,11 @@ End Class
 ''' 2 Blue Kurta by Stitching, given size M here.
 ''' </summary>
 Public Class ItemGeneratedBySizeTests
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner()
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -921,15 +921,15 @@ Public Class ItemGeneratedBySizeTests
 End Class
 
 ''' <summary>
-''' The purchase columnar analyses by account group and with opening items, on PartKCompany, with
+''' The purchase columnar analyses by account group and with opening items, on MixReportCompany, with
 ''' P/3 (24-Jun) of 2 Trouser at 750 from Hari Mills into Shop, beside P/2's 5 into Main Store.
 ''' </summary>
-Public Class PartLPurchaseColumnarTwoStoresTests
-    Implements IClassFixture(Of PartKCompany)
+Public Class PurchaseColumnarTwoStoresTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -951,15 +951,15 @@ Public Class PartLPurchaseColumnarTwoStoresTests
 End Class
 
 ''' <summary>
-''' The purchase columnar analyses in the alternate unit, on PartKCompany, with P/3 (24-Jun) of 2
+''' The purchase columnar analyses in the alternate unit, on MixReportCompany, with P/3 (24-Jun) of 2
 ''' Trouser (0.2 Box) at 750 from Hari Mills.
 ''' </summary>
-Public Class PartLPurchaseColumnarAlternateUnitTests
-    Implements IClassFixture(Of PartKCompany)
+Public Class PurchaseColumnarAlternateUnitTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -980,14 +980,14 @@ Public Class PartLPurchaseColumnarAlternateUnitTests
 End Class
 
 ''' <summary>
-''' The purchase return register by account group, on PartKCompany: PR/1 (17-Jun, 896) is Shyam
+''' The purchase return register by account group, on MixReportCompany: PR/1 (17-Jun, 896) is Shyam
 ''' and Sons', an account of Local Debtors, a group under Sundry Debtors.
 ''' </summary>
-Public Class PartLPurchaseReturnRegisterGroupTests
-    Implements IClassFixture(Of PartKCompany)
+Public Class PurchaseReturnRegisterGroupTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 

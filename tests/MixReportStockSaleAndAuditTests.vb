@@ -19,10 +19,10 @@ Imports GALRAZO
 ''' and the opening job card OJC/1 (each described where it is made).
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
-Public Class PartKCompany
+Public Class MixReportCompany
     Implements IDisposable
-    Public ReadOnly F As New PartFCompany
-    Public ReadOnly Co As MastersFixture.MastersCompany = F.Co
+    Public ReadOnly Stock As New CostedStockCompany
+    Public ReadOnly Co As MastersFixture.MastersCompany = Stock.Co
     Public ReadOnly TmpName As String = "Tmp" & Guid.NewGuid().ToString("N").Substring(0, 8)
 
     Public Sub New()
@@ -205,14 +205,14 @@ Public Class PartKCompany
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        F.Dispose()
+        Stock.Dispose()
         If ReportConnection.State = 1 Then ReportConnection.Close()
         IO.File.Delete(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(CreateCompDB).Assembly.Location), TmpName & ".dds"))
     End Sub
 End Class
 
-Public Class PartKTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class MixReportStockSaleAndAuditTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -221,7 +221,7 @@ Public Class PartKTests
     Private ReadOnly Runner As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedMC = "" : AppGlobals.TempSelectedAccount = ""
@@ -685,12 +685,12 @@ Public Class ParameterRepModuleTests
     End Sub
 End Class
 
-''' <summary>Sale analyses of an item group's parties, on PartKCompany.</summary>
-Public Class PartKTestsItemGroupPartySales
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>Sale analyses of an item group's parties, on MixReportCompany.</summary>
+Public Class ItemGroupPartySalesTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -702,13 +702,13 @@ Public Class PartKTestsItemGroupPartySales
     End Sub
 End Class
 
-''' <summary>The grouped stock detail from a from-date inside the month, on PartKCompany.</summary>
-Public Class PartKStockDetailPeriodTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>The grouped stock detail from a from-date inside the month, on MixReportCompany.</summary>
+Public Class StockDetailPeriodTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -728,10 +728,10 @@ End Class
 ''' (18-Jun), SJ/1 makes 2 of them (19-Jun).
 ''' </summary>
 Public Class WorkOrderAdjustmentReportTests
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -749,13 +749,13 @@ Public Class WorkOrderAdjustmentReportTests
     End Sub
 End Class
 
-''' <summary>The stock transfer pendency by parameter in both units, on PartKCompany, with the alternate and sub units on.</summary>
+''' <summary>The stock transfer pendency by parameter in both units, on MixReportCompany, with the alternate and sub units on.</summary>
 Public Class PendingStockTransferBothUnitsTests
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -778,13 +778,13 @@ Public Class PendingStockTransferBothUnitsTests
     End Sub
 End Class
 
-''' <summary>The packing register, on PartKCompany, with a packing list of no party (PL/2, July), as the packing screen outside this project writes it.</summary>
+''' <summary>The packing register, on MixReportCompany, with a packing list of no party (PL/2, July), as the packing screen outside this project writes it.</summary>
 Public Class PackingRegisterWithoutPartyTests
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -802,13 +802,13 @@ Public Class PackingRegisterWithoutPartyTests
     End Sub
 End Class
 
-''' <summary>Voucher-number ranges, a reference used up in steps and the units a company keeps, on PartKCompany.</summary>
-Public Class PartKRangesAndBalancesTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>Voucher-number ranges, a reference used up in steps and the units a company keeps, on MixReportCompany.</summary>
+Public Class RangesAndBalancesTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -848,12 +848,12 @@ Public Class PartKRangesAndBalancesTests
     End Sub
 End Class
 
-''' <summary>Reports of part K run with the filters and the refresh box a report window passes, on PartKCompany.</summary>
-Public Class PartKReportFilterTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>Reports of part K run with the filters and the refresh box a report window passes, on MixReportCompany.</summary>
+Public Class ReportFilterTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -889,13 +889,13 @@ Public Class PartKReportFilterTests
     End Sub
 End Class
 
-''' <summary>Sale and purchase analyses on PartKCompany's plain lines: bills with no settlement row yet, lines with no unit of their own (V7), totals of several items, months without amounts.</summary>
-Public Class PartKSaleAnalysisPlainLinesTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>Sale and purchase analyses on MixReportCompany's plain lines: bills with no settlement row yet, lines with no unit of their own (V7), totals of several items, months without amounts.</summary>
+Public Class SaleAnalysisPlainLinesTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -928,13 +928,13 @@ Public Class PartKSaleAnalysisPlainLinesTests
     End Sub
 End Class
 
-''' <summary>A party of Local Debtors, Ravi, that buys a Shirt in May and one in June and sends 5 back in June, on PartKCompany.</summary>
-Public Class PartKPartyReturningMoreTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>A party of Local Debtors, Ravi, that buys a Shirt in May and one in June and sends 5 back in June, on MixReportCompany.</summary>
+Public Class PartyReturningMoreTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -956,13 +956,13 @@ Public Class PartKPartyReturningMoreTests
     End Sub
 End Class
 
-''' <summary>A purchase in another unit from a party of an account category, and a sale to a party with two salesmen, on PartKCompany.</summary>
-Public Class PartKOtherUnitCategoryAndSecondSalesmanTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>A purchase in another unit from a party of an account category, and a sale to a party with two salesmen, on MixReportCompany.</summary>
+Public Class OtherUnitCategoryAndSecondSalesmanTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -998,13 +998,13 @@ Public Class PartKOtherUnitCategoryAndSecondSalesmanTests
     End Sub
 End Class
 
-''' <summary>A party's purchase analysis without item details and its sale analysis in the alternate unit, on PartKCompany.</summary>
-Public Class PartKPartyAnalysisLayoutTests
-    Implements IClassFixture(Of PartKCompany)
+''' <summary>A party's purchase analysis without item details and its sale analysis in the alternate unit, on MixReportCompany.</summary>
+Public Class PartyAnalysisLayoutTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub

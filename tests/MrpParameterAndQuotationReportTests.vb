@@ -16,7 +16,7 @@ Imports GALRAZO
 ''' transfer, job J-1, a reverse-charge journal, two July vouchers in series of their own, a
 ''' contact and a September production.
 ''' </summary>
-Public Class PartNCompany
+Public Class MrpAndParameterCompany
     Implements IDisposable
     Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
 
@@ -177,8 +177,8 @@ Public Class PartNCompany
     End Sub
 End Class
 
-Public Class PartNTests
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class MrpParameterAndQuotationReportTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -187,7 +187,7 @@ Public Class PartNTests
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -437,12 +437,12 @@ Public Class PartNTests
 End Class
 
 ''' <summary>
-''' PartNCompany plus barcode BC-FR of Shirt (Green, S) in fractional quantities, 2.5 in on P/1
+''' MrpAndParameterCompany plus barcode BC-FR of Shirt (Green, S) in fractional quantities, 2.5 in on P/1
 ''' and 1.25 out on S/1, at 450, and quotation reference Q-11 of PQ/1 quoting two items, 10
 ''' Shirt at 450 and 3 Trouser at 800 (lines as the voucher screen keeps them).
 ''' </summary>
-Public Class PartNFractionCompany
-    Inherits PartNCompany
+Public Class FractionalBarcodeCompany
+    Inherits MrpAndParameterCompany
 
     Public Sub New()
         Para("P/1", Co.Code("Shirt"), "Green", "S", 2.5, 450, "L-9", "BC-FR")
@@ -455,14 +455,14 @@ Public Class PartNFractionCompany
     End Sub
 End Class
 
-Public Class PartNTestsQuotationsAndBarcodes
-    Implements IClassFixture(Of PartNFractionCompany), IDisposable
+Public Class QuotationsAndBarcodesTests
+    Implements IClassFixture(Of FractionalBarcodeCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
     Private Shared ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As PartNFractionCompany)
+    Public Sub New(ByVal Fixture As FractionalBarcodeCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -510,13 +510,13 @@ End Class
 ''' An adjustment whose quotation lies before the from-date: the quoted totals are null, and the
 ''' open quotation report lists the adjustment with its price and amount left blank.
 ''' </summary>
-Public Class PartNQuotedTotalOutsideTheRangeTests
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class QuotedTotalOutsideTheRangeTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -536,14 +536,14 @@ End Class
 ''' A reference quoted on two lines of its voucher and cleared on two lines of another: each
 ''' quoted row shows its own line, each adjustment row takes off its own line.
 ''' </summary>
-Public Class PartNTwoQuotedLinesTests
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class TwoQuotedLinesTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -579,12 +579,12 @@ End Class
 ''' MixReport3.7's closing stock by parameter filtered to one material centre (Main Store, where
 ''' every Shirt line is): each row is costed once, at its own closing value, as without the filter.
 ''' </summary>
-Public Class PartNParameterClosingOfOneCentreCostsEachRowOnce
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class ParameterClosingOfOneCentreCostsEachRowOnce
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -603,15 +603,15 @@ End Class
 
 ''' <summary>
 ''' MixReport3.3's MRP-wise stock ledger of Kurta: PD/1 of 5-Sep made 4 at MRP 500 costing 1,601.50
-''' (its MRP line put in as PartNCompany.Mrp does), and the balance keeps the paise.
+''' (its MRP line put in as MrpAndParameterCompany.Mrp does), and the balance keeps the paise.
 ''' </summary>
-Public Class PartNMrpLedgerKeepsThePaise
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class MrpLedgerKeepsThePaise
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
-    Private ReadOnly Fixture As PartNCompany
+    Private ReadOnly Fixture As MrpAndParameterCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Me.Fixture = Fixture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -632,12 +632,12 @@ End Class
 ''' MixReport3.3's MRP-wise stock ledger of Shirt in every unit with the batch code column on: it
 ''' loads P/1, S/1 and MR/1 (their MRP lines carry no batch code).
 ''' </summary>
-Public Class PartNMrpLedgerInEveryUnitWithBatchCodes
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class MrpLedgerInEveryUnitWithBatchCodes
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -653,13 +653,13 @@ Public Class PartNMrpLedgerInEveryUnitWithBatchCodes
     End Sub
 End Class
 
-Public Class PartNTestsQuotationTotalOutsideThePeriod
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class QuotationTotalOutsideThePeriodTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -678,13 +678,13 @@ Public Class PartNTestsQuotationTotalOutsideThePeriod
     End Sub
 End Class
 
-Public Class PartNTestsInventorySearchAmounts
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class InventorySearchAmountsTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -705,14 +705,14 @@ Public Class PartNTestsInventorySearchAmounts
     End Sub
 End Class
 
-Public Class PartNTestsTwoLinesAgainstOneQuotation
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class TwoLinesAgainstOneQuotationTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -745,16 +745,16 @@ Public Class PartNTestsTwoLinesAgainstOneQuotation
 End Class
 
 ''' <summary>
-''' The parameterized closing columnar with amounts, on PartNCompany: each size row's Total Amt
+''' The parameterized closing columnar with amounts, on MrpAndParameterCompany: each size row's Total Amt
 ''' is that row's own stock value, not a running sum over the item's rows.
 ''' </summary>
-Public Class PartNClAutoConfiguredAmountTests
-    Implements IClassFixture(Of PartNCompany), IDisposable
+Public Class ClAutoConfiguredAmountTests
+    Implements IClassFixture(Of MrpAndParameterCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(Count:=160, FooterCells:=100, LabelsOnly:=True)
 
-    Public Sub New(ByVal Fixture As PartNCompany)
+    Public Sub New(ByVal Fixture As MrpAndParameterCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 

@@ -4,7 +4,7 @@ Imports GALRAZO
 ''' The company the outstanding, gate pass, audit and approval reports (part I) run on:
 ''' VoucherFixture's company with June 2024 vouchers, plus the company record (financial year
 ''' and books from 1-Apr-2024, currency Rs. with two decimals, English dates), which screens
-''' outside this project write and so is inserted, as PartE1Tests does; the outstanding reports'
+''' outside this project write and so is inserted, as AccountSummaryAndRegisterTests does; the outstanding reports'
 ''' own party groups under their fixed codes, Debtors (116, holding Sundry Debtors) and
 ''' Sundry Creditors (117); under Sundry Creditors, Gopal Suppliers (bill by bill, credit limit
 ''' 5000) with purchase P/2 of 10-Jun-2024 (1120, series Purchase Bills) and payment PY/2 of 25-Jun-2024 settling 400
@@ -13,7 +13,7 @@ Imports GALRAZO
 ''' 28-Jun-2024 of 200 on account; journals J/2 (12-Jun, Hari owes 300) and J/3 (14-Jun, 150
 ''' owed to Gopal), their bills carrying salesman Mohan; and the parties' Master2 rows.
 ''' </summary>
-Public Module PartIFixture
+Public Module OutstandingFixture
     Public Function NewCompany() As MastersFixture.MastersCompany
         Dim Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
         DatabaseHandles.CompanyConnection.Execute("INSERT INTO CompanyInfo (Name, Country, State, FYBegin, BooksFrom, CurrSymbol, CurrFormat, DateType) VALUES ('Asha Traders', 'India', 'Delhi', #01-Apr-2024#, #01-Apr-2024#, 'Rs.', '##,##,##0.00', '')")
@@ -148,9 +148,9 @@ Public Module PartIFixture
 End Module
 
 ''' <summary>The fixture company, shared by the tests of a class and closed after them.</summary>
-Public Class PartICompany
+Public Class OutstandingCompany
     Implements IDisposable
-    Public ReadOnly Co As MastersFixture.MastersCompany = PartIFixture.NewCompany()
+    Public ReadOnly Co As MastersFixture.MastersCompany = OutstandingFixture.NewCompany()
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Co.Config.DeActivateAddOn()
@@ -162,7 +162,7 @@ End Class
 ''' program's users see them (en-IN, dd-MM-yyyy) and the ageing slabs a report window sets from
 ''' the company's time slabs (0-10, 11-20, 21-30 days and over).
 ''' </summary>
-Public MustInherit Class PartIReportTests
+Public MustInherit Class OutstandingReportBase
     Implements IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Protected ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
@@ -203,11 +203,11 @@ End Class
 ''' account (ledger 1280 Dr, over its limit of 900), Shyam and Sons 19240 on P/1 (ledger 13794
 ''' Cr) and Ram Traders 1700 on S/1 (ledger 2378 Dr).
 ''' </summary>
-Public Class PartIOutstandingTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class OutstandingTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
     End Sub
 
     Protected Overrides ReadOnly Property Cls As String
@@ -461,12 +461,12 @@ End Class
 ''' of Hari Stores and S/2, Admin's log and Gopal Suppliers blocked; run by a user with account
 ''' and item rights, under the Enterprise edition the program runs as.
 ''' </summary>
-Public Class PartIAuditTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class AuditAndApprovalTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Co = Fixture.Co
         AppGlobals.CurrentEdition = 4
     End Sub
@@ -581,12 +581,12 @@ End Class
 ''' The gate pass, indent, weighment, quality check, packing and job work reports
 ''' (AdvInvRepModule) on the fixture.
 ''' </summary>
-Public Class PartIInventoryTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class AdvancedInventoryReportTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Co = Fixture.Co
     End Sub
 
@@ -721,7 +721,7 @@ End Class
 ''' settling 1500 of it (its adjusting row due that day), purchase P/202 of 25-Jun (10 at 100: 1050). Then, by SQL, J/2's cash line cut to 150 and J/3's cash line pointed at an account
 ''' that does not exist: the damage the mismatch list is there to find, which no save makes.
 ''' </summary>
-Public Class IWorkingCompany
+Public Class MismatchedVouchersCompany
     Inherits CompanyFixture
     Public ReadOnly Co As New MastersFixture.MastersCompany
 
@@ -760,13 +760,13 @@ Public Class IWorkingCompany
     End Sub
 End Class
 
-''' <summary>The bills receivable summary and the mismatched vouchers on IWorkingCompany, April to June 2024.</summary>
-Public Class PartIWorkingCompanyTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of IWorkingCompany)
+''' <summary>The bills receivable summary and the mismatched vouchers on MismatchedVouchersCompany, April to June 2024.</summary>
+Public Class BillsSummaryAndMismatchTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of MismatchedVouchersCompany)
     Private ReadOnly April As Date = #4/1/2024#
 
-    Public Sub New(ByVal Fixture As IWorkingCompany)
+    Public Sub New(ByVal Fixture As MismatchedVouchersCompany)
         AppGlobals.ReportBranchName = "ALL"
     End Sub
 
@@ -808,11 +808,11 @@ End Class
 ''' PR/1 896, as on 30-Jun-2024) and counted once in the footer; and on a machine that reads dates
 ''' month first.
 ''' </summary>
-Public Class PartIAgeingBillRowTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class AgeingBillRowTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
     End Sub
 
     Protected Overrides ReadOnly Property Cls As String
@@ -854,7 +854,7 @@ End Class
 ''' account. Hari Stores has bill J/3 of 1000 (5-Jun), to which J/4 (8-Jun) appends 200; Shyam
 ''' and Sons bill J/5 of 1000 (5-Jun), to which J/6 (8-Jun) appends 200; each bill due on its day.
 ''' </summary>
-Public Class IBillPartsCompany
+Public Class BillPartsCompany
     Inherits CompanyFixture
     Public ReadOnly Co As New MastersFixture.MastersCompany
 
@@ -890,12 +890,12 @@ Public Class IBillPartsCompany
     End Sub
 End Class
 
-''' <summary>The FIFO reports and the bills summaries on IBillPartsCompany, as on 30-Jun-2024.</summary>
-Public Class PartIBillPartsTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of IBillPartsCompany)
+''' <summary>The FIFO reports and the bills summaries on BillPartsCompany, as on 30-Jun-2024.</summary>
+Public Class BillPartsTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of BillPartsCompany)
 
-    Public Sub New(ByVal Fixture As IBillPartsCompany)
+    Public Sub New(ByVal Fixture As BillPartsCompany)
         AppGlobals.ReportBranchName = "ALL"
     End Sub
 
@@ -929,7 +929,7 @@ End Class
 ''' and debtor Ram Traders (bill by bill), and receipt R/1 of 10-Jun-2024, 100 from Ram Traders,
 ''' whose bills adjust references no bill of Ram's holds: X/1 by 0, then X/2 by 100.
 ''' </summary>
-Public Class IOnAccountCompany
+Public Class OnAccountReceiptCompany
     Inherits CompanyFixture
     Public ReadOnly Co As New MastersFixture.MastersCompany
 
@@ -950,12 +950,12 @@ Public Class IOnAccountCompany
     End Sub
 End Class
 
-''' <summary>The on-account entries on IOnAccountCompany, June 2024.</summary>
-Public Class PartIOnAccountTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of IOnAccountCompany)
+''' <summary>The on-account entries on OnAccountReceiptCompany, June 2024.</summary>
+Public Class OnAccountEntryTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OnAccountReceiptCompany)
 
-    Public Sub New(ByVal Fixture As IOnAccountCompany)
+    Public Sub New(ByVal Fixture As OnAccountReceiptCompany)
         AppGlobals.ReportBranchName = "ALL"
     End Sub
 
@@ -975,13 +975,13 @@ Public Class PartIOnAccountTests
 End Class
 
 ''' <summary>
-''' PartIFixture's company and two purchases of Gopal Suppliers in series Purchase Bills (quality
+''' OutstandingFixture's company and two purchases of Gopal Suppliers in series Purchase Bills (quality
 ''' check on), two item lines each, saved through the voucher class with no material centre on
 ''' the voucher: P/8 (20-Jun, 1 Shirt and 2 Trousers) and P/9 (22-Jun, 3 Shirts and 4 Trousers).
 ''' </summary>
-Public Class IQualityCheckCompany
+Public Class QualityCheckCompany
     Implements IDisposable
-    Public ReadOnly Co As MastersFixture.MastersCompany = PartIFixture.NewCompany()
+    Public ReadOnly Co As MastersFixture.MastersCompany = OutstandingFixture.NewCompany()
 
     Public Sub New()
         For Each P As Object() In {New Object() {"P/8", #6/20/2024#, 1.0, 2.0}, New Object() {"P/9", #6/22/2024#, 3.0, 4.0}}
@@ -997,12 +997,12 @@ Public Class IQualityCheckCompany
     End Sub
 End Class
 
-''' <summary>The quality check reports (AdvInvRepModule.2, .3) on IQualityCheckCompany, 15 to 30 June 2024.</summary>
-Public Class PartIQualityCheckTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of IQualityCheckCompany)
+''' <summary>The quality check reports (AdvInvRepModule.2, .3) on QualityCheckCompany, 15 to 30 June 2024.</summary>
+Public Class QualityCheckTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of QualityCheckCompany)
 
-    Public Sub New(ByVal Fixture As IQualityCheckCompany)
+    Public Sub New(ByVal Fixture As QualityCheckCompany)
     End Sub
 
     Protected Overrides ReadOnly Property Cls As String
@@ -1030,13 +1030,13 @@ Public Class PartIQualityCheckTests
     End Sub
 End Class
 
-''' <summary>The packing statement in sub units, on PartICompany's packing list PL/1.</summary>
-Public Class PartIPackingSubUnitTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+''' <summary>The packing statement in sub units, on OutstandingCompany's packing list PL/1.</summary>
+Public Class PackingSubUnitTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Co = Fixture.Co
     End Sub
 
@@ -1058,15 +1058,15 @@ Public Class PartIPackingSubUnitTests
 End Class
 
 ''' <summary>
-''' The gate pass reports on PartIFixture's company with, as the gate pass screens outside this
+''' The gate pass reports on OutstandingFixture's company with, as the gate pass screens outside this
 ''' project keep them, GP/2 of 9-Jun referenced with no location (centre 0) and an opening gate
 ''' pass line OP/1 of 3-Jun (voucher type 0) for Hari Stores, 2 Shirts worth 900, with no location.
 ''' </summary>
-Public Class PartIGatePassNoLocationTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class GatePassNoLocationTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
         If Val("" & MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef_GatePass WHERE RefCode = 4")) = 0 Then
             DatabaseHandles.Connection2.Execute("INSERT INTO VchGatePassRef (Vchcode, RefCode, RefNo, VchNo, VchType, Method, PartyCode, MCCode, Dated, ItemDesc) VALUES (" & Co.Code("GP/2@09") & ", 3, 'GP/2', 'GP/2', 28, 1, " & Co.Code("Gopal Suppliers") & ", 0, #09-Jun-2024#, 'Trouser 2 Pcs')")
@@ -1099,15 +1099,15 @@ Public Class PartIGatePassNoLocationTests
 End Class
 
 ''' <summary>
-''' The indent and production order statements on PartIFixture's company, where item group
+''' The indent and production order statements on OutstandingFixture's company, where item group
 ''' Garments (its own parameter configuration) takes one parameter, Size, in its ParameterConfig
 ''' row, which the configuration screen outside this project writes.
 ''' </summary>
-Public Class PartIIndentParameterTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class IndentParameterTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         DatabaseHandles.Connection2.Execute("UPDATE ParameterConfig SET NumberOfParameter = 1, P1 = 'Size' WHERE ItemGrpCode = " & Fixture.Co.Code("Garments"))
     End Sub
 
@@ -1127,12 +1127,12 @@ Public Class PartIIndentParameterTests
 End Class
 
 ''' <summary>
-''' PartICompany with a second job, JW-2, sent on a job work transfer (vchtype 39): JT/9 of
+''' OutstandingCompany with a second job, JW-2, sent on a job work transfer (vchtype 39): JT/9 of
 ''' 20-Jun-2024 sends Ram Traders 10 Shirts, MR/9 of 22-Jun brings 3 back. Their tracking rows,
 ''' which the job work screens outside this project write, share refcode 2 and rectype 1.
 ''' </summary>
-Public Class PartIJobTransferCompany
-    Inherits PartICompany
+Public Class JobTransferCompany
+    Inherits OutstandingCompany
 
     Public Sub New()
         Dim Ram As Long = Co.Code("Ram Traders"), Shirt As Long = Co.Code("Shirt")
@@ -1145,12 +1145,12 @@ Public Class PartIJobTransferCompany
     End Sub
 End Class
 
-''' <summary>The job work statement (FG) of job JW-2 on PartIJobTransferCompany.</summary>
-Public Class PartIJobTransferTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartIJobTransferCompany)
+''' <summary>The job work statement (FG) of job JW-2 on JobTransferCompany.</summary>
+Public Class JobTransferTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of JobTransferCompany)
 
-    Public Sub New(ByVal Fixture As PartIJobTransferCompany)
+    Public Sub New(ByVal Fixture As JobTransferCompany)
     End Sub
 
     Protected Overrides ReadOnly Property Cls As String
@@ -1170,12 +1170,12 @@ Public Class PartIJobTransferTests
 End Class
 
 ''' <summary>
-''' PartICompany with job JW-3 of an item with no main unit (v4 0 on its tracking rows, which the
+''' OutstandingCompany with job JW-3 of an item with no main unit (v4 0 on its tracking rows, which the
 ''' job work screens outside this project write): DN/1's second line sends Ram Traders 12 Shirts
 ''' (v1; 1 in v3) on 19-Jun-2024, MR/1 brings 6 back (v1 -6; v3 -0.5) on 20-Jun, refcode 3.
 ''' </summary>
-Public Class PartIJobNoUnitCompany
-    Inherits PartICompany
+Public Class JobNoUnitCompany
+    Inherits OutstandingCompany
 
     Public Sub New()
         For Each R As String In {"2, " & Co.Code("DN/1") & ", 'JW-3', 1, #19-Jun-2024#, 11, 12, 1", "2, " & Co.Code("MR/1") & ", 'JW-3', 2, #20-Jun-2024#, 4, -6, -0.5"}
@@ -1184,12 +1184,12 @@ Public Class PartIJobNoUnitCompany
     End Sub
 End Class
 
-''' <summary>The job work statement (FG) and its drill-down of job JW-3 on PartIJobNoUnitCompany.</summary>
-Public Class PartIJobNoUnitTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartIJobNoUnitCompany)
+''' <summary>The job work statement (FG) and its drill-down of job JW-3 on JobNoUnitCompany.</summary>
+Public Class JobNoUnitTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of JobNoUnitCompany)
 
-    Public Sub New(ByVal Fixture As PartIJobNoUnitCompany)
+    Public Sub New(ByVal Fixture As JobNoUnitCompany)
     End Sub
 
     Protected Overrides ReadOnly Property Cls As String
@@ -1215,12 +1215,12 @@ End Class
 ''' The audit reports on the fixture company with a blank-numbered indent of 15-Jun without a
 ''' party, a country and a currency master, and an audit trail entry of a voucher without number.
 ''' </summary>
-Public Class PartIAuditGapTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class AuditGapTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Co = Fixture.Co
         AppGlobals.CurrentEdition = 4
     End Sub
@@ -1269,17 +1269,17 @@ Public Class PartIAuditGapTests
 End Class
 
 ''' <summary>
-''' PartICompany with gate pass GP/7 (8-Jun, 5 Trousers) taken with no party and material receipt
+''' OutstandingCompany with gate pass GP/7 (8-Jun, 5 Trousers) taken with no party and material receipt
 ''' MR/7 (10-Jun, 2 Trousers) clearing 2 of it, saved through the voucher class; their references
 ''' (RefCode 7, party code 0), which the gate pass screen outside this project keeps.
 ''' </summary>
-Public Class PartIGatePassNoPartyTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class GatePassNoPartyTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Co = Fixture.Co
     End Sub
 
@@ -1303,14 +1303,14 @@ Public Class PartIGatePassNoPartyTests
 End Class
 
 ''' <summary>
-''' The duplicate voucher number report on PartICompany with contra 1001 (27-Jun, 30 from Bank to
+''' The duplicate voucher number report on OutstandingCompany with contra 1001 (27-Jun, 30 from Bank to
 ''' Cash) numbered again on 28-Jun (20 from Bank to Cash); neither has a series.
 ''' </summary>
-Public Class PartIDuplicateContraTests
-    Inherits PartIReportTests
-    Implements IClassFixture(Of PartICompany)
+Public Class DuplicateContraTests
+    Inherits OutstandingReportBase
+    Implements IClassFixture(Of OutstandingCompany)
 
-    Public Sub New(ByVal Fixture As PartICompany)
+    Public Sub New(ByVal Fixture As OutstandingCompany)
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
         AppGlobals.CurrentEdition = 4
         VoucherFixture.SaveAcc(Co, CONTRA, "1001", #6/28/2024#, {New Object() {Co.Code("Cash"), -20.0}, New Object() {Co.Code("Bank"), 20.0}}, Nothing)

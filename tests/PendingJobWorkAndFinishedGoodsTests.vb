@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' Part K's company (PartKCompany) plus the job work that the job work screens, which are outside
+''' Part K's company (MixReportCompany) plus the job work that the job work screens, which are outside
 ''' this project, keep: job JW-1 of Ram Traders, 10 Shirt at 450 sent out on DN/1 (18-Jun, due
 ''' 25-Jun) and 4 back on MR/1 (20-Jun); job JW-2 of Shyam and Sons, 8 Trouser at 800 received on
 ''' ST/1 (19-Jun) and 3 sent back on SJ/1 (21-Jun). Each is kept as the reports read it: the job
@@ -9,8 +9,8 @@ Imports GALRAZO
 ''' method 2 the adjustment with its quantity negative; the vouchers' material issue/receipt type;
 ''' the challans' and job work orders' lines (VchItemRef); a job of process Stitching (JW-3).
 ''' </summary>
-Public Class PartM1bCompany
-    Inherits PartKCompany
+Public Class PendingJobWorkCompany
+    Inherits MixReportCompany
 
     Public Sub New()
         DatabaseHandles.Connection2.Execute("UPDATE Tran1 SET MatIssRecType = 4 WHERE VchCode IN (" & Co.Code("DN/1") & ", " & Co.Code("MR/1") & ")")
@@ -65,13 +65,13 @@ End Class
 ''' The pending job work and finished goods reports of MixReport2 (MixReport2.30 on, part M1),
 ''' run as a report window runs them. Dates show as the program's users see them (en-IN).
 ''' </summary>
-Public Class PartM1bTests
-    Implements IClassFixture(Of PartM1bCompany), IDisposable
+Public Class PendingJobWorkAndFinishedGoodsTests
+    Implements IClassFixture(Of PendingJobWorkCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Footer() As String
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -206,7 +206,7 @@ End Class
 ''' units, and the rows fill them, PR/1's 6 Trouser at 800 and P/2 adjusting 2, 4 pending (3,200).
 ''' </summary>
 Public Class PendingJobChargesChallansInAllUnits
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     <Fact>
     Public Sub ColumnsAndRowsAreThoseOfAllUnits()
@@ -221,12 +221,12 @@ End Class
 ''' outside the range: each order row shows its own voucher; the adjustment row still loads.
 ''' </summary>
 Public Class PendingReportsShowEachOrderAndLoadWithoutIt
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly R As New ReportRunner("", 40, 60)
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
         R.Defaults("LableHading") = New Windows.Forms.Label
     End Sub
@@ -275,11 +275,11 @@ End Class
 ''' adjustments of 8 and then 1 leave 2 and then 3 over, still priced at 800.
 ''' </summary>
 Public Class PendingJobChargesChallansKeepTheirOwnOrderAndSign
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -309,11 +309,11 @@ End Class
 ''' so 3 over on S/2's row, not 1: the running pending keeps its sign from row to row.
 ''' </summary>
 Public Class PendingChallansCarryANegativePendingBalance
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -337,11 +337,11 @@ End Class
 ''' so 3 over on S/2's row, not 1, in each pending report with one unit chosen.
 ''' </summary>
 Public Class PendingJobWorkCarriesANegativePendingBalance
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -373,11 +373,11 @@ End Class
 ''' Each order row shows its own voucher (10 and 5, footer 15, not 15 twice and 30); 11 pending.
 ''' </summary>
 Public Class PendingFinishedGoodsShowEachOrderVoucher
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -405,11 +405,11 @@ End Class
 ''' 29; JW-2 its own 8 received and 5 pending, not 28 and 25.
 ''' </summary>
 Public Class PendingJobWorkPartywiseShowsOnlyItsPartyAndJob
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -434,11 +434,11 @@ End Class
 ''' closing row 6 pending (not 29), 2,700.00.
 ''' </summary>
 Public Class PendingFinishedGoodsKeepToTheirPartyAndJob
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -462,7 +462,7 @@ End Class
 ''' 4 pending over, price and amount left blank.
 ''' </summary>
 Public Class PendingPartywiseReportsLoadWithTheOrderOutsideTheRange
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     <Fact>
     Public Sub ClosingRowLoadsWithoutItsOrder()
@@ -479,11 +479,11 @@ End Class
 ''' shows DN/1 and S/2 only (6 pending), not XL's MR/1.
 ''' </summary>
 Public Class PendingJobWorkOutKeepsItsParameters
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -511,11 +511,11 @@ End Class
 ''' 4 adjusted, 6 pending (2,700), not MR/1's M as well.
 ''' </summary>
 Public Class PendingChallansWithParametersKeepToTheChosenOnes
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM1bCompany)
+    Public Sub New(ByVal Fixture As PendingJobWorkCompany)
         Co = Fixture.Co
     End Sub
 
@@ -542,7 +542,7 @@ End Class
 ''' the ordered total is null; S/2's adjustment of 2 still loads, 2 pending over, with no price.
 ''' </summary>
 Public Class PendingJobChargesChallansForSaleLoadWithoutTheirOrder
-    Implements IClassFixture(Of PartM1bCompany)
+    Implements IClassFixture(Of PendingJobWorkCompany)
 
     <Fact>
     Public Sub AdjustmentLoadsWithItsOrderOutsideTheRange()

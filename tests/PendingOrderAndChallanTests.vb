@@ -3,7 +3,7 @@ Imports GALRAZO
 ''' <summary>
 ''' The pending order and pending challan reports of MixReport2 (part M1, files MixReport2.vb to
 ''' MixReport2.29.vb, MixReport21*.vb), run as a report window runs them, on part K's company
-''' (PartKCompany: VoucherFixture's June 2024 vouchers, the order lines of SO/1 and PO/1). The
+''' (MixReportCompany: VoucherFixture's June 2024 vouchers, the order lines of SO/1 and PO/1). The
 ''' voucher screens write the reference lines (VchItemRef) these reports read, so they are
 ''' inserted: DN/1 as sale challan (rectype 8) of 2 Shirt at 600, S/1 adjusting 1 of them and 5
 ''' Shirt of SO/1; MR/1 as purchase challan (rectype 25) and as returnable material receipt
@@ -15,15 +15,15 @@ Imports GALRAZO
 ''' job work lines (VchJobDetails) and challan types (Tran1 MatIssRecType) the job work screens keep.
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
-Public Class PartM1aTests
-    Implements IClassFixture(Of PartKCompany), IDisposable
+Public Class PendingOrderAndChallanTests
+    Implements IClassFixture(Of MixReportCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Footer() As String
     Private Const F As String = "01-06-2024", T As String = "30-06-2024"
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef WHERE RecType = 25")) = 0 Then
@@ -428,18 +428,18 @@ Public Class PartM1aTests
 End Class
 
 ''' <summary>
-''' On part K's company with PartM1aTests' references and job work types: PO/1's Shirt line
+''' On part K's company with PendingOrderAndChallanTests' references and job work types: PO/1's Shirt line
 ''' (refcode 3, rectype 18), which the order screen saves as 20 for +9,000, shows its order row at
 ''' +450 and +9,000 with the price column on, like MR/1's 3 adjusted at 450; job work in and out
 ''' by item group (Shirt's group) list the challans' lines of the group's items.
 ''' </summary>
 Public Class PendingOrderPriceAndJobWorkGroupTests
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Filler:="", Count:=40, FooterCells:=60)
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartKCompany)
-        Call New PartM1aTests(Fixture).Dispose()
+    Public Sub New(ByVal Fixture As MixReportCompany)
+        Call New PendingOrderAndChallanTests(Fixture).Dispose()
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -468,12 +468,12 @@ End Class
 ''' challan's own row has no adjustment, so its unit cells stay blank.
 ''' </summary>
 Public Class DrilledAdjustmentStatementsKeepTheMcAndShowAllUnits
-    Implements IClassFixture(Of PartKCompany), IDisposable
+    Implements IClassFixture(Of MixReportCompany), IDisposable
     ' Puts in part M1's reference lines and the en-IN culture; Dispose gives the culture back.
-    Private ReadOnly Part As PartM1aTests
+    Private ReadOnly Part As PendingOrderAndChallanTests
 
-    Public Sub New(ByVal Fixture As PartKCompany)
-        Part = New PartM1aTests(Fixture)
+    Public Sub New(ByVal Fixture As MixReportCompany)
+        Part = New PendingOrderAndChallanTests(Fixture)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -496,11 +496,11 @@ End Class
 ''' V15 the amount, rows the job work screens keep): DN/1 orders 10 Shirt for 4,500 to Ram Traders,
 ''' MR/1 adjusts 4 (1,800) and PO/1 2 (900). Each row shows its own voucher's quantity and amount.
 ''' </summary>
-Public Class PartM1aJobWorkOutOrderRowsTests
-    Implements IClassFixture(Of PartKCompany)
+Public Class JobWorkOutOrderRowsTests
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner("")
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchJobDetails WHERE RecType = 800")) > 0 Then Return
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
@@ -526,10 +526,10 @@ End Class
 ''' at the issue price of 500, so the amounts total 3,500.
 ''' </summary>
 Public Class PendingSaleChallanWithParametersShowsEachLine
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner("", 40, 60)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
+    Public Sub New(ByVal Fixture As MixReportCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef WHERE RefCode = 41")) > 0 Then Return
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
@@ -565,11 +565,11 @@ End Class
 ''' In the single units and in every unit alike.
 ''' </summary>
 Public Class PendingIndentAdjustedInTwoVouchersShowsEachVoucher
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner("", 40, 60)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
-        Call New PartM1aTests(Fixture).Dispose()
+    Public Sub New(ByVal Fixture As MixReportCompany)
+        Call New PendingOrderAndChallanTests(Fixture).Dispose()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         If CLng(MastersFixture.ReadValue("SELECT COUNT(*) FROM VchItemRef WHERE RefCode = 28")) > 2 Then Return
         Dim Co As MastersFixture.MastersCompany = Fixture.Co
@@ -592,11 +592,11 @@ End Class
 ''' main unit alone (filter 4): 10 ordered, MR/1's 4 adjusted, 6 pending, with their totals.
 ''' </summary>
 Public Class PendingProductionOrderInOneUnitShowsItsQuantities
-    Implements IClassFixture(Of PartKCompany)
+    Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner("", 40, 60)
 
-    Public Sub New(ByVal Fixture As PartKCompany)
-        Call New PartM1aTests(Fixture).Dispose()
+    Public Sub New(ByVal Fixture As MixReportCompany)
+        Call New PendingOrderAndChallanTests(Fixture).Dispose()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 

@@ -7,8 +7,8 @@ Imports GALRAZO
 ''' rectype 2), of which SO/1 took 2; indent IN/1 of 12-Jun asks Main Store for 8 Shirt at 450
 ''' (refcode 6, vchtype 31, rectype 37), of which PO/1 ordered 3; the rest below.
 ''' </summary>
-Public Class PartM2Company
-    Inherits PartKCompany
+Public Class QuotationAndReturnableCompany
+    Inherits MixReportCompany
 
     Public Sub New()
         ' The bin of part K's order lines: none (0), as the voucher screens write it when bins are off.
@@ -118,20 +118,20 @@ End Class
 
 ''' <summary>
 ''' The pending order, quotation, indent, job work, returnable material and rent reports of MixReport2
-''' (part M2), run as a report window runs them, on PartM2Company (part K's company: VoucherFixture's
+''' (part M2), run as a report window runs them, on QuotationAndReturnableCompany (part K's company: VoucherFixture's
 ''' June 2024 vouchers, the order lines of SO/1 and PO/1 and what cleared them; plus the quotation,
 ''' indent, returnable, rent and job work lines above). Dates show as the program's users see them (en-IN,
 ''' dd-MM-yyyy).
 ''' </summary>
-Public Class PartM2Tests
-    Implements IClassFixture(Of PartM2Company), IDisposable
+Public Class PendingQuotationIndentAndReturnableTests
+    Implements IClassFixture(Of QuotationAndReturnableCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As List(Of Windows.Forms.Label)
     Private Footer() As String
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -546,11 +546,11 @@ End Class
 ''' after JI/2 was taken in: DN/9's return of 2 shows with no ordered total, so no price or amount.
 ''' </summary>
 Public Class PendingJobWorkOutOfFinishedGoodsLoads
-    Implements IClassFixture(Of PartM2Company)
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
     End Sub
 
@@ -578,11 +578,11 @@ End Class
 ''' so 15 (6,750) and then 14 (6,300) stay pending, and 6 in all are adjusted.
 ''' </summary>
 Public Class PendingOrdersAdjustedInSeveralLines
-    Implements IClassFixture(Of PartM2Company)
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
     End Sub
 
@@ -607,9 +607,9 @@ End Class
 ''' of 20-Jun themselves: each loads the every-unit columns and the adjustment row.
 ''' </summary>
 Public Class PendingReportsInAllUnitsLoadWithoutTheirOrder
-    Implements IClassFixture(Of PartM2Company)
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
     End Sub
 
     <Fact>
@@ -626,17 +626,17 @@ Public Class PendingReportsInAllUnitsLoadWithoutTheirOrder
 End Class
 
 ''' <summary>
-''' The pending job work reports on their own job lines, on PartM2Company: job work in JI-3 of Ram
+''' The pending job work reports on their own job lines, on QuotationAndReturnableCompany: job work in JI-3 of Ram
 ''' Traders read from the reference lines (VchItemRef, refcode 31, rectype 803): 15 Shirt at 450
 ''' taken on JI/1, 6 sent back on S/1; job work out JW-9 of Shyam and Sons (VchJobDetails, refcode
 ''' 32, rectype 800): 10 Shirt sent on JW/1 and 6 on MR/5, 4 back on DN/5.
 ''' </summary>
 Public Class PendingJobWorkOrderParametersLoadFromTheOrders
-    Implements IClassFixture(Of PartM2Company)
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -678,12 +678,12 @@ End Class
 ''' in the alternate unit, which Shirt lacks, the footer keeps the quoted amount; and a parameter
 ''' filter no line carries lists nothing.
 ''' </summary>
-Public Class PartM2QuotationAdjustmentsLoadInEveryUnit
-    Implements IClassFixture(Of PartM2Company)
+Public Class QuotationAdjustmentsLoadInEveryUnit
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -731,16 +731,16 @@ End Class
 ''' <summary>
 ''' The pending returnable lists with parameters (MixReport2.88 rent out, 2.90 taken in to give back)
 ''' in every unit and, with alternate and sub units on, in both units, as the report window hands
-''' them over, on PartM2Company (Garments' parameter setting as the setup screens write it): DN/7
+''' them over, on QuotationAndReturnableCompany (Garments' parameter setting as the setup screens write it): DN/7
 ''' rents out 2 Trouser for 2,000, 1 still out; MR/6 takes in 6 Shirt for 2,700, 4 still held.
 ''' </summary>
 Public Class ReturnableListsWithParametersShowPriceAndAmountInEveryUnit
-    Implements IClassFixture(Of PartM2Company), IDisposable
+    Implements IClassFixture(Of QuotationAndReturnableCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Alt As Boolean = AppGlobals.InventorySettings.AltUnit, SubUnit As Boolean = AppGlobals.InventorySettings.SubUnit
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AccountingVoucherUDT.RunParamQuery("INSERT INTO ParameterConfig (ItemGrpCode, NumberOfParameter, P1, P2, P3, P4, P5) VALUES (?, 0, '', '', '', '', '')", New Object() {Co.Code("Garments")})
@@ -784,11 +784,11 @@ End Class
 ''' 40 and 41, no returns): the ordered footer is 2 + 1,200 + 300 = 1,502.
 ''' </summary>
 Public Class RentOutOrderedTotalPastAThousand
-    Implements IClassFixture(Of PartM2Company)
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -814,11 +814,11 @@ End Class
 ''' for 450), not both vouchers' 3 for 1,350 twice, so 3 are adjusted and 4,050 is the amount.
 ''' </summary>
 Public Class IndentwiseStatementAdjustmentRowsShowTheirOwnVoucher
-    Implements IClassFixture(Of PartM2Company)
+    Implements IClassFixture(Of QuotationAndReturnableCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
 
-    Public Sub New(ByVal Fixture As PartM2Company)
+    Public Sub New(ByVal Fixture As QuotationAndReturnableCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub

@@ -2,15 +2,15 @@ Imports GALRAZO
 
 ''' <summary>
 ''' The print field functions of PrintFuntions.84 to .166, called as a voucher's print layout calls
-''' them (voucher code, line), on PartO1Company's vouchers. Figures follow from VoucherFixture.
+''' them (voucher code, line), on PrintedVoucherCompany's vouchers. Figures follow from VoucherFixture.
 ''' </summary>
-Public Class PartO2Tests
-    Implements IClassFixture(Of PartO1Company)
+Public Class PrintFieldDetailTests
+    Implements IClassFixture(Of PrintedVoucherCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly P As New PrintFuntions
 
-    Public Sub New(ByVal Company As PartO1Company)
+    Public Sub New(ByVal Company As PrintedVoucherCompany)
         Co = Company.Co
     End Sub
 
@@ -292,13 +292,13 @@ End Class
 ''' stores them (empty columns, Windows line breaks, several references, no job or finished goods,
 ''' a table heading that names no parameter), on a company of their own.
 ''' </summary>
-Public Class PartO2StoredRowsTests
-    Implements IClassFixture(Of PartO1Company)
+Public Class PrintFieldStoredRowsTests
+    Implements IClassFixture(Of PrintedVoucherCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly P As New PrintFuntions
 
-    Public Sub New(ByVal Company As PartO1Company)
+    Public Sub New(ByVal Company As PrintedVoucherCompany)
         Co = Company.Co
     End Sub
 

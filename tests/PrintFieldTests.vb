@@ -8,7 +8,7 @@ Imports GALRAZO
 ''' and Trouser 1 x 1000), a purchase P/2 from it (Shirt 2 x 450), both at 6% CGST and 6% SGST,
 ''' and its receipt R/2 of 1500.75 in cash.
 ''' </summary>
-Public Class PartO1Company
+Public Class PrintedVoucherCompany
     Public ReadOnly Co As MastersFixture.MastersCompany
 
     Public Sub New()
@@ -43,13 +43,13 @@ End Class
 ''' The print field functions of PrintFuntions, called as a voucher's print layout calls them: the
 ''' voucher code and the line number. Figures follow from VoucherFixture's vouchers.
 ''' </summary>
-Public Class PartO1Tests
-    Implements IClassFixture(Of PartO1Company)
+Public Class PrintFieldTests
+    Implements IClassFixture(Of PrintedVoucherCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly P As New PrintFuntions
 
-    Public Sub New(ByVal Company As PartO1Company)
+    Public Sub New(ByVal Company As PrintedVoucherCompany)
         Co = Company.Co
     End Sub
 
@@ -331,7 +331,7 @@ End Class
 ''' receipt R/9 of 1000 in cash, and a sale S/9 to it (Shirt 10 x 500) whose Packing Charges are
 ''' worked as 2% (basis 3) on the items.
 ''' </summary>
-Public Class PartO1SundryCompany
+Public Class PercentSundryCompany
     Public ReadOnly Co As MastersFixture.MastersCompany
 
     Public Sub New()
@@ -348,13 +348,13 @@ Public Class PartO1SundryCompany
     End Sub
 End Class
 
-Public Class PartO1SundryTests
-    Implements IClassFixture(Of PartO1SundryCompany)
+Public Class PercentSundryPrintTests
+    Implements IClassFixture(Of PercentSundryCompany)
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly P As New PrintFuntions
 
-    Public Sub New(ByVal Company As PartO1SundryCompany)
+    Public Sub New(ByVal Company As PercentSundryCompany)
         Co = Company.Co
     End Sub
 

@@ -15,7 +15,7 @@ Imports GALRAZO
 ''' rows are inserted.
 ''' Dates show in the form the reports build their Jet date literals from (dd-MMM-yyyy).
 ''' </summary>
-Public Class HReportsCompany
+Public Class TaxReportsCompany
     Implements IDisposable
     Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
     Public ReadOnly TmpName As String = "Tmp" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -61,8 +61,8 @@ Public Class HReportsCompany
     End Sub
 End Class
 
-Public Class PartHTests
-    Implements IClassFixture(Of HReportsCompany), IDisposable
+Public Class TaxAndAnalysisReportTests
+    Implements IClassFixture(Of TaxReportsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -71,7 +71,7 @@ Public Class PartHTests
     Private Footer() As String
     Private ReadOnly Runner As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As HReportsCompany)
+    Public Sub New(ByVal Fixture As TaxReportsCompany)
         Co = Fixture.Co
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
@@ -626,7 +626,7 @@ End Class
 ''' 1000), which the indent screens outside this project write, under the record types the two
 ''' indent statements read (37 and 38).
 ''' </summary>
-Public Class HWorkingCompany
+Public Class PenAndInkCompany
     Inherits CompanyFixture
     Public ReadOnly Co As New MastersFixture.MastersCompany
 
@@ -687,14 +687,14 @@ Public Class HWorkingCompany
     End Sub
 End Class
 
-''' <summary>Tax and order reports on HWorkingCompany, in June and July 2024.</summary>
-Public Class PartHWorkingCompanyTests
-    Implements IClassFixture(Of HWorkingCompany), IDisposable
+''' <summary>Tax and order reports on PenAndInkCompany, in June and July 2024.</summary>
+Public Class PenAndInkTaxAndOrderTests
+    Implements IClassFixture(Of PenAndInkCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As HWorkingCompany)
+    Public Sub New(ByVal Fixture As PenAndInkCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -799,11 +799,11 @@ Public Class PartHWorkingCompanyTests
 End Class
 
 ''' <summary>
-''' HReportsCompany plus P/2 of 15-Jul-2024 from Shyam and Sons: 2 Shirt at 450 in Pcs and 1 Shirt
+''' TaxReportsCompany plus P/2 of 15-Jul-2024 from Shyam and Sons: 2 Shirt at 450 in Pcs and 1 Shirt
 ''' at 4000 in Box, so July holds Shirt in two units.
 ''' </summary>
-Public Class HTwoUnitsCompany
-    Inherits HReportsCompany
+Public Class TwoUnitsPurchaseCompany
+    Inherits TaxReportsCompany
 
     Public Sub New()
         Dim H As InventryVoucherUDT.TranSaleVchHeaderDetails = VoucherFixture.NewInvVoucher(Co, PURCHASE, "P/2", #7/15/2024#, Co.Code("Shyam and Sons"), Co.Code("GST Purchase"),
@@ -813,13 +813,13 @@ Public Class HTwoUnitsCompany
     End Sub
 End Class
 
-''' <summary>Purchase analyses on HTwoUnitsCompany.</summary>
-Public Class PartHTestsPurchaseAnalyses
-    Implements IClassFixture(Of HTwoUnitsCompany), IDisposable
+''' <summary>Purchase analyses on TwoUnitsPurchaseCompany.</summary>
+Public Class TwoUnitsPurchaseAnalysesTests
+    Implements IClassFixture(Of TwoUnitsPurchaseCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As HTwoUnitsCompany)
+    Public Sub New(ByVal Fixture As TwoUnitsPurchaseCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -858,23 +858,23 @@ Public Class PartHTestsPurchaseAnalyses
     End Sub
 End Class
 
-''' <summary>HReportsCompany plus S/2 of 15-Jul-2024 to Ram Traders: 3 Shirt at 610.50 (1831.50), a month of sales without a return.</summary>
-Public Class HJulySaleCompany
-    Inherits HReportsCompany
+''' <summary>TaxReportsCompany plus S/2 of 15-Jul-2024 to Ram Traders: 3 Shirt at 610.50 (1831.50), a month of sales without a return.</summary>
+Public Class JulySaleCompany
+    Inherits TaxReportsCompany
 
     Public Sub New()
         VoucherFixture.SaveInv(Co, SALE, "S/2", #7/15/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 3.0, 610.5}}, Nothing)
     End Sub
 End Class
 
-''' <summary>Sale analyses on HJulySaleCompany, June and July: Shirt 8 sold for 4831.50 and 1 returned for 600, Trouser 2 sold for 2000.</summary>
-Public Class PartHTestsSaleAnalyses
-    Implements IClassFixture(Of HJulySaleCompany), IDisposable
+''' <summary>Sale analyses on JulySaleCompany, June and July: Shirt 8 sold for 4831.50 and 1 returned for 600, Trouser 2 sold for 2000.</summary>
+Public Class JulySaleAnalysesTests
+    Implements IClassFixture(Of JulySaleCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #7/31/2024#
 
-    Public Sub New(ByVal Fixture As HJulySaleCompany)
+    Public Sub New(ByVal Fixture As JulySaleCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -920,14 +920,14 @@ Public Class PartHTestsSaleAnalyses
     End Sub
 End Class
 
-''' <summary>Sale analyses by party group and by party and item, on HReportsCompany.</summary>
-Public Class PartHTestsSaleAnalysesByPartyAndItem
-    Implements IClassFixture(Of HReportsCompany), IDisposable
+''' <summary>Sale analyses by party group and by party and item, on TaxReportsCompany.</summary>
+Public Class SaleAnalysesByPartyAndItemTests
+    Implements IClassFixture(Of TaxReportsCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
     Private ReadOnly F As Date = #6/1/2024#, T As Date = #6/30/2024#
 
-    Public Sub New(ByVal Fixture As HReportsCompany)
+    Public Sub New(ByVal Fixture As TaxReportsCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -969,13 +969,13 @@ Public Class PartHTestsSaleAnalysesByPartyAndItem
     End Sub
 End Class
 
-''' <summary>Prices of the item-wise party-wise and the party group's group items sales on HJulySaleCompany.</summary>
-Public Class PartHTestsSaleAnalysesPrices
-    Implements IClassFixture(Of HJulySaleCompany), IDisposable
+''' <summary>Prices of the item-wise party-wise and the party group's group items sales on JulySaleCompany.</summary>
+Public Class SaleAnalysesPricesTests
+    Implements IClassFixture(Of JulySaleCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As HJulySaleCompany)
+    Public Sub New(ByVal Fixture As JulySaleCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -1001,12 +1001,12 @@ Public Class PartHTestsSaleAnalysesPrices
 End Class
 
 ''' <summary>
-''' HReportsCompany plus July 2024 receipts with TCS at 0.1%: Ram Traders R/11 3-Jul 30,00,000,
+''' TaxReportsCompany plus July 2024 receipts with TCS at 0.1%: Ram Traders R/11 3-Jul 30,00,000,
 ''' R/12 10-Jul 25,00,000, R/13 20-Jul 10,00,000; Shyam and Sons R/14 5-Jul 10,00,000, R/15
 ''' 15-Jul 20,00,000.
 ''' </summary>
-Public Class HTcsReceiptsCompany
-    Inherits HReportsCompany
+Public Class TcsReceiptsCompany
+    Inherits TaxReportsCompany
 
     Public Sub New()
         For Each R As Object() In {New Object() {"R/11", #7/3/2024#, "Ram Traders", 3000000.0}, New Object() {"R/12", #7/10/2024#, "Ram Traders", 2500000.0},
@@ -1021,13 +1021,13 @@ Public Class HTcsReceiptsCompany
     End Sub
 End Class
 
-''' <summary>The TCS threshold and the annexure's purchase columns on HTcsReceiptsCompany.</summary>
-Public Class PartHTestsTcsThreshold
-    Implements IClassFixture(Of HTcsReceiptsCompany), IDisposable
+''' <summary>The TCS threshold and the annexure's purchase columns on TcsReceiptsCompany.</summary>
+Public Class TcsThresholdTests
+    Implements IClassFixture(Of TcsReceiptsCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As HTcsReceiptsCompany)
+    Public Sub New(ByVal Fixture As TcsReceiptsCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -1055,13 +1055,13 @@ Public Class PartHTestsTcsThreshold
 End Class
 
 ''' <summary>
-''' HWorkingCompany plus items Chalk (Zero Rated) and Slate (no tax category), and in August 2024:
+''' PenAndInkCompany plus items Chalk (Zero Rated) and Slate (no tax category), and in August 2024:
 ''' S/5 5-Aug (2 Pen at 75000, 1,50,000 to Asha Buyers), P/5 6-Aug Central (10 Chalk at 20), PR/3
 ''' 7-Aug Central (the 10 Chalk back), P/6 8-Aug (5 Slate at 10) and S/6 9-Aug (1 Slate at 20), the
 ''' Slate lines taxed by hand at 6% + 6%.
 ''' </summary>
-Public Class HAugustCompany
-    Inherits HWorkingCompany
+Public Class PenAndInkAugustCompany
+    Inherits PenAndInkCompany
 
     Public Sub New()
         For Each I As String() In {New String() {"Chalk", "Zero Rated"}, New String() {"Slate", ""}}
@@ -1088,14 +1088,14 @@ Public Class HAugustCompany
     End Sub
 End Class
 
-''' <summary>Tax reports on HAugustCompany.</summary>
-Public Class PartHAugustTests
-    Implements IClassFixture(Of HAugustCompany), IDisposable
+''' <summary>Tax reports on PenAndInkAugustCompany.</summary>
+Public Class PenAndInkAugustTests
+    Implements IClassFixture(Of PenAndInkAugustCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
     Private ReadOnly AugF As Date = #8/1/2024#, AugT As Date = #8/31/2024#
 
-    Public Sub New(ByVal Fixture As HAugustCompany)
+    Public Sub New(ByVal Fixture As PenAndInkAugustCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C
@@ -1139,13 +1139,13 @@ Public Class PartHAugustTests
 End Class
 
 ''' <summary>
-''' HWorkingCompany plus tax category Exempt (zero tax type 0), items Salt (Zero Rated, zero tax type
+''' PenAndInkCompany plus tax category Exempt (zero tax type 0), items Salt (Zero Rated, zero tax type
 ''' 1) and Rice (Exempt), S/5 of 5-Aug-2024 to Asha Buyers: 10 Salt at 20, 5 Rice at 60 and 1 Pen
 ''' at 150 (GST 12%); and, their header naming no material centre, P/5 of 2-Sep-2024 from Gita Mills
 ''' (2 Pen at 100) and S/6 of 5-Sep-2024 to Asha Buyers (1 Pen at 150).
 ''' </summary>
-Public Class HZeroRateSaleCompany
-    Inherits HWorkingCompany
+Public Class ZeroRateSaleCompany
+    Inherits PenAndInkCompany
 
     Public Sub New()
         Dim Tax As New MasterConfig.udtMasterTaxCategory
@@ -1170,13 +1170,13 @@ Public Class HZeroRateSaleCompany
     End Sub
 End Class
 
-''' <summary>The VAT summary and its drill-downs on HZeroRateSaleCompany, in August and September 2024.</summary>
-Public Class PartHTestsVATSummaryZeroRates
-    Implements IClassFixture(Of HZeroRateSaleCompany), IDisposable
+''' <summary>The VAT summary and its drill-downs on ZeroRateSaleCompany, in August and September 2024.</summary>
+Public Class VATSummaryZeroRatesTests
+    Implements IClassFixture(Of ZeroRateSaleCompany), IDisposable
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly R As New ReportRunner()
 
-    Public Sub New(ByVal Fixture As HZeroRateSaleCompany)
+    Public Sub New(ByVal Fixture As ZeroRateSaleCompany)
         Dim C As New Globalization.CultureInfo("en-IN")
         C.DateTimeFormat.ShortDatePattern = "dd-MMM-yyyy"
         Threading.Thread.CurrentThread.CurrentCulture = C

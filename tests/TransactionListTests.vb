@@ -10,9 +10,9 @@ Imports GALRAZO
 ''' vouchers; on 10-Jul-2024 vouchers of series QC Main, whose settings ask for QC (SeriesConfig,
 ''' which no screen of this project writes), Trouser 3 each, purchase P/QC marked checked
 ''' (VchQCItems, written by the QC screen outside this project). The company record is inserted as
-''' PartE1Tests does. Dates show as the program's users see them (en-IN, dd-MM-yyyy).
+''' AccountSummaryAndRegisterTests does. Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
-Public Class JListsCompany
+Public Class TransactionListsCompany
     Implements IDisposable
     Public ReadOnly Co As MastersFixture.MastersCompany = VoucherFixture.NewCompanyWithVouchers()
 
@@ -72,15 +72,15 @@ Public Class JListsCompany
     End Sub
 End Class
 
-Public Class PartJTests
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class TransactionListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private Labels As Dictionary(Of String, Windows.Forms.Label)
     Private Footer() As String
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -272,7 +272,7 @@ Public Class PartJTests
 End Class
 
 ''' <summary>Part J's filters written as text, for ReportRunner.</summary>
-Friend Module PartJFilters
+Friend Module TransactionListFilters
     ''' <summary>
     ''' The filters of Spec ("index=value;..."; "S" stands for all series, the dates From and To and
     ''' the name columns 3 and 4, "O" for the open lists' dates and name columns 2 and 3) as
@@ -295,15 +295,15 @@ End Module
 
 ''' <summary>
 ''' Part J's lists on lines the fixture's vouchers don't have: each case saves its own vouchers
-''' (from August 2024, a month for each test) through InventryVoucherUDT in JListsCompany's company.
+''' (from August 2024, a month for each test) through InventryVoucherUDT in TransactionListsCompany's company.
 ''' </summary>
-Public Class PartJTestsReturnsQuotationsOrdersAndGatePasses
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class ReturnsQuotationsOrdersAndGatePassesListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -385,16 +385,16 @@ Public Class PartJTestsReturnsQuotationsOrdersAndGatePasses
 End Class
 
 ''' <summary>
-''' The material receipt lists (loadMatRetList, loadMatRetListOpen) on JListsCompany's vouchers,
+''' The material receipt lists (loadMatRetList, loadMatRetListOpen) on TransactionListsCompany's vouchers,
 ''' with the columns a line or voucher may leave empty.
 ''' </summary>
-Public Class PartJTestsMaterialReceipts
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class MaterialReceiptsListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -469,11 +469,11 @@ Public Class PartJTestsMaterialReceipts
 End Class
 
 ''' <summary>
-''' Part J's lists with more of their filters on, on JListsCompany's vouchers: the marker
+''' Part J's lists with more of their filters on, on TransactionListsCompany's vouchers: the marker
 ''' column of unapproved vouchers, the narrations and optional fields of credit notes.
 ''' </summary>
-Public Class PartJTestsCreditNotesAndStockTransfers
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class CreditNotesAndStockTransfersListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -484,7 +484,7 @@ Public Class PartJTestsCreditNotesAndStockTransfers
     ''' Ram Traders credited), and CR/1's optional fields 1 to 3 (VchOtherInfo, written by the
     ''' voucher screen outside this project).
     ''' </summary>
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         If Not Co.Code.ContainsKey("CR/2") Then
@@ -543,18 +543,18 @@ Public Class PartJTestsCreditNotesAndStockTransfers
 End Class
 
 ''' <summary>
-''' More of part J's lists on JListsCompany, each test on vouchers of its own month saved through
+''' More of part J's lists on TransactionListsCompany, each test on vouchers of its own month saved through
 ''' the program, with the optional fields a voucher keeps in VchOtherInfo (written by the optional
 ''' window, outside this project).
 ''' </summary>
-Public Class PartJTestsSalesAndInternalChallans
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class SalesAndInternalChallansListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         ' No masters picked, as a report window starts.
@@ -664,17 +664,17 @@ Public Class PartJTestsSalesAndInternalChallans
 End Class
 
 ''' <summary>
-''' The lists of ReportTransactionList that look further than PartJTests does: one series chosen,
+''' The lists of ReportTransactionList that look further than TransactionListTests does: one series chosen,
 ''' the detail lines of an item, the optional fields. Each test adds its own vouchers to
-''' JListsCompany, in August or September 2024, when the fixture has none.
+''' TransactionListsCompany, in August or September 2024, when the fixture has none.
 ''' </summary>
-Public Class PartJTestsPackingListsIndentsReceiptsAndStockCounts
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class PackingListsIndentsReceiptsAndStockCountsTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -791,19 +791,19 @@ Public Class PartJTestsPackingListsIndentsReceiptsAndStockCounts
 End Class
 
 ''' <summary>
-''' More of part J's lists, each over vouchers a test saves in a month of its own on JListsCompany,
+''' More of part J's lists, each over vouchers a test saves in a month of its own on TransactionListsCompany,
 ''' through the program's calls; by SQL only what no code of this project writes: a voucher's
 ''' optional fields (VchOtherInfo, the voucher screen's), a voucher cancelled (Tran1.Cancelled,
 ''' the cancel step's), the voucher type of a series (series config, Master1.V1).
 ''' </summary>
-Public Class PartJTestsAccountPurchaseAndJobWorkLists
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class AccountPurchaseAndJobWorkListsTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
@@ -894,19 +894,19 @@ Public Class PartJTestsAccountPurchaseAndJobWorkLists
 End Class
 
 ''' <summary>
-''' The sales list (LoadSalesList) with optional fields on, on JListsCompany's company: sales of
+''' The sales list (LoadSalesList) with optional fields on, on TransactionListsCompany's company: sales of
 ''' their own month saved through the program, their optional fields in VchOtherInfo and a
 ''' series' optional-field settings in Master1 and MasterOptional (both written by screens
 ''' outside this project).
 ''' </summary>
-Public Class PartJTestsSalesList
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class SalesListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
@@ -964,16 +964,16 @@ End Class
 ''' <summary>
 ''' The indent lists on an in-house indent of January 2025 whose second line goes to another
 ''' centre: Shirt 6 for Main Store and Trouser 2 for Shop, out of Trouser 3 (saved through
-''' InventryVoucherUDT on JListsCompany's company), as IN/5 and, in the program's fixed series of
+''' InventryVoucherUDT on TransactionListsCompany's company), as IN/5 and, in the program's fixed series of
 ''' open indents, IN/O5.
 ''' </summary>
-Public Class PartJTestsIndentLinesOfAnotherCentre
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class IndentLinesOfAnotherCentreTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
@@ -1011,13 +1011,13 @@ End Class
 ''' Part J's lists on a line's serial numbers and on a QC production line without a material
 ''' centre, each case on vouchers of its own month of early 2025 saved through InventryVoucherUDT.
 ''' </summary>
-Public Class PartJTestsSerialsAndQCProduction
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class SerialsAndQCProductionListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""
@@ -1083,16 +1083,16 @@ End Class
 
 ''' <summary>
 ''' The payment list (PaymentAdvice), the list of vouchers of a chosen kind (LoadListOfVch) and the
-''' decompose list (LoadUnassemble) on JListsCompany's vouchers and vouchers saved in a month of
+''' decompose list (LoadUnassemble) on TransactionListsCompany's vouchers and vouchers saved in a month of
 ''' their own through the program; optional fields in VchOtherInfo (the voucher screen's).
 ''' </summary>
-Public Class PartJTestsPaymentsVoucherKindsAndDecompose
-    Implements IClassFixture(Of JListsCompany), IDisposable
+Public Class PaymentsVoucherKindsAndDecomposeListTests
+    Implements IClassFixture(Of TransactionListsCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
 
-    Public Sub New(ByVal Fixture As JListsCompany)
+    Public Sub New(ByVal Fixture As TransactionListsCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         AppGlobals.TempSelectedItem = "" : AppGlobals.TempSelectedAccount = "" : AppGlobals.TempSelectedMC = ""

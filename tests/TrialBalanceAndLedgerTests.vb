@@ -10,7 +10,7 @@ Imports GALRAZO
 ''' City Bank, contra CT/2 moving 500 from City Bank to Petty Cash, payment PY/2 of 150 for
 ''' Packing from Petty Cash, journal J/3 billing Hari Stores 1000 (bill H/1) and receipt R/3 of
 ''' 800 from Hari Stores into Cash, 600 of it against H/1. What the reports read and screens
-''' outside this project write is inserted, as ConfigurationTests and PartE1Tests do: the
+''' outside this project write is inserted, as ConfigurationTests and AccountSummaryAndRegisterTests do: the
 ''' company record (financial year and books from 1-Apr-2024, two decimals, English dates), the
 ''' Company Act figures of Machinery,
 ''' Ram Traders' own cost centre (Delhi Office), the cost centres' group, the cost centre
@@ -20,7 +20,7 @@ Imports GALRAZO
 ''' series Main. The report working file is made by CreateCompDB.TmpDatabase, as the program
 ''' makes it.
 ''' </summary>
-Public Class E2ReportsCompany
+Public Class TrialBalanceCompany
     Implements IDisposable
     Public ReadOnly Co As MastersFixture.MastersCompany
     Public ReadOnly TmpName As String = "Tmp" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -125,8 +125,8 @@ Public Class E2ReportsCompany
     End Sub
 End Class
 
-Public Class PartE2Tests
-    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+Public Class TrialBalanceAndLedgerTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -134,7 +134,7 @@ Public Class PartE2Tests
     Private Footer() As String
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2ReportsCompany)
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
@@ -640,7 +640,7 @@ End Class
 
 ''' <summary>
 ''' A company of its own for the columnar cash and bank books: VoucherFixture's masters, the
-''' company record inserted as E2ReportsCompany does, group Cash-in-Hand under its fixed code 111
+''' company record inserted as TrialBalanceCompany does, group Cash-in-Hand under its fixed code 111
 ''' with Till 1 to Till 13 and, in its sub-group Counters, Counter Till; and receipt R/9 of 300
 ''' from Ram Traders into Counter Till on 10-Jul-2024.
 ''' </summary>
@@ -675,7 +675,7 @@ Public Class CashBookCompany
     End Sub
 End Class
 
-Public Class PartE2CashBookTests
+Public Class CashBookTests
     Implements IClassFixture(Of CashBookCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
@@ -705,13 +705,13 @@ Public Class PartE2CashBookTests
     End Sub
 End Class
 
-Public Class PartE2TestsMonthlySummary
-    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+Public Class GroupMonthlySummaryTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2ReportsCompany)
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -727,13 +727,13 @@ Public Class PartE2TestsMonthlySummary
     End Sub
 End Class
 
-Public Class PartE2TestsInterestLedgers
-    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+Public Class InterestLedgerTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2ReportsCompany)
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -772,17 +772,17 @@ Public Class PartE2TestsInterestLedgers
 End Class
 
 ''' <summary>
-''' The interest summaries (loadInterestSummary and loadInterestSummary_OLD) on E2ReportsCompany, 12%
+''' The interest summaries (loadInterestSummary and loadInterestSummary_OLD) on TrialBalanceCompany, 12%
 ''' a year on a 365-day year. Ram Traders' balance: 1500 Dr, 7200 from the sale of 16 June, 6528
 ''' from the 17th, 2528 from the receipt of the 21st, 2378 from the 23rd on.
 ''' </summary>
-Public Class PartE2InterestSummaryTests
-    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+Public Class InterestSummaryTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2ReportsCompany)
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -827,14 +827,14 @@ Public Class PartE2InterestSummaryTests
 End Class
 
 ''' <summary>
-''' E2ReportsCompany plus: group Sales Accounts under its fixed code 122 with account Service
+''' TrialBalanceCompany plus: group Sales Accounts under its fixed code 122 with account Service
 ''' Income, which journal J/9 bills 500 in cash on the books-from day, 1-Apr-2024; and primary
 ''' group Current Assets holding Stock-in-hand (fixed code 115) with account Closing Stock, and
 ''' Deposits with Security Deposit (opening 2000 Dr), paid 1000 more from City Bank by journal
 ''' J/10 on 20-Jun-2024.
 ''' </summary>
-Public Class E2BooksDayCompany
-    Inherits E2ReportsCompany
+Public Class BooksDayCompany
+    Inherits TrialBalanceCompany
 
     Public Sub New()
         For Each G As Object() In {New Object() {122L, "Sales Accounts", ""}, New Object() {0L, "Current Assets", ""},
@@ -859,13 +859,13 @@ Public Class E2BooksDayCompany
     End Sub
 End Class
 
-Public Class PartE2BooksDayTests
-    Implements IClassFixture(Of E2BooksDayCompany), IDisposable
+Public Class BooksDayTests
+    Implements IClassFixture(Of BooksDayCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2BooksDayCompany)
+    Public Sub New(ByVal Fixture As BooksDayCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -890,11 +890,11 @@ Public Class PartE2BooksDayTests
 End Class
 
 ''' <summary>
-''' E2ReportsCompany plus account Depreciation under its fixed code 1090, charged on Machinery by
+''' TrialBalanceCompany plus account Depreciation under its fixed code 1090, charged on Machinery by
 ''' journals of 30-Sep-2024 (5000) and 31-Mar-2025 (4000).
 ''' </summary>
-Public Class E2DepreciationCompany
-    Inherits E2ReportsCompany
+Public Class DepreciationCompany
+    Inherits TrialBalanceCompany
 
     Public Sub New()
         Dim Acc As New MasterConfig.udtMasterAcc
@@ -905,13 +905,13 @@ Public Class E2DepreciationCompany
     End Sub
 End Class
 
-Public Class PartE2TestsDepreciationCompany
-    Implements IClassFixture(Of E2DepreciationCompany), IDisposable
+Public Class DepreciationCompanyTests
+    Implements IClassFixture(Of DepreciationCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2DepreciationCompany)
+    Public Sub New(ByVal Fixture As DepreciationCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -938,17 +938,17 @@ Public Class PartE2TestsDepreciationCompany
 End Class
 
 ''' <summary>
-''' E2ReportsCompany of its own, plus journal J/8 adding 2000.25 of Machinery paid from City Bank
+''' TrialBalanceCompany of its own, plus journal J/8 adding 2000.25 of Machinery paid from City Bank
 ''' on 20-Aug-2024 and journal J/9 selling 5000.50 of it into City Bank on 10-Nov-2024.
 ''' </summary>
-Public Class PartE2AssetSaleTests
-    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+Public Class AssetSaleTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
 
     Private ReadOnly Co As MastersFixture.MastersCompany
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2ReportsCompany)
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
         Co = Fixture.Co
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
         If Not Co.Code.ContainsKey("J/8") Then
@@ -1015,13 +1015,13 @@ Public Class PartE2AssetSaleTests
     End Sub
 End Class
 
-Public Class PartE2TestsMonthStartBalance
-    Implements IClassFixture(Of E2ReportsCompany), IDisposable
+Public Class GroupMonthStartBalanceTests
+    Implements IClassFixture(Of TrialBalanceCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly Runner As New ReportRunner(LabelsOnly:=True, Kind:="")
 
-    Public Sub New(ByVal Fixture As E2ReportsCompany)
+    Public Sub New(ByVal Fixture As TrialBalanceCompany)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-IN")
     End Sub
 
@@ -1041,7 +1041,7 @@ End Class
 
 ''' <summary>
 ''' A company of its own for the account ledgers' voucher details: VoucherFixture's masters, the
-''' company record inserted as E2ReportsCompany does, series Main and Branch, and on 10-Jun-2024
+''' company record inserted as TrialBalanceCompany does, series Main and Branch, and on 10-Jun-2024
 ''' receipt R/1 in each series, numbered alike: 100 from Ram Traders (alias RT) into Cash in Main
 ''' and 200 from Shyam and Sons into Cash in Branch; on 12-Jun payment PY/1 of 50 for Packing from
 ''' Cash.
@@ -1074,7 +1074,7 @@ Public Class LedgerDetailsCompany
     End Sub
 End Class
 
-Public Class PartE2LedgerDetailsTests
+Public Class LedgerDetailsTests
     Implements IClassFixture(Of LedgerDetailsCompany), IDisposable
 
     Private ReadOnly Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
