@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The challan, quotation, job work, production and sale analysis reports (part G), run as a
+''' The challan, quotation, job work, production and sale analysis reports, run as a
 ''' report window runs them, on VoucherFixture's company with its June 2024 vouchers, plus the
 ''' company record (books from 1-Apr-2024, Rs. with two decimals) and, in June 2024, the
 ''' challans below saved through InventryVoucherUDT. The item references of the challans
@@ -584,7 +584,7 @@ Public Class JobCardTests
 End Class
 
 ''' <summary>
-''' The job charges and in-house finished goods job work statements on part G's company. The
+''' The job charges and in-house finished goods job work statements on ChallanCompany. The
 ''' finished goods tracking rows (TrackFinishGoods), which screens outside this project write, are
 ''' put in by SQL for job FG-1 of Shyam and Sons: Shirts received on MRN/2 (6, tracking T-6) and
 ''' PCR/1 (3, T-3), of which JW/2 clears 2 of the first and RRI/1 1 of the second; each case takes
@@ -995,7 +995,7 @@ Public Class PartySalesTests
 End Class
 
 ''' <summary>
-''' The sale challan statement on part G's company with a second sale challan, SC/2 to Ram Traders
+''' The sale challan statement on ChallanCompany with a second sale challan, SC/2 to Ram Traders
 ''' on 13-Jun (2 Trouser at 1000, reference 32, nothing adjusted), of the same item and material
 ''' centre as SC/1 just before it.
 ''' </summary>
@@ -1142,7 +1142,7 @@ Public Class InternalChallansTests
 End Class
 
 ''' <summary>
-''' The NRGP receipt register on part G's company with NGR/2, an NRGP receipt (type 5) from Shyam
+''' The NRGP receipt register on ChallanCompany with NGR/2, an NRGP receipt (type 5) from Shyam
 ''' and Sons on 23-Jun of 2 Trouser at 800, saved without a material centre as a company keeping
 ''' none saves it.
 ''' </summary>

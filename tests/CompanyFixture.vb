@@ -2,7 +2,7 @@ Imports System.IO
 Imports GALRAZO
 
 ''' <summary>
-''' One company made the way the program makes it, for the tests of every part: a new data folder
+''' One company made the way the program makes it, for the tests of every report and screen: a new data folder
 ''' named in the registry (HKCU\DollarERP\SetDataDir, model Acc_Model), a company created there by
 ''' the library example's WorkingCompany.Create (CreateCompDB.ACCDatabase with the default rows of
 ''' its InsertDefault… procedures, its working file made by TmpDatabase), and the company opened by

@@ -1,8 +1,8 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The inventory reports of InvRepModule, BatchRepModule, SerialNoRepModule and StockValuationReport
-''' (part F), run as a report window runs them, on VoucherFixture's company with its June 2024
+''' The inventory reports of InvRepModule, BatchRepModule, SerialNoRepModule and StockValuationReport,
+''' run as a report window runs them, on VoucherFixture's company with its June 2024
 ''' vouchers and the items' opening stock in Main Store (Shirt 10 at 450, Trouser 5.5 at 800), saved
 ''' through the item master. Costed as the program costs a saved voucher (ExternalVoucherUDT.AfterSaveRegenerate).
 ''' What screens outside this project write is inserted: the company record (books from

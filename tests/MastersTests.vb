@@ -5,7 +5,7 @@ Imports GALRAZO
 ''' <summary>
 ''' A company made by CreateCompDB.ACCDatabase under a fresh data folder, opened through
 ''' MasterConfig.ActivateAddOn, with one or more masters of each type saved through MasterConfig.
-''' Other parts' tests may build on it (NewCompanyWithMasters).
+''' Other test files may build on it (NewCompanyWithMasters).
 ''' </summary>
 Public Module MastersFixture
     Public Class MastersCompany

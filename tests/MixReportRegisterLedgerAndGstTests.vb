@@ -1,8 +1,8 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The MixReport reports of part L, run as a report window runs them, on part K's company
-''' (MixReportCompany: VoucherFixture's June 2024 vouchers and what part K adds to them).
+''' The register, GST, ledger, stock and bill reports of MixReport, run as a report window runs
+''' them, on MixReportCompany (VoucherFixture's June 2024 vouchers and what it adds to them).
 ''' Dates show as the program's users see them (en-IN, dd-MM-yyyy).
 ''' </summary>
 Public Class MixReportRegisterLedgerAndGstTests
@@ -182,7 +182,7 @@ Public Class MixReportRegisterLedgerAndGstTests
     <Fact>
     Public Sub StockReportsValueTheStockOfEachGroupAndCentre()
         ' Opening: Shirt 10 (4500), Trouser 5.5 (4400), in Main Store.
-        ' The groups with no opening stock (part K's fixture adds more) follow with zeros.
+        ' The groups with no opening stock (MixReportCompany adds more) follow with zeros.
         Assert.Equal({"Garments|15.50|Units|8,900.00", "      General|0.00|Units|0.00"}, Rows(Run("loadOpeningStockGrouped", 0, "ALL", 2, "ALL", 4, #4/1/2024#, 6, "Y", 7, "Y", 8, "Name")).Take(2).ToArray())
         ' On 30-Jun: Shirt 26, Trouser 17.5 in all centres.
         Dim L = Run("loadGroupClsstk", 0, T, 1, "Garments", 2, "ALL", 3, "ALL", 5, "N", 6, "Y")
@@ -192,7 +192,7 @@ Public Class MixReportRegisterLedgerAndGstTests
         L = Run("loadClosingStockMCWise2", 0, "ALL", 3, "ALL", 6, T, 7, "Name", 8, "Main", 9, "Y", 10, "Y", 11, "Y", 12, "Y", 13, "Y")
         Assert.StartsWith("Main Store|37.50|", Row(L, 0))
         ' Shirt: 10 + 20 bought, 7 sold, 1 returned; Trouser: 5.5 + 15 bought, 1 sent back, 2 sold.
-        ' (Part K's fixture adds Kurta, Saree and Stole, left out here.)
+        ' (MixReportCompany adds Kurta, Saree and Stole, left out here.)
         Dim Activity = Rows(Run("loadStockActivity", 0, F, 1, T, 2, "Y")).Where(Function(R) R.StartsWith("Shirt|") Or R.StartsWith("Trouser|"))
         Assert.Equal({"Shirt|10.00", "Trouser|5.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Take(2))).ToArray())
         Assert.Equal({"20.00|9,000.00|30.00|0.00|0.00|7.00|1.00|24.00", "15.00|11,750.00|20.50|1.00|800.00|2.00|0.00|17.50"}, Activity.Select(Function(R) String.Join("|", R.Split("|"c).Skip(4).Take(8))).ToArray())
@@ -405,7 +405,7 @@ End Class
 
 ''' <summary>
 ''' Bills Receivable and Bills Payable for one account with the adjustment rows and narration
-''' shown, ledger balance off, on part K's company.
+''' shown, ledger balance off, on MixReportCompany.
 ''' </summary>
 Public Class BillAdjustmentTests
     Implements IClassFixture(Of MixReportCompany), IDisposable
@@ -462,8 +462,8 @@ Public Class NettSalesTests
 End Class
 
 ''' <summary>
-''' The one-party ledger's reconcile filter, the point ledgers and item versus parameter, on part
-''' K's company.
+''' The one-party ledger's reconcile filter, the point ledgers and item versus parameter, on
+''' MixReportCompany.
 ''' </summary>
 Public Class LedgerAndPointTests
     Implements IClassFixture(Of MixReportCompany), IDisposable
@@ -526,7 +526,7 @@ Public Class LedgerAndPointTests
     End Sub
 End Class
 
-''' <summary>More MixReport reports of part L, each on its own MixReportCompany.</summary>
+''' <summary>More MixReport reports, each on its own MixReportCompany.</summary>
 Public Class LedgerAndColumnarTests
     Implements IClassFixture(Of MixReportCompany), IDisposable
 
@@ -592,7 +592,7 @@ Public Class LedgerAndColumnarTests
 End Class
 
 ''' <summary>
-''' The columnar sales analyses and the bin stock of one centre, on part K's company: Ram Traders
+''' The columnar sales analyses and the bin stock of one centre, on MixReportCompany: Ram Traders
 ''' bought 5 Shirt and 2 Trouser (S/1) and sent 1 Shirt back (SR/1), Gita Stores 2 Shirt (S/2),
 ''' all from Main Store; both are Local Debtors.
 ''' </summary>
@@ -654,7 +654,7 @@ End Class
 
 ''' <summary>
 ''' Stock by centre for one item, the GST payable row, the group closing stock's footer and the
-''' bundle ledger of one centre, on part K's company.
+''' bundle ledger of one centre, on MixReportCompany.
 ''' </summary>
 Public Class StockByCentreTests
     Implements IClassFixture(Of MixReportCompany), IDisposable
@@ -713,7 +713,7 @@ Public Class StockByCentreTests
 End Class
 
 ''' <summary>
-''' The bank's entries of all kinds, on part K's company: each amount counts once in the footer.
+''' The bank's entries of all kinds, on MixReportCompany: each amount counts once in the footer.
 ''' </summary>
 Public Class BankEntriesFooterTests
     Implements IClassFixture(Of MixReportCompany)
@@ -732,7 +732,7 @@ Public Class BankEntriesFooterTests
 End Class
 
 ''' <summary>
-''' The group opening stock valued by the latest purchases, on part K's company with one more sale.
+''' The group opening stock valued by the latest purchases, on MixReportCompany with one more sale.
 ''' </summary>
 Public Class GroupOpeningStockValueTests
     Implements IClassFixture(Of MixReportCompany)
@@ -763,7 +763,7 @@ End Class
 
 ''' <summary>
 ''' A bank opening without a second account, the group closing stock of one centre, before a
-''' bundle and of an item without stock, and the stock status of moved items only, on part K's company.
+''' bundle and of an item without stock, and the stock status of moved items only, on MixReportCompany.
 ''' </summary>
 Public Class OpeningsAndStockFiltersTests
     Implements IClassFixture(Of MixReportCompany), IDisposable
@@ -826,7 +826,7 @@ Public Class OpeningsAndStockFiltersTests
 End Class
 
 ''' <summary>
-''' Bill-wise profitability and the payables of all accounts, on part K's company.
+''' Bill-wise profitability and the payables of all accounts, on MixReportCompany.
 ''' </summary>
 Public Class BillProfitAndPayablesTests
     Implements IClassFixture(Of MixReportCompany), IDisposable
@@ -863,7 +863,7 @@ Public Class BillProfitAndPayablesTests
 End Class
 
 ''' <summary>
-''' The production variance in all three units, on part K's company: WO/1 asks for 6 Shirt and
+''' The production variance in all three units, on MixReportCompany: WO/1 asks for 6 Shirt and
 ''' 2 Blue Kurta by Stitching, SJ/1 makes 2 Shirt and 1 Kurta.
 ''' </summary>
 Public Class ProductionVarianceInAllUnitsTests
@@ -885,7 +885,7 @@ Public Class ProductionVarianceInAllUnitsTests
 End Class
 
 ''' <summary>
-''' The items generated on work orders by size (the third parameter), on part K's company: WO/1's
+''' The items generated on work orders by size (the third parameter), on MixReportCompany: WO/1's
 ''' 2 Blue Kurta by Stitching, given size M here.
 ''' </summary>
 Public Class ItemGeneratedBySizeTests

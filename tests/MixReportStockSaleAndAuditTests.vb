@@ -1,8 +1,8 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The MixReport reports of part K, run as a report window runs them, on part F's company
-''' (VoucherFixture's June 2024 vouchers, costed, with opening stock and Shirt's batch B-1), plus:
+''' The stock, sale, audit and work order reports of MixReport, run as a report window runs them,
+''' on CostedStockCompany (VoucherFixture's June 2024 vouchers, costed, with opening stock and Shirt's batch B-1), plus:
 ''' the report working file (CreateCompDB.TmpDatabase); account group Cash-in-Hand under its fixed
 ''' code 111 with Petty Cash; Gita Stores (Local Debtors) with salesman Mohan at 2.5%; on 22-Jun-2024
 ''' sale S/2 of 2 Shirt (0.2 Box) at 700 to Gita Stores; on 23-Jun receipt R/2 of 1000 from Gita Stores into
@@ -47,7 +47,7 @@ Public Class MixReportCompany
         Next
         ' SO/1 and PO/1 saved again as fixed orders (rec types 3 and 18), which raise a reference for
         ' each line, and DN/1 and MR/1 as issued and received against them (adjusting rec types 3
-        ' and 18), which take their quantities out of those references; costed again as part F costs them.
+        ' and 18), which take their quantities out of those references; costed again as CostedStockCompany costs them.
         Dim Items As Object() = {New Object() {Co.Code("Shirt"), 20.0, 450.0}, New Object() {Co.Code("Trouser"), 10.0, 800.0}}
         For Each V As Object() In {New Object() {SALE_ORDER, "SO/1", 5, "Ram Traders", "GST Sale", Items, 3, 0},
                                    New Object() {PURCHASE_ORDER, "PO/1", 5, "Shyam and Sons", "GST Purchase", Items, 18, 0},
@@ -162,7 +162,7 @@ Public Class MixReportCompany
         Ref(6, 41, 2, "S/2", SALE, "Ram Traders", "Shirt", 1, -1, -450)
         DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & ", V5 = 0, V6 = 1, T3 = '1' WHERE RefCode = 6")
         ' ST/1 also sends 3 Red Kurta for Stitching (only its reference is kept here, so the stock
-        ' stays as the other parts count it), 1 back by S/2; Kurtas' own parameter, Colour.
+        ' stays as the other tests count it), 1 back by S/2; Kurtas' own parameter, Colour.
         Ref(7, 41, 1, "ST/1", STOCK_TRANSFER, "Ram Traders", "Kurta", 2, 3, 1200)
         Ref(7, 41, 2, "S/2", SALE, "Ram Traders", "Kurta", 1, -1, -400)
         DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET V4 = " & Co.Code("Stitching") & ", V5 = 0, V6 = 1, T3 = '1', Para1 = 'Red', Para2 = '', Para3 = '', Para4 = '', Para5 = '' WHERE RefCode = 7")
@@ -724,7 +724,7 @@ Public Class StockDetailPeriodTests
 End Class
 
 ''' <summary>
-''' The work order report with adjustment details, on part K's company: WO/1 asks for 6 Shirt
+''' The work order report with adjustment details, on MixReportCompany: WO/1 asks for 6 Shirt
 ''' (18-Jun), SJ/1 makes 2 of them (19-Jun).
 ''' </summary>
 Public Class WorkOrderAdjustmentReportTests
@@ -848,7 +848,7 @@ Public Class RangesAndBalancesTests
     End Sub
 End Class
 
-''' <summary>Reports of part K run with the filters and the refresh box a report window passes, on MixReportCompany.</summary>
+''' <summary>MixReport reports run with the filters and the refresh box a report window passes, on MixReportCompany.</summary>
 Public Class ReportFilterTests
     Implements IClassFixture(Of MixReportCompany)
     Private ReadOnly R As New ReportRunner(Count:=40, LabelsOnly:=True)

@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The MRP, parameter, quotation, search and other reports of MixReport3 and MixReports (part N),
+''' The MRP, parameter, quotation, search and other reports of MixReport3 and MixReports,
 ''' run as a report window runs them, on VoucherFixture's company with its June 2024 vouchers,
 ''' plus the company record (books from 1-Apr-2024, Rs. with two decimals) and the company's two
 ''' item parameters (Colour, Size; Configuration2 and ParameterConfig, kept by the settings

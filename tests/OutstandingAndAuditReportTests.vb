@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The company the outstanding, gate pass, audit and approval reports (part I) run on:
+''' The company the outstanding, gate pass, audit and approval reports run on:
 ''' VoucherFixture's company with June 2024 vouchers, plus the company record (financial year
 ''' and books from 1-Apr-2024, currency Rs. with two decimals, English dates), which screens
 ''' outside this project write and so is inserted, as AccountSummaryAndRegisterTests does; the outstanding reports'
@@ -158,7 +158,7 @@ Public Class OutstandingCompany
 End Class
 
 ''' <summary>
-''' Shared by the part I test classes: runs a report of class Cls with dates shown as the
+''' Shared by this file's test classes: runs a report of class Cls with dates shown as the
 ''' program's users see them (en-IN, dd-MM-yyyy) and the ageing slabs a report window sets from
 ''' the company's time slabs (0-10, 11-20, 21-30 days and over).
 ''' </summary>
@@ -803,7 +803,7 @@ Public Class BillsSummaryAndMismatchTests
 End Class
 
 ''' <summary>
-''' The ageing reports' bill rows on the part I fixture: with bill details, each account's bills
+''' The ageing reports' bill rows on OutstandingCompany: with bill details, each account's bills
 ''' are listed under it (Hari Stores S/2 1180 and J/2 300, Ram Traders S/1 1700, Shyam and Sons
 ''' PR/1 896, as on 30-Jun-2024) and counted once in the footer; and on a machine that reads dates
 ''' month first.

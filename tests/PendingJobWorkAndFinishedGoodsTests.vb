@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' Part K's company (MixReportCompany) plus the job work that the job work screens, which are outside
+''' MixReportCompany plus the job work that the job work screens, which are outside
 ''' this project, keep: job JW-1 of Ram Traders, 10 Shirt at 450 sent out on DN/1 (18-Jun, due
 ''' 25-Jun) and 4 back on MR/1 (20-Jun); job JW-2 of Shyam and Sons, 8 Trouser at 800 received on
 ''' ST/1 (19-Jun) and 3 sent back on SJ/1 (21-Jun). Each is kept as the reports read it: the job
@@ -62,7 +62,7 @@ Public Class PendingJobWorkCompany
 End Class
 
 ''' <summary>
-''' The pending job work and finished goods reports of MixReport2 (MixReport2.30 on, part M1),
+''' The pending job work and finished goods reports of MixReport2 (MixReport2.30 on),
 ''' run as a report window runs them. Dates show as the program's users see them (en-IN).
 ''' </summary>
 Public Class PendingJobWorkAndFinishedGoodsTests

@@ -1,9 +1,9 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The pending order and pending challan reports of MixReport2 (part M1, files MixReport2.vb to
-''' MixReport2.29.vb, MixReport21*.vb), run as a report window runs them, on part K's company
-''' (MixReportCompany: VoucherFixture's June 2024 vouchers, the order lines of SO/1 and PO/1). The
+''' The pending order and pending challan reports of MixReport2 (files MixReport2.vb to
+''' MixReport2.29.vb, MixReport21*.vb), run as a report window runs them, on MixReportCompany
+''' (VoucherFixture's June 2024 vouchers, the order lines of SO/1 and PO/1). The
 ''' voucher screens write the reference lines (VchItemRef) these reports read, so they are
 ''' inserted: DN/1 as sale challan (rectype 8) of 2 Shirt at 600, S/1 adjusting 1 of them and 5
 ''' Shirt of SO/1; MR/1 as purchase challan (rectype 25) and as returnable material receipt
@@ -428,7 +428,7 @@ Public Class PendingOrderAndChallanTests
 End Class
 
 ''' <summary>
-''' On part K's company with PendingOrderAndChallanTests' references and job work types: PO/1's Shirt line
+''' On MixReportCompany with PendingOrderAndChallanTests' references and job work types: PO/1's Shirt line
 ''' (refcode 3, rectype 18), which the order screen saves as 20 for +9,000, shows its order row at
 ''' +450 and +9,000 with the price column on, like MR/1's 3 adjusted at 450; job work in and out
 ''' by item group (Shirt's group) list the challans' lines of the group's items.
@@ -469,15 +469,15 @@ End Class
 ''' </summary>
 Public Class DrilledAdjustmentStatementsKeepTheMcAndShowAllUnits
     Implements IClassFixture(Of MixReportCompany), IDisposable
-    ' Puts in part M1's reference lines and the en-IN culture; Dispose gives the culture back.
-    Private ReadOnly Part As PendingOrderAndChallanTests
+    ' Puts in PendingOrderAndChallanTests' reference lines and the en-IN culture; Dispose gives the culture back.
+    Private ReadOnly References As PendingOrderAndChallanTests
 
     Public Sub New(ByVal Fixture As MixReportCompany)
-        Part = New PendingOrderAndChallanTests(Fixture)
+        References = New PendingOrderAndChallanTests(Fixture)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Part.Dispose()
+        References.Dispose()
     End Sub
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' Part K's company plus quotations, an indent, returnable, rented and job work goods, saved through
+''' MixReportCompany plus quotations, an indent, returnable, rented and job work goods, saved through
 ''' InventryVoucherUDT under no rec type, with their reference lines (VchItemRef) as the voucher
 ''' screens write them: SQ/1 of 10-Jun quotes Ram Traders 5 Shirt at 600 (refcode 5,
 ''' rectype 2), of which SO/1 took 2; indent IN/1 of 12-Jun asks Main Store for 8 Shirt at 450
@@ -11,7 +11,7 @@ Public Class QuotationAndReturnableCompany
     Inherits MixReportCompany
 
     Public Sub New()
-        ' The bin of part K's order lines: none (0), as the voucher screens write it when bins are off.
+        ' The bin of MixReportCompany's order lines: none (0), as the voucher screens write it when bins are off.
         DatabaseHandles.Connection2.Execute("UPDATE VchItemRef SET BinCode = 0 WHERE BinCode IS NULL")
         Co.Code("SQ/1") = VoucherFixture.SaveInv(Co, SALE_QUOTATION, "SQ/1", #6/10/2024#, Co.Code("Ram Traders"), Co.Code("GST Sale"), {New Object() {Co.Code("Shirt"), 5.0, 600.0}}, Nothing)
         Co.Code("IN/1") = VoucherFixture.SaveInv(Co, INDENT, "IN/1", #6/12/2024#, 0, 0, {New Object() {Co.Code("Shirt"), 8.0, 450.0}}, Nothing)
@@ -118,7 +118,7 @@ End Class
 
 ''' <summary>
 ''' The pending order, quotation, indent, job work, returnable material and rent reports of MixReport2
-''' (part M2), run as a report window runs them, on QuotationAndReturnableCompany (part K's company: VoucherFixture's
+''' run as a report window runs them, on QuotationAndReturnableCompany (MixReportCompany: VoucherFixture's
 ''' June 2024 vouchers, the order lines of SO/1 and PO/1 and what cleared them; plus the quotation,
 ''' indent, returnable, rent and job work lines above). Dates show as the program's users see them (en-IN,
 ''' dd-MM-yyyy).

@@ -1,8 +1,8 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The tax and analysis reports of part H (VATReportModule, GSTRepModule, TDSTCSRepModule,
-''' SaleAnalysRepModule, PurAnalysRepModule), run as a report window runs them, on VoucherFixture's
+''' The tax and analysis reports of VATReportModule, GSTRepModule, TDSTCSRepModule,
+''' SaleAnalysRepModule and PurAnalysRepModule, run as a report window runs them, on VoucherFixture's
 ''' company with its June 2024 vouchers (P/1 purchase of 20 Shirt at 450 and 10 Trouser at 800 from
 ''' Shyam and Sons, S/1 sale of 5 Shirt at 600 and 2 Trouser at 1000 to Ram Traders, SR/1 return of
 ''' 1 Shirt, PR/1 return of 1 Trouser, all at GST 6% + 6%), plus: the company record (financial

@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The transaction lists of ReportTransactionList (part J), run as a report window runs them, on
+''' The transaction lists of ReportTransactionList, run as a report window runs them, on
 ''' VoucherFixture's company with June 2024 vouchers, plus, saved through InventryVoucherUDT: on
 ''' 20-Jun-2024 one voucher of each kind the fixture has none of (quotations, gate passes, work
 ''' order, indent, packing list, stock taking, job work, internal challans, job card, weighbridge,
@@ -271,7 +271,7 @@ Public Class TransactionListTests
     End Sub
 End Class
 
-''' <summary>Part J's filters written as text, for ReportRunner.</summary>
+''' <summary>The transaction lists' filters written as text, for ReportRunner.</summary>
 Friend Module TransactionListFilters
     ''' <summary>
     ''' The filters of Spec ("index=value;..."; "S" stands for all series, the dates From and To and
@@ -294,7 +294,7 @@ Friend Module TransactionListFilters
 End Module
 
 ''' <summary>
-''' Part J's lists on lines the fixture's vouchers don't have: each case saves its own vouchers
+''' The transaction lists on lines the fixture's vouchers don't have: each case saves its own vouchers
 ''' (from August 2024, a month for each test) through InventryVoucherUDT in TransactionListsCompany's company.
 ''' </summary>
 Public Class ReturnsQuotationsOrdersAndGatePassesListTests
@@ -469,7 +469,7 @@ Public Class MaterialReceiptsListTests
 End Class
 
 ''' <summary>
-''' Part J's lists with more of their filters on, on TransactionListsCompany's vouchers: the marker
+''' The transaction lists with more of their filters on, on TransactionListsCompany's vouchers: the marker
 ''' column of unapproved vouchers, the narrations and optional fields of credit notes.
 ''' </summary>
 Public Class CreditNotesAndStockTransfersListTests
@@ -543,7 +543,7 @@ Public Class CreditNotesAndStockTransfersListTests
 End Class
 
 ''' <summary>
-''' More of part J's lists on TransactionListsCompany, each test on vouchers of its own month saved through
+''' More of the transaction lists on TransactionListsCompany, each test on vouchers of its own month saved through
 ''' the program, with the optional fields a voucher keeps in VchOtherInfo (written by the optional
 ''' window, outside this project).
 ''' </summary>
@@ -791,7 +791,7 @@ Public Class PackingListsIndentsReceiptsAndStockCountsTests
 End Class
 
 ''' <summary>
-''' More of part J's lists, each over vouchers a test saves in a month of its own on TransactionListsCompany,
+''' More of the transaction lists, each over vouchers a test saves in a month of its own on TransactionListsCompany,
 ''' through the program's calls; by SQL only what no code of this project writes: a voucher's
 ''' optional fields (VchOtherInfo, the voucher screen's), a voucher cancelled (Tran1.Cancelled,
 ''' the cancel step's), the voucher type of a series (series config, Master1.V1).
@@ -1008,7 +1008,7 @@ Public Class IndentLinesOfAnotherCentreTests
 End Class
 
 ''' <summary>
-''' Part J's lists on a line's serial numbers and on a QC production line without a material
+''' The transaction lists on a line's serial numbers and on a QC production line without a material
 ''' centre, each case on vouchers of its own month of early 2025 saved through InventryVoucherUDT.
 ''' </summary>
 Public Class SerialsAndQCProductionListTests

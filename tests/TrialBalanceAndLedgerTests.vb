@@ -1,7 +1,8 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The account reports of AccRepModule part E2, run as a report window runs them, on
+''' The trial balance, cost centre, interest, depreciation and ledger reports of AccRepModule, run
+''' as a report window runs them, on
 ''' VoucherFixture's company with June 2024 vouchers, plus: groups Fixed Assets, Cash-in-Hand and
 ''' Bank Accounts under their fixed codes 104, 111 and 112 with accounts Machinery (opening 100000
 ''' Dr, depreciation 15% a year, 7.5% for half a year), Petty Cash and City Bank (opening 10000

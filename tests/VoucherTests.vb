@@ -2,7 +2,7 @@ Imports GALRAZO
 
 ''' <summary>
 ''' Vouchers saved through AccountingVoucherUDT.SetAccvchDetails and InventryVoucherUDT.SaveInvVoucher
-''' on a company with masters (MastersFixture). NewCompanyWithVouchers gives the report parts a
+''' on a company with masters (MastersFixture). NewCompanyWithVouchers gives the report tests a
 ''' company with a few vouchers of each kind.
 ''' </summary>
 Public Module VoucherFixture
@@ -667,7 +667,7 @@ Public Class VoucherTests
         Assert.Equal(5.0, CDbl(MastersFixture.ReadValue("SELECT V1 FROM Tran2 WHERE TranType = 1 AND SrNo = 1 AND VchCode = " & Code)))
     End Sub
 
-    ' ---- Issue 24: what the stock, order and GST reports read from the saves ----
+    ' ---- What the stock, order and GST reports read from the saves ----
 
     <Fact>
     Public Sub OpeningStockInTwoCentresRunsThroughTheStockReports()
