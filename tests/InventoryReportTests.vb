@@ -298,7 +298,7 @@ Public Class InventoryReportTests
     <Fact>
     Public Sub StockValuationReportHandsOnToTheCoreReportGlobals()
         ' The report globals live in AppGlobals; StockValuationReport.ReportOptions reads and writes them.
-        Dim Svr As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.StockValuationReport", True)
+        Dim Svr As Type = GetType(StockValuationReport)
         Dim Options As Type = Svr.GetNestedType("ReportOptions")
         AppGlobals.reportAbort = True
         Assert.True(Options.GetProperty("reportAbort").GetValue(Nothing))
@@ -313,7 +313,7 @@ Public Class InventoryReportTests
     <Fact>
     Public Sub RefreshWhileLoadingOnlyStopsTheLoad()
         ' A second call with Refresh checked while a load is flagged raises the stop flags and returns.
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.InvRepModule", True)
+        Dim Reports As Type = GetType(InvRepModule)
         Dim L As New Windows.Forms.ListView
         L.Columns.Add("kept")
         Dim Args As Object() = {New Windows.Forms.Label, New Windows.Forms.ProgressBar, L, New ArrayList, New String(49) {}, New Windows.Forms.Label, New Windows.Forms.Label, New Windows.Forms.Label,

@@ -84,8 +84,7 @@ Public Class PendingJobWorkAndFinishedGoodsTests
     ''' filters given by index (the others ""), and gives its rows' cells joined by "|".
     ''' </summary>
     Private Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As String()
-        ' Named rather than typed, so this file builds while part M1's files are still out of the build.
-        Dim Type As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.MixReport2", True)
+        Dim Type As Type = GetType(MixReport2)
         Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("", 40).ToArray())
         RF(3) = "01-06-2024" : RF(4) = "30-06-2024" : RF(5) = "Dated"
         For i As Integer = 0 To Filters.Length - 1 Step 2

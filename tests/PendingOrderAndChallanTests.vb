@@ -105,8 +105,7 @@ Public Class PendingOrderAndChallanTests
     ''' footer, the filters given by index (the others ""), the stop flag cleared.
     ''' </summary>
     Private Function Run(ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        ' Named rather than typed, so this file builds while part M1's files are still out of the build.
-        Dim Type As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.MixReport2", True)
+        Dim Type As Type = GetType(MixReport2)
         Dim M As Reflection.MethodInfo = Type.GetMethod(Proc)
         Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("", 40).ToArray())
         For i As Integer = 0 To Filters.Length - 1 Step 2

@@ -31,7 +31,6 @@ Public Class ReportRunner
     ''' parameter by name. Returns the filled list.
     ''' </summary>
     Public Function Run(ByVal Cls As String, ByVal Proc As String, ByVal ParamArray Filters() As Object) As Windows.Forms.ListView
-        ' Named rather than typed, so the tests build while a part's files are still out of the build.
         Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO." & Cls, True)
         Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
         Dim RF As New ArrayList(Enumerable.Repeat(Of Object)(Filler, Count).ToArray())

@@ -98,8 +98,7 @@ Public Class TransactionListTests
     ''' </summary>
     Private Function Run(ByVal Proc As String, ByVal ReportID As String, ByVal Spec As String, ByVal From As Date, ByVal [To] As Date,
                          Optional ByVal Refresh As Boolean = False, Optional ByVal List As Windows.Forms.ListView = Nothing, Optional ByVal PickedItems As String = "") As Windows.Forms.ListView
-        ' Named rather than typed, so this file builds while part J's files are still out of the build.
-        Dim Reports As Type = GetType(AppGlobals).Assembly.GetType("GALRAZO.ReportTransactionList", True)
+        Dim Reports As Type = GetType(ReportTransactionList)
         Dim M As Reflection.MethodInfo = Reports.GetMethod(Proc)
         Dim RF As New ArrayList(Enumerable.Repeat(Of Object)("N", 30).ToArray())
         For Each Part As String In Spec.Split(";"c)
