@@ -350,7 +350,7 @@ Partial Public Class AccRepModule
                                 TmpCurCol = 0
 
                                 ' setting  OtherAmt
-                                tmpOtherAmt = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("OtherAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                tmpOtherAmt = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("OtherAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
 
                                 If StockValuationReport.ReportState.Comp_CompanyDateType = StockValuationReport.DateFormatTag Then
                                     TmpStrArr(0 + TmpCurCol) = FormatCompanyDate(RsMasterMain.Fields("dated").Value)
@@ -443,14 +443,14 @@ Partial Public Class AccRepModule
                                     If StockValuationReport.ReportState.Comp_Country <> "India" Then
                                         ' Outside India the three tax columns are Taxable, Tax and
                                         ' Other. Tax takes the summed SGST field.
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
                                         ' Other Amt is GrandTotal minus the gstsummary sum.
@@ -464,24 +464,24 @@ Partial Public Class AccRepModule
 
                                         TmpCurCol = TmpCurCol + 1
                                     Else
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
-                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
+                                        TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.AppSettings.ItemPriceDecimal)
                                         If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                        Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                         TmpCurCol = TmpCurCol + 1
                                         TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
@@ -666,13 +666,13 @@ Partial Public Class AccRepModule
                                     If ReportFilters(11) = "Y" Then
                                         Dim TmpCgstSgstAmt As Double = 0
                                         If StockValuationReport.ReportState.Comp_Country <> "India" Then
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
                                             TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
                                             If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
@@ -681,21 +681,21 @@ Partial Public Class AccRepModule
                                             Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + TmpCgstSgstAmt, 2)
                                             TmpCurCol = TmpCurCol + 1
                                         Else
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
-                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                            TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                             If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                            Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
                                             TmpCurCol = TmpCurCol + 1
                                             TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
                                             If TmpCgstSgstAmt < 0 Then TmpCgstSgstAmt = NumberToWords.FormatAmount(TmpCgstSgstAmt, AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
@@ -876,14 +876,14 @@ Partial Public Class AccRepModule
                         If ReportFilters(11) = "Y" Then
                             Dim TmpCgstSgstAmt As Double = 0
                             If StockValuationReport.ReportState.Comp_Country <> "India" Then
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
                                 TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
@@ -894,24 +894,24 @@ Partial Public Class AccRepModule
 
                                 TmpCurCol = TmpCurCol + 1
                             Else
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalTaxableAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalIgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalCgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
-                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
+                                TmpStrArr(0 + TmpCurCol) = NumberToWords.FormatAmount(RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), AppGlobals.CompanyInfo2.CurrencyDecimalPlace)
                                 If Len(Trim(Throw_Total_Footer(0 + TmpCurCol))) = 0 Then Throw_Total_Footer(0 + TmpCurCol) = 0
-                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + DbAmount(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
+                                Throw_Total_Footer(0 + TmpCurCol) = NumberToWords.FormatAmount(Throw_Total_Footer(0 + TmpCurCol) + RecalculateBalance.Num(RsMasterMain.Fields("TotalSgstAmt").Value), 2)
 
                                 TmpCurCol = TmpCurCol + 1
                                 TmpCgstSgstAmt = RsMasterMain.Fields("GrandTotal").Value - tmpOtherAmt
@@ -1086,11 +1086,4 @@ Partial Public Class AccRepModule
         Application.DoEvents()
     End Sub
 
-    ''' <summary>A summed amount of the query, 0 where the voucher has no rows to sum (NULL).</summary>
-    Private Function DbAmount(ByVal Value As Object) As Double
-        If IsDBNull(Value) Then
-            Return 0
-        End If
-        Return CDbl(Value)
-    End Function
 End Class

@@ -890,7 +890,7 @@ Partial Public Class JobWorkRepModule
                             End If
                         End If
                         If ReportFilters(9) = "All" Then
-                            If (PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("mqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("aqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("sqty1").Value)) Then
+                            If (RecalculateBalance.Num(RcdReader.Fields("mpqty1").Value) = 0 Or RecalculateBalance.Num(RcdReader.Fields("mpqty1").Value) = RecalculateBalance.Num(RcdReader.Fields("mqty1").Value)) Or (RecalculateBalance.Num(RcdReader.Fields("apqty1").Value) = 0 Or RecalculateBalance.Num(RcdReader.Fields("apqty1").Value) = RecalculateBalance.Num(RcdReader.Fields("aqty1").Value)) Or (RecalculateBalance.Num(RcdReader.Fields("spqty1").Value) = 0 Or RecalculateBalance.Num(RcdReader.Fields("spqty1").Value) = RecalculateBalance.Num(RcdReader.Fields("sqty1").Value)) Then
                                 newitem.Tag = RcdReader.Fields("vchcode").Value & ";" & RcdReader.Fields("series").Value & ";" & RcdReader.Fields("vchtype").Value & ";"
                             Else
                                 newitem.Tag = "PendingfinishgoodsoutItemwiseParadet" & ";" & RcdReader.Fields("pname").Value & ";" & RcdReader.Fields("jobid").Value & ";" & RcdReader.Fields("Iname").Value & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & RcdReader.Fields("rectype").Value & ";" & RcdReader.Fields("par1").Value & ";" & RcdReader.Fields("par2").Value & ";" & RcdReader.Fields("par3").Value & ";" & RcdReader.Fields("par4").Value & ";" & RcdReader.Fields("par5").Value & ";"
@@ -1139,7 +1139,7 @@ Partial Public Class JobWorkRepModule
                             End If
                         End If
                         If ReportFilters(9) = "All" Then
-                            If (PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("mpqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("mqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("apqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("aqty1").Value)) Or (PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = 0 Or PendingFGOutQtyOrZero(RcdReader.Fields("spqty1").Value) = PendingFGOutQtyOrZero(RcdReader.Fields("sqty1").Value)) Then
+                            If (RecalculateBalance.Num(RcdReader.Fields("mpqty1").Value) = 0 Or RecalculateBalance.Num(RcdReader.Fields("mpqty1").Value) = RecalculateBalance.Num(RcdReader.Fields("mqty1").Value)) Or (RecalculateBalance.Num(RcdReader.Fields("apqty1").Value) = 0 Or RecalculateBalance.Num(RcdReader.Fields("apqty1").Value) = RecalculateBalance.Num(RcdReader.Fields("aqty1").Value)) Or (RecalculateBalance.Num(RcdReader.Fields("spqty1").Value) = 0 Or RecalculateBalance.Num(RcdReader.Fields("spqty1").Value) = RecalculateBalance.Num(RcdReader.Fields("sqty1").Value)) Then
                                 newitem.Tag = RcdReader.Fields("vchcode").Value & ";" & RcdReader.Fields("series").Value & ";" & RcdReader.Fields("vchtype").Value & ";"
                             Else
                                 newitem.Tag = "PendingfinishgoodsoutItemwiseParadet" & ";" & RcdReader.Fields("pname").Value & ";" & RcdReader.Fields("jobid").Value & ";" & RcdReader.Fields("Iname").Value & ";" & ReportFilters(6) & ";" & ReportFilters(7) & ";" & ReportFilters(8) & ";" & ReportFilters(9) & ";" & RcdReader.Fields("rectype").Value & ";" & RcdReader.Fields("par1").Value & ";" & RcdReader.Fields("par2").Value & ";" & RcdReader.Fields("par3").Value & ";" & RcdReader.Fields("par4").Value & ";" & RcdReader.Fields("par5").Value & ";"
@@ -1164,11 +1164,6 @@ Partial Public Class JobWorkRepModule
         PrgressBar.Visible = False
         Application.DoEvents()
     End Sub
-
-    Private Function PendingFGOutQtyOrZero(ByVal Value As Object) As Double
-        If IsDBNull(Value) Then Return 0
-        Return CDbl(Value)
-    End Function
 
     Private Sub AddPendingFGOutItemQty(ByVal Row As System.Windows.Forms.ListViewItem, ByVal Throw_Total_Footer() As String, ByVal Col As Integer, ByVal Qty As Object)
         If IsDBNull(Qty) Then Exit Sub

@@ -153,22 +153,22 @@ Dim ICnt As Long
                     Filtertrue = True
                 ElseIf ReportFilters(4) = "Settled" Then
                     Filtertrue = False
-                    If SettlementFieldAmount(Rs2.Fields("CashAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card1Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card2Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card3Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card4Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card5Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card6Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card7Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card8Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card9Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("Card10Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("ChequeAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
-                    If SettlementFieldAmount(Rs2.Fields("PartyAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("CashAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card1Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card2Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card3Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card4Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card5Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card6Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card7Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card8Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card9Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("Card10Amount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("ChequeAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("PartyAmount").Value) > 0 And Filtertrue = False Then Filtertrue = True
                 ElseIf ReportFilters(4) = "Un Settled" Then
                     Filtertrue = False
-                    If SettlementFieldAmount(Rs2.Fields("CashAmount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card1Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card2Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card3Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card4Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card5Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card6Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card7Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card8Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card9Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("Card10Amount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("ChequeAmount").Value) = 0 And SettlementFieldAmount(Rs2.Fields("PartyAmount").Value) = 0 Then Filtertrue = True
+                    If RecalculateBalance.Num(Rs2.Fields("CashAmount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card1Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card2Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card3Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card4Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card5Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card6Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card7Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card8Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card9Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("Card10Amount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("ChequeAmount").Value) = 0 And RecalculateBalance.Num(Rs2.Fields("PartyAmount").Value) = 0 Then Filtertrue = True
                 ElseIf ReportFilters(4) = "Mis Matched" Then
                     ' Holds the voucher's total from the amount field, not the PartyAmount column.
                     Dim PartyAmount As Decimal = 0
@@ -235,10 +235,5 @@ Dim ICnt As Long
         Application.DoEvents()
 
     End Sub
-
-    Private Function SettlementFieldAmount(ByVal FieldValue As Object) As Double
-        If IsDBNull(FieldValue) Then Return 0
-        Return CDbl(FieldValue)
-    End Function
 
 End Class

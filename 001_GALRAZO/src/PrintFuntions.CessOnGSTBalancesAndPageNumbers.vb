@@ -19,7 +19,7 @@ Partial Public Class PrintFuntions
         If Recordset2.RecordCount > 0 Then
             ' Only the first sum is checked for null; a null sum of another level counts as 0.
             If IsDBNull(Recordset2.Fields(0).Value) = False Then
-                Markup_Grand_Total = FormatAmount2(CDbl(Recordset2.Fields(0).Value) + SumOrZero(Recordset2.Fields(1).Value) + SumOrZero(Recordset2.Fields(2).Value) + SumOrZero(Recordset2.Fields(3).Value) + SumOrZero(Recordset2.Fields(4).Value), 2)
+                Markup_Grand_Total = FormatAmount2(CDbl(Recordset2.Fields(0).Value) + RecalculateBalance.Num(Recordset2.Fields(1).Value) + RecalculateBalance.Num(Recordset2.Fields(2).Value) + RecalculateBalance.Num(Recordset2.Fields(3).Value) + RecalculateBalance.Num(Recordset2.Fields(4).Value), 2)
             End If
         End If
     End Function

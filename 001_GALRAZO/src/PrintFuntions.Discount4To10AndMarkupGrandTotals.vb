@@ -495,7 +495,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' The five level sums are added before formatting. Example: 5, 2.5, 0, 0 and 1.25
                 ' give 8.75.
-                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(1).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(2).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(3).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(4).Value), 2)
             End If
         End If
         Return Retval
@@ -521,7 +521,7 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' Example: level sums of 4 and 1.5 with the other eight at 0 give 5.5, formatted
                 ' to 2 decimals.
-                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(5).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(6).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(7).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(8).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(9).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(1).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(2).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(3).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(4).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(5).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(6).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(7).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(8).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(9).Value), 2)
             End If
         End If
         Return Retval
@@ -546,15 +546,10 @@ Partial Public Class PrintFuntions
             If Not IsDBNull(DatabaseHandles.Recordset2.Fields(0).Value) Then
                 ' The five markup sums are added before formatting. Example: 3, 1.25, 0, 0 and
                 ' 0.75 give 5.00.
-                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(1).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(2).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(3).Value) + SumOrZero(DatabaseHandles.Recordset2.Fields(4).Value), 2)
+                Retval = NumberToWords.FormatAmount(CDbl(DatabaseHandles.Recordset2.Fields(0).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(1).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(2).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(3).Value) + RecalculateBalance.Num(DatabaseHandles.Recordset2.Fields(4).Value), 2)
             End If
         End If
         Return Retval
-    End Function
-
-    Private Function SumOrZero(ByVal Value As Object) As Double
-        If IsDBNull(Value) Then Return 0
-        Return CDbl(Value)
     End Function
 
 End Class
