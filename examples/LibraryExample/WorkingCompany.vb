@@ -210,7 +210,7 @@ Public Module WorkingCompany
         Cmd.ActiveConnection = Connection
         Cmd.CommandText = Sql
         For Each Value As Object In Values
-            Cmd.Parameters.Append(Cmd.CreateParameter("", 0, 1, 0, Value))
+            Cmd.Parameters.Append(Cmd.CreateParameter("", 0, ADODB.ParameterDirectionEnum.adParamInput, 0, Value))
         Next
         Cmd.Execute()
         Connection.Close()
