@@ -576,7 +576,7 @@ Public Class TwoQuotedLinesTests
 End Class
 
 ''' <summary>
-''' MixReport3.7's closing stock by parameter filtered to one material centre (Main Store, where
+''' MixReport3.loadClDetailed22's closing stock by parameter filtered to one material centre (Main Store, where
 ''' every Shirt line is): each row is costed once, at its own closing value, as without the filter.
 ''' </summary>
 Public Class ParameterClosingOfOneCentreCostsEachRowOnce
@@ -602,7 +602,7 @@ Public Class ParameterClosingOfOneCentreCostsEachRowOnce
 End Class
 
 ''' <summary>
-''' MixReport3.3's MRP-wise stock ledger of Kurta: PD/1 of 5-Sep made 4 at MRP 500 costing 1,601.50
+''' MixReport3.loadMRPWiseStockLedger's MRP-wise stock ledger of Kurta: PD/1 of 5-Sep made 4 at MRP 500 costing 1,601.50
 ''' (its MRP line put in as MrpAndParameterCompany.Mrp does), and the balance keeps the paise.
 ''' </summary>
 Public Class MrpLedgerKeepsThePaise
@@ -629,7 +629,7 @@ Public Class MrpLedgerKeepsThePaise
 End Class
 
 ''' <summary>
-''' MixReport3.3's MRP-wise stock ledger of Shirt in every unit with the batch code column on: it
+''' MixReport3.loadMRPWiseStockLedger's MRP-wise stock ledger of Shirt in every unit with the batch code column on: it
 ''' loads P/1, S/1 and MR/1 (their MRP lines carry no batch code).
 ''' </summary>
 Public Class MrpLedgerInEveryUnitWithBatchCodes

@@ -997,7 +997,7 @@ Public Class QualityCheckCompany
     End Sub
 End Class
 
-''' <summary>The quality check reports (AdvInvRepModule.2, .3) on QualityCheckCompany, 15 to 30 June 2024.</summary>
+''' <summary>The quality check reports (AdvInvRepModule.LoadQualityCheckStatus and LoadQualityCheckStatement) on QualityCheckCompany, 15 to 30 June 2024.</summary>
 Public Class QualityCheckTests
     Inherits OutstandingReportBase
     Implements IClassFixture(Of QualityCheckCompany)

@@ -62,7 +62,7 @@ Public Class PendingJobWorkCompany
 End Class
 
 ''' <summary>
-''' The pending job work and finished goods reports of MixReport2 (MixReport2.30 on),
+''' The pending job work and finished goods reports of MixReport2,
 ''' run as a report window runs them. Dates show as the program's users see them (en-IN).
 ''' </summary>
 Public Class PendingJobWorkAndFinishedGoodsTests
@@ -269,7 +269,7 @@ Public Class PendingReportsShowEachOrderAndLoadWithoutIt
 End Class
 
 ''' <summary>
-''' Pending job charges challans with parameters (MixReport2.49) and for sale (MixReport2.50): 6
+''' Pending job charges challans with parameters (MixReport2.loadPendingJobChargesChallansParadet) and for sale (MixReport2.loadPendingJobChargesChallansSaleParadet): 6
 ''' Trouser at 800 ordered on JC-5 and 10 Shirt of another party on JC-6 under the same refcode;
 ''' adjustments of 8 and then 1 leave 2 and then 3 over, still priced at 800.
 ''' </summary>
@@ -367,7 +367,8 @@ Public Class PendingJobWorkCarriesANegativePendingBalance
 End Class
 
 ''' <summary>
-''' The pending finished goods reports (MixReport2.41, 2.42, 2.51, 2.52, 2.55, 2.56, 2.59, 2.60) on
+''' The pending finished goods reports (MixReport2's loadPendingfinishgoods… reports,
+''' out and in, item-wise and party-wise, with and without parameters) on
 ''' job JW-7 (rectype 7) of Ram Traders: 10 Shirt ordered on DN/1 and 5 on SR/1, 4 adjusted on S/2.
 ''' Each order row shows its own voucher (10 and 5, footer 15, not 15 twice and 30); 11 pending.
 ''' </summary>
@@ -399,8 +400,8 @@ End Class
 
 ''' <summary>
 ''' The party-wise pending job work reports on another party's job of the same item and refcode:
-''' JW-4 of Shyam and Sons, 23 Shirt out on SR/1 (MixReport2.58), and JW-5 of Ram Traders, 20
-''' Trouser in on SR/1 (MixReport2.57). JW-1 still shows its own 10 sent and 6 pending, not 33 and
+''' JW-4 of Shyam and Sons, 23 Shirt out on SR/1 (MixReport2.loadPendingJobWorkOutPartywiseParadet), and JW-5 of Ram Traders, 20
+''' Trouser in on SR/1 (MixReport2.loadPendingJobWorkInPartywisedet). JW-1 still shows its own 10 sent and 6 pending, not 33 and
 ''' 29; JW-2 its own 8 received and 5 pending, not 28 and 25.
 ''' </summary>
 Public Class PendingJobWorkPartywiseShowsOnlyItsPartyAndJob
@@ -429,7 +430,8 @@ End Class
 ''' <summary>
 ''' Job JW-5 of Ram Traders (rectype 6): 10 Shirt at 450 on DN/1, which also holds 3 for job JW-6,
 ''' and 4 closed on MR/1; Shyam and Sons has 20 on SR/1 under JW-5. In the party-wise pending
-''' finished goods reports (MixReport2.55, 2.56) the order row shows JW-5's own 10 (not 13) and the
+''' finished goods reports (MixReport2.loadPendingfinishgoodsOutPartywisedet and
+''' loadPendingfinishgoodsPartywisedet) the order row shows JW-5's own 10 (not 13) and the
 ''' closing row 6 pending (not 29), 2,700.00.
 ''' </summary>
 Public Class PendingFinishedGoodsKeepToTheirPartyAndJob
@@ -457,7 +459,8 @@ End Class
 
 ''' <summary>
 ''' From 20-Jun the order of JW-1 (DN/1, 18-Jun) falls outside: the party-wise pending job work
-''' out and finished goods reports (MixReport2.54, 2.55, 2.56) still load MR/1's 4 with prices on,
+''' out and finished goods reports (MixReport2.loadPendingJobWorkOutPartywisedet,
+''' loadPendingfinishgoodsOutPartywisedet and loadPendingfinishgoodsPartywisedet) still load MR/1's 4 with prices on,
 ''' 4 pending over, price and amount left blank.
 ''' </summary>
 Public Class PendingPartywiseReportsLoadWithTheOrderOutsideTheRange
@@ -474,7 +477,7 @@ End Class
 
 ''' <summary>
 ''' Job JW-10 of Ram Traders, Shirt of size L and XL: 10 L out on DN/1 (18-Jun), 6 XL on MR/1
-''' (19-Jun), 4 L back on S/2 (22-Jun). Job work out with parameters (MixReport2.48) for size L
+''' (19-Jun), 4 L back on S/2 (22-Jun). Job work out with parameters (MixReport2.loadPendingJobWorkOutItemwiseParadet) for size L
 ''' shows DN/1 and S/2 only (6 pending), not XL's MR/1.
 ''' </summary>
 Public Class PendingJobWorkOutKeepsItsParameters
@@ -506,7 +509,7 @@ End Class
 
 ''' <summary>
 ''' Challan IC-8 (refcode 17) of Shirt to Shop: 10 at 450 of size L on DN/1, 5 of size M on MR/1,
-''' 4 of size L back on S/2. With size L chosen (MixReport2.47) only the L rows show: 10 ordered,
+''' 4 of size L back on S/2. With size L chosen (MixReport2.loadPendingInternalChallanItemwiseParadet) only the L rows show: 10 ordered,
 ''' 4 adjusted, 6 pending (2,700), not MR/1's M as well.
 ''' </summary>
 Public Class PendingChallansWithParametersKeepToTheChosenOnes
@@ -537,7 +540,7 @@ Public Class PendingChallansWithParametersKeepToTheChosenOnes
 End Class
 
 ''' <summary>
-''' Job work for sale JS-1 (MixReport2.40) from 20-Jun: its order SR/1 of 17-Jun falls outside, so
+''' Job work for sale JS-1 (MixReport2.loadPendingJobChargesChallansSaledet) from 20-Jun: its order SR/1 of 17-Jun falls outside, so
 ''' the ordered total is null; S/2's adjustment of 2 still loads, 2 pending over, with no price.
 ''' </summary>
 Public Class PendingJobChargesChallansForSaleLoadWithoutTheirOrder

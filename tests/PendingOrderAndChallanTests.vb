@@ -1,8 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The pending order and pending challan reports of MixReport2 (files MixReport2.vb to
-''' MixReport2.29.vb, MixReport21*.vb), run as a report window runs them, on MixReportCompany
+''' The pending order and pending challan reports of MixReport2, run as a report window runs them, on MixReportCompany
 ''' (VoucherFixture's June 2024 vouchers, the order lines of SO/1 and PO/1). The
 ''' voucher screens write the reference lines (VchItemRef) these reports read, so they are
 ''' inserted: DN/1 as sale challan (rectype 8) of 2 Shirt at 600, S/1 adjusting 1 of them and 5
@@ -518,8 +517,8 @@ Public Class JobWorkOutOrderRowsTests
 End Class
 
 ''' <summary>
-''' The pending sale challan party-wise reports, with parameters (MixReport2.7) and without
-''' (MixReport2.6), of a challan reference (refcode 41, rectype 8) with two issue lines of Red
+''' The pending sale challan party-wise reports, with parameters (MixReport2.loadSaleChallanPartywiseParadet) and without
+''' (MixReport2.loadSaleChallanPartywisedet), of a challan reference (refcode 41, rectype 8) with two issue lines of Red
 ''' Kurta, DN/1's 4 for 2,000 and S/2's 2 for 1,000, and S/1 taking 1 back for 500: each issue
 ''' row shows its own quantity and amount; the return row shows 1 adjusted, 5 of the 6 pending,
 ''' at the issue price of 500, so the amounts total 3,500.
@@ -558,7 +557,7 @@ Public Class PendingSaleChallanWithParametersShowsEachLine
 End Class
 
 ''' <summary>
-''' Pending indent IN-1 (MixReport21.vb; refcode 28, rectype 10) of 10 Shirt at 450 after PO/1 of
+''' Pending indent IN-1 (MixReport2.loadSaleOrderItemWiseDet.vb; refcode 28, rectype 10) of 10 Shirt at 450 after PO/1 of
 ''' 20-Jun took 2 more besides MR/1's 4: each adjustment row shows its own voucher's quantity,
 ''' 4 and then 2, and the pending falls from 10 to 6 and then 4, not by both vouchers' 6 twice.
 ''' In the single units and in every unit alike.
@@ -587,7 +586,7 @@ Public Class PendingIndentAdjustedInTwoVouchersShowsEachVoucher
 End Class
 
 ''' <summary>
-''' Pending production order PD-1 (MixReport21Part5.vb; refcode 24, rectype 39) of 10 Shirt in the
+''' Pending production order PD-1 (MixReport2.loadPendingIndentReportPrdOrdParadet.vb; refcode 24, rectype 39) of 10 Shirt in the
 ''' main unit alone (filter 4): 10 ordered, MR/1's 4 adjusted, 6 pending, with their totals.
 ''' </summary>
 Public Class PendingProductionOrderInOneUnitShowsItsQuantities

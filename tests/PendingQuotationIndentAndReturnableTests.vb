@@ -539,9 +539,9 @@ Public Class PendingQuotationIndentAndReturnableTests
 End Class
 
 ''' <summary>
-''' Pending job work out of finished goods (MixReport2.62, its reference lines in VchItemRef under
+''' Pending job work out of finished goods (MixReport2.loadPendingJobWorkOutPartywiseOrderdet, its reference lines in VchItemRef under
 ''' rectype 20): JW/1 sends Shyam and Sons 10 Shirt worth 4,500 (refcode 31), MR/5 brings 4 back, so 6
-''' stay pending (2,700). And job work in with parameters (MixReport2.61) over a period that starts
+''' stay pending (2,700). And job work in with parameters (MixReport2.loadPendingJobWorkInPartywiseParadet) over a period that starts
 ''' after JI/2 was taken in: DN/9's return of 2 shows with no ordered total, so no price or amount.
 ''' </summary>
 Public Class PendingJobWorkOutOfFinishedGoodsLoads
@@ -571,7 +571,8 @@ Public Class PendingJobWorkOutOfFinishedGoodsLoads
 End Class
 
 ''' <summary>
-''' The party-wise pending purchase order reports (MixReport2.72, and 2.75 with parameters) on PO/1's
+''' The party-wise pending purchase order reports (MixReport2.loadPurcOrdersPartyWiseDet, and
+''' loadPurcOrdersPartyParaWisedet with parameters) on PO/1's
 ''' Shirt line (refcode 3, rectype 18: 20 ordered at 450, MR/1 received 3) after P/2 of 24-Jun
 ''' received 2 and 1 more in two lines: each line shows its own quantity, not the voucher's 3 twice,
 ''' so 15 (6,750) and then 14 (6,300) stay pending, and 6 in all are adjusted.
@@ -601,7 +602,7 @@ Public Class PendingOrdersAdjustedInSeveralLines
 End Class
 
 ''' <summary>
-''' The pending order reports MixReport2.71 to 2.77 in every unit ("All", as the report window
+''' The pending order reports MixReport2.loadPurcOrdersItemWiseOpendet to loadSaleOrdersPartyWiseOpenDet in every unit ("All", as the report window
 ''' hands it over) over 1 to 19 June, which holds MR/1's and DN/1's adjustments but not PO/1 and SO/1
 ''' of 20-Jun themselves: each loads the every-unit columns and the adjustment row.
 ''' </summary>
@@ -671,7 +672,7 @@ Public Class PendingJobWorkOrderParametersLoadFromTheOrders
 End Class
 
 ''' <summary>
-''' The quotation reports MixReport2.78 to 2.84 on PQ/1 (10 Shirt quoted at 440, PO/1 took 4, 6 pending,
+''' The quotation reports MixReport2.loadPurcQuotationdet to loadPurcQuotationParadet on PQ/1 (10 Shirt quoted at 440, PO/1 took 4, 6 pending,
 ''' 2,640) and SQ/1 (5 Shirt at 600, SO/1 took 2): in every unit the adjustment row's pending amount
 ''' stands under Amount; over a period that starts after the quotation, its adjustment still loads;
 ''' in the alternate unit, which Shirt lacks, the footer keeps the quoted amount; and a parameter
@@ -728,7 +729,8 @@ Public Class QuotationAdjustmentsLoadInEveryUnit
 End Class
 
 ''' <summary>
-''' The pending returnable lists with parameters (MixReport2.88 rent out, 2.90 taken in to give back)
+''' The pending returnable lists with parameters (MixReport2.loadReturnableRentOut rent out,
+''' loadReturnableMaterialRcvdt taken in to give back)
 ''' in every unit and, with alternate and sub units on, in both units, as the report window hands
 ''' them over, on QuotationAndReturnableCompany (Garments' parameter setting as the setup screens write it): DN/7
 ''' rents out 2 Trouser for 2,000, 1 still out; MR/6 takes in 6 Shirt for 2,700, 4 still held.
@@ -778,7 +780,7 @@ Public Class ReturnableListsWithParametersShowPriceAndAmountInEveryUnit
 End Class
 
 ''' <summary>
-''' The pending rent out list without parameters (MixReport2.88) over ordered totals past 1,000: DN/7
+''' The pending rent out list without parameters (MixReport2.loadReturnableRentOut) over ordered totals past 1,000: DN/7
 ''' rents out Ram Traders 2 Trouser (refcode 16), and on two more references 1,200 and 300 (refcodes
 ''' 40 and 41, no returns): the ordered footer is 2 + 1,200 + 300 = 1,502.
 ''' </summary>
@@ -807,7 +809,7 @@ Public Class RentOutOrderedTotalPastAThousand
 End Class
 
 ''' <summary>
-''' The indent-wise statement to purchase (MixReport2.96) of IN/1's line to purchase (refcode 10,
+''' The indent-wise statement to purchase (MixReport2.loadIndentwiseStatementReportPurReqdet) of IN/1's line to purchase (refcode 10,
 ''' rectype 38: 6 Shirt for 2,700, PO/1 ordered 2) after P/2 of 24-Jun ordered 1 more: each
 ''' adjustment row shows its own voucher's quantity and amount at the indent's 450 (2 for 900, 1
 ''' for 450), not both vouchers' 3 for 1,350 twice, so 3 are adjusted and 4,050 is the amount.

@@ -1,7 +1,7 @@
 Imports GALRAZO
 
 ''' <summary>
-''' The print field functions of PrintFuntions.84 to .166, called as a voucher's print layout calls
+''' The print field functions of PrintFuntions' later pieces (Param_Continuous_Row_Wise on), called as a voucher's print layout calls
 ''' them (voucher code, line), on PrintedVoucherCompany's vouchers. Figures follow from VoucherFixture.
 ''' </summary>
 Public Class PrintFieldDetailTests
@@ -288,7 +288,7 @@ Public Class PrintFieldDetailTests
 End Class
 
 ''' <summary>
-''' Print fields of PrintFuntions .101 to .151 on rows a voucher's print meets as another program
+''' Print fields of PrintFuntions on rows a voucher's print meets as another program
 ''' stores them (empty columns, Windows line breaks, several references, no job or finished goods,
 ''' a table heading that names no parameter), on a company of their own.
 ''' </summary>
